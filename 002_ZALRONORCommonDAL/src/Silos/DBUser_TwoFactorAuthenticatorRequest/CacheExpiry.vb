@@ -1,0 +1,108 @@
+Imports ZALRONOR.Common.DAL.Helpers
+Imports ZALRONOR.Common.Helpers
+
+Namespace Silos.DBUser_TwoFactorAuthenticatorRequest
+
+    ''' <summary>
+    ''' Clears the cached lists that a process procedure's changes could leave stale. The lists
+    ''' cover clients, contact logs, jobs, stock, products, production, purchase orders, quotes,
+    ''' timesheets, users, permissions, configuration and schedules.
+    ''' </summary>
+    Public Class CacheExpiry
+
+        ''' <summary>
+        ''' Every Clear empties its whole list, not just the entries for the changed record. The
+        ''' calls run in sequence with no handling, so an exception from one leaves all later lists
+        ''' as they were. This method is Shared and acts on the global RENNONOR.DataLayer, so every user
+        ''' of that data layer loses these caches.
+        ''' </summary>
+        Public Shared Sub ExpireProcessRelatedCache()
+            RENNONOR.DataLayer.Client.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.Client_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.CommType_ByPurchaseOrder.CacheItemList.Clear()
+            RENNONOR.DataLayer.ContactLog.CacheItemList.Clear()
+            RENNONOR.DataLayer.ContactLog_ActionCount.CacheItemList.Clear()
+            ' Set among the contact log action clears so the menu count is flagged for refresh
+            ' whenever the action count cache is emptied.
+            RENNONOR.IsRefreshMenuCount = True
+            RENNONOR.DataLayer.ContactLog_ActionList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Job.CacheItemList.Clear()
+            RENNONOR.DataLayer.Job_ByPurchaseOrder.CacheItemList.Clear()
+            RENNONOR.DataLayer.Job_CostSummary.CacheItemList.Clear()
+            RENNONOR.DataLayer.Job_Editor.CacheItemList.Clear()
+            RENNONOR.DataLayer.Job_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.Job_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.JobProduct.CacheItemList.Clear()
+            RENNONOR.DataLayer.JobProduct_StockRequiredList.CacheItemList.Clear()
+            RENNONOR.DataLayer.JobProduct_Total.CacheItemList.Clear()
+            RENNONOR.DataLayer.JobProductItem.CacheItemList.Clear()
+            RENNONOR.DataLayer.Movement.CacheItemList.Clear()
+            RENNONOR.DataLayer.Movement_CurrentStockReq.CacheItemList.Clear()
+            RENNONOR.DataLayer.Product.CacheItemList.Clear()
+            RENNONOR.DataLayer.Product_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.Product_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProductionList.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProductionList_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProductionListItem.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProductionListItem_ReturnToStock.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProductOption.CacheItemList.Clear()
+            RENNONOR.DataLayer.ProductSelectionItem.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrder_RecipientList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderCreditLine.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_Analysis.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_Delivery.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_GridList.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.PurchaseOrderLine_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.Quote.CacheItemList.Clear()
+            RENNONOR.DataLayer.Quote_Editor.CacheItemList.Clear()
+            RENNONOR.DataLayer.Quote_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.Quote_Report.CacheItemList.Clear()
+            RENNONOR.DataLayer.Quote_Search.CacheItemList.Clear()
+            RENNONOR.DataLayer.StockAllocation_Available.CacheItemList.Clear()
+            RENNONOR.DataLayer.StockAllocation_Available_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.StockTake.CacheItemList.Clear()
+            RENNONOR.DataLayer.StockTake_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.StocktakeItem.CacheItemList.Clear()
+            RENNONOR.DataLayer.StocktakeItem_Totals.CacheItemList.Clear()
+            RENNONOR.DataLayer.SupplierProduct.CacheItemList.Clear()
+            RENNONOR.DataLayer.SupplierProduct_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Timesheet.CacheItemList.Clear()
+            ' User, permission and two-factor caches are cleared so a user's changed status is not
+            ' read from a stale list.
+            RENNONOR.DataLayer.DBUser.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUser_IsAllPasswordResetEmailPending.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUser_IsTwoFactorAuthenticatorEmailPending.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUser_IsVerifyEmailPending.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUser_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUser_SimpleList.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUser_SQLServerList.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUserPermission.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.Permissions.CacheItemList.Clear()
+            RENNONOR.DataLayer.Permissions_Web.CacheItemList.Clear()
+            RENNONOR.DataLayer.SQLUser_Invalid.CacheItemList.Clear()
+            RENNONOR.DataLayer.SQLUser_Missing.CacheItemList.Clear()
+            RENNONOR.DataLayer.TwoFactorDevice.CacheItemList.Clear()
+            RENNONOR.DataLayer.UnauthorisedSession.CacheItemList.Clear()
+            ' Configuration, scheduler and website action lists are cleared as well, so no cached
+            ' list in this set outlives the change.
+            RENNONOR.DataLayer.Config.CacheItemList.Clear()
+            RENNONOR.DataLayer.Config_SMSAlertRecipientList.CacheItemList.Clear()
+            RENNONOR.DataLayer.Config_UpdateScript.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBSchedule.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBScheduleJob.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBScheduler_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.ErrorLog_SQLTimeoutAlertText.CacheItemList.Clear()
+            RENNONOR.DataLayer.WebsiteAction.CacheItemList.Clear()
+        End Sub
+
+    End Class
+
+End Namespace

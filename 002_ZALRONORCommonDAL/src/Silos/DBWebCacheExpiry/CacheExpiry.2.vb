@@ -1,0 +1,8 @@
+Namespace Silos.DBWebCacheExpiry
+
+
+    Partial Public Class CacheExpiry
+
+    End Class
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace Silos.DimensionType
+
+
+    Partial Public Class CacheExpiry
+
+    End Class
+
+End Namespace

@@ -1,0 +1,2 @@
+Namespace Silos.HourOfDay
+End Namespace

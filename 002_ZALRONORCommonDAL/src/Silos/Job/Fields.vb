@@ -1,0 +1,74 @@
+Namespace Silos.Job
+''' <summary>
+''' Each field holds its own name as an upper-case column name string.
+''' </summary>
+Public Module Fields
+#Region "Field Names"
+         ''' <summary>
+         ''' These are public module variables rather than constants, so any code can reassign them.
+         ''' When adding a column, keep the field name and its value identical.
+         ''' </summary>
+         Public ADDEDDATETIME As String = "ADDEDDATETIME"
+Public ADDITIONALNOTES As String = "ADDITIONALNOTES"
+Public BUILDTYPEID As String = "BUILDTYPEID"
+Public BUILDTYPENAME As String = "BUILDTYPENAME"
+Public CABTYPEID As String = "CABTYPEID"
+Public CHASSISCOLOUR As String = "CHASSISCOLOUR"
+Public CHASSISNO As String = "CHASSISNO"
+Public CLIENTCONTACTID As String = "CLIENTCONTACTID"
+Public CLIENTID As String = "CLIENTID"
+Public CLIENTNAME As String = "CLIENTNAME"
+Public COMPLETIONDATE As String = "COMPLETIONDATE"
+Public ENDCLIENTID As String = "ENDCLIENTID"
+Public ENDCLIENTNAME As String = "ENDCLIENTNAME"
+Public FILELOCATION As String = "FILELOCATION"
+Public GVW As String = "GVW"
+Public HEIGHTDIMENSIONTYPEID As String = "HEIGHTDIMENSIONTYPEID"
+Public ISCANCELLED As String = "ISCANCELLED"
+Public ISCOMPLETE As String = "ISCOMPLETE"
+Public ISNEXTJOBBATCH As String = "ISNEXTJOBBATCH"
+Public ISNOTCOMPLETE As String = "ISNOTCOMPLETE"
+Public ISREADYTOPURCHASE As String = "ISREADYTOPURCHASE"
+Public ISVEHICLEONSITE As String = "ISVEHICLEONSITE"
+Public JOBBYUID As String = "JOBBYUID"
+Public JOBFULLNAME As String = "JOBFULLNAME"
+Public JOBID As String = "JOBID"
+Public JOBITEMCOUNT As String = "JOBITEMCOUNT"
+Public JOBNO As String = "JOBNO"
+Public JOBOPTIONCOUNT As String = "JOBOPTIONCOUNT"
+Public JOBPRICE As String = "JOBPRICE"
+Public JOBSTATUSNAME As String = "JOBSTATUSNAME"
+Public LENGTHDIMENSIONTYPEID As String = "LENGTHDIMENSIONTYPEID"
+Public MANUFACTURERID As String = "MANUFACTURERID"
+Public MANUFACTURERNAME As String = "MANUFACTURERNAME"
+Public NOOFAXLES As String = "NOOFAXLES"
+Public NOTES As String = "NOTES"
+Public POREF As String = "POREF"
+Public PRODUCTIONYEAR As String = "PRODUCTIONYEAR"
+Public QUOTEID As String = "QUOTEID"
+Public QUOTENOTEXT As String = "QUOTENOTEXT"
+Public QUOTEPRICE As String = "QUOTEPRICE"
+Public STARTDATE As String = "STARTDATE"
+Public TARGETCOMPLETIONDATE As String = "TARGETCOMPLETIONDATE"
+Public TOTALOPTIONPRICEEXCVAT As String = "TOTALOPTIONPRICEEXCVAT"
+Public TRAFFICLIGHTID As String = "TRAFFICLIGHTID"
+Public VEHICLEHEIGHT As String = "VEHICLEHEIGHT"
+Public VEHICLEHEIGHTTEXT As String = "VEHICLEHEIGHTTEXT"
+Public VEHICLELENGTH As String = "VEHICLELENGTH"
+Public VEHICLELENGTHTEXT As String = "VEHICLELENGTHTEXT"
+Public VEHICLEMODELID As String = "VEHICLEMODELID"
+Public VEHICLEMODELNAME As String = "VEHICLEMODELNAME"
+Public VEHICLEWIDTH As String = "VEHICLEWIDTH"
+Public VEHICLEWIDTHTEXT As String = "VEHICLEWIDTHTEXT"
+Public WIDTHDIMENSIONTYPEID As String = "WIDTHDIMENSIONTYPEID"
+
+'Job_List
+Public ADDEDBYUSERDISPLAYNAME As String = "ADDEDBYUSERDISPLAYNAME"
+
+'ProductionList_Report
+Public OPENPRODUCTIONLISTID As String = "OPENPRODUCTIONLISTID"
+Public OPENPRODUCTIONLISTTYPEID As String = "OPENPRODUCTIONLISTTYPEID"
+
+#End Region
+End Module
+End Namespace

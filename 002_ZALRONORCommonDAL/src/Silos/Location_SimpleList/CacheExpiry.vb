@@ -1,0 +1,8 @@
+Namespace Silos.Location_SimpleList
+  ''' <summary>
+  ''' Has no members; expiry is read from each item's ExpiryDateTime.
+  ''' </summary>
+  Public Class CacheExpiry
+
+  End Class
+End Namespace

@@ -1,0 +1,12 @@
+Imports System.Xml.Serialization
+
+Namespace Silos.PurchaseOrderLine_GridList
+  ''' <summary>
+  ''' Empty class: it declares no members and holds no state.
+  ''' </summary>
+  Public Class CacheExpiry
+
+
+  End Class
+
+End Namespace

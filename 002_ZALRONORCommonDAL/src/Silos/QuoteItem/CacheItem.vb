@@ -1,0 +1,45 @@
+Imports ZALRONOR.Common.DAL.Helpers
+
+Namespace Silos.QuoteItem
+
+''' <summary>
+''' One cached Get result, keyed by QuoteID.
+''' </summary>
+Public Class CacheItem
+    Inherits Framework.CacheItem
+
+    Public Property QuoteID As Integer?
+
+    ''' <summary>
+    ''' Builds new SqlParameter objects on every read, so each command gets parameters no other
+    ''' collection owns.
+    ''' </summary>
+    Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
+        Get
+            Dim ret As New List(Of SqlClient.SqlParameter)
+            ret.Add(ParameterHelper.CreateParameter("QuoteID", SqlDbType.Int, ParameterDirection.Input, QuoteID))
+            Return ret
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The same parameters as SQLParameters, in a separate list.
+    ''' </summary>
+    Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
+        Get
+            Dim ret As New List(Of SqlClient.SqlParameter)
+            ret.AddRange(SQLParameters)
+            Return ret
+        End Get
+    End Property
+
+    Public Sub New()
+    End Sub
+
+    Public Sub New(ByVal QuoteID As Integer?)
+        Me.QuoteID = QuoteID
+    End Sub
+
+End Class
+
+End Namespace

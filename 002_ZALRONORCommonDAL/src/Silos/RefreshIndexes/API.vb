@@ -1,0 +1,121 @@
+Imports ZALRONOR.Common.DAL.Framework
+
+Namespace Silos.RefreshIndexes
+
+Public Class API
+
+#Region "Constructor & Private Members"
+
+  ''' <param name="appDbCredentials">The IAppDALProcessor will instantiate this with the stored LogDBCredentials.</param>
+  Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+    _appDbCredentials = appDbCredentials
+  End Sub
+  Private ReadOnly _appDbCredentials As AppDBCredentials
+
+  Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+  Friend Property CacheName As String = "RefreshIndexes"
+
+  Default ReadOnly Property CacheExists(ByVal id As Long) As Boolean
+    Get
+      Return Me.CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
+    End Get
+  End Property
+
+#End Region
+
+
+  ''' <summary>
+  ''' Runs usp_Admin_ProcessRefreshIndexes with no parameters. Failures inside the inner Try are
+  ''' recorded through Finalise, not thrown. Server info messages end up in Information.
+  ''' </summary>
+  Public Function Execute() As ProcResult
+    Dim result As ProcResult
+    Dim mParameters As New List(Of SqlClient.SqlParameter)
+    Dim pErrorMessage As String = Nothing
+
+    Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+    Try
+
+      Dim mProcResult As New ProcResult
+      With mProcResult
+        .ProcName = "usp_Admin_ProcessRefreshIndexes"
+        .RootName = "RefreshIndexes"
+        .Parameters = mParameters
+        .ProcType = Constants.Enums.ProcType.PROCESS
+        .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+      End With
+      result = mProcResult
+
+      Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+      Dim connection As New Connection
+      Dim cmd As New SqlClient.SqlCommand
+      Dim msStart As Long = DateTime.Now.Ticks
+
+      Try
+        'open the connection
+        connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
+
+        With cmd
+          .Connection = connection.Conn
+          .CommandType = System.Data.CommandType.StoredProcedure
+          .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(10042)
+          .CommandText = mProcResult.ProcName
+          .Parameters.AddRange(mParameters.ToArray)
+        End With
+
+        ' Must exist before the handler is attached, because Proc_InfoMessage appends to it.
+        _infoMessage = New Text.StringBuilder
+        ' The handler goes on the connection, not the command. It is removed in Finally before the
+        ' connection closes.
+        AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+        cmd.ExecuteNonQuery()
+
+        mProcResult.Finalise(pErrorMessage, msStart)
+
+      Catch ex As SqlClient.SqlException
+
+        mProcResult.Finalise(pErrorMessage, msStart, , , ex)
+
+      Catch ex As Exception
+
+        mProcResult.Finalise(pErrorMessage, msStart, , ex)
+
+      Finally
+        result.Information = _infoMessage
+        ' Connection stays Nothing when OpenConn throws before it is assigned, and RemoveHandler
+        ' on Nothing would throw.
+        If Not cmd.Connection Is Nothing Then
+          RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+        End If
+
+        ' This runs whether the proc succeeded or failed.
+        CacheExpiry.ExpireProcessRelatedCache()
+        connection?.CloseConn()
+        connection.Dispose()
+
+      End Try
+
+      Return result
+
+    Finally
+      Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+    End Try
+
+  End Function
+
+  Private Sub Proc_InfoMessage(ByVal sender As Object, ByVal e As SqlClient.SqlInfoMessageEventArgs)
+    _infoMessage.AppendLine(e.Message)
+  End Sub
+
+  ''' <summary>
+  ''' One builder per instance, so overlapping Execute calls on the same API would mix their
+  ''' messages.
+  ''' </summary>
+  Private _infoMessage As Text.StringBuilder
+
+End Class
+
+End Namespace

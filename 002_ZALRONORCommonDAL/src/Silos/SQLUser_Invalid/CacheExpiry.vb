@@ -1,0 +1,10 @@
+Namespace Silos.SQLUser_Invalid
+
+    ''' <summary>
+    ''' Declares no members; this silo's cache is expired inside API.Get.
+    ''' </summary>
+    Public Class CacheExpiry
+
+    End Class
+
+End Namespace

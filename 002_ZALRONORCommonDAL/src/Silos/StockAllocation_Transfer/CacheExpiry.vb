@@ -1,0 +1,57 @@
+Imports ZALRONOR.Common.DAL.Helpers
+Imports ZALRONOR.Common.Helpers
+
+Namespace Silos.StockAllocation_Transfer
+''' <summary>
+''' The caches cleared after usp_ProcessStockAllocation_Transfer runs. The list matches the one in
+''' the StockAllocation_StockRequired silo.
+''' </summary>
+Public Class CacheExpiry
+
+    ''' <summary>
+    ''' Called from the Finally block of API.Execute, so it runs even when the transfer fails. Each
+    ''' list is emptied whole rather than by id. Cached jobs, purchase orders, movements, production
+    ''' lists, stock allocations and timesheets are then fetched again on next use. A new cache
+    ''' holding data this procedure changes must be added here.
+    ''' </summary>
+    Public Shared Sub ExpireProcessRelatedCache()
+        RENNONOR.DataLayer.CommType_ByPurchaseOrder.CacheItemList.Clear()
+        RENNONOR.DataLayer.Job.CacheItemList.Clear()
+        RENNONOR.DataLayer.Job_ByPurchaseOrder.CacheItemList.Clear()
+        RENNONOR.DataLayer.Job_Cost.CacheItemList.Clear()
+        RENNONOR.DataLayer.Job_CostSummary.CacheItemList.Clear()
+        RENNONOR.DataLayer.Job_Editor.CacheItemList.Clear()
+        RENNONOR.DataLayer.Job_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.Job_SimpleList.CacheItemList.Clear()
+        RENNONOR.DataLayer.JobProduct.CacheItemList.Clear()
+        RENNONOR.DataLayer.JobProduct_Required.CacheItemList.Clear()
+        RENNONOR.DataLayer.JobProduct_StockRequiredList.CacheItemList.Clear()
+        RENNONOR.DataLayer.JobProduct_Total.CacheItemList.Clear()
+        RENNONOR.DataLayer.JobProductItem.CacheItemList.Clear()
+        RENNONOR.DataLayer.Movement.CacheItemList.Clear()
+        RENNONOR.DataLayer.Movement_CurrentStockReq.CacheItemList.Clear()
+        RENNONOR.DataLayer.Movement_CurrentTotalStock.CacheItemList.Clear()
+        RENNONOR.DataLayer.ProductionList.CacheItemList.Clear()
+        RENNONOR.DataLayer.ProductionList_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.ProductionListItem.CacheItemList.Clear()
+        RENNONOR.DataLayer.ProductionListItem_ReturnToStock.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_ByJob.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrder_RecipientList.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrderCreditLine.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrderLine.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrderLine_Analysis.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrderLine_Delivery.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrderLine_GridList.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrderLine_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.PurchaseOrderLine_Search.CacheItemList.Clear()
+        RENNONOR.DataLayer.StockAllocation.CacheItemList.Clear()
+        RENNONOR.DataLayer.StockAllocation_Available.CacheItemList.Clear()
+        RENNONOR.DataLayer.StockAllocation_Available_List.CacheItemList.Clear()
+        RENNONOR.DataLayer.Timesheet.CacheItemList.Clear()
+    End Sub
+
+End Class
+End Namespace

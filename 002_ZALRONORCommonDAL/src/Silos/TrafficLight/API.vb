@@ -1,0 +1,122 @@
+Imports System.Data.SqlClient
+Imports ZALRONOR.Common.DAL.Framework
+Namespace Silos.TrafficLight
+    Public Class API
+        Private ReadOnly _appDbCredentials As AppDBCredentials
+
+        Friend Property CacheItemList As New Concurrent.BlockingCollection(Of CacheItem)
+        Friend Property CacheName As String = "TrafficLight"
+
+        Default Public ReadOnly Property CacheExists(id As Int64) As Boolean
+            Get
+                Return CacheItemList.
+                    Where(Function(item) item.CacheItemID = id).
+                    Count = 1
+            End Get
+        End Property
+
+        Public Sub New(ByVal appDbCredentials As AppDBCredentials)
+            _appDbCredentials = appDbCredentials
+        End Sub
+
+        Public Function [Get](Optional TrafficLightID As Int32? = Nothing) As CacheItem
+            Dim cacheItem As New CacheItem
+
+            Dim notUsed As String = Nothing
+
+            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+
+            Try
+                For Each expiredItem As CacheItem In
+                    CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+                    CacheItemList.TryTake(expiredItem)
+
+                Next
+
+                For Each latestItem As CacheItem In
+                    CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
+
+                    cacheItem = latestItem
+                    Exit For
+                Next
+
+                If cacheItem.MasterData Is Nothing Then
+
+                    cacheItem.CacheItemID = DateTime.Now.Ticks
+                    cacheItem.ProcName = "usp_System_GetTrafficLight"
+                    cacheItem.RootName = "TrafficLight"
+                    cacheItem.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                    cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(9985)
+                    cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9985)
+                    cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(9985)
+                    Dim dataConnection As New Connection
+                    Dim sqlCommand As SqlCommand
+                    Dim dataAdapter As New SqlDataAdapter
+                    Dim dataTable As New DataTable
+                    Dim startTicks As Int64 = DateTime.Now.Ticks
+
+                    cacheItem.Parameters = cacheItem.SQLParameters
+
+                    Try
+                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+
+                        dataConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
+
+                        sqlCommand = New SqlCommand With {
+                            .Connection = dataConnection.Conn,
+                            .CommandType = CommandType.StoredProcedure,
+                            .CommandTimeout = cacheItem.QueryTimeout,
+                            .CommandText = cacheItem.ProcName
+                            }
+
+                        sqlCommand.Parameters.AddRange(cacheItem.SQLParameters.ToArray())
+
+                        dataAdapter.SelectCommand = sqlCommand
+
+                        dataTable.BeginLoadData()
+
+                        dataAdapter.Fill(dataTable)
+
+                        dataTable.EndLoadData()
+
+                        Dim fetchSize As Integer = dataTable.Rows.Count
+
+                        If fetchSize > cacheItem.MaxRows Then
+                            cacheItem.IsMaxRows = True
+
+                            dataTable = dataTable.AsEnumerable.Take(cacheItem.MaxRows.Value).CopyToDataTable
+                        End If
+
+                        cacheItem.MasterData = dataTable
+
+                        CacheItemList.Add(cacheItem)
+
+                        cacheItem.Finalise(notUsed, startTicks, Nothing, Nothing, Nothing)
+
+                    Catch sqlException As SqlException
+                        cacheItem.Finalise(notUsed, startTicks, Nothing, Nothing, sqlException)
+                    Catch exception As Exception
+                        cacheItem.Finalise(notUsed, startTicks, Nothing, exception, Nothing)
+                    Finally
+                        If dataConnection IsNot Nothing Then dataConnection.CloseConn()
+                        dataConnection.Dispose()
+                        dataAdapter.Dispose()
+                    End Try
+
+                    If Not cacheItem.Success Then
+                        Return cacheItem
+                    End If
+                End If
+
+                If cacheItem.IsMaxRows Then
+                    Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+                End If
+
+                Return cacheItem.ApplyLinq(TrafficLightID)
+
+            Finally
+                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            End Try
+        End Function
+    End Class
+End Namespace

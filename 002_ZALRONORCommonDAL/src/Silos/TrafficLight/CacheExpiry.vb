@@ -1,0 +1,5 @@
+Namespace Silos.TrafficLight
+    Public Class CacheExpiry
+
+    End Class
+End Namespace

@@ -1,0 +1,10 @@
+Namespace Silos.TwoFactorType
+
+    ''' <summary>
+    ''' Declares no members.
+    ''' </summary>
+    Public Class CacheExpiry
+
+    End Class
+
+End Namespace

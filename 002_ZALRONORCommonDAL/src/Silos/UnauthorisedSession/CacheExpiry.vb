@@ -1,0 +1,5 @@
+Namespace Silos.UnauthorisedSession
+    Public Class CacheExpiry
+
+    End Class
+End Namespace

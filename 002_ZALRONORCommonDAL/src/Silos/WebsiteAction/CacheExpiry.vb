@@ -1,0 +1,8 @@
+Namespace Silos.WebsiteAction
+''' <summary>
+''' Declares no members.
+''' </summary>
+Public Class CacheExpiry
+
+End Class
+End Namespace

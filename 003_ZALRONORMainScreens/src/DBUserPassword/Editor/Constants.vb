@@ -1,0 +1,17 @@
+Option Explicit On
+Option Strict On
+
+Namespace DBUserPassword.Editor
+  ''' <summary>
+  ''' Tab keys for the DBUserPassword editor, which defines only one tab.
+  ''' </summary>
+  Friend Module Constants
+
+#Region "Tab Constants"
+
+    Friend Const TAB_MAIN = "Main"
+
+#End Region
+
+  End Module
+End Namespace

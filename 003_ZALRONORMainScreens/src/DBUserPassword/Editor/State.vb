@@ -1,0 +1,14 @@
+Namespace DBUserPassword.Editor
+''' <summary>
+''' Add and Edit are fixed when the structure is constructed and cannot be changed afterwards.
+''' </summary>
+Public Structure State
+    Public ReadOnly Property Add As Boolean
+    Public ReadOnly Property Edit As Boolean
+
+    Public Sub New(Add As Boolean, Edit As Boolean)
+        _Add = Add
+        _Edit = Edit
+    End Sub
+End Structure
+End Namespace

@@ -1,0 +1,23 @@
+Namespace EndClient.List
+Public Class Controller
+    ''' <summary>
+    ''' Wires grid and button events to BusinessLogic. Each construction adds every handler again,
+    ''' so Configuration creates only one.
+    ''' </summary>
+    Public Sub New(config As Configuration)
+        With config
+            AddHandler .Fields.GridSaveButton.Click, AddressOf .BusinessLogic.GridSaveButton_Click
+            AddHandler .Fields.GridCancelButton.Click, AddressOf .BusinessLogic.CancelButton_Click
+            AddHandler .Fields.Grid.ButtonClick, AddressOf .BusinessLogic.Grid_ButtonClick
+            AddHandler .Fields.Grid.GridChanged, AddressOf .BusinessLogic.Grid_GridChanged
+
+            AddHandler .Fields.Grid.Leave, AddressOf .BusinessLogic.Grid_Leave
+            AddHandler .Fields.Grid.RowClick, AddressOf .BusinessLogic.Grid_RowClick
+
+        End With
+
+    End Sub
+
+
+End Class
+End Namespace

@@ -1,0 +1,44 @@
+Option Explicit On
+Option Strict On
+
+Namespace Job.List
+  ''' <summary>
+  ''' Keys for the job list screen, which has Grid and Report tabs.
+  ''' </summary>
+  Friend Module Constants
+
+#Region "View Data"
+
+    Friend Const FILTER_DATA = "FILTER_DATA"
+
+#End Region
+
+#Region "Tab Constants"
+
+    Friend Const TAB_GRID = "Grid"
+    Friend Const TAB_REPORT = "Report"
+
+#End Region
+
+#Region "Control Constants"
+
+    ''' <summary>
+    ''' Shares the value "Grid" with TAB_GRID, but this key names the control.
+    ''' </summary>
+    Friend Const GRID = "Grid"
+
+    ' Header Buttons
+    Friend Const ADDJOBBUTTON = "ADDJOBBUTTON"
+
+    ' Grid
+
+    Friend Const GRID_VIEWJOBPRODUCTBUTTON = "GRID_VIEWJOBPRODUCTBUTTON"
+    ''' <summary>
+    ''' Both grid buttons carry the GRID_ prefix for the grid control.
+    ''' </summary>
+    Friend Const GRID_EDITJOBBUTTON = "GRID_EDITJOBBUTTON"
+
+#End Region
+
+  End Module
+End Namespace

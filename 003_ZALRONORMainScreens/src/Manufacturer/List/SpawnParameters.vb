@@ -1,0 +1,13 @@
+Imports RalnoRo.WinForms.Interfaces
+
+Namespace Manufacturer.List
+    Public Class SpawnParameters
+        Implements ISpawnParameters
+
+        ''' <summary>
+        ''' Starts False, and nothing in this class sets it.
+        ''' </summary>
+        Public Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
+
+    End Class
+End Namespace

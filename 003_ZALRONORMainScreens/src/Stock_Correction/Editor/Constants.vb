@@ -1,0 +1,10 @@
+Namespace Stock_Correction.Editor
+''' <summary>
+''' GRID_EDITSTOCK_CORRECTIONBUTTON on Stock_Manage.List carries this screen's name in upper case.
+''' </summary>
+Module Constants
+
+    Public Const TAB_MAIN As String = "Main"
+
+End Module
+End Namespace

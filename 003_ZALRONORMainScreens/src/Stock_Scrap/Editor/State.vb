@@ -1,0 +1,14 @@
+Namespace Stock_Scrap.Editor
+''' <summary>
+''' Add when no current stock record exists, Edit otherwise.
+''' </summary>
+Public Structure State
+    Public ReadOnly Property Add As Boolean
+    Public ReadOnly Property Edit As Boolean
+
+    Public Sub New(ByVal Add As Boolean, ByVal Edit As Boolean)
+        _Add = Add
+        _Edit = Edit
+    End Sub
+End Structure
+End Namespace
