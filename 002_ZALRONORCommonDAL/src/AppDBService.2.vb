@@ -100,9 +100,9 @@ Partial Public Class AppDBService
       Return defaultQueryTimeout
     End If
 
-    Dim dataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
+    Dim dataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
     ' Gives 30 when there is no matching row or the column is null.
-    Dim queryTimeout As Nullable(Of Int32) = If(dataRow Is Nothing, Nothing, dataRow.Field(Of Int32?)(DBProcData.Fields.QUERYTIMEOUT))
+    Dim queryTimeout As Nullable(Of Int32) = If(dataRow Is Nothing, Nothing, dataRow.Field(Of Int32?)(Silos.DBProcData.Fields.QUERYTIMEOUT))
 
     Return If(queryTimeout, defaultQueryTimeout)
   End Function
@@ -114,8 +114,8 @@ Partial Public Class AppDBService
       Return defaultCacheExpiryMins
     End If
 
-    Dim dataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
-    Dim cacheExpiryMins As Nullable(Of Int32) = If(dataRow Is Nothing, Nothing, dataRow.Field(Of Int32?)(DBProcData.Fields.CACHEEXPIRYMINS))
+    Dim dataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
+    Dim cacheExpiryMins As Nullable(Of Int32) = If(dataRow Is Nothing, Nothing, dataRow.Field(Of Int32?)(Silos.DBProcData.Fields.CACHEEXPIRYMINS))
 
     Return If(cacheExpiryMins, defaultCacheExpiryMins)
   End Function
@@ -127,8 +127,8 @@ Partial Public Class AppDBService
       Return returnValue
     End If
 
-    Dim dataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, DBProcData.Fields.PROCID, ProcID), 0)
-    Dim maxRows As Nullable(Of Int32) = If(dataRow Is Nothing, Nothing, dataRow.Field(Of Int32?)(DBProcData.Fields.MAXROWS))
+    Dim dataRow = GeneralHelpers.SafeRows(GeneralHelpers.Filter(_dbProcDataData, Silos.DBProcData.Fields.PROCID, ProcID), 0)
+    Dim maxRows As Nullable(Of Int32) = If(dataRow Is Nothing, Nothing, dataRow.Field(Of Int32?)(Silos.DBProcData.Fields.MAXROWS))
 
     ' Gives Nothing when there is no row or the value is null.
     Return If(maxRows, returnValue)

@@ -301,6 +301,34 @@ Partial Public Class AppDBService
         End Get
     End Property
 
+    Public ReadOnly Property Config_UpdateScript_IsInstantiated As Boolean
+        Get
+            Return _config_UpdateScript_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property Config_UpdateScript As ZALRONOR.Common.DAL.Silos.Config_UpdateScript.API
+        Get
+            If _config_UpdateScript Is Nothing Then _config_UpdateScript = New ZALRONOR.Common.DAL.Silos.Config_UpdateScript.API(DBConnection.AppDbCredentials)
+            _config_UpdateScript_IsInstantiated = True
+            Return _config_UpdateScript
+        End Get
+    End Property
+
+    Public ReadOnly Property Config_SMSAlertRecipientList_IsInstantiated As Boolean
+        Get
+            Return _config_SMSAlertRecipientList_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property Config_SMSAlertRecipientList As ZALRONOR.Common.DAL.Silos.Config_SMSAlertRecipientList.API
+        Get
+            If _config_SMSAlertRecipientList Is Nothing Then _config_SMSAlertRecipientList = New ZALRONOR.Common.DAL.Silos.Config_SMSAlertRecipientList.API(DBConnection.AppDbCredentials)
+            _config_SMSAlertRecipientList_IsInstantiated = True
+            Return _config_SMSAlertRecipientList
+        End Get
+    End Property
+
     Public ReadOnly Property Contact_IsInstantiated As Boolean
         Get
             Return _contact_IsInstantiated
@@ -708,6 +736,20 @@ Partial Public Class AppDBService
         End Get
     End Property
 
+    Public ReadOnly Property DBUser_DeleteIsNotVerified_IsInstantiated As Boolean
+        Get
+            Return _dBUser_DeleteIsNotVerified_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_DeleteIsNotVerified As ZALRONOR.Common.DAL.Silos.DBUser_DeleteIsNotVerified.API
+        Get
+            If _dBUser_DeleteIsNotVerified Is Nothing Then _dBUser_DeleteIsNotVerified = New ZALRONOR.Common.DAL.Silos.DBUser_DeleteIsNotVerified.API(DBConnection.AppDbCredentials)
+            _dBUser_DeleteIsNotVerified_IsInstantiated = True
+            Return _dBUser_DeleteIsNotVerified
+        End Get
+    End Property
+
     Public ReadOnly Property DBUser_DeleteUnverified_IsInstantiated As Boolean
         Get
             Return _dBUser_DeleteUnverified_IsInstantiated
@@ -761,6 +803,20 @@ Partial Public Class AppDBService
             If _dBUser_ForcedLogOutDateTime Is Nothing Then _dBUser_ForcedLogOutDateTime = New ZALRONOR.Common.DAL.Silos.DBUser_ForcedLogOutDateTime.API(Me.DBConnection.AppDbCredentials)
             _dBUser_ForcedLogOutDateTime_IsInstantiated = True
             Return _dBUser_ForcedLogOutDateTime
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_IsAllPasswordResetEmailPending_IsInstantiated As Boolean
+        Get
+            Return _dBUser_IsAllPasswordResetEmailPending_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_IsAllPasswordResetEmailPending As ZALRONOR.Common.DAL.Silos.DBUser_IsAllPasswordResetEmailPending.API
+        Get
+            If _dBUser_IsAllPasswordResetEmailPending Is Nothing Then _dBUser_IsAllPasswordResetEmailPending = New ZALRONOR.Common.DAL.Silos.DBUser_IsAllPasswordResetEmailPending.API(DBConnection.AppDbCredentials)
+            _dBUser_IsAllPasswordResetEmailPending_IsInstantiated = True
+            Return _dBUser_IsAllPasswordResetEmailPending
         End Get
     End Property
 
@@ -834,6 +890,20 @@ Partial Public Class AppDBService
         End Get
     End Property
 
+    Public ReadOnly Property DBUser_IsTwoFactorAuthenticatorEmailPending_IsInstantiated As Boolean
+        Get
+            Return _dBUser_IsTwoFactorAuthenticatorEmailPending_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_IsTwoFactorAuthenticatorEmailPending As ZALRONOR.Common.DAL.Silos.DBUser_IsTwoFactorAuthenticatorEmailPending.API
+        Get
+            If _dBUser_IsTwoFactorAuthenticatorEmailPending Is Nothing Then _dBUser_IsTwoFactorAuthenticatorEmailPending = New ZALRONOR.Common.DAL.Silos.DBUser_IsTwoFactorAuthenticatorEmailPending.API(DBConnection.AppDbCredentials)
+            _dBUser_IsTwoFactorAuthenticatorEmailPending_IsInstantiated = True
+            Return _dBUser_IsTwoFactorAuthenticatorEmailPending
+        End Get
+    End Property
+
     Public ReadOnly Property DBUser_IsVerified_IsInstantiated As Boolean
         Get
             Return _dBUser_IsVerified_IsInstantiated
@@ -845,6 +915,20 @@ Partial Public Class AppDBService
             If _dBUser_IsVerified Is Nothing Then _dBUser_IsVerified = New ZALRONOR.Common.DAL.Silos.DBUser_IsVerified.API(Me.DBConnection.AppDbCredentials)
             _dBUser_IsVerified_IsInstantiated = True
             Return _dBUser_IsVerified
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_IsVerifyEmailPending_IsInstantiated As Boolean
+        Get
+            Return _dBUser_IsVerifyEmailPending_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_IsVerifyEmailPending As ZALRONOR.Common.DAL.Silos.DBUser_IsVerifyEmailPending.API
+        Get
+            If _dBUser_IsVerifyEmailPending Is Nothing Then _dBUser_IsVerifyEmailPending = New ZALRONOR.Common.DAL.Silos.DBUser_IsVerifyEmailPending.API(DBConnection.AppDbCredentials)
+            _dBUser_IsVerifyEmailPending_IsInstantiated = True
+            Return _dBUser_IsVerifyEmailPending
         End Get
     End Property
 
@@ -918,6 +1002,20 @@ Partial Public Class AppDBService
         End Get
     End Property
 
+    Public ReadOnly Property DBUser_SimpleList_IsInstantiated As Boolean
+        Get
+            Return _dBUser_SimpleList_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_SimpleList As ZALRONOR.Common.DAL.Silos.DBUser_SimpleList.API
+        Get
+            If _dBUser_SimpleList Is Nothing Then _dBUser_SimpleList = New ZALRONOR.Common.DAL.Silos.DBUser_SimpleList.API(DBConnection.AppDbCredentials)
+            _dBUser_SimpleList_IsInstantiated = True
+            Return _dBUser_SimpleList
+        End Get
+    End Property
+
     Public ReadOnly Property DBUser_SqlLoginAgentPassword_IsInstantiated As Boolean
         Get
             Return _dBUser_SqlLoginAgentPassword_IsInstantiated
@@ -933,6 +1031,20 @@ Partial Public Class AppDBService
             If _dBUser_SqlLoginAgentPassword Is Nothing Then _dBUser_SqlLoginAgentPassword = New ZALRONOR.Common.DAL.Silos.DBUser_SqlLoginAgentPassword.API(Me.DBConnection.AppDbCredentials)
             _dBUser_SqlLoginAgentPassword_IsInstantiated = True
             Return _dBUser_SqlLoginAgentPassword
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_SQLServerList_IsInstantiated As Boolean
+        Get
+            Return _dBUser_SQLServerList_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property DBUser_SQLServerList As ZALRONOR.Common.DAL.Silos.DBUser_SQLServerList.API
+        Get
+            If _dBUser_SQLServerList Is Nothing Then _dBUser_SQLServerList = New ZALRONOR.Common.DAL.Silos.DBUser_SQLServerList.API(DBConnection.AppDbCredentials)
+            _dBUser_SQLServerList_IsInstantiated = True
+            Return _dBUser_SQLServerList
         End Get
     End Property
 

@@ -379,6 +379,34 @@ Partial Public Class AppDBService
     End Get
   End Property
 
+  Public ReadOnly Property ErrorLog_SQLTimeoutList_IsInstantiated As Boolean
+    Get
+      Return _errorLog_SQLTimeoutList_IsInstantiated
+    End Get
+  End Property
+
+  Public ReadOnly Property ErrorLog_SQLTimeoutList As ZALRONOR.Common.DAL.Silos.ErrorLog_SQLTimeoutList.API
+    Get
+      If _errorLog_SQLTimeoutList Is Nothing Then _errorLog_SQLTimeoutList = New ZALRONOR.Common.DAL.Silos.ErrorLog_SQLTimeoutList.API(DBConnection.AppDbCredentials)
+      _errorLog_SQLTimeoutList_IsInstantiated = True
+      Return _errorLog_SQLTimeoutList
+    End Get
+  End Property
+
+  Public ReadOnly Property ErrorLog_SQLTimeoutAlertText_IsInstantiated As Boolean
+    Get
+      Return _errorLog_SQLTimeoutAlertText_IsInstantiated
+    End Get
+  End Property
+
+  Public ReadOnly Property ErrorLog_SQLTimeoutAlertText As ZALRONOR.Common.DAL.Silos.ErrorLog_SQLTimeoutAlertText.API
+    Get
+      If _errorLog_SQLTimeoutAlertText Is Nothing Then _errorLog_SQLTimeoutAlertText = New ZALRONOR.Common.DAL.Silos.ErrorLog_SQLTimeoutAlertText.API(DBConnection.AppDbCredentials)
+      _errorLog_SQLTimeoutAlertText_IsInstantiated = True
+      Return _errorLog_SQLTimeoutAlertText
+    End Get
+  End Property
+
 #End Region
 
 #Region "   ErrorType "

@@ -134,6 +134,20 @@ Partial Public Class AppDBService
 			Return _orderStatus
 		End Get
 	End Property
+
+	Public ReadOnly Property Overnight_IsInstantiated As Boolean
+		Get
+			Return _overnight_IsInstantiated
+		End Get
+	End Property
+
+	Public ReadOnly Property Overnight As ZALRONOR.Common.DAL.Silos.Overnight.API
+		Get
+			If _overnight Is Nothing Then _overnight = New ZALRONOR.Common.DAL.Silos.Overnight.API(DBConnection.AppDbCredentials)
+			_overnight_IsInstantiated = True
+			Return _overnight
+		End Get
+	End Property
 	''' <summary>
 	''' True once the Permissions accessor below has returned an instance. Checking it leaves that
 	''' API unbuilt.

@@ -69,6 +69,20 @@ Partial Public Class AppDBService
         End Get
     End Property
 
+    Public ReadOnly Property SQLUser_Invalid_IsInstantiated As Boolean
+        Get
+            Return _sQLUser_Invalid_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property SQLUser_Invalid As ZALRONOR.Common.DAL.Silos.SQLUser_Invalid.API
+        Get
+            If _sQLUser_Invalid Is Nothing Then _sQLUser_Invalid = New ZALRONOR.Common.DAL.Silos.SQLUser_Invalid.API(DBConnection.AppDbCredentials)
+            _sQLUser_Invalid_IsInstantiated = True
+            Return _sQLUser_Invalid
+        End Get
+    End Property
+
     ''' <summary>
     ''' Lets a caller ask whether SQLUser_IsMissing was used without triggering its construction.
     ''' </summary>
@@ -82,6 +96,20 @@ Partial Public Class AppDBService
             If _sQLUser_IsMissing Is Nothing Then _sQLUser_IsMissing = New Silos.SQLUser_IsMissing.API(DBConnection.AppDbCredentials)
             _sQLUser_IsMissing_IsInstantiated = True
             Return _sQLUser_IsMissing
+        End Get
+    End Property
+
+    Public ReadOnly Property SQLUser_Missing_IsInstantiated As Boolean
+        Get
+            Return _sQLUser_Missing_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property SQLUser_Missing As ZALRONOR.Common.DAL.Silos.SQLUser_Missing.API
+        Get
+            If _sQLUser_Missing Is Nothing Then _sQLUser_Missing = New ZALRONOR.Common.DAL.Silos.SQLUser_Missing.API(DBConnection.AppDbCredentials)
+            _sQLUser_Missing_IsInstantiated = True
+            Return _sQLUser_Missing
         End Get
     End Property
 
@@ -518,6 +546,20 @@ Partial Public Class AppDBService
             If _trafficLight Is Nothing Then _trafficLight = New Silos.TrafficLight.API(DBConnection.AppDbCredentials)
             _trafficLight_IsInstantiated = True
             Return _trafficLight
+        End Get
+    End Property
+
+    Public ReadOnly Property TwoFactorDevice_IsInstantiated As Boolean
+        Get
+            Return _twoFactorDevice_IsInstantiated
+        End Get
+    End Property
+
+    Public ReadOnly Property TwoFactorDevice As ZALRONOR.Common.DAL.Silos.TwoFactorDevice.API
+        Get
+            If _twoFactorDevice Is Nothing Then _twoFactorDevice = New ZALRONOR.Common.DAL.Silos.TwoFactorDevice.API(DBConnection.AppDbCredentials)
+            _twoFactorDevice_IsInstantiated = True
+            Return _twoFactorDevice
         End Get
     End Property
 

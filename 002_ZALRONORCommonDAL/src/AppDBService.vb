@@ -8,38 +8,8 @@ Partial Public Class AppDBService
     Private _dbProcDataData As DataTable
 
     ' MULTIGEN Variables for Connections.
-
-    Public Property [DBConnection] As Connection
-
-
-    ''' <summary>
-    ''' A ReadOnly auto-property can be set only in a constructor, in an initializer, or inside the
-    ''' class through its hidden _InfoMessage backing field. It stays Nothing until one of those
-    ''' assigns it. Callers share the same StringBuilder and append to it; they cannot swap it for
-    ''' another.
-    ''' </summary>
-    Public ReadOnly Property [InfoMessage] As StringBuilder
-
-#Region "Data Access"
-    ''' <summary>
-    ''' Base namespace for all APIs.
-    ''' e.g. "ZALRONOR.Endurance.DAL"
-    ''' </summary>
-    Friend ReadOnly Property [APPNAMESPACE] As String
-
-    ''' <summary>
-    ''' Friend limits this flag to code in the same assembly. ReadOnly means it is fixed once the
-    ''' object is built, so it cannot be changed for a single call.
-    ''' </summary>
-    Friend ReadOnly Property [IsAzure] As Boolean
-
-#End Region
-
-    ''' <summary>
-    ''' An Integer that defaults to 0 until it is assigned. Like the other ReadOnly properties here,
-    ''' it can only be set while the object is being built.
-    ''' </summary>
-    Public ReadOnly Property [PerformanceLogThreshold] As Integer
+    ' DBConnection, InfoMessage, APPNAMESPACE, IsAzure and PerformanceLogThreshold are declared once,
+    ' in AppDBService.2.vb, where the constructors and OpenConn set them.
 
 #Region "Actions"
 
@@ -149,6 +119,10 @@ Partial Public Class AppDBService
     Private _config_SetIsDeploymentInProgress_IsInstantiated As Boolean
     Private _config_SetIsDeploymentInProgress As Silos.Config_SetIsDeploymentInProgress.API
 
+    Private _config_UpdateScript_IsInstantiated As Boolean
+    Private _config_UpdateScript As Silos.Config_UpdateScript.API
+    Private _config_SMSAlertRecipientList_IsInstantiated As Boolean
+    Private _config_SMSAlertRecipientList As Silos.Config_SMSAlertRecipientList.API
 #End Region
 
 
@@ -311,6 +285,8 @@ Partial Public Class AppDBService
     Private _dBUser_CheckPassword_IsInstantiated As Boolean
     Private _dBUser_CheckPassword As Silos.DBUser_CheckPassword.API
 
+    Private _dBUser_DeleteIsNotVerified_IsInstantiated As Boolean
+    Private _dBUser_DeleteIsNotVerified As Silos.DBUser_DeleteIsNotVerified.API
     Private _dBUser_DeleteUnverified_IsInstantiated As Boolean
     Private _dBUser_DeleteUnverified As Silos.DBUser_DeleteUnverified.API
 
@@ -323,6 +299,8 @@ Partial Public Class AppDBService
     Private _dBUser_ForcedLogOutDateTime_IsInstantiated As Boolean
     Private _dBUser_ForcedLogOutDateTime As Silos.DBUser_ForcedLogOutDateTime.API
 
+    Private _dBUser_IsAllPasswordResetEmailPending_IsInstantiated As Boolean
+    Private _dBUser_IsAllPasswordResetEmailPending As Silos.DBUser_IsAllPasswordResetEmailPending.API
     Private _dBUser_IsNotActive_IsInstantiated As Boolean
     Private _dBUser_IsNotActive As Silos.DBUser_IsNotActive.API
 
@@ -338,9 +316,13 @@ Partial Public Class AppDBService
     Private _dBUser_IsTemporaryPassword_IsInstantiated As Boolean
     Private _dBUser_IsTemporaryPassword As Silos.DBUser_IsTemporaryPassword.API
 
+    Private _dBUser_IsTwoFactorAuthenticatorEmailPending_IsInstantiated As Boolean
+    Private _dBUser_IsTwoFactorAuthenticatorEmailPending As Silos.DBUser_IsTwoFactorAuthenticatorEmailPending.API
     Private _dBUser_IsVerified_IsInstantiated As Boolean
     Private _dBUser_IsVerified As Silos.DBUser_IsVerified.API
 
+    Private _dBUser_IsVerifyEmailPending_IsInstantiated As Boolean
+    Private _dBUser_IsVerifyEmailPending As Silos.DBUser_IsVerifyEmailPending.API
     Private _dBUser_List_IsInstantiated As Boolean
     Private _dBUser_List As Silos.DBUser_List.API
 
@@ -356,9 +338,13 @@ Partial Public Class AppDBService
     Private _dBUser_PasswordResetRequiredAll_IsInstantiated As Boolean
     Private _dBUser_PasswordResetRequiredAll As Silos.DBUser_PasswordResetRequiredAll.API
 
+    Private _dBUser_SimpleList_IsInstantiated As Boolean
+    Private _dBUser_SimpleList As Silos.DBUser_SimpleList.API
     Private _dBUser_SqlLoginAgentPassword_IsInstantiated As Boolean
     Private _dBUser_SqlLoginAgentPassword As Silos.DBUser_SqlLoginAgentPassword.API
 
+    Private _dBUser_SQLServerList_IsInstantiated As Boolean
+    Private _dBUser_SQLServerList As Silos.DBUser_SQLServerList.API
     Private _dBUser_TwoFactorSentDateTime_IsInstantiated As Boolean
     Private _dBUser_TwoFactorSentDateTime As Silos.DBUser_TwoFactorSentDateTime.API
 
@@ -463,6 +449,10 @@ Partial Public Class AppDBService
     Private _errorLog_Retry_IsInstantiated As Boolean
     Private _errorLog_Retry As Silos.ErrorLog_Retry.API
 
+    Private _errorLog_SQLTimeoutList_IsInstantiated As Boolean
+    Private _errorLog_SQLTimeoutList As Silos.ErrorLog_SQLTimeoutList.API
+    Private _errorLog_SQLTimeoutAlertText_IsInstantiated As Boolean
+    Private _errorLog_SQLTimeoutAlertText As Silos.ErrorLog_SQLTimeoutAlertText.API
 #End Region
 
 
@@ -715,6 +705,8 @@ Partial Public Class AppDBService
 #Region "OrderStatus"
     Private _orderStatus_IsInstantiated As Boolean
     Private _orderStatus As Silos.OrderStatus.API
+    Private _overnight_IsInstantiated As Boolean
+    Private _overnight As Silos.Overnight.API
 #End Region
 
 
@@ -1020,9 +1012,13 @@ Partial Public Class AppDBService
 
     Private _sQLUser_Inactive_IsInstantiated As Boolean
     Private _sQLUser_Inactive As Silos.SQLUser_Inactive.API
+    Private _sQLUser_Invalid_IsInstantiated As Boolean
+    Private _sQLUser_Invalid As Silos.SQLUser_Invalid.API
     Private _sQLUser_IsMissing_IsInstantiated As Boolean
     Private _sQLUser_IsMissing As Silos.SQLUser_IsMissing.API
 
+    Private _sQLUser_Missing_IsInstantiated As Boolean
+    Private _sQLUser_Missing As Silos.SQLUser_Missing.API
 #End Region
 
 
@@ -1183,6 +1179,8 @@ Partial Public Class AppDBService
     Private _trafficLight_IsInstantiated As Boolean
     Private _trafficLight As Silos.TrafficLight.API
 
+    Private _twoFactorDevice_IsInstantiated As Boolean
+    Private _twoFactorDevice As Silos.TwoFactorDevice.API
 #End Region
 
 

@@ -12,6 +12,7 @@ Namespace Framework
     ' *************************************************************************************
     Public Property ProcName As String
     Public Property RootName As String
+    Public Property RootDisplayName As String
     Public Property SelectCommand As String
     Public Property Parameters As List(Of SqlParameter)
     Public Property QueryTimeout As Integer
@@ -110,6 +111,29 @@ Namespace Framework
         End If
       End Get
     End Property
+    Public ReadOnly Property EmptyDataErrorMessage As String
+      Get
+        Return String.Format("An error occurred while getting data, {0} did not return any data", ProcName)
+      End Get
+    End Property
+    Public ReadOnly Property SingleRowDataErrorMessage As String
+      Get
+        Return String.Format("An error occurred while getting data, {0} did not return a single row", ProcName)
+      End Get
+    End Property
+    ''' <summary>
+    ''' The user's text for a result with no rows; recordName, or else RootName, names the record.
+    ''' </summary>
+    Public Function EmptyUserDataErrorMessage(recordName As String) As String
+      Return String.Format("This {0} record could not be found. It may have been deleted by another user", If(recordName, RootName))
+    End Function
+    ''' <summary>
+    ''' The user's text for a result that is not a single row; recordName, or else the procedure,
+    ''' names what was read.
+    ''' </summary>
+    Public Function SingleRowUserDataErrorMessage(recordName As String) As String
+      Return String.Format("An error occurred while getting data, {0} did not return a single row", If(recordName, ProcName))
+    End Function
     ''' <summary>
     ''' Callers get a copy, so changes they make never reach the table held for caching.
     ''' </summary>

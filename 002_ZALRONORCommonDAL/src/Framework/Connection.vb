@@ -108,7 +108,7 @@ Namespace Framework
         Catch ex As Exception
           ConnectionError = ex.Message
           If Not SuppressFeedback Then
-            RennoNor.HandleError(ex.Message)
+            RennoNor.HandleError?.Invoke(ex.Message)
           End If
           Return False
         End Try

@@ -176,7 +176,7 @@ Public Class ProcResult
             Dim isHideSuccess = CommandText Is Nothing AndAlso (ExecutionTime / 1000) >= PerformanceLogThreshold
 
             If isHideSuccess AndAlso ProcName <> "usp_System_SaveDBWebCacheExpiry" AndAlso ProcName <> "usp_System_SaveEventLog_Notes" Then
-                RENNONOR.DataLayer.ErrorLog.Save(Nothing, Nothing, Nothing, ErrorType.Success, ProcName, ExecutionTime, ParameterText, webUserName)
+                RENNONOR.DataLayer.ErrorLog.Save(Nothing, Nothing, Nothing, ErrorType.SQLPerformance, ProcName, ExecutionTime, ParameterText, webUserName)
             End If
         End If
     End Sub

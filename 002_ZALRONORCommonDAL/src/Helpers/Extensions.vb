@@ -6,6 +6,7 @@ Module Extensions
     ''' <summary>
     ''' Takes items until Count reads zero. Every item taken is discarded.
     ''' </summary>
+    <System.Runtime.CompilerServices.Extension>
     Public Sub Clear(Of T)(blockingCollection As BlockingCollection(Of T))
         If blockingCollection Is Nothing Then Throw New ArgumentNullException(NameOf(blockingCollection))
         While blockingCollection.Count > 0

@@ -21,7 +21,7 @@ Namespace Silos.ActionPriority
       Dim item As New CacheItem
       Dim UserNameForAudit As String = Nothing
       ' Stamped on every call, whether or not the cache is hit.
-      Helpers.RENNONOR.LastActivityDateTime = Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = Now
 
       Try
 
@@ -49,10 +49,10 @@ Namespace Silos.ActionPriority
           item.CacheItemID = Now.Ticks
           item.ProcName = "usp_GetActionPriority"
           item.RootName = "ActionPriority"
-          item.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-          item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(9994)
-          item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9994)
-          item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(9994)
+          item.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+          item.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(9994)
+          item.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9994)
+          item.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(9994)
 
           Dim conn As New Connection
           Dim comm As SqlClient.SqlCommand
@@ -63,7 +63,7 @@ Namespace Silos.ActionPriority
           item.Parameters = item.SQLParameters
 
           Try
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
             comm = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
@@ -116,7 +116,7 @@ Namespace Silos.ActionPriority
         ' Also runs on cache hits, so a truncated item raises this on every call while it stays
         ' cached.
         If item.IsMaxRows Then
-          Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+          Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(item)
         End If
 
         Return item
@@ -124,7 +124,7 @@ Namespace Silos.ActionPriority
       Finally
 
         ' Runs on every exit, even when the hourglass was never shown.
-        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 

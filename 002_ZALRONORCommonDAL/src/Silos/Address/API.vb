@@ -20,7 +20,7 @@ Namespace Silos.Address
     Public Function [Get](Optional AddressID As Integer? = Nothing) As CacheItem
       Dim item As New CacheItem(AddressID)
       Dim UserNameForAudit As String = Nothing
-      Helpers.RENNONOR.LastActivityDateTime = Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = Now
 
       Try
 
@@ -37,12 +37,12 @@ Namespace Silos.Address
           ' Both branches reuse an item only when ExactMatch accepts its AddressID, so IsMaxRows
           ' never changes the result. The latest-expiring match wins.
           If itemVersion.IsMaxRows Then
-            If Helpers.GeneralHelpers.ExactMatch(itemVersion.AddressID, AddressID) Then
+            If Common.Helpers.GeneralHelpers.ExactMatch(itemVersion.AddressID, AddressID) Then
               item = itemVersion
               Exit For
             End If
           Else
-            If Not Helpers.GeneralHelpers.ExactMatch(itemVersion.AddressID, AddressID) Then
+            If Not Common.Helpers.GeneralHelpers.ExactMatch(itemVersion.AddressID, AddressID) Then
               Continue For
             End If
             item = itemVersion
@@ -56,10 +56,10 @@ Namespace Silos.Address
           item.CacheItemID = Now.Ticks
           item.ProcName = "usp_GetAddress"
           item.RootName = "Address"
-          item.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-          item.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(9995)
-          item.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9995)
-          item.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(9995)
+          item.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+          item.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(9995)
+          item.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9995)
+          item.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(9995)
 
           Dim conn As New Connection
           Dim comm As SqlClient.SqlCommand
@@ -70,7 +70,7 @@ Namespace Silos.Address
           item.Parameters = item.SQLParameters
 
           Try
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
             conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
             comm = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = item.QueryTimeout, .CommandText = item.ProcName}
@@ -124,7 +124,7 @@ Namespace Silos.Address
 
         If item.IsMaxRows Then
           ' Fires on cache hits as well as on fresh fetches.
-          Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(item)
+          Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(item)
         End If
 
         Return item
@@ -132,7 +132,7 @@ Namespace Silos.Address
       Finally
 
         ' Runs even on cache hits, where the hourglass was never shown.
-        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 
@@ -146,7 +146,7 @@ Namespace Silos.Address
       'parameters
       Dim parameters As New List(Of SqlClient.SqlParameter)
       Dim UserNameForAudit As String = Nothing
-      Helpers.RENNONOR.LastActivityDateTime = Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = Now
 
       Try
         'Address1
@@ -168,9 +168,9 @@ Namespace Silos.Address
 
         ' Exceptions raised while building the parameters above reach the caller; only those
         ' inside the inner Try are captured in the result.
-        Dim item As New ProcResult With {.ProcName = "usp_SaveAddress", .RootName = "Address", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE, .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
+        Dim item As New ProcResult With {.ProcName = "usp_SaveAddress", .RootName = "Address", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE, .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
 
-        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
         Dim conn As New Connection
         Dim comm As SqlClient.SqlCommand
@@ -179,7 +179,7 @@ Namespace Silos.Address
         Try
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           ' Key 10032 selects the save timeout, separate from the 9995 read settings.
-          comm = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(10032), .CommandText = item.ProcName}
+          comm = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10032), .CommandText = item.ProcName}
           comm.Parameters.AddRange(parameters.ToArray)
           ' Output values can be read only after execution completes.
           comm.ExecuteNonQuery()
@@ -218,7 +218,7 @@ Namespace Silos.Address
         Return item
       Finally
         'Exit ShowHourGlass
-        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
       End Try
     End Function
 

@@ -17,7 +17,7 @@ Namespace Silos.CabType
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
       Get
         Dim params As New List(Of SqlClient.SqlParameter)
-        params.Add(ParameterHelper.CreateParameter("IsActive", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsActive))
+        params.Add(ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
         Return params
       End Get
     End Property

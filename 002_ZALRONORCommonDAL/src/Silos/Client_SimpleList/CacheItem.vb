@@ -30,6 +30,8 @@ Namespace Silos.Client_SimpleList
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
                 Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
+                ' IsActive filters the cached rows in memory only (merged from CacheItem.2.vb).
+                parameters.Add(ZALRONOR.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
                 parameters.AddRange(Me.SQLParameters)
                 Return parameters
             End Get
@@ -47,6 +49,28 @@ Namespace Silos.Client_SimpleList
             LResult.ExpiryDateTime = Me.ExpiryDateTime
             LResult.ProcName = Me.ProcName
             LResult.RootName = Me.RootName
+
+            ' Filtering merged from CacheItem.2.vb: False lets every row through; True keeps only
+            ' rows whose ISACTIVE column is true.
+            If Not LinqParameters Is Nothing AndAlso LinqParameters.Count > 0 Then
+                Dim filteredRows As IEnumerable(Of DataRow)
+                Try
+                    filteredRows = From row In MasterData
+                                   Where If(Not LResult.IsActive, True, LResult.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE))
+                                   Select row
+                Catch ex As Exception
+                    Throw New Exception("Linq filtering exception for Client_SimpleList", ex)
+                End Try
+                If Not filteredRows Is Nothing AndAlso filteredRows.Count > 0 Then
+                    LResult.MasterData = filteredRows.CopyToDataTable
+                Else
+                    ' CopyToDataTable throws on an empty sequence, so an empty result uses Clone.
+                    LResult.MasterData = MasterData.Clone
+                End If
+            Else
+                LResult.MasterData = MasterData.Copy
+            End If
+
             Return LResult
         End Function
     End Class

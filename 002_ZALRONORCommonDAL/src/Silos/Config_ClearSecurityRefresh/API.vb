@@ -55,7 +55,7 @@ Namespace Silos.Config_ClearSecurityRefresh
                 Dim result As New ProcResult With {.ProcName = "usp_Permissions_ProcessConfig_ClearSecurityRefresh", .RootName = "Config_ClearSecurityRefresh", .Parameters = lParameters, .ProcType = Constants.Enums.ProcType.PROCESS, .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
 
                 If Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then
-                    Common.Helpers.RENNONOR.ShowDALHourGlass()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 End If
 
                 Dim cn As New Connection
@@ -93,7 +93,7 @@ Namespace Silos.Config_ClearSecurityRefresh
                         RemoveHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     End If
                     ' Runs even when the procedure fails.
-                    DAL.Framework.CacheExpiry.ExpireProcessRelatedCache()
+                    CacheExpiry.ExpireProcessRelatedCache()
                     cn?.CloseConn()
                     cn.Dispose()
                 End Try
@@ -102,7 +102,7 @@ Namespace Silos.Config_ClearSecurityRefresh
             Finally
                 ' Pairs with the show call above and runs even if building the result throws.
                 If Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then
-                    Common.Helpers.RENNONOR.HideDALHourGlass()
+                    Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
                 End If
             End Try
         End Function

@@ -70,12 +70,12 @@ Namespace Silos.Config_IsSecurityRefresh
           AddHandler localCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
           localCmd.ExecuteNonQuery()
 
-          res.Finalise(spName, startTicks, Nothing, Nothing, Nothing, False)
+          res.Finalise(spName, startTicks, Nothing, Nothing, Nothing)
 
         Catch ex As SqlClient.SqlException
-          res.Finalise(spName, startTicks, Nothing, Nothing, ex, False)
+          res.Finalise(spName, startTicks, Nothing, Nothing, ex)
         Catch ex As Exception
-          res.Finalise(spName, startTicks, Nothing, ex, Nothing, False)
+          res.Finalise(spName, startTicks, Nothing, ex, Nothing)
         Finally
           res.Information = _infoMessage
           If Not localCmd.Connection Is Nothing Then RemoveHandler localCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -83,6 +83,85 @@ Namespace Silos.Config_IsWebsiteActionNotification
             End Try
         End Function
 
+        Public Function Execute() As ProcResult
+          ' A SqlParameter can belong to only one command's collection, so a list reused across calls
+          ' would throw on the second AddRange. This procedure takes no parameters, so the list stays
+          ' empty.
+          Dim prm As New List(Of SqlParameter)  ' ALWAYS NEW LIST OF PARAMETERS (has to be unique)
+          Dim outVal As String = Nothing
+
+          'Performance
+          RENNONOR.LastActivityDateTime = DateTime.Now
+
+          Try
+            ' Built before the inner Try so every failure path can still record into it and return it.
+            Dim result As New ProcResult With {.ProcName = "usp_System_ProcessConfig_IsWebsiteActionNotification", .RootName = "Config_IsWebsiteActionNotification", .Parameters = prm, .ProcType = ZALRONOR.Common.DAL.Constants.Enums.ProcType.PROCESS, .PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold}
+
+            'Performance
+            RENNONOR.ShowDALHourGlass?.Invoke()
+
+            'Execute
+            Dim conn As New Connection
+            Dim cmd As New SqlCommand
+
+            ' Taken before the connection opens, so the recorded time includes connecting. The value
+            ' is in ticks, at 10,000,000 per second.
+            Dim dtStart As Long = DateTime.Now.Ticks
+            Try
+              ' Opening sits inside the Try so connection failures reach Finalise and are not thrown
+              ' to the caller.
+              conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
+              cmd.Connection = conn.Conn
+              cmd.CommandType = CommandType.StoredProcedure
+              cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13904)
+              cmd.CommandText = result.ProcName
+              cmd.Parameters.AddRange(prm.ToArray)
+
+              ' Get InfoMessage
+              _infoMessage = New StringBuilder()
+              ' Attached before execution so server PRINT and low-severity messages are collected as
+              ' they arrive.
+              AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+
+              cmd.ExecuteNonQuery()
+
+              'Complete
+              result.Finalise(outVal, dtStart, Nothing, Nothing, Nothing)
+
+            Catch ex As SqlException
+              ' SqlException has to be caught before Exception. SQL errors go in the last Finalise
+              ' slot and all other errors in the one before it.
+              result.Finalise(outVal, dtStart, Nothing, Nothing, ex)
+
+            Catch ex As Exception
+              result.Finalise(outVal, dtStart, Nothing, ex, Nothing)
+
+            Finally
+              ' Add infomessage
+              result.Information = _infoMessage
+
+              ' Connection is still Nothing if opening failed. Unhooking stops the connection calling
+              ' back into this instance.
+              If cmd.Connection IsNot Nothing Then
+                RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
+              End If
+              ' Runs on success and on failure alike, so the dependent caches are cleared even when
+              ' the procedure errors.
+              CacheExpiry.ExpireProcessRelatedCache()
+              If conn IsNot Nothing Then
+                conn.CloseConn()
+              End If
+              conn.Dispose()
+            End Try
+            ' Errors come back inside the result and are not thrown, so callers must check it.
+            Return result
+          Finally
+            'Performance
+            RENNONOR.HideDALHourGlass?.Invoke()
+          End Try
+
+        End Function
+
         ''' <summary>
         ''' Appends each server message as a line. It runs only while attached during Execute.
         ''' </summary>
@@ -90,4 +169,52 @@ Namespace Silos.Config_IsWebsiteActionNotification
             _infoMessage.AppendLine(e.Message)
         End Sub
     End Class
+
+    ''' <summary>
+    ''' Clears every cached list whose data may change when this procedure runs.
+    ''' </summary>
+    Public Class CacheExpiry
+
+      Public Shared Sub ExpireProcessRelatedCache()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.CommType_ByPurchaseOrder.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ContactLog.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ContactLog_ActionCount.CacheItemList.Clear()
+        ' This sets a flag so menu counts are reloaded, and clears no list.
+        ZALRONOR.Common.Helpers.RENNONOR.IsRefreshMenuCount = True
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ContactLog_ActionList.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Movement.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_List.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrder_RecipientList.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderCreditLine.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_Analysis.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_Delivery.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_DeliveryList.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_GridList.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_List.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PurchaseOrderLine_Search.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Quote.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Quote_Editor.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Quote_List.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Quote_Report.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Quote_Search.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.WebsiteAction.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUser.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUser_IsNotTwoFactorSent.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUser_IsNotVerified.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUser_IsPasswordResetRequired.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUser_List.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Permissions.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.SQLUser_Inactive.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.SQLUser_IsMissing.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.UnauthorisedSession.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Config.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBSchedule.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBScheduleJob.CacheItemList.Clear()
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBScheduler_List.CacheItemList.Clear()
+      End Sub
+
+    End Class
+
 End Namespace

@@ -99,12 +99,12 @@ Namespace Silos.Config_SMSAlertRecipientList
             ' The item is added only after the table is fully loaded, so a failed fill never
             ' enters the cache.
             CacheItemList.Add(res)
-            res.Finalise(spName, startTicks, Nothing, Nothing, Nothing, False)
+            res.Finalise(spName, startTicks, Nothing, Nothing, Nothing)
 
           Catch ex As SqlClient.SqlException
-            res.Finalise(spName, startTicks, Nothing, Nothing, ex, False)
+            res.Finalise(spName, startTicks, Nothing, Nothing, ex)
           Catch ex As Exception
-            res.Finalise(spName, startTicks, Nothing, ex, Nothing, False)
+            res.Finalise(spName, startTicks, Nothing, ex, Nothing)
           Finally
 
             If Not localCon Is Nothing Then localCon.CloseConn()

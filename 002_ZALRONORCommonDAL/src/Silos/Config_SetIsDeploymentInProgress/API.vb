@@ -104,14 +104,6 @@ Namespace Silos.Config_SetIsDeploymentInProgress
   End Class
 
 
-  ''' <summary>
-  ''' Has no cache lists to clear. Execute still calls it after every run.
-  ''' </summary>
-  Public NotInheritable Class CacheExpiry
-
-    Public Shared Sub ExpireProcessRelatedCache()
-    End Sub
-
-  End Class
+  ' CacheExpiry, which Execute calls after every run, is declared once, in CacheExpiry.vb.
 
 End Namespace

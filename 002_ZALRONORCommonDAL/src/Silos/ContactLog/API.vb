@@ -183,4 +183,100 @@ Public Class API
   End Function
 
 End Class
+  Public Class CacheItem
+    Inherits ZALRONOR.Common.DAL.Framework.CacheItem
+
+    Public Property ClientID As Integer?
+    Public Property ContactID As Integer?
+    Public Property ContactLogID As Integer?
+    Public Property SupplierID As Integer?
+
+    ''' <summary>
+    ''' The command is a stored procedure call, so these names must match the procedure's parameter
+    ''' names.
+    ''' </summary>
+    Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
+      Get
+        Dim params As New List(Of SqlClient.SqlParameter)
+        params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
+        params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ContactID", SqlDbType.Int, ParameterDirection.Input, ContactID))
+        params.Add(DAL.Helpers.ParameterHelper.CreateParameter("ContactLogID", SqlDbType.Int, ParameterDirection.Input, ContactLogID))
+        params.Add(DAL.Helpers.ParameterHelper.CreateParameter("SupplierID", SqlDbType.Int, ParameterDirection.Input, SupplierID))
+        Return params
+      End Get
+    End Property
+
+    Public ReadOnly Property LinqParameters As List(Of SqlClient.SqlParameter)
+      Get
+        Dim params As New List(Of SqlClient.SqlParameter)
+        params.AddRange(SQLParameters)
+        Return params
+      End Get
+    End Property
+
+    Public Sub New()
+
+    End Sub
+
+    Public Sub New(ClientID As Integer?, ContactID As Integer?, ContactLogID As Integer?, SupplierID As Integer?)
+      Me.ClientID = ClientID
+      Me.ContactID = ContactID
+      Me.ContactLogID = ContactLogID
+      Me.SupplierID = SupplierID
+    End Sub
+
+    ''' <summary>
+    ''' Returns a new item whose MasterData is a separate table, so filtering never alters the
+    ''' cached MasterData. A Nothing argument leaves that column unfiltered.
+    ''' </summary>
+    Public Function ApplyLinq(ClientID As Integer?, ContactID As Integer?, ContactLogID As Integer?, SupplierID As Integer?) As CacheItem
+
+      Dim FilteredItem As New CacheItem(Me.ClientID, Me.ContactID, Me.ContactLogID, Me.SupplierID)
+
+      FilteredItem.ClientID = ClientID
+      FilteredItem.ContactID = ContactID
+      FilteredItem.ContactLogID = ContactLogID
+      FilteredItem.SupplierID = SupplierID
+
+      FilteredItem.CacheItemID = Me.CacheItemID
+      FilteredItem.CacheExpiryMins = Me.CacheExpiryMins
+      FilteredItem.ExpiryDateTime = Me.ExpiryDateTime
+      FilteredItem.ProcName = Me.ProcName
+      FilteredItem.RootName = Me.RootName
+
+      ' SQLParameters always yields four entries here, so the filter branch always runs.
+      If LinqParameters IsNot Nothing AndAlso LinqParameters.Count > 0 Then
+        Dim query As IEnumerable(Of DataRow)
+        Try
+          ' A row whose column is null never matches a non-Nothing filter, because comparing with
+          ' Nothing gives Nothing and Where treats that as False.
+          query = From row In MasterData
+                  Where (If(FilteredItem.ClientID Is Nothing, True, row.Field(Of Integer?)(Fields.CLIENTID) = FilteredItem.ClientID)) _
+                  AndAlso (If(FilteredItem.ContactID Is Nothing, True, row.Field(Of Integer?)(Fields.CONTACTID) = FilteredItem.ContactID)) _
+                  AndAlso (If(FilteredItem.ContactLogID Is Nothing, True, row.Field(Of Integer?)(Fields.CONTACTLOGID) = FilteredItem.ContactLogID)) _
+                  AndAlso (If(FilteredItem.SupplierID Is Nothing, True, row.Field(Of Integer?)(Fields.SUPPLIERID) = FilteredItem.SupplierID))
+                  Select row
+
+        Catch ex As Exception
+          Throw New Exception("Linq filtering exception for ContactLog", ex)
+        End Try
+
+        ' The query is enumerated twice, once by Count and once by CopyToDataTable.
+        ' CopyToDataTable throws on an empty sequence, so no matches yields Clone: the same
+        ' columns with no rows.
+        If query IsNot Nothing AndAlso query.Count > 0 Then
+          FilteredItem.MasterData = query.CopyToDataTable()
+        Else
+          FilteredItem.MasterData = MasterData.Clone
+        End If
+      Else
+        FilteredItem.MasterData = MasterData.Copy
+      End If
+
+      Return FilteredItem
+
+    End Function
+
+  End Class
+
 End Namespace

@@ -71,9 +71,9 @@ Namespace Silos.DBUserPassword
 
                     procResult.Finalise(Message, start)
                 Catch ex As SqlException
-                    procResult.Finalise(Message, start, sqlEx:=ex)
+                    procResult.Finalise(Message, start, sqlException:=ex)
                 Catch ex As Exception
-                    procResult.Finalise(Message, start, ex:=ex)
+                    procResult.Finalise(Message, start, exception:=ex)
                 Finally
                     ' This runs in Finally, so the related caches are cleared even when the save
                     ' fails or throws.

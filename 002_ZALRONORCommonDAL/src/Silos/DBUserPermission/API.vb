@@ -117,9 +117,9 @@ Namespace Silos.DBUserPermission
                         CacheItemList.Add(item)
                         item.Finalise(Message, start)
                     Catch ex As SqlException
-                        item.Finalise(Message, start, sqlEx:=ex)
+                        item.Finalise(Message, start, sqlException:=ex)
                     Catch ex As Exception
-                        item.Finalise(Message, start, ex:=ex)
+                        item.Finalise(Message, start, exception:=ex)
                     Finally
                         conn?.CloseConn()
                         conn.Dispose()

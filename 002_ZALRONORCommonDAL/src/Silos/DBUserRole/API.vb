@@ -174,7 +174,7 @@ Public Class API
                 result.Finalise(errMsg, startTicks, , ex)
             Finally
                 ' In Finally so related cache is cleared even when the save fails.
-                Framework.CacheExpiry.ExpireSaveRelatedCache()
+                CacheExpiry.ExpireSaveRelatedCache()
                 If conn IsNot Nothing Then
                     conn.CloseConn()
                 End If
@@ -221,7 +221,7 @@ Public Class API
                 result.Finalise(errMsg, startTicks, , ex)
             Finally
                 ' In Finally so related cache is cleared even when the delete fails.
-                Framework.CacheExpiry.ExpireDeleteRelatedCache()
+                CacheExpiry.ExpireDeleteRelatedCache()
                 If conn IsNot Nothing Then
                     conn.CloseConn()
                 End If

@@ -203,7 +203,7 @@ Namespace Silos.DBUserRoleSecurity
                     procResult.Finalise(procStatus, startTicks, Nothing, ex2)
                 Finally
                     ' Clean up the cache
-                    Silos.CacheExpiry.ExpireSaveRelatedCache()
+                    CacheExpiry.ExpireSaveRelatedCache()
                     ' ExpireSaveRelatedCache above sits in Finally, so related cache is cleared
                     ' even when the save failed.
                     If conn IsNot Nothing Then conn.CloseConn()

@@ -36,7 +36,7 @@ Namespace Silos.DBUserRoleSecurity_List
             Dim resultItem As CacheItem = New CacheItem(IsUserDefined, SecurityGroupID, UserRoleID)
             Dim UserName As String = Nothing
 
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
@@ -55,7 +55,7 @@ Namespace Silos.DBUserRoleSecurity_List
                     ' A truncated set is missing rows, so it can only serve a request with exactly
                     ' the same parameters.
                     If cachedItem.IsMaxRows Then
-                        If GeneralHelpers.ExactMatch(cachedItem.IsUserDefined, IsUserDefined) AndAlso GeneralHelpers.ExactMatch(cachedItem.SecurityGroupID, SecurityGroupID) AndAlso GeneralHelpers.ExactMatch(cachedItem.UserRoleID, UserRoleID) Then
+                        If Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.IsUserDefined, IsUserDefined) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.SecurityGroupID, SecurityGroupID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.UserRoleID, UserRoleID) Then
                             resultItem = cachedItem
                             Exit For
                         End If
@@ -65,8 +65,8 @@ Namespace Silos.DBUserRoleSecurity_List
                         If cachedItem.IsUserDefined AndAlso cachedItem.IsUserDefined <> IsUserDefined Then Continue For
                         ' A Nothing ID in the cached set means it was fetched unfiltered, so it
                         ' covers any requested ID.
-                        If cachedItem.SecurityGroupID IsNot Nothing AndAlso GeneralHelpers.ExactMatch(cachedItem.SecurityGroupID, SecurityGroupID) = False Then Continue For
-                        If cachedItem.UserRoleID IsNot Nothing AndAlso GeneralHelpers.ExactMatch(cachedItem.UserRoleID, UserRoleID) = False Then Continue For
+                        If cachedItem.SecurityGroupID IsNot Nothing AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.SecurityGroupID, SecurityGroupID) = False Then Continue For
+                        If cachedItem.UserRoleID IsNot Nothing AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.UserRoleID, UserRoleID) = False Then Continue For
 
                         resultItem = cachedItem
                         Exit For
@@ -80,11 +80,11 @@ Namespace Silos.DBUserRoleSecurity_List
                     resultItem.CacheItemID = Date.Now.Ticks
                     resultItem.ProcName = "usp_Permissions_GetDBUserRoleSecurity_List"
                     resultItem.RootName = "DBUserRoleSecurity_List"
-                    resultItem.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                    resultItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key is passed to the timeout, expiry and row-limit lookups.
-                    resultItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(17436)
-                    resultItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17436)
-                    resultItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(17436)
+                    resultItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17436)
+                    resultItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17436)
+                    resultItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17436)
 
                     Dim dbConnection As New Connection
                     Dim command As SqlCommand
@@ -95,7 +95,7 @@ Namespace Silos.DBUserRoleSecurity_List
                     resultItem.Parameters = resultItem.SQLParameters
 
                     Try
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                         'LOGIC
                         dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -150,7 +150,7 @@ Namespace Silos.DBUserRoleSecurity_List
 
                 ' This also fires for truncated sets served from the cache, not only for new
                 ' fetches.
-                If resultItem.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(resultItem)
+                If resultItem.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(resultItem)
 
                 ' The request's own filters are applied here, since the cached set may have been
                 ' fetched more broadly.
@@ -161,7 +161,7 @@ Namespace Silos.DBUserRoleSecurity_List
             Finally
                 ' This runs on every exit, including cache hits where the hourglass was never
                 ' shown.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
 
         End Function

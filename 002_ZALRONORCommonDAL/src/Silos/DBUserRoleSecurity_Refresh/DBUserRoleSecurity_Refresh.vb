@@ -33,7 +33,7 @@ Namespace Silos.DBUserRoleSecurity_Refresh
 
             Dim UserName As String = Nothing
 
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
@@ -45,10 +45,10 @@ Namespace Silos.DBUserRoleSecurity_Refresh
                    .RootName = "DBUserRoleSecurity_Refresh",
                    .Parameters = Params,
                    .ProcType = Constants.Enums.ProcType.PROCESS,
-                   .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                   .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                 }
 
-                Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                 'LOGIC 
                 Dim dbConnection As New Connection
@@ -61,7 +61,7 @@ Namespace Silos.DBUserRoleSecurity_Refresh
 
                     command.Connection = dbConnection.Conn
                     command.CommandType = CommandType.StoredProcedure
-                    command.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18224)
+                    command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18224)
                     command.CommandText = result.ProcName
                     command.Parameters.AddRange(Params.ToArray)
 
@@ -98,7 +98,7 @@ Namespace Silos.DBUserRoleSecurity_Refresh
                 Return result
 
             Finally
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
 
         End Function
@@ -117,12 +117,12 @@ Namespace Silos.DBUserRoleSecurity_Refresh
         ''' </summary>
         Public Shared Sub ExpireProcessRelatedCache()
 
-            Helpers.Extensions.Clear(Helpers.RENNONOR.DataLayer.DBUserPermission.CacheItemList)
-            Helpers.Extensions.Clear(Helpers.RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList)
-            Helpers.Extensions.Clear(Helpers.RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.CacheItemList)
-            Helpers.Extensions.Clear(Helpers.RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList)
-            Helpers.Extensions.Clear(Helpers.RENNONOR.DataLayer.Permissions.CacheItemList)
-            Helpers.Extensions.Clear(Helpers.RENNONOR.DataLayer.Permissions_Web.CacheItemList)
+            Helpers.Extensions.Clear(Common.Helpers.RENNONOR.DataLayer.DBUserPermission.CacheItemList)
+            Helpers.Extensions.Clear(Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList)
+            Helpers.Extensions.Clear(Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.CacheItemList)
+            Helpers.Extensions.Clear(Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList)
+            Helpers.Extensions.Clear(Common.Helpers.RENNONOR.DataLayer.Permissions.CacheItemList)
+            Helpers.Extensions.Clear(Common.Helpers.RENNONOR.DataLayer.Permissions_Web.CacheItemList)
 
         End Sub
 

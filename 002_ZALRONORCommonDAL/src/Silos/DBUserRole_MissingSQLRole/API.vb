@@ -113,14 +113,14 @@ Public Class API
                     CacheItemList.Add(resultCacheItem)
 
                     'Build in exception handling into your DAL.  This returns useful information to the DAL caller if something goes wrong
-                    resultCacheItem.Finalise(tableName, startDateTime, Nothing, Nothing, Nothing, False)
+                    resultCacheItem.Finalise(tableName, startDateTime, Nothing, Nothing, Nothing)
 
                 Catch ex As SqlClient.SqlException
                     ' SQL errors go in the fifth argument and other errors in the fourth. A
                     ' failure before Add leaves the list unchanged.
-                    resultCacheItem.Finalise(tableName, startDateTime, Nothing, Nothing, ex, False)
+                    resultCacheItem.Finalise(tableName, startDateTime, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    resultCacheItem.Finalise(tableName, startDateTime, Nothing, ex, Nothing, False)
+                    resultCacheItem.Finalise(tableName, startDateTime, Nothing, ex, Nothing)
                 Finally
                     If databaseConnection IsNot Nothing Then databaseConnection.CloseConn()
                     databaseConnection.Dispose()

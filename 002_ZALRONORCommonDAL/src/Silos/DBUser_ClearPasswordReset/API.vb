@@ -71,12 +71,12 @@ Namespace Silos.DBUser_ClearPasswordReset
                     AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     sqlCommand.ExecuteNonQuery()
 
-                    result.Finalise(tableName, startDateTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(tableName, startDateTime, Nothing, Nothing, Nothing)
 
                 Catch ex As SqlClient.SqlException
-                    result.Finalise(tableName, startDateTime, Nothing, Nothing, ex, False)
+                    result.Finalise(tableName, startDateTime, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    result.Finalise(tableName, startDateTime, Nothing, ex, Nothing, False)
+                    result.Finalise(tableName, startDateTime, Nothing, ex, Nothing)
                 Finally
                     ' Set on failure too, so messages printed before an error still reach the
                     ' caller.

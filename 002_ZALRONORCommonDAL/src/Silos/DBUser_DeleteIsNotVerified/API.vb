@@ -78,13 +78,13 @@ Namespace Silos.DBUser_DeleteIsNotVerified
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                         .ExecuteNonQuery()
-                        processRes.Finalise(err, timeStamp, Nothing, Nothing, Nothing, False)
+                        processRes.Finalise(err, timeStamp, Nothing, Nothing, Nothing)
                     End With
 
                 Catch sqlEX As SqlClient.SqlException
-                    processRes.Finalise(err, timeStamp, Nothing, Nothing, sqlEX, False)
+                    processRes.Finalise(err, timeStamp, Nothing, Nothing, sqlEX)
                 Catch ex As Exception
-                    processRes.Finalise(err, timeStamp, Nothing, ex, Nothing, False)
+                    processRes.Finalise(err, timeStamp, Nothing, ex, Nothing)
                 Finally
                     ' Set in Finally so messages gathered before a failure are still returned with
                     ' the result.

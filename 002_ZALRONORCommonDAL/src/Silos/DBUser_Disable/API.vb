@@ -38,7 +38,7 @@ Namespace Silos.DBUser_Disable
             Dim theseParams As New Generic.List(Of SqlParameter)
             Dim theseWhereClauses As String = Nothing '  arbitrary clauses, which apply only to a select query from a cache table
 
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
 
@@ -51,10 +51,10 @@ Namespace Silos.DBUser_Disable
                 Dim result = New ProcResult() With {
                     .ProcName = "usp_Permissions_ProcessDBUser_Disable", .RootName = "DBUser_Disable",
                     .Parameters = theseParams, .ProcType = Constants.Enums.ProcType.PROCESS,
-                    .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                    .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                 }
 
-                Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                 Dim newcon As New Connection
 
@@ -67,7 +67,7 @@ Namespace Silos.DBUser_Disable
                     newcon.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     searchCommand.Connection = newcon.Conn
                     searchCommand.CommandType = CommandType.StoredProcedure ' only for SPROC interaction
-                    searchCommand.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18728) ' see Schema.sql, this is for SPROC interaction
+                    searchCommand.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18728) ' see Schema.sql, this is for SPROC interaction
                     searchCommand.CommandText = result.ProcName ' for SPROC and TABLE direct
                     searchCommand.Parameters.AddRange(theseParams.ToArray)
 
@@ -105,7 +105,7 @@ Namespace Silos.DBUser_Disable
             Finally
                 ' Pairs with ShowDALHourGlass. The outer Finally hides it even if building the
                 ' parameters throws.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
             End Try
 

@@ -122,11 +122,11 @@ Namespace Silos.DBUser_IsAllPasswordResetEmailPending
                         ' cached.
                         CacheItemList.Add(cacheRes)
 
-                        cacheRes.Finalise(err, timeStamp, Nothing, Nothing, Nothing, False)
+                        cacheRes.Finalise(err, timeStamp, Nothing, Nothing, Nothing)
                     Catch sqlEx As SqlClient.SqlException
-                        cacheRes.Finalise(err, timeStamp, Nothing, Nothing, sqlEx, False)
+                        cacheRes.Finalise(err, timeStamp, Nothing, Nothing, sqlEx)
                     Catch ex As Exception
-                        cacheRes.Finalise(err, timeStamp, Nothing, ex, Nothing, False)
+                        cacheRes.Finalise(err, timeStamp, Nothing, ex, Nothing)
                     Finally
                         If Not conn Is Nothing Then conn.CloseConn()
                         conn.Dispose()

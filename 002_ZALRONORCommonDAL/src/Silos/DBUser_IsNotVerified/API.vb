@@ -50,7 +50,7 @@ Public Class API
         Dim ErrorMessage As String = Nothing
 
         ' This is set on every call, whether the cache is hit or missed.
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
             '' first purge the interim cache
@@ -75,10 +75,10 @@ Public Class API
                 Result.CacheItemID = DateTime.Now.Ticks
                 Result.ProcName = "usp_Permissions_GetDBUser_IsNotVerified"
                 Result.RootName = "DBUser_IsNotVerified"
-                Result.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                Result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
-                Result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
-                Result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
+                Result.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
+                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
+                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
 
                 Dim cn As New DAL.Framework.Connection
                 Dim Cmd As SqlClient.SqlCommand
@@ -92,7 +92,7 @@ Public Class API
 
                 Try
 
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                     cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -158,13 +158,13 @@ Public Class API
 
             ' IsMaxRows stays on the cached item, so this handler fires on every Get that returns
             ' a truncated list.
-            If Result.IsMaxRows Then Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(Result)
+            If Result.IsMaxRows Then Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(Result)
 
             Return Result
 
         Finally
             ' This runs on every path, including cache hits where the hourglass was never shown.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
 
 

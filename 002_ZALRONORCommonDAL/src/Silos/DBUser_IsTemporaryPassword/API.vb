@@ -43,7 +43,7 @@ Public Class API
         Dim SQLParameters As New List(Of SqlClient.SqlParameter)
         Dim ErrorMessage As String = Nothing
 
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
 
@@ -56,10 +56,10 @@ Public Class API
             Result.RootName = "DBUser_IsTemporaryPassword"
             Result.Parameters = SQLParameters
             Result.ProcType = DAL.Constants.Enums.ProcType.PROCESS
-            Result.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+            Result.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
 
             ' Shown before the connection opens and hidden in the outer Finally.
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim cn As New DAL.Framework.Connection
             Dim Cmd As New SqlClient.SqlCommand
             Dim OperationPerformanceTimer As Long = DateTime.Now.Ticks
@@ -69,7 +69,7 @@ Public Class API
                 cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 Cmd.Connection = cn.Conn
                 Cmd.CommandType = CommandType.StoredProcedure
-                Cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Enums.DatabaseOperation.ProcessDBUser_IsTemporaryPassword)
+                Cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Enums.DatabaseOperation.ProcessDBUser_IsTemporaryPassword)
                 Cmd.CommandText = Result.ProcName
                 Cmd.Parameters.AddRange(SQLParameters.ToArray)
 
@@ -107,7 +107,7 @@ Public Class API
             Return Result
 
         Finally
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
 
     End Function

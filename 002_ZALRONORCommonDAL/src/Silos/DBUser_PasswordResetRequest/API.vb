@@ -98,12 +98,12 @@ Namespace Silos.DBUser_PasswordResetRequest
 
                     sqlComm.ExecuteNonQuery()
 
-                    ProcResult.Finalise(CacheKey, ProcStart, Nothing, Nothing, Nothing, False)
+                    ProcResult.Finalise(CacheKey, ProcStart, Nothing, Nothing, Nothing)
 
                 Catch SQLEx As SqlException
-                    ProcResult.Finalise(CacheKey, ProcStart, Nothing, Nothing, SQLEx, False)
+                    ProcResult.Finalise(CacheKey, ProcStart, Nothing, Nothing, SQLEx)
                 Catch ex As Exception
-                    ProcResult.Finalise(CacheKey, ProcStart, Nothing, ex, Nothing, False)
+                    ProcResult.Finalise(CacheKey, ProcStart, Nothing, ex, Nothing)
                 Finally
                     ' Set in Finally so messages gathered before a failure still reach the caller.
                     ProcResult.Information = _infoMessage

@@ -28,12 +28,12 @@ Namespace Silos.DBUser_PasswordResetRequiredAll
         Public Function Execute(Optional IsWindowsUser As Boolean = False) As DAL.Framework.ProcResult
             Dim params As New List(Of SqlParameter)
             Dim info As String = Nothing
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             Try
                 params.Add(ParameterHelper.CreateParameter("IsWindowsUser", Data.SqlDbType.Bit, Data.ParameterDirection.Input, IsWindowsUser))
-                Dim result As New Framework.ProcResult With {.ProcName = "usp_Permissions_ProcessDBUser_PasswordResetRequiredAll", .RootName = "DBUser_PasswordResetRequiredAll", .Parameters = params, .ProcType = Constants.Enums.ProcType.PROCESS, .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
-                Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                Dim result As New Framework.ProcResult With {.ProcName = "usp_Permissions_ProcessDBUser_PasswordResetRequiredAll", .RootName = "DBUser_PasswordResetRequiredAll", .Parameters = params, .ProcType = Constants.Enums.ProcType.PROCESS, .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
+                Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                 Dim conn As New Connection
                 Dim cmd As New SqlCommand
                 Dim tickStarted As Int64 = Date.Now.Ticks
@@ -41,7 +41,7 @@ Namespace Silos.DBUser_PasswordResetRequiredAll
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18220)
+                    cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18220)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
                     ' A fresh builder per run keeps messages from an earlier call out of this
@@ -73,7 +73,7 @@ Namespace Silos.DBUser_PasswordResetRequiredAll
             Finally
                 ' The hourglass is hidden on every exit path, including errors raised before the
                 ' inner Try.
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
         Private Sub Proc_InfoMessage(sender As Object, e As SqlInfoMessageEventArgs)

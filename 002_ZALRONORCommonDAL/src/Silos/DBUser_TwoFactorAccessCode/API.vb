@@ -68,12 +68,12 @@ Public Class API
                 End If
                 ' If the procedure raises an error, control skips straight to a catch and
                 ' ReturnValue is never assigned.
-                pr.Finalise(returnValue, start, Nothing, Nothing, Nothing, False)
+                pr.Finalise(returnValue, start, Nothing, Nothing, Nothing)
 
             Catch sex As Data.SqlClient.SqlException
-                pr.Finalise(returnValue, start, Nothing, Nothing, sex, False)
+                pr.Finalise(returnValue, start, Nothing, Nothing, sex)
             Catch ex As Exception
-                pr.Finalise(returnValue, start, Nothing, ex, Nothing, False)
+                pr.Finalise(returnValue, start, Nothing, ex, Nothing)
             Finally
                 pr.Information = _infoMessage
                 If Not command.Connection Is Nothing Then

@@ -64,12 +64,12 @@ Public Class API
 
                 ' returnValue is always Nothing here because this procedure returns no output
                 ' value.
-                pr.Finalise(returnValue, start, Nothing, Nothing, Nothing, False)
+                pr.Finalise(returnValue, start, Nothing, Nothing, Nothing)
 
             Catch sex As Data.SqlClient.SqlException
-                pr.Finalise(returnValue, start, Nothing, Nothing, sex, False)
+                pr.Finalise(returnValue, start, Nothing, Nothing, sex)
             Catch ex As Exception
-                pr.Finalise(returnValue, start, Nothing, ex, Nothing, False)
+                pr.Finalise(returnValue, start, Nothing, ex, Nothing)
             Finally
                 pr.Information = _infoMessage
                 If Not command.Connection Is Nothing Then

@@ -100,14 +100,14 @@ Public Class API
 				' stay on the connection after the call.
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				cmd.ExecuteNonQuery()
-				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, Nothing, Nothing, False)
+				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, Nothing, Nothing)
 
 			Catch sqlEx As SqlClient.SqlException
 				' SqlException must be caught before Exception, which would otherwise take it;
 				' Finalise receives it in its own argument slot.
-				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, Nothing, sqlEx, False)
+				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, Nothing, sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, ex, Nothing, False)
+				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, ex, Nothing)
 			Finally
 				procResult.Information = _infoMessage
 				If Not cmd.Connection Is Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -99,14 +99,14 @@ Public Class API
 				' stays attached after the call.
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				cmd.ExecuteNonQuery()
-				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, Nothing, Nothing, False)
+				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, Nothing, Nothing)
 
 			Catch sqlEx As SqlClient.SqlException
 				' SqlException has to come before Exception, which would catch it too; Finalise
 				' takes it as a separate argument.
-				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, Nothing, sqlEx, False)
+				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, Nothing, sqlEx)
 			Catch ex As Exception
-				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, ex, Nothing, False)
+				procResult.Finalise(cacheUpdateOperation, procAPStart, Nothing, ex, Nothing)
 			Finally
 				procResult.Information = _infoMessage
 				If Not cmd.Connection Is Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

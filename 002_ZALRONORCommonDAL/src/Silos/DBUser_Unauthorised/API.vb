@@ -78,13 +78,13 @@ Namespace Silos.DBUser_Unauthorised
                     Else
                         result.ReturnValue = CType(command.Parameters("@DBUserID").Value, System.Nullable(Of Int32))
                     End If
-                    result.Finalise(_debugName, _loadTime, Nothing, Nothing, Nothing, False)
+                    result.Finalise(_debugName, _loadTime, Nothing, Nothing, Nothing)
                 Catch ex As SqlException
                     ' SqlException must be caught before Exception because it derives from it. It
                     ' goes into its own Finalise slot.
-                    result.Finalise(_debugName, _loadTime, Nothing, Nothing, ex, False)
+                    result.Finalise(_debugName, _loadTime, Nothing, Nothing, ex)
                 Catch ex As Exception
-                    result.Finalise(_debugName, _loadTime, Nothing, ex, Nothing, False)
+                    result.Finalise(_debugName, _loadTime, Nothing, ex, Nothing)
                 Finally
                     ' Assigned in Finally so messages gathered before a failure still reach the
                     ' caller.

@@ -70,11 +70,11 @@ Public Class API
         ' DBNull cannot be cast to Int32?, so a NULL output is checked first and gives a
         ' ReturnValue of Nothing.
         If comm.Parameters("@DBUserID").Value Is DBNull.Value Then result.ReturnValue = Nothing Else result.ReturnValue = DirectCast(comm.Parameters("@DBUserID").Value, Int32?)
-        result.Finalise(resultText, startTicks, Nothing, Nothing, Nothing, False)
+        result.Finalise(resultText, startTicks, Nothing, Nothing, Nothing)
       Catch Exc As SqlClient.SqlException
-        result.Finalise(resultText, startTicks, Nothing, Nothing, Exc, False)
+        result.Finalise(resultText, startTicks, Nothing, Nothing, Exc)
       Catch Exc As System.Exception
-        result.Finalise(resultText, startTicks, Nothing, Exc, Nothing, False)
+        result.Finalise(resultText, startTicks, Nothing, Exc, Nothing)
       Finally
         result.Information = infoMessage
         If Not comm.Connection Is Nothing Then

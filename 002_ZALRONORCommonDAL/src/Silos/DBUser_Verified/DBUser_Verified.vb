@@ -98,13 +98,13 @@ Namespace Silos.DBUser_Verified
                         ProcResult.ReturnValue = Comm.Parameters("@DBUserID").Value
                     End If
 
-                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, Nothing, Nothing, False)
+                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, Nothing, Nothing)
                 Catch SqlEX As SqlClient.SqlException
                     ' SqlException is caught before Exception because it derives from it. In the
                     ' reverse order this branch would never be reached.
-                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, Nothing, SqlEX, False)
+                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, Nothing, SqlEX)
                 Catch EX As Exception
-                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, EX, Nothing, False)
+                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, EX, Nothing)
                 Finally
                     ' Set in Finally so messages received before a failure are still returned.
                     ProcResult.Information = _infoMessage

@@ -76,11 +76,11 @@ Namespace Silos.DBUser_VerifyEmailSent
 
                     Comm.ExecuteNonQuery()
 
-                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, Nothing, Nothing, False)
+                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, Nothing, Nothing)
                 Catch SqlEX As SqlClient.SqlException
-                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, Nothing, SqlEX, False)
+                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, Nothing, SqlEX)
                 Catch EX As Exception
-                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, EX, Nothing, False)
+                    ProcResult.Finalise(Right4, SqlStartTicks, Nothing, EX, Nothing)
                 Finally
                     ' Messages received before a failure are still returned.
                     ProcResult.Information = _infoMessage

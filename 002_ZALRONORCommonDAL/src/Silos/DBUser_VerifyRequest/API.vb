@@ -132,14 +132,14 @@ Namespace Silos.DBUser_VerifyRequest
 					sqlCommand.ExecuteNonQuery()
 
 					'' Update our objects and log the call
-					result.Finalise(sql, t, Nothing, Nothing, Nothing, False)
+					result.Finalise(sql, t, Nothing, Nothing, Nothing)
 
 				Catch sqlEx As SqlException
 					' Log failure and save sql which will help for fixing the issue
-					result.Finalise(sql, t, Nothing, Nothing, sqlEx, False)
+					result.Finalise(sql, t, Nothing, Nothing, sqlEx)
 				Catch ex As Exception
 					' Log failure and save sql which will help for fixing the issue
-					result.Finalise(sql, t, Nothing, ex, Nothing, False)
+					result.Finalise(sql, t, Nothing, ex, Nothing)
 				Finally
 
 					' Add the informational stuff we have gathered

@@ -19,7 +19,7 @@ Namespace Silos.DBWebCacheExpiry
 
       ' Init RENNONOR
       ' ..
-      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
@@ -27,9 +27,9 @@ Namespace Silos.DBWebCacheExpiry
 
         ' Init the proc result object
         ' ..
-        Dim procResult As New Framework.ProcResult With {.ProcName = "usp_System_SaveDBWebCacheExpiry", .RootName = "DBWebCacheExpiry", .Parameters = params, .ProcType = Constants.Enums.ProcType.SAVE, .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
+        Dim procResult As New Framework.ProcResult With {.ProcName = "usp_System_SaveDBWebCacheExpiry", .RootName = "DBWebCacheExpiry", .Parameters = params, .ProcType = Constants.Enums.ProcType.SAVE, .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
 
-        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
         Using conn As New Framework.Connection
           Dim cmd As SqlClient.SqlCommand = Nothing
@@ -37,7 +37,7 @@ Namespace Silos.DBWebCacheExpiry
           Try
             conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
             ' Timeout key differs from Get's and Delete's.
-            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18606), .CommandText = procResult.ProcName}
+            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18606), .CommandText = procResult.ProcName}
             cmd.Parameters.AddRange(params.ToArray)
             cmd.ExecuteNonQuery()
 
@@ -70,7 +70,7 @@ Namespace Silos.DBWebCacheExpiry
 
       Finally
 
-        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 
@@ -94,23 +94,23 @@ Namespace Silos.DBWebCacheExpiry
 
       ' Init RENNONOR
       ' ..
-      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
 
         ' Init the proc result object
         ' ..
-        Dim procResult As New Framework.ProcResult With {.ProcName = "usp_System_DeleteDBWebCacheExpiry", .RootName = "DBWebCacheExpiry", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE, .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
+        Dim procResult As New Framework.ProcResult With {.ProcName = "usp_System_DeleteDBWebCacheExpiry", .RootName = "DBWebCacheExpiry", .Parameters = params, .ProcType = Constants.Enums.ProcType.DELETE, .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
 
-        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
         Using conn As New Framework.Connection
           Dim cmd As SqlClient.SqlCommand = Nothing
           Dim procStartTicks As Int64 = DateTime.Now.Ticks
           Try
             conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18604), .CommandText = procResult.ProcName}
+            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18604), .CommandText = procResult.ProcName}
             cmd.Parameters.AddRange(params.ToArray)
             cmd.ExecuteNonQuery()
 
@@ -134,7 +134,7 @@ Namespace Silos.DBWebCacheExpiry
 
       Finally
 
-        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 

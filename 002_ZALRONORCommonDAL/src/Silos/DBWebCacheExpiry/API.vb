@@ -36,7 +36,7 @@ Namespace Silos.DBWebCacheExpiry
 
       ' Init RENNONOR
       ' ..
-      Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+      Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
       Try
 
@@ -61,12 +61,12 @@ Namespace Silos.DBWebCacheExpiry
           cacheItem.CacheItemID = DateTime.Now.Ticks
           cacheItem.ProcName = "usp_System_GetDBWebCacheExpiry"
           cacheItem.RootName = "DBWebCacheExpiry"
-          cacheItem.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+          cacheItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
           ' Timeout, expiry and row limit are all looked up with the same key, so they stay
           ' matched for this proc.
-          cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18605)
-          cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18605)
-          cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18605)
+          cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18605)
+          cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18605)
+          cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18605)
 
           Using conn As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand = Nothing
@@ -80,7 +80,7 @@ Namespace Silos.DBWebCacheExpiry
 
             Try
 
-              Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+              Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
               conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
               cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = cacheItem.QueryTimeout, .CommandText = cacheItem.ProcName}
               cmd.Parameters.AddRange(cacheItem.SQLParameters.ToArray)
@@ -133,7 +133,7 @@ Namespace Silos.DBWebCacheExpiry
         ' if required.
         ' ..
         If cacheItem.IsMaxRows = True Then
-          Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+          Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
         End If
 
         ' Return the newly created item to the caller
@@ -143,7 +143,7 @@ Namespace Silos.DBWebCacheExpiry
       Finally
 
         ' Runs on every exit, including a cache hit where the hourglass was never shown.
-        Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+        Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
 
       End Try
 

@@ -119,9 +119,9 @@ Public Class API
 
                     masterItem.Finalise(ErrorMessage, sTickCountStart)
                 Catch sqlException As SqlException
-                    masterItem.Finalise(ErrorMessage, sTickCountStart, sqL:=sqlException)
+                    masterItem.Finalise(ErrorMessage, sTickCountStart, sqlException:=sqlException)
                 Catch ex As Exception
-                    masterItem.Finalise(ErrorMessage, sTickCountStart, e:=ex)
+                    masterItem.Finalise(ErrorMessage, sTickCountStart, exception:=ex)
                 Finally
                     If bwConnection IsNot Nothing Then
                         bwConnection.CloseConn()

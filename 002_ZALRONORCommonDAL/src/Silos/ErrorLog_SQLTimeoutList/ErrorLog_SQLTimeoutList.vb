@@ -173,12 +173,12 @@ Namespace Silos.ErrorLog_SQLTimeoutList
                         result.MasterData = dT 'populate the cach from the dataset
                         CacheItemList.Add(result) 'Add to AppCache
 
-                        result.Finalise(procAccessLogGuid, procAccessID, Nothing, Nothing, Nothing, False)
+                        result.Finalise(procAccessLogGuid, procAccessID, Nothing, Nothing, Nothing)
 
                     Catch ex As SqlException
-                        result.Finalise(procAccessLogGuid, procAccessID, Nothing, Nothing, ex, False)
+                        result.Finalise(procAccessLogGuid, procAccessID, Nothing, Nothing, ex)
                     Catch ex As Exception
-                        result.Finalise(procAccessLogGuid, procAccessID, Nothing, ex, Nothing, False)
+                        result.Finalise(procAccessLogGuid, procAccessID, Nothing, ex, Nothing)
                     Finally
                         If dbConnection IsNot Nothing Then
                             dbConnection.CloseConn()

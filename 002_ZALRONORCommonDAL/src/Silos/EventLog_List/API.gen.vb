@@ -45,7 +45,7 @@ Public Class API
         Dim requestItem As CacheItem = New CacheItem(DBSearchText, EventDate, FilterEventStatusID, IsScheduled, JobID, ScheduleID, SchedulerID)
         Dim changesSinceLastRequest As String = Nothing
 
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
 
             For Each outItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
@@ -58,7 +58,7 @@ Public Class API
                 ' A truncated result may lack rows that a narrower filter needs, so it is reused
                 ' only when all seven filters match exactly.
                 If cachedItem.IsMaxRows Then
-                    If Helpers.GeneralHelpers.ExactMatch(cachedItem.DBSearchText, DBSearchText) AndAlso Helpers.GeneralHelpers.ExactMatch(cachedItem.EventDate, EventDate) AndAlso Helpers.GeneralHelpers.ExactMatch(cachedItem.FilterEventStatusID, FilterEventStatusID) AndAlso Helpers.GeneralHelpers.ExactMatch(cachedItem.IsScheduled, IsScheduled) AndAlso Helpers.GeneralHelpers.ExactMatch(cachedItem.JobID, JobID) AndAlso Helpers.GeneralHelpers.ExactMatch(cachedItem.ScheduleID, ScheduleID) AndAlso Helpers.GeneralHelpers.ExactMatch(cachedItem.SchedulerID, SchedulerID) Then
+                    If Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.DBSearchText, DBSearchText) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.EventDate, EventDate) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.FilterEventStatusID, FilterEventStatusID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.IsScheduled, IsScheduled) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.JobID, JobID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.ScheduleID, ScheduleID) AndAlso Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.SchedulerID, SchedulerID) Then
                         requestItem = cachedItem
                         Exit For
                     End If
@@ -70,22 +70,22 @@ Public Class API
                     If cachedItem.DBSearchText <> DBSearchText Then
                         Continue For
                     End If
-                    If Not Helpers.GeneralHelpers.ExactMatch(cachedItem.EventDate, EventDate) Then
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.EventDate, EventDate) Then
                         Continue For
                     End If
-                    If Not Helpers.GeneralHelpers.ExactMatch(cachedItem.FilterEventStatusID, FilterEventStatusID) Then
+                    If Not Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.FilterEventStatusID, FilterEventStatusID) Then
                         Continue For
                     End If
                     If cachedItem.IsScheduled AndAlso cachedItem.IsScheduled <> IsScheduled Then
                         Continue For
                     End If
-                    If cachedItem.JobID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(cachedItem.JobID, JobID) Then
+                    If cachedItem.JobID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.JobID, JobID) Then
                         Continue For
                     End If
-                    If cachedItem.ScheduleID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(cachedItem.ScheduleID, ScheduleID) Then
+                    If cachedItem.ScheduleID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.ScheduleID, ScheduleID) Then
                         Continue For
                     End If
-                    If cachedItem.SchedulerID IsNot Nothing AndAlso Not Helpers.GeneralHelpers.ExactMatch(cachedItem.SchedulerID, SchedulerID) Then
+                    If cachedItem.SchedulerID IsNot Nothing AndAlso Not Common.Helpers.GeneralHelpers.ExactMatch(cachedItem.SchedulerID, SchedulerID) Then
                         Continue For
                     End If
 
@@ -99,12 +99,12 @@ Public Class API
                 requestItem.CacheItemID = DateTime.Now.Ticks
                 requestItem.ProcName = "usp_System_GetEventLog_List"
                 requestItem.RootName = "EventLog_List"
-                requestItem.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                requestItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                 ' All three settings are read with the same argument; keep them in step if it
                 ' changes.
-                requestItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(15518)
-                requestItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15518)
-                requestItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(15518)
+                requestItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15518)
+                requestItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15518)
+                requestItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15518)
 
                 Dim conn As New Connection()
                 Dim cmd As SqlClient.SqlCommand
@@ -116,7 +116,7 @@ Public Class API
 
                 Try
 
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -168,14 +168,14 @@ Public Class API
             ' Runs for cache hits as well as fresh fetches, so the handler fires whenever
             ' truncated data is served.
             If requestItem.IsMaxRows Then
-                Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(requestItem)
+                Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(requestItem)
             End If
 
             ' Apply our Linq condition where required.
             Return requestItem.ApplyLinq(IsScheduled, JobID, ScheduleID, SchedulerID)
         Finally
             ' Runs on every path, including cache hits where the hourglass was never shown.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
     End Function
 

@@ -38,7 +38,7 @@ Public Class API
         Dim result As ProcResult
         Dim changesSinceLastRequest As String = Nothing
 
-        Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
         Try
 
@@ -47,10 +47,10 @@ Public Class API
             parameters.Add(ParameterHelper.CreateParameter("EventLogID", SqlDbType.Int, ParameterDirection.InputOutput, EventLogID))
             parameters.Add(ParameterHelper.CreateParameter("Notes", SqlDbType.VarChar, ParameterDirection.Input, Notes))
 
-            result = New ProcResult With {.ProcName = "usp_System_SaveEventLog_Notes", .RootName = "EventLog_Notes", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE, .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
+            result = New ProcResult With {.ProcName = "usp_System_SaveEventLog_Notes", .RootName = "EventLog_Notes", .Parameters = parameters, .ProcType = Constants.Enums.ProcType.SAVE, .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold}
 
             ' Shown inside the outer Try so the Finally hides it however the save ends.
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As Connection = New Connection()
             Dim cmd As SqlClient.SqlCommand
             Dim sqlTimer As Long = DateTime.Now.Ticks
@@ -61,7 +61,7 @@ Public Class API
                 cmd = New SqlClient.SqlCommand()
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(15509)
+                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15509)
                 cmd.CommandText = result.ProcName
 
                 cmd.Parameters.AddRange(parameters.ToArray)
@@ -92,7 +92,7 @@ Public Class API
             End Try
 
         Finally
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
 
         Return result

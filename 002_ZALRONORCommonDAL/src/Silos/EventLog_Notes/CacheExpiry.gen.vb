@@ -9,8 +9,8 @@ Public Class CacheExpiry
     ''' </summary>
     Public Shared Sub ExpireSaveRelatedCache()
 
-        Helpers.Extensions.Clear(Helpers.RENNONOR.DataLayer.DBScheduleJob.CacheItemList)
-        Helpers.Extensions.Clear(Helpers.RENNONOR.DataLayer.EventLog_DeploymentList.CacheItemList)
+        Helpers.Extensions.Clear(Common.Helpers.RENNONOR.DataLayer.DBScheduleJob.CacheItemList)
+        Helpers.Extensions.Clear(Common.Helpers.RENNONOR.DataLayer.EventLog_DeploymentList.CacheItemList)
 
     End Sub
 

@@ -8,7 +8,7 @@ Imports ZALRONOR.Common.DAL.Framework
 Imports ZALRONOR.Common.DAL.Constants.Enums
 Imports GeneralHelpers = ZALRONOR.Common.Helpers.GeneralHelpers
 Imports RENNONOR = ZALRONOR.Common.Helpers.RENNONOR
-Imports DataLayer = ZALRONOR.Common.Helpers.RENNONOR.DataLayer
+Imports ZALRONOR.Common.Helpers
 Imports ParameterHelper = ZALRONOR.Common.DAL.Helpers.ParameterHelper
 Imports Extensions = ZALRONOR.Common.DAL.Helpers.Extensions
 

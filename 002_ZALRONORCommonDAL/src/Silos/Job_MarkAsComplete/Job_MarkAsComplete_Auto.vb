@@ -74,9 +74,9 @@ Namespace Silos.Job_MarkAsComplete
                     procResult.Finalise(errorInstance, procStartTick)
 
                 Catch exSql As SqlException
-                    procResult.Finalise(errorInstance, procStartTick, sqlEx:=exSql)
+                    procResult.Finalise(errorInstance, procStartTick, sqlException:=exSql)
                 Catch ex As Exception
-                    procResult.Finalise(errorInstance, procStartTick, generalEx:=ex)
+                    procResult.Finalise(errorInstance, procStartTick, exception:=ex)
                 Finally
                     ' Set in Finally, so the collected messages are returned on failure as well as
                     ' on success.

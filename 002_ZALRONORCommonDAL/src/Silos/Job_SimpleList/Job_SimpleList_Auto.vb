@@ -123,9 +123,9 @@ Namespace Silos.Job_SimpleList
                         cacheInstance.Finalise(errorInstance, procStartTick)
 
                     Catch exSql As SqlException
-                        cacheInstance.Finalise(errorInstance, procStartTick, sqlEx:=exSql)
+                        cacheInstance.Finalise(errorInstance, procStartTick, sqlException:=exSql)
                     Catch ex As Exception
-                        cacheInstance.Finalise(errorInstance, procStartTick, generalEx:=ex)
+                        cacheInstance.Finalise(errorInstance, procStartTick, exception:=ex)
                     Finally
                         If conn IsNot Nothing Then
                             conn.CloseConn()

@@ -52,7 +52,7 @@ Public Class API
         Dim SQLParameters As New List(Of SqlClient.SqlParameter)
         Dim ErrorDescription As String = Nothing
         ' Activity time is stamped before any work, so it moves even when the call fails.
-        Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
         Dim result As ProcResult
 
@@ -69,10 +69,10 @@ Public Class API
                     .RootName = "Job_UnMarkAsComplete",
                     .Parameters = SQLParameters,
                     .ProcType = DAL.Constants.Enums.ProcType.PROCESS,
-                    .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                    .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                 }
 
-            Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
             Dim conn As New Connection
             Dim cmd As New SqlClient.SqlCommand
             Dim OperationStartTime As Long = Date.Now.Ticks
@@ -82,7 +82,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(13361)
+                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13361)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(SQLParameters.ToArray)
 
@@ -137,7 +137,7 @@ Public Class API
         Finally
             ' The hourglass is hidden on every exit path, including exceptions raised before the
             ' query starts.
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
     End Function
 

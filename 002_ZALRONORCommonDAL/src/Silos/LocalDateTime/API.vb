@@ -41,7 +41,7 @@ Public Class API
         Dim result As New CacheItem
         Dim ErrorDescription As String = Nothing
 
-        Helpers.RENNONOR.LastActivityDateTime = Date.Now
+        Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
         Try
 
@@ -65,10 +65,10 @@ Public Class API
                 result.CacheItemID = Date.Now.Ticks
                 result.ProcName = "usp_System_GetLocalDateTime"
                 result.RootName = "LocalDateTime"
-                result.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                result.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(18988)
-                result.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18988)
-                result.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(18988)
+                result.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18988)
+                result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18988)
+                result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18988)
 
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand
@@ -79,7 +79,7 @@ Public Class API
                 result.Parameters = result.SQLParameters
                 Try
                     ' Shown only when querying, but the outer Finally hides it on cache hits too.
-                    Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                    Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                     ' connect.
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -145,11 +145,11 @@ Public Class API
             If result.IsMaxRows Then
                 ' IsMaxRows is stored on the cached item, so this also fires on cache hits for a
                 ' truncated entry.
-                Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+                Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
             End If
             Return result
         Finally
-            Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+            Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
         End Try
     End Function
 

@@ -97,12 +97,12 @@ Namespace Silos.Login
                         result.ReturnValue = DirectCast(command.Parameters("@DBUserID").Value, Integer)
                     End If
 
-                    result.Finalise(procAccessLogGuid, procAccessID, Nothing, Nothing, Nothing, False)
+                    result.Finalise(procAccessLogGuid, procAccessID, Nothing, Nothing, Nothing)
 
                 Catch sqlEx As SqlException
-                    result.Finalise(procAccessLogGuid, procAccessID, Nothing, Nothing, sqlEx, False)
+                    result.Finalise(procAccessLogGuid, procAccessID, Nothing, Nothing, sqlEx)
                 Catch ex As Exception
-                    result.Finalise(procAccessLogGuid, procAccessID, Nothing, ex, Nothing, False)
+                    result.Finalise(procAccessLogGuid, procAccessID, Nothing, ex, Nothing)
                 Finally
                     ' Set on success and failure alike, so messages received before an error are
                     ' still returned.

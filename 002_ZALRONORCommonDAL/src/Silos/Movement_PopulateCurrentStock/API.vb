@@ -39,8 +39,9 @@ Public Class API
 	''' <param name="ProductID">Corresponds to same SQL parameter name in proc usp_ProcessMovement_PopulateCurrentStock</param>
 	''' <param name="PurchaseOrderID">Corresponds to same SQL parameter name in proc usp_ProcessMovement_PopulateCurrentStock</param>
 	''' <param name="StockLocationID">Corresponds to same SQL parameter name in proc usp_ProcessMovement_PopulateCurrentStock</param>
+	''' <param name="IsOvernight">Corresponds to same SQL parameter name in proc usp_ProcessMovement_PopulateCurrentStock</param>
 	''' <returns>ProcResult instance</returns>
-	Public Function Execute(Optional LocationID As Integer? = Nothing, Optional ProductID As Integer? = Nothing, Optional PurchaseOrderID As Integer? = Nothing, Optional StockLocationID As Integer? = Nothing) As ProcResult
+	Public Function Execute(Optional LocationID As Integer? = Nothing, Optional ProductID As Integer? = Nothing, Optional PurchaseOrderID As Integer? = Nothing, Optional StockLocationID As Integer? = Nothing, Optional IsOvernight As Boolean = False) As ProcResult
 		Dim sqlParams = New List(Of SqlParameter)
 		Dim cacheKey As String = Nothing
 		RENNONOR.LastActivityDateTime = Date.Now
@@ -49,6 +50,7 @@ Public Class API
 			sqlParams.Add(ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, ParameterDirection.Input, ProductID))
 			sqlParams.Add(ParameterHelper.CreateParameter("PurchaseOrderID", SqlDbType.Int, ParameterDirection.Input, PurchaseOrderID))
 			sqlParams.Add(ParameterHelper.CreateParameter("StockLocationID", SqlDbType.Int, ParameterDirection.Input, StockLocationID))
+			sqlParams.Add(ParameterHelper.CreateParameter("IsOvernight", SqlDbType.Bit, ParameterDirection.Input, IsOvernight))
 			
 			Dim result As New ProcResult() With {
 				.ProcName = "usp_ProcessMovement_PopulateCurrentStock",

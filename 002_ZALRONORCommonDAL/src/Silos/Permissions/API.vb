@@ -131,7 +131,7 @@ Public Class API
             ' Lets the host react to truncation, for cache hits as well as fresh loads.
             If result.IsMaxRows Then
                 If RENNONOR.HandleDALIsMaxRows IsNot Nothing Then
-                    RENNONOR.HandleDALIsMaxRows(result)
+                    RENNONOR.HandleDALIsMaxRows?.Invoke(result)
                 End If
             End If
             ' Role filtering runs on every call, including cache hits.

@@ -135,7 +135,7 @@ Public Class API
             ' Lets the host react to truncation, for cache hits as well as fresh loads.
             If result.IsMaxRows Then
                 If RENNONOR.HandleDALIsMaxRows IsNot Nothing Then
-                    RENNONOR.HandleDALIsMaxRows(result)
+                    RENNONOR.HandleDALIsMaxRows?.Invoke(result)
                 End If
             End If
             ' Only the role is re-filtered; the user was already fixed by the cache match or the

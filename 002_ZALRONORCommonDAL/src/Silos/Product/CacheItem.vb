@@ -16,9 +16,7 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
         Get
             Dim result As New List(Of SqlParameter)
-            With ZALRONOR.Common.DAL.Helpers.ParameterHelper
-                result.Add(.CreateParameter("ProductID", SqlDbType.Int, System.Data.ParameterDirection.Input, ProductID))
-            End With
+            result.Add(ZALRONOR.Common.DAL.Helpers.ParameterHelper.CreateParameter("ProductID", SqlDbType.Int, System.Data.ParameterDirection.Input, ProductID))
             Return result
         End Get
     End Property

@@ -12,7 +12,7 @@ Namespace Silos.ProductionList
     Public ReadOnly Property SQLParameters As List(Of SqlParameter)
       Get
         Dim parameters As New List(Of SqlParameter)
-        parameters.Add(ParameterHelper.CreateParameter("ProductionListID", Data.SqlDbType.Int, ParameterDirection.Input, ProductionListID))
+        parameters.Add(ParameterHelper.CreateParameter("ProductionListID", SqlDbType.Int, ParameterDirection.Input, ProductionListID))
         Return parameters
       End Get
     End Property

@@ -64,7 +64,7 @@ Public Class API
                 .PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
             }
 
-            If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass()
+            If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
 
             Dim objDBSave As New Connection
 
@@ -126,7 +126,7 @@ Public Class API
 
         Finally
 
-            If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass()
+            If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
 
         End Try
 

@@ -108,7 +108,7 @@ Public Class API
 
                 Try
 
-                    If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass()
+                    If RENNONOR.ShowDALHourGlass IsNot Nothing Then RENNONOR.ShowDALHourGlass.Invoke()
                     objDBSave.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     '--- Create Query String ---
                     '--- Execute Query ---
@@ -176,7 +176,7 @@ Public Class API
 
                 If RENNONOR.HandleDALIsMaxRows IsNot Nothing Then
 
-                    RENNONOR.HandleDALIsMaxRows(result)
+                    RENNONOR.HandleDALIsMaxRows?.Invoke(result)
 
                 End If
 
@@ -187,7 +187,7 @@ Public Class API
         Finally
 
             ' Runs on every exit, including cache hits where the hourglass was never shown.
-            If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass()
+            If RENNONOR.HideDALHourGlass IsNot Nothing Then RENNONOR.HideDALHourGlass.Invoke()
 
         End Try
 

@@ -33,7 +33,7 @@ Public Class API
     Dim mParameters As New List(Of SqlClient.SqlParameter)
     Dim pErrorMessage As String = Nothing
 
-    Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+    Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
     Try
 
@@ -43,11 +43,11 @@ Public Class API
         .RootName = "RefreshIndexes"
         .Parameters = mParameters
         .ProcType = Constants.Enums.ProcType.PROCESS
-        .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+        .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
       End With
       result = mProcResult
 
-      Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+      Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
       Dim connection As New Connection
       Dim cmd As New SqlClient.SqlCommand
@@ -60,7 +60,7 @@ Public Class API
         With cmd
           .Connection = connection.Conn
           .CommandType = System.Data.CommandType.StoredProcedure
-          .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(10042)
+          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10042)
           .CommandText = mProcResult.ProcName
           .Parameters.AddRange(mParameters.ToArray)
         End With
@@ -101,7 +101,7 @@ Public Class API
       Return result
 
     Finally
-      Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+      Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
     End Try
 
   End Function

@@ -19,7 +19,7 @@ Public Class API
     Dim err As String = Nothing
 
     ' Set before the cache check, so cache hits also count as activity.
-    Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+    Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
     Try
 
@@ -45,10 +45,10 @@ Public Class API
           .CacheItemID = DateTime.Now.Ticks
           .ProcName = "usp_System_GetRemoteServerType"
           .RootName = "RemoteServerType"
-          .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-          .QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(10879)
-          .CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10879)
-          .MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(10879)
+          .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+          .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10879)
+          .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10879)
+          .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10879)
         End With
 
         Dim connection As New Connection
@@ -60,7 +60,7 @@ Public Class API
 
         Try
 
-          Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+          Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
           'open the connection
           connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -118,13 +118,13 @@ Public Class API
 
       ' This also fires on cache hits, because IsMaxRows is stored on the cached item.
       If result.IsMaxRows Then
-        Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
+        Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(result)
       End If
 
       Return result
 
     Finally
-      Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+      Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
     End Try
   End Function
 

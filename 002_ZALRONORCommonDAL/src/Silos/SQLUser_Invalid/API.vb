@@ -96,11 +96,11 @@ Namespace Silos.SQLUser_Invalid
                         ' unchanged.
                         CacheItemList.Add(currentItem)
 
-                        currentItem.Finalise(errorCode, dbExecutionStart, Nothing, Nothing, Nothing, False)
+                        currentItem.Finalise(errorCode, dbExecutionStart, Nothing, Nothing, Nothing)
                     Catch exSql As SqlException
-                        currentItem.Finalise(errorCode, dbExecutionStart, Nothing, Nothing, exSql, False)
+                        currentItem.Finalise(errorCode, dbExecutionStart, Nothing, Nothing, exSql)
                     Catch ex As Exception
-                        currentItem.Finalise(errorCode, dbExecutionStart, Nothing, ex, Nothing, False)
+                        currentItem.Finalise(errorCode, dbExecutionStart, Nothing, ex, Nothing)
                     Finally
                         If dbConn IsNot Nothing Then dbConn.CloseConn()
                         dbConn.Dispose()

@@ -65,9 +65,9 @@ Namespace Silos.StockAllocation_Correction
      End If
      retVal.Finalise(errorMessage, startTicks)
     Catch ex As SqlClient.SqlException
-     retVal.Finalise(errorMessage, startTicks, sqlEx:=ex)
+     retVal.Finalise(errorMessage, startTicks, sqlException:=ex)
     Catch ex As Exception
-     retVal.Finalise(errorMessage, startTicks, ex:=ex)
+     retVal.Finalise(errorMessage, startTicks, exception:=ex)
     Finally
      ' Server messages are attached whether or not the run succeeded.
      retVal.Information = _infoMessage

@@ -58,9 +58,9 @@ Namespace Silos.StockAllocation_StockDelivery
      cmd.ExecuteNonQuery()
      retVal.Finalise(errorMessage, startTicks)
     Catch ex As SqlClient.SqlException
-     retVal.Finalise(errorMessage, startTicks, sqlEx:=ex)
+     retVal.Finalise(errorMessage, startTicks, sqlException:=ex)
     Catch ex As Exception
-     retVal.Finalise(errorMessage, startTicks, ex:=ex)
+     retVal.Finalise(errorMessage, startTicks, exception:=ex)
     Finally
      retVal.Information = _infoMessage
      ' Detaches the handler added above. Because this sits in Finally, it happens on success and

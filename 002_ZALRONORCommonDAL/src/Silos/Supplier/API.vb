@@ -66,7 +66,7 @@ Namespace Silos.Supplier
             Dim MessageText As String = Nothing
 
             'For web apps only - used to record the time of the last database request, so the connection can be maintained (keep alive) 
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             ' This Try has no Catch and only ensures the hourglass is hidden. Hide runs on every
             ' call, including cache hits where Show was never called, so host handlers must accept
@@ -109,12 +109,12 @@ Namespace Silos.Supplier
                     CurrentCacheItem.CacheItemID = Date.Now.Ticks
                     CurrentCacheItem.ProcName = "usp_GetSupplier"
                     CurrentCacheItem.RootName = "Supplier"
-                    CurrentCacheItem.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                    CurrentCacheItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                     ' All three read settings come from the same key, while Save and Delete use
                     ' their own keys for the timeout.
-                    CurrentCacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(12422)
-                    CurrentCacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12422)
-                    CurrentCacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(12422)
+                    CurrentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12422)
+                    CurrentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12422)
+                    CurrentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12422)
                     Dim CurrentConnection As New Connection
                     Dim CurrentSqlCommand As SqlCommand
                     Dim CurrentSqlAdapter As New SqlDataAdapter
@@ -133,7 +133,7 @@ Namespace Silos.Supplier
 
                         'Send the HourGlass message (if any)
                         '-------------------------------
-                        If Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then Helpers.RENNONOR.ShowDALHourGlass()
+                        If Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
                         'Connect to the DB (and get a guid for the connection)
                         CurrentConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -201,13 +201,13 @@ Namespace Silos.Supplier
 
                 ' IsMaxRows is stored on the cached item, so the host is told about the cap on
                 ' every cache hit as well as on the first fetch.
-                If CurrentCacheItem.IsMaxRows Then If Helpers.RENNONOR.HandleDALIsMaxRows IsNot Nothing Then Helpers.RENNONOR.HandleDALIsMaxRows(CurrentCacheItem)
+                If CurrentCacheItem.IsMaxRows Then If Common.Helpers.RENNONOR.HandleDALIsMaxRows IsNot Nothing Then Common.Helpers.RENNONOR.HandleDALIsMaxRows.Invoke(CurrentCacheItem)
                 Return CurrentCacheItem
 
             Finally
                 'Send the HourGlass message (if any)
                 '-------------------------------
-                If Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then Helpers.RENNONOR.HideDALHourGlass()
+                If Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
             End Try
 
         End Function
@@ -236,7 +236,7 @@ Namespace Silos.Supplier
             Dim MessageText As String = Nothing
 
             'For web apps only - used to record the time of the last database request, so the connection can be maintained (keep alive) 
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             ' Exceptions while building parameters happen outside the inner Try, so they reach the
             ' caller uncaught. This Finally still hides the hourglass.
@@ -261,12 +261,12 @@ Namespace Silos.Supplier
                     .RootName = "Supplier",
                     .Parameters = InputParameters,
                     .ProcType = Enums.ProcType.SAVE,
-                    .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                    .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                 }
 
                 'Send the HourGlass message (if any)
                 '-------------------------------
-                If Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then Helpers.RENNONOR.ShowDALHourGlass()
+                If Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
                 'Connect to the DB (and get a guid for the connection)
                 Dim Conn As New Connection
@@ -286,7 +286,7 @@ Namespace Silos.Supplier
                     CurrentSqlCommand = New SqlCommand With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(12423),
+                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12423),
                         .CommandText = result.ProcName
                     }
 
@@ -343,7 +343,7 @@ Namespace Silos.Supplier
 
                 'Send the Hide HourGlass message (if any)
                 '----------------------------------------
-                If Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then Helpers.RENNONOR.HideDALHourGlass()
+                If Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
 
             End Try
 
@@ -364,7 +364,7 @@ Namespace Silos.Supplier
             Dim MessageText As String = Nothing
 
             'For web apps only - used to record the time of the last database request, so the connection can be maintained (keep alive) 
-            Helpers.RENNONOR.LastActivityDateTime = Date.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
 
             ' Exceptions while building parameters reach the caller uncaught. The Finally below
             ' still hides the hourglass.
@@ -378,12 +378,12 @@ Namespace Silos.Supplier
                     .RootName = "Supplier",
                     .Parameters = InputParameters,
                     .ProcType = Enums.ProcType.DELETE,
-                    .PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                    .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                 }
 
                 'Send the HourGlass message (if any)
                 '-------------------------------
-                If Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then Helpers.RENNONOR.ShowDALHourGlass()
+                If Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then Common.Helpers.RENNONOR.ShowDALHourGlass.Invoke()
 
                 'Connect to the DB (and get a guid for the connection)
                 Dim Conn As New Connection
@@ -403,7 +403,7 @@ Namespace Silos.Supplier
                     CurrentSqlCommand = New SqlCommand With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(12421),
+                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12421),
                         .CommandText = result.ProcName
                     }
 
@@ -448,7 +448,7 @@ Namespace Silos.Supplier
 
                 'Send the Hide HourGlass message (if any)
                 '----------------------------------------
-                If Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then Helpers.RENNONOR.HideDALHourGlass()
+                If Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then Common.Helpers.RENNONOR.HideDALHourGlass.Invoke()
 
             End Try
 

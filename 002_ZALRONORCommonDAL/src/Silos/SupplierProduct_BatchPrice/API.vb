@@ -67,9 +67,9 @@ Public Class API
         command.ExecuteNonQuery()
         executionItem.Finalise(xml, start)
       Catch sqlEx As SqlClient.SqlException
-        executionItem.Finalise(xml, start, sqlEx:=sqlEx)
+        executionItem.Finalise(xml, start, sqlException:=sqlEx)
       Catch ex As Exception
-        executionItem.Finalise(xml, start, ex:=ex)
+        executionItem.Finalise(xml, start, exception:=ex)
       Finally
         ' This is set in Finally so the messages reach the caller even when the procedure failed.
         executionItem.Information = _infoMessage

@@ -117,9 +117,9 @@ Public Class API
           CacheItemList.Add(requestedItem)
           requestedItem.Finalise(xml, start)
         Catch ex As SqlException
-          requestedItem.Finalise(xml, start, sqlEx:=ex)
+          requestedItem.Finalise(xml, start, sqlException:=ex)
         Catch ex As Exception
-          requestedItem.Finalise(xml, start, ex:=ex)
+          requestedItem.Finalise(xml, start, exception:=ex)
         Finally
           If connection IsNot Nothing Then
             connection.CloseConn()

@@ -37,7 +37,7 @@ Namespace Silos.SysDate
             Dim cacheEntry As CacheItem = New CacheItem()
 
             ' This is set on every call, including cache hits, before any cache or database work.
-            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 '########### EXPIRY
@@ -65,11 +65,11 @@ Namespace Silos.SysDate
                     cacheEntry.RootName = "SysDate"
 
                     '########### CacheItem Behaviour Settings
-                    cacheEntry.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold       'debug timings - 0/nullable means don't log this one.
+                    cacheEntry.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold       'debug timings - 0/nullable means don't log this one.
                     ' The same key selects the timeout, the expiry and the row limit.
-                    cacheEntry.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(10018)                 'db timeout
-                    cacheEntry.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10018)             'how long to cache this
-                    cacheEntry.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(10018)                           'limit rows returned
+                    cacheEntry.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10018)                 'db timeout
+                    cacheEntry.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10018)             'how long to cache this
+                    cacheEntry.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10018)                           'limit rows returned
 
                     '########### DB Vars
                     Dim dbConnection As Connection = New Connection()
@@ -84,7 +84,7 @@ Namespace Silos.SysDate
                     Try
                         ' The busy indicator is only shown on a cache miss. The outer Finally
                         ' hides it on every path.
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                         '########### Make DB Call
                         dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -146,13 +146,13 @@ Namespace Silos.SysDate
                 ' call that returns it.
                 If cacheEntry.IsMaxRows Then
                     'you can handle it as you see fit, throw a big event, log in to a xref file, etc.
-                    Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheEntry)
+                    Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheEntry)
                 End If
 
                 Return cacheEntry
 
             Finally
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
     End Class

@@ -62,11 +62,11 @@ Namespace Silos.SysDateTime
                     cacheEntry.RootName = "SysDateTime"
 
                     '########### CacheItem Behaviour Settings
-                    cacheEntry.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold       'debug timings - 0/nullable means don't log this one.
+                    cacheEntry.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold       'debug timings - 0/nullable means don't log this one.
                     ' The same key selects the timeout, the expiry and the row limit.
-                    cacheEntry.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(10021)                 'db timeout
-                    cacheEntry.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10021)             'how long to cache this
-                    cacheEntry.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(10021)                           'limit rows returned
+                    cacheEntry.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10021)                 'db timeout
+                    cacheEntry.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10021)             'how long to cache this
+                    cacheEntry.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10021)                           'limit rows returned
 
                     '########### DB Vars
                     Dim dbConnection As Connection = New Connection()
@@ -81,7 +81,7 @@ Namespace Silos.SysDateTime
                     Try
                         ' The busy indicator is only shown on a cache miss. The outer Finally
                         ' hides it on every path, including cache hits and early returns.
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                         '########### Make DB Call
                         dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -143,13 +143,13 @@ Namespace Silos.SysDateTime
                 ' call that returns it.
                 If cacheEntry.IsMaxRows Then
                     'you can handle it as you see fit, throw a big event, log in to a xref file, etc.
-                    Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheEntry)
+                    Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheEntry)
                 End If
 
                 Return cacheEntry
 
             Finally
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
     End Class

@@ -24,7 +24,7 @@ Namespace Silos.TrafficLight
 
             Dim notUsed As String = Nothing
 
-            Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
+            Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
                 For Each expiredItem As CacheItem In
@@ -45,10 +45,10 @@ Namespace Silos.TrafficLight
                     cacheItem.CacheItemID = DateTime.Now.Ticks
                     cacheItem.ProcName = "usp_System_GetTrafficLight"
                     cacheItem.RootName = "TrafficLight"
-                    cacheItem.PerformanceLogThreshold = Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    cacheItem.QueryTimeout = Helpers.RENNONOR.DataLayer.GetQueryTimeout(9985)
-                    cacheItem.CacheExpiryMins = Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9985)
-                    cacheItem.MaxRows = Helpers.RENNONOR.DataLayer.GetMaxRows(9985)
+                    cacheItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
+                    cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(9985)
+                    cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9985)
+                    cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(9985)
                     Dim dataConnection As New Connection
                     Dim sqlCommand As SqlCommand
                     Dim dataAdapter As New SqlDataAdapter
@@ -58,7 +58,7 @@ Namespace Silos.TrafficLight
                     cacheItem.Parameters = cacheItem.SQLParameters
 
                     Try
-                        Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
+                        Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
 
                         dataConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -109,13 +109,13 @@ Namespace Silos.TrafficLight
                 End If
 
                 If cacheItem.IsMaxRows Then
-                    Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
+                    Common.Helpers.RENNONOR.HandleDALIsMaxRows?.Invoke(cacheItem)
                 End If
 
                 Return cacheItem.ApplyLinq(TrafficLightID)
 
             Finally
-                Helpers.RENNONOR.HideDALHourGlass?.Invoke()
+                Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End Try
         End Function
     End Class

@@ -79,7 +79,7 @@ Public Class API
                 cacheItem.Parameters = cacheItem.SQLParameters
                 Try
                     If ZALRONOR.Common.Helpers.RENNONOR.ShowDALHourGlass IsNot Nothing Then
-                        ZALRONOR.Common.Helpers.RENNONOR.ShowDALHourGlass()
+                        ZALRONOR.Common.Helpers.RENNONOR.ShowDALHourGlass?.Invoke()
                     End If
 
                     zalroNorDataConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -142,7 +142,7 @@ Public Class API
         Finally
             ' This runs even on a cache hit, when ShowDALHourGlass was never called.
             If ZALRONOR.Common.Helpers.RENNONOR.HideDALHourGlass IsNot Nothing Then
-                ZALRONOR.Common.Helpers.RENNONOR.HideDALHourGlass()
+                ZALRONOR.Common.Helpers.RENNONOR.HideDALHourGlass?.Invoke()
             End If
         End Try
 

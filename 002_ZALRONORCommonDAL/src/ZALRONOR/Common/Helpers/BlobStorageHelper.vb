@@ -24,6 +24,13 @@ Namespace Global.ZALRONOR.Common.Helpers
         ''' Carried in JobHelperResult.ReturnValue. FileExists is returned when the blob exists and
         ''' overwrite is not allowed.
         ''' </summary>
+        ''' <summary>
+        ''' The remote server rows that hold blob storage connections, by name.
+        ''' </summary>
+        Public Enum BlobStorageConnection
+            ZALRONOR = Global.ZALRONOR.Common.DAL.Constants.Enums.RemoteServer.BackupBlobStorage
+        End Enum
+
         Public Enum UploadStatus
             Success = 0
             FileExists = 1

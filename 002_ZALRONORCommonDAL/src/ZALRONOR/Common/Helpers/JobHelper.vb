@@ -292,6 +292,31 @@ Public Class JobHelper
 
 	End Function
 
+	''' <summary>
+	''' Sets the Azure service level (service objective) of the target database, e.g. "S3". The
+	''' level name is passed as a parameter. Only Azure SQL Database accepts the change; elsewhere
+	''' the server's error comes back as a critical error.
+	''' </summary>
+	Public Function SetAzureLevel(ByVal azureLevelName As String, ByVal AddInfo As Action(Of String, Boolean)) As Common.Structures.JobHelperResult
+
+		AddInfo?.Invoke("Setting Azure level: " & azureLevelName & " @" & RENNONOR.LocalDateTime.ToString, False)
+
+		Try
+			Using cmd As SqlClient.SqlCommand = _toAppDbService.DBConnection.Conn.CreateCommand()
+				cmd.CommandText = "DECLARE @sql NVARCHAR(400) = N'ALTER DATABASE CURRENT MODIFY (SERVICE_OBJECTIVE = ' + QUOTENAME(@AzureLevelName, '''') + N')'; EXEC (@sql);"
+				cmd.Parameters.Add("@AzureLevelName", SqlDbType.NVarChar, 128).Value = azureLevelName
+				cmd.ExecuteNonQuery()
+			End Using
+		Catch ex As Exception
+			Return New Common.Structures.JobHelperResult With {
+				.CriticalErrorMessage = "An error occurred while setting the Azure level: " & ex.Message
+			}
+		End Try
+
+		Return New Common.Structures.JobHelperResult
+
+	End Function
+
 #End Region ' " Public Functions "
 
 #Region " Private Functions "

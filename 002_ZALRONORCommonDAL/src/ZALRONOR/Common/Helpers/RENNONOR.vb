@@ -21,6 +21,11 @@ Namespace Global.ZALRONOR.Common.Helpers
 
         Public Property UseLiveEmailRecipients As Boolean
 
+        ''' <summary>
+        ''' When False, the silos that check it skip the cache lookup and always query.
+        ''' </summary>
+        Public Property UseCache As Boolean = True
+
 #End Region
 
 #Region "Application Variables"

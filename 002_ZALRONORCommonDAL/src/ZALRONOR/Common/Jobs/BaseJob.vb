@@ -38,7 +38,7 @@ Namespace Global.ZALRONOR.Common.Jobs
 
         Friend ReadOnly Property ParameterText As String
             Get
-                Return DBScheduleJobDataRow.Field(Of String)(DBScheduleJob.Fields.PARAMETERTEXT)
+                Return DBScheduleJobDataRow.Field(Of String)(Silos.DBScheduleJob.Fields.PARAMETERTEXT)
             End Get
         End Property
 
@@ -52,7 +52,7 @@ Namespace Global.ZALRONOR.Common.Jobs
 
         Protected ReadOnly Property Name As String
             Get
-                Return String.Format("Job ({0}) - ", DBScheduleJobDataRow.Field(Of String)(DBScheduleJob.Fields.JOBNAME))
+                Return String.Format("Job ({0}) - ", DBScheduleJobDataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME))
             End Get
         End Property
 
@@ -138,6 +138,46 @@ Namespace Global.ZALRONOR.Common.Jobs
                 Return JobCriticalErrorResult(procResult.ExtendedErrorMessage, appNamespace)
             End Get
         End Property
+
+        ''' <summary>
+        ''' Failed and Error end the job with a critical error, as JobCriticalErrorResult does, so
+        ''' read them once and return the result.
+        ''' </summary>
+        Protected Function Failed(errorMessage As String, Optional appNamespace As String = Nothing) As JobExecutionResult
+            Return JobCriticalErrorResult(errorMessage, appNamespace)
+        End Function
+
+        Protected Function Failed(procResult As ProcResult, Optional appNamespace As String = Nothing) As JobExecutionResult
+            Return JobCriticalErrorResult(procResult, appNamespace)
+        End Function
+
+        Protected Function [Error](errorMessage As String) As JobExecutionResult
+            Return JobCriticalErrorResult(errorMessage)
+        End Function
+
+        Protected Function [Error](procResult As ProcResult) As JobExecutionResult
+            Return JobCriticalErrorResult(procResult)
+        End Function
+
+        Protected Function [Error](cacheItem As CacheItem, Optional isDataError As Boolean = False) As JobExecutionResult
+            Return JobCriticalErrorResult(cacheItem, isDataError)
+        End Function
+
+        Protected Function [Error](jobHelperResult As JobHelperResult) As JobExecutionResult
+            Return JobCriticalErrorResult(jobHelperResult)
+        End Function
+
+        ''' <summary>
+        ''' Records the error and completes the job as CompletedWithErrors rather than aborting it.
+        ''' </summary>
+        Protected Function CompleteWithError(errorMessage As String) As JobExecutionResult
+            AddError(errorMessage)
+            Return JobCompletionResult
+        End Function
+
+        Protected Function CompleteWithError(procResult As ProcResult) As JobExecutionResult
+            Return CompleteWithError(procResult.ExtendedErrorMessage)
+        End Function
 
         Protected ReadOnly Property ErrorCount As Integer
             Get

@@ -101,15 +101,15 @@ Namespace Global.ZALRONOR.Common.Jobs
             _scheduleName = scheduleName
             _schedulerID = schedulerID
 
-            _jobID = _dbScheduleJobDataRow.Field(Of Integer?)(DBScheduleJob.Fields.JOBID)
-            _jobDefID = _dbScheduleJobDataRow.Field(Of Integer?)(DBScheduleJob.Fields.JOBDEFID)
-            _jobName = _dbScheduleJobDataRow.Field(Of String)(DBScheduleJob.Fields.JOBNAME)
+            _jobID = _dbScheduleJobDataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBID)
+            _jobDefID = _dbScheduleJobDataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBDEFID)
+            _jobName = _dbScheduleJobDataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME)
         End Sub
 
         Friend Function SaveEventLog() As Boolean
             ' The event log id is taken from ReturnValue even when the save fails. The failure
             ' message is kept on the result.
-            Dim result As ProcResult = RENNONOR.DataLayer.EventLog.Save(Nothing, _dbScheduleJobDataRow.Field(Of String)(DBScheduleJob.Fields.ADMINNAME), _dbScheduleJobDataRow.Field(Of Integer?)(DBScheduleJob.Fields.JOBID), _scheduleDateTime, _scheduleID, _schedulerID, RENNONOR.DataLayer.DBConnection.AppDbCredentials.UserName, CInt(_eventTypeID))
+            Dim result As ProcResult = RENNONOR.DataLayer.EventLog.Save(Nothing, _dbScheduleJobDataRow.Field(Of String)(Silos.DBScheduleJob.Fields.ADMINNAME), _dbScheduleJobDataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBID), _scheduleDateTime, _scheduleID, _schedulerID, RENNONOR.DataLayer.DBConnection.AppDbCredentials.UserName, CInt(_eventTypeID))
             _eventLogID = result.ReturnValue
             If Not result.Success Then JobExecutionResult.SaveEventLogError = result.ExtendedErrorMessage
             Return result.Success
@@ -126,10 +126,10 @@ Namespace Global.ZALRONOR.Common.Jobs
 
             ' A missing data row, as with the ad hoc constructor, leaves both notification flags
             ' False.
-            Dim notifiyUserEmail As Boolean = If(_dbScheduleJobDataRow?.Field(Of Boolean)(DBScheduleJob.Fields.ISNOTIFYUSEREMAIL), False)
-            Dim notifiyAlertEmail As Boolean = If(_dbScheduleJobDataRow?.Field(Of Boolean)(DBScheduleJob.Fields.ISNOTIFYALERTEMAIL), False)
-            Dim requestedByEmailAddress As String = _dbScheduleJobDataRow?.Field(Of String)(DBScheduleJob.Fields.REQUESTEDBYEMAILADDRESS)
-            Dim requestedByUserDisplayName As String = _dbScheduleJobDataRow?.Field(Of String)(DBScheduleJob.Fields.REQUESTEDBYUSERDISPLAYNAME)
+            Dim notifiyUserEmail As Boolean = If(_dbScheduleJobDataRow?.Field(Of Boolean)(Silos.DBScheduleJob.Fields.ISNOTIFYUSEREMAIL), False)
+            Dim notifiyAlertEmail As Boolean = If(_dbScheduleJobDataRow?.Field(Of Boolean)(Silos.DBScheduleJob.Fields.ISNOTIFYALERTEMAIL), False)
+            Dim requestedByEmailAddress As String = _dbScheduleJobDataRow?.Field(Of String)(Silos.DBScheduleJob.Fields.REQUESTEDBYEMAILADDRESS)
+            Dim requestedByUserDisplayName As String = _dbScheduleJobDataRow?.Field(Of String)(Silos.DBScheduleJob.Fields.REQUESTEDBYUSERDISPLAYNAME)
             JobExecutionResult.JobName = JobName
             JobExecutionResult.ScheduleDateTime = _scheduleDateTime
             JobExecutionResult.SchedulerServerName = _schedulerServerName

@@ -74,12 +74,12 @@ Public Class JobManager
             Dim dataRow = scheduleJobCacheItem.Data.Rows(0)
 
             'Set properties that may override the database values
-            If (localUserID.HasValue) Then dataRow.SetField(Of Integer?)(DBScheduleJob.Fields.REQUESTEDBYUID, localUserID)
+            If (localUserID.HasValue) Then dataRow.SetField(Of Integer?)(Silos.DBScheduleJob.Fields.REQUESTEDBYUID, localUserID)
             ' This tests for Nothing only, so an empty string still replaces the stored parameter
             ' text.
-            If (Not parameterText Is Nothing) Then dataRow.SetField(Of String)(DBScheduleJob.Fields.PARAMETERTEXT, parameterText)
+            If (Not parameterText Is Nothing) Then dataRow.SetField(Of String)(Silos.DBScheduleJob.Fields.PARAMETERTEXT, parameterText)
 
-            Dim isImmediate As Boolean = dataRow.Field(Of Boolean)(DBScheduleJob.Fields.ISIMMEDIATE)
+            Dim isImmediate As Boolean = dataRow.Field(Of Boolean)(Silos.DBScheduleJob.Fields.ISIMMEDIATE)
             Dim eventType As EventType
 
             ' Precedence is scheduleID, then the row's ISIMMEDIATE flag, then localUserID. Flagged
@@ -101,13 +101,13 @@ Public Class JobManager
             ' passed to TryExecute.
             If (Not jobExecution.SaveEventLog()) Then
                 jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
-                jobExecution.JobExecutionResult.JobErrorMessage = $"Unable to create Event Log record for JobID = {dataRow.Field(Of Integer?)(DBScheduleJob.Fields.JOBID)}"
+                jobExecution.JobExecutionResult.JobErrorMessage = $"Unable to create Event Log record for JobID = {dataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBID)}"
             Else
                 Try
                     Try
                         ' An unlisted subtype, or an unlisted JOBID under 54, aborts with a
                         ' critical error. New jobs need a Case here.
-                        Select Case dataRow.Field(Of Integer?)(DBScheduleJob.Fields.OPERATIONSUBTYPEID) 'Find and execute the correct job
+                        Select Case dataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.OPERATIONSUBTYPEID) 'Find and execute the correct job
                             Case 30
                                 job = New Jobs.BakBackup(jobExecution)
 
@@ -126,7 +126,7 @@ Public Class JobManager
                             Case 54
                                 ' Each job class is listed under two JOBIDs. For example, 389 and
                                 ' 1711 both run RefreshIndexes. Every ID needs its own Case.
-                                Select Case dataRow.Field(Of Integer?)(DBScheduleJob.Fields.JOBID)
+                                Select Case dataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBID)
                                     Case 389
                                         job = New Jobs.RefreshIndexes(jobExecution)
 
@@ -177,20 +177,20 @@ Public Class JobManager
 
                                     Case Else
                                         jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
-                                        jobExecution.JobExecutionResult.JobErrorMessage = $"The Exec Proc Job '{dataRow.Field(Of String)(DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
+                                        jobExecution.JobExecutionResult.JobErrorMessage = $"The Exec Proc Job '{dataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
                                 End Select
 
                             ' Every subtype 27 row aborts. No job object is created, so job stays
                             ' Nothing.
                             Case 27
-                                Dim customJobID = dataRow.Field(Of Integer?)(DBScheduleJob.Fields.JOBID)
+                                Dim customJobID = dataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBID)
 
                                 jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
-                                jobExecution.JobExecutionResult.JobErrorMessage = $"The Custom Job '{dataRow.Field(Of String)(DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
+                                jobExecution.JobExecutionResult.JobErrorMessage = $"The Custom Job '{dataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
 
                             Case Else
                                 jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
-                                jobExecution.JobExecutionResult.JobErrorMessage = $"The Job '{dataRow.Field(Of String)(DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
+                                jobExecution.JobExecutionResult.JobErrorMessage = $"The Job '{dataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
                         End Select
 
                         ' When no job was created, the error set above is kept. Otherwise

@@ -17,7 +17,7 @@ Public Class ManageBackups
 
         If (Not configCacheItem.Success) Then
             ' A failed config read ends the job before any backup file is touched.
-            Return Me(configCacheItem, False, Nothing)
+            Return JobCriticalErrorResult(configCacheItem, False, Nothing)
         End If
 
         Dim jobResult As JobHelperResult
@@ -27,7 +27,7 @@ Public Class ManageBackups
 
         ' Only critical errors end the job early. Non-critical ones still reach
         ' JobCompletionResult.
-        If (jobResult.IsCriticalError) Then Return Me(jobResult, Nothing)
+        If (jobResult.IsCriticalError) Then Return JobCriticalErrorResult(jobResult, Nothing)
 
         Return JobCompletionResult
     End Function

@@ -18,13 +18,13 @@ Public Class ManageBlobBackups
         Dim jobResult = bsh.Initialise(AddressOf AddInfo)
         Dim blobContainer As CloudBlobContainer
 
-        If (jobResult.IsCriticalError) Then Return Me(jobResult.CriticalErrorMessage, Nothing)
+        If (jobResult.IsCriticalError) Then Return JobCriticalErrorResult(jobResult.CriticalErrorMessage, Nothing)
 
         Try
             AddInfo($"Connecting to Storage Container: {containerName} ...", True, False)
             blobContainer = bsh.Client.GetContainerReference(containerName)
         Catch err As Exception
-            Return Me($"An error occurred while locating the blob storage container '{containerName}':{vbCrLf}{vbCrLf}{err.Message}", Nothing)
+            Return JobCriticalErrorResult($"An error occurred while locating the blob storage container '{containerName}':{vbCrLf}{vbCrLf}{err.Message}", Nothing)
         End Try
 
         Dim itemFound As Boolean = False
@@ -43,7 +43,7 @@ Public Class ManageBlobBackups
                 Try
                     blob.Metadata.TryGetValue("creationdatetime", dateTimeString)
                 Catch err As Exception
-                    Return Me($"An error occurred while retrieving metadata or blob '{blob.Name}':{vbCrLf}{vbCrLf}{err.Message}", Nothing)
+                    Return JobCriticalErrorResult($"An error occurred while retrieving metadata or blob '{blob.Name}':{vbCrLf}{vbCrLf}{err.Message}", Nothing)
                 End Try
 
                 ' A missing key leaves dateTimeString as Nothing, so TryParse fails. Parsing

@@ -78,7 +78,7 @@ Namespace Global.ZALRONOR.Common.Jobs
                         Return [Error]("Elevated Azure Level has not been specified")
                     End If
 
-                    Dim jh As New JobHelper(_jobExecution.DBScheduleJobDataRow, _toAppDbService, _fromAppDBCredentials, _toAppDBCredentials)
+                    Dim jh As New JobHelper(_jobExecution.DBScheduleJobDataRow, _fromDatabase, _toDatabase, _toAppDbService)
                     Dim result As JobHelperResult = jh.SetAzureLevel(ElevatedAzureLevelName, AddressOf AddInfo)
                     ' A scaling failure is logged as an error, and the alert email is still sent.
                     If result.IsCriticalError Then

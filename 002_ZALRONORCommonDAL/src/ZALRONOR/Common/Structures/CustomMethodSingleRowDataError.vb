@@ -9,12 +9,12 @@ Namespace Global.ZALRONOR.Common.Structures
   Public Class CustomMethodSingleRowDataError
     Implements ICustomMethodResult
 
-    Public ReadOnly Property Message As String Implements ICustomMethodResult.Message
-    Public ReadOnly Property UserMessage As String Implements ICustomMethodResult.UserMessage
+    Public ReadOnly Property Message As String Implements ICustomMethodResult.ErrorMessage
+    Public ReadOnly Property UserMessage As String Implements ICustomMethodResult.UserErrorMessage
     Public ReadOnly Property Success As Boolean Implements ICustomMethodResult.Success
-    Public ReadOnly Property HasError As Boolean Implements ICustomMethodResult.HasError
+    Public ReadOnly Property HasError As Boolean
 
-    Public ReadOnly Property HasMessage As Boolean Implements ICustomMethodResult.HasMessage
+    Public ReadOnly Property HasMessage As Boolean Implements ICustomMethodResult.HasUserErrorMessage
       Get
         Return Not Message Is Nothing
       End Get

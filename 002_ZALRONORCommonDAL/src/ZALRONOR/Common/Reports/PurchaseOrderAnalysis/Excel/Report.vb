@@ -18,7 +18,7 @@ Namespace Global.ZALRONOR.Common.Reports.PurchaseOrderAnalysis.Excel
 
 #Region "Public Members"
 
-    Public ReadOnly Property DocumentFileName As String = "Purchase Order Analysis Report"
+    Public ReadOnly Property DocumentFileName As String = "Purchase Order Analysis Report" Implements IReport.DocumentFileName
 
 #End Region
 

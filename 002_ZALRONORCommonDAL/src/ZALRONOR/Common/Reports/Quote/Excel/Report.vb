@@ -17,7 +17,7 @@ Namespace Global.ZALRONOR.Common.Reports.Quote.Excel
 
 #Region "Public Members"
 
-    Public ReadOnly Property DocumentFileName As String = "Quotes Report"
+    Public ReadOnly Property DocumentFileName As String = "Quotes Report" Implements IReport.DocumentFileName
 
 #End Region
 

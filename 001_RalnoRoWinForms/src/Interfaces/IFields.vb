@@ -1,0 +1,7 @@
+Namespace Interfaces
+    ''' <summary>
+    ''' Marks a screen's Fields class; the framework hands it back as ScreenResult.Fields.
+    ''' </summary>
+    Public Interface IFields
+    End Interface
+End Namespace

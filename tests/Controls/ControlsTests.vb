@@ -1,0 +1,121 @@
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.Grids
+Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports RalnoRo.WinForms.Security
+Imports RalnoRo.WinForms.Settings
+Imports Xunit
+
+Namespace Controls
+    <Collection("WinForms")>
+    Public Class ControlsTests
+        Implements IDisposable
+
+        Private Structure Grid_Columns
+            Public Shared Property COLUMN_HASCHANGED As GridColumn
+            Public Shared Property ID As GridColumn
+            Public Shared Property Name As GridColumn
+            Public Shared Property DeleteButton As GridColumn
+        End Structure
+
+        Public Sub New()
+            ' The database's permission rows: type 1 full access, 2 read-only, 3 denied.
+            Dim permissions As New DataTable
+            permissions.Columns.Add("SECURITYGROUPNAME", GetType(String))
+            permissions.Columns.Add("PERMISSIONTYPEID", GetType(Integer))
+            permissions.Rows.Add("Admin", 1)
+            permissions.Rows.Add("Clients", 2)
+            permissions.Rows.Add("Stock", 3)
+            WFSV.CurrentUser = New User With {.UserID = 1, .SecurityContext = New SecurityContext(permissions)}
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            WFSV.CurrentUser = Nothing
+            WFSV.IsSuppressEvents = False
+        End Sub
+
+        <Fact>
+        Public Sub SecurityGroupHidesOrLocksControls()
+            Dim denied As New NonMaskedTextBox
+            denied.ControlPermissions.SecurityGroup = "Stock"
+            denied.ApplyPermissionType()
+            Dim readOnlyBox As New NonMaskedTextBox
+            readOnlyBox.ControlPermissions.SecurityGroup = "Clients"
+            readOnlyBox.ApplyPermissionType()
+            Dim save As New Button With {.IsDataAction = True}
+            save.ControlPermissions.SecurityGroup = "Clients"
+            save.ApplyPermissionType()
+            Dim full As New NonMaskedTextBox
+            full.ControlPermissions.SecurityGroup = "Admin"
+            full.ApplyPermissionType()
+
+            Assert.False(denied.Visible)
+            Assert.True(readOnlyBox.IsReadOnly)
+            Assert.False(save.ButtonControl.Enabled)
+            Assert.False(full.IsReadOnly)
+            Assert.True(full.Visible)
+            Assert.Equal(PermissionType.AccessDenied, WFSV.CurrentUser.SecurityContext.GetPermissionType("Unknown group"))
+        End Sub
+
+        <Fact>
+        Public Sub SuppressedEventsAreNotRaised()
+            Dim box As New NonMaskedTextBox
+            Dim raised As Integer = 0
+            AddHandler box.TextChanged, Sub(s, e) raised += 1
+            WFSV.IsSuppressEvents = True
+            box.Value = "loaded"
+            WFSV.IsSuppressEvents = False
+            box.Value = "typed"
+            Assert.Equal(1, raised)
+        End Sub
+
+        Private Function NewGrid(permissionType As PermissionType, ByRef form As Form) As Grid
+            Grid_Columns.COLUMN_HASCHANGED = New GridColumn("COLUMN_HASCHANGED", ColumnType.Boolean)
+            Grid_Columns.ID = New GridColumn("ID", ColumnType.Integer)
+            Grid_Columns.Name = New GridColumn("NAME", ColumnType.Text, "Name", SecurityGroup:="Admin")
+            Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X", 21, IsDataAction:=True)
+            Dim grid As New Grid("Grid", GetType(Grid_Columns), "ID", permissionType)
+            form = New Form
+            form.Controls.Add(grid)
+            form.CreateControl()
+            Dim data As New DataTable
+            data.Columns.Add("ID", GetType(Integer))
+            data.Columns.Add("NAME", GetType(String))
+            data.Columns.Add("COLUMN_HASCHANGED", GetType(Boolean)).DefaultValue = False
+            data.Rows.Add(1, "Mr")
+            data.Rows.Add(2, "Mrs")
+            data.AcceptChanges()
+            grid.RefreshGrid(data, Nothing)
+            Return grid
+        End Function
+
+        <Fact>
+        Public Sub GridReportsTheRowsTheUserChanged()
+            Dim form As Form = Nothing
+            Dim grid As Grid = NewGrid(PermissionType.FullAccess, form)
+            Dim changed As GridRow = Nothing
+            AddHandler grid.GridChanged, Sub(s, row) changed = row
+            Dim view As DataGridView = grid.Controls.OfType(Of DataGridView).Single()
+
+            view.Rows(1).Cells("NAME").Value = "Ms"
+
+            Assert.True(grid.IsDirty)
+            Assert.Equal(2, changed.Value(Grid_Columns.ID))
+            Assert.Equal({False, True}, grid.Data.AsEnumerable().Select(Function(r) r.Field(Of Boolean)("COLUMN_HASCHANGED")).ToArray())
+            Assert.False(view.Columns("ID").Visible)
+            form.Dispose()
+        End Sub
+
+        <Fact>
+        Public Sub ReadOnlyGridLocksCellsAndHidesDataActions()
+            Dim form As Form = Nothing
+            Dim grid As Grid = NewGrid(PermissionType.ReadOnly, form)
+            grid.IsInsertable = True
+            Dim view As DataGridView = grid.Controls.OfType(Of DataGridView).Single()
+
+            Assert.True(view.Columns("NAME").ReadOnly)
+            Assert.False(view.Columns("GRID_DELETEBUTTON").Visible)
+            Assert.False(view.AllowUserToAddRows)
+            form.Dispose()
+        End Sub
+    End Class
+End Namespace

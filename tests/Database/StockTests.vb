@@ -1,0 +1,82 @@
+' Tests of the stock procedures (database/procedures/stock-lookups.sql) through the DAL's silos.
+' They share the fixture's product 1, so each compares the stock with what it was before.
+Imports Xunit
+Imports ZALRONOR.Common.DAL
+Imports ZALRONOR.Common.DAL.Framework
+
+Namespace Database
+
+    <Collection("Database")>
+    Public Class StockTests
+
+        Private ReadOnly _db As SystemDatabaseFixture
+
+        Public Sub New(fixture As SystemDatabaseFixture)
+            _db = fixture
+        End Sub
+
+        Private Function StockAt(stockLocationID As Integer) As Decimal
+            Dim rows = New Silos.Movement_CurrentStock.API(_db.Credentials).Get(Nothing, Nothing, 1, Nothing, stockLocationID).Data.AsEnumerable()
+            Return rows.Sum(Function(r) r.Field(Of Decimal)("STOCKQTY"))
+        End Function
+
+        <Fact>
+        Public Sub AddedStockShowsInCurrentStock()
+            Dim before As Decimal = StockAt(1)
+
+            Dim result = New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, "test", 1, Nothing, 1, 7D)
+
+            Assert.True(result.Success, result.ErrorMessage)
+            Assert.True(result.ReturnValue > 0)
+            Assert.Equal(before + 7D, StockAt(1))
+        End Sub
+
+        <Fact>
+        Public Sub ScrappingMoreThanTheStockIsRefused()
+            Dim result = New Silos.Movement_StockScrap.API(_db.Credentials).Execute(Nothing, "test", 1, Nothing, 1, StockAt(1) + 1D)
+
+            Assert.False(result.Success)
+            Assert.Contains("more than the stock", result.ErrorMessage)
+        End Sub
+
+        <Fact>
+        Public Sub MovedStockLeavesOneLocationForTheOther()
+            Assert.True(New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, Nothing, 1, Nothing, 1, 4D).Success)
+            Dim from As Decimal = StockAt(1), [to] As Decimal = StockAt(2)
+
+            Dim result = New Silos.Movement_StockMove.API(_db.Credentials).Execute(1, Nothing, 1, Nothing, 3D, 2)
+
+            Assert.True(result.Success, result.ErrorMessage)
+            Assert.Equal(from - 3D, StockAt(1))
+            Assert.Equal([to] + 3D, StockAt(2))
+        End Sub
+
+        <Fact>
+        Public Sub ConfirmedStocktakeSetsTheStockToTheCountAndRecordsTheDifference()
+            Assert.True(New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, Nothing, 1, Nothing, 2, 5D).Success)
+            Dim take = New Silos.StockTake.API(_db.Credentials).Save(1, Nothing, 2)
+            Assert.True(take.Success, take.ErrorMessage)
+            Dim expected As Decimal = StockAt(2)
+
+            Dim confirm As New Silos.StockTake_Confirm.API(_db.Credentials)
+            Assert.Contains("no items", confirm.Execute(take.ReturnValue).ErrorMessage)
+            Assert.True(New Silos.StocktakeItem.API(_db.Credentials).Save(expected - 2D, 1, Nothing, 2, take.ReturnValue, Nothing).Success)
+            Assert.True(confirm.Execute(take.ReturnValue).Success)
+
+            Assert.Equal(expected - 2D, StockAt(2))
+            Dim corrections = New Silos.Movement.API(_db.Credentials).Get(Nothing, Nothing, False, Nothing, 4, Nothing, Nothing, Nothing, Nothing, Nothing, take.ReturnValue, Nothing).Data
+            Assert.Equal(-2D, corrections.Rows(0).Field(Of Decimal)("ITEMQTY"))
+            Assert.Contains("already been confirmed", confirm.Execute(take.ReturnValue).ErrorMessage)
+        End Sub
+
+        <Fact>
+        Public Sub OverlappingVatRateIsRefused()
+            Dim result = New Silos.VATRate.API(_db.Credentials).Save(#2020-01-01#, Nothing, 17.5D, Nothing, 1)
+
+            Assert.False(result.Success)
+            Assert.Contains("overlap", result.ErrorMessage)
+        End Sub
+
+    End Class
+
+End Namespace

@@ -1,0 +1,75 @@
+' Tests of the SQL Server stand-in (stubs/SqlServer), driven through the DAL's own silos and
+' connection against the fixture's small MariaDB schema.
+Imports Xunit
+Imports ZALRONOR.Common.DAL
+Imports ZALRONOR.Common.DAL.Constants.Enums
+Imports ZALRONOR.Common.DAL.Framework
+
+Namespace SqlServer
+
+    Public Class StandInTests
+        Implements IClassFixture(Of StandInFixture)
+
+        Private ReadOnly _fixture As StandInFixture
+
+        Public Sub New(fixture As StandInFixture)
+            _fixture = fixture
+        End Sub
+
+        <Fact>
+        Public Sub SaveReturnsItsNewIdThroughTheInputOutputParameter()
+            Dim api As New Silos.CabType.API(_fixture.Credentials)
+
+            Dim result As ProcResult = api.Save(Nothing, "Day cab", True)
+
+            Assert.True(result.Success, result.ErrorMessage)
+            Dim saved = api.Get(False).Data.AsEnumerable().Single(Function(r) r.Field(Of Integer)("CabTypeID") = result.ReturnValue.Value)
+            Assert.Equal("Day cab", saved.Field(Of String)("CabTypeName"))
+            Assert.True(saved.Field(Of Boolean)("IsActive"))
+        End Sub
+
+        <Fact>
+        Public Sub RefusedLoginIsLoginFailed()
+            Using connection As New Connection With {.SuppressFeedback = True}
+                Assert.False(connection.OpenConn(_fixture.Credentials.Server, StandInFixture.Database, StandInFixture.UserName, "not the password"))
+                Assert.StartsWith("Login failed for user 'standin_test'.", connection.ConnectionError)
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub ValidationSignalledByTheProcedureIsSqlValidation()
+            Dim result As ProcResult = New Silos.CabType.API(_fixture.Credentials).Save(Nothing, "", True)
+
+            Assert.Equal(50000, result.ErrorNumber)
+            Assert.Equal(ErrorType.SQLValidation, result.ErrorTypeID)
+            Assert.Contains("Cab type name is required", result.ErrorMessage)
+        End Sub
+
+        <Fact>
+        Public Sub UnknownProcedureIsError2812()
+            Dim result As ProcResult = New Silos.CabType.API(_fixture.Credentials).Delete(1)
+
+            Assert.True(result.IsProcedureNotFound)
+            Assert.Contains("Could not find stored procedure 'usp_DeleteCabType'", result.ErrorMessage)
+        End Sub
+
+        <Fact>
+        Public Sub ScriptRollsBackWhenOneOfItsBatchesFails()
+            Dim service As New AppDBService(_fixture.Credentials)
+
+            Dim result As ProcResult = service.ExecuteSqlScript("INSERT INTO CabType (CabTypeName, IsActive) SELECT 'Script cab', 1" & vbCrLf & "GO" & vbCrLf & "SELECT * FROM NoSuchTable")
+
+            Assert.Equal(1146, result.ErrorNumber)
+            Assert.DoesNotContain(New Silos.CabType.API(_fixture.Credentials).Get(False).Data.AsEnumerable(), Function(r) r.Field(Of String)("CabTypeName") = "Script cab")
+        End Sub
+
+        <Fact>
+        Public Sub ServerWarningsReachTheResultAsInformation()
+            Dim result As ProcResult = New AppDBService(_fixture.Credentials).ExecuteSqlCommand("DROP TABLE IF EXISTS NoSuchTable")
+
+            Assert.True(result.Success, result.ErrorMessage)
+            Assert.Contains("Unknown table", result.Information.ToString())
+        End Sub
+    End Class
+
+End Namespace
