@@ -634,16 +634,16 @@ END$$
 -- Who a purchase order is e-mailed to: the supplier's purchase order contacts, and the buyer (copied, reply-to).
 CREATE PROCEDURE usp_GetPurchaseOrder_RecipientList(IN PurchaseOrderID INT)
 BEGIN
-  SELECT po.PurchaseOrderID, c.EmailAddress, CONCAT_WS(' ', c.FirstName, c.LastName) AS UserDisplayName,
-         ufn_ToBit(0) AS IsCC, ufn_ToBit(0) AS IsReplyTo
-  FROM PurchaseOrder po
-  JOIN Contact c ON c.SupplierID = po.SupplierID AND c.IsActive = 1 AND c.IsPurchaseOrderContact = 1
-  WHERE po.PurchaseOrderID = PurchaseOrderID AND COALESCE(c.EmailAddress, '') <> ''
-  UNION ALL
-  SELECT po.PurchaseOrderID, u.EmailAddress, u.DisplayName, ufn_ToBit(1), ufn_ToBit(1)
-  FROM PurchaseOrder po
-  JOIN DBUser u ON u.DBUserID = po.PurchaseByUID
-  WHERE po.PurchaseOrderID = PurchaseOrderID AND COALESCE(u.EmailAddress, '') <> '';
+  SELECT r.PurchaseOrderID, r.EmailAddress, r.UserDisplayName, ufn_ToBit(r.IsCC) AS IsCC, ufn_ToBit(r.IsReplyTo) AS IsReplyTo
+  FROM (SELECT po.PurchaseOrderID, c.EmailAddress, CONCAT_WS(' ', c.FirstName, c.LastName) AS UserDisplayName, 0 AS IsCC, 0 AS IsReplyTo
+        FROM PurchaseOrder po
+        JOIN Contact c ON c.SupplierID = po.SupplierID AND c.IsActive = 1 AND c.IsPurchaseOrderContact = 1
+        WHERE po.PurchaseOrderID = PurchaseOrderID AND COALESCE(c.EmailAddress, '') <> ''
+        UNION ALL
+        SELECT po.PurchaseOrderID, u.EmailAddress, u.DisplayName, 1, 1
+        FROM PurchaseOrder po
+        JOIN DBUser u ON u.DBUserID = po.PurchaseByUID
+        WHERE po.PurchaseOrderID = PurchaseOrderID AND COALESCE(u.EmailAddress, '') <> '') r;
 END$$
 
 -- Lines' prices and delivery statuses from their quantities.
@@ -656,10 +656,10 @@ BEGIN
       l.LinePrice = l.BatchQty * l.BatchPrice,
       l.DeliveryStatusID = CASE
         WHEN po.OrderStatusID IN (1, 11) THEN 3
-        WHEN l.DeliveryQty + l.NonDeliveryQty = 0 THEN 1
-        WHEN l.DeliveryQty + l.NonDeliveryQty < l.BatchQty * l.BatchSize THEN 4
-        WHEN l.DeliveryQty + l.NonDeliveryQty = l.BatchQty * l.BatchSize THEN 2
-        ELSE 5 END
+        WHEN l.DeliveryQty + l.NonDeliveryQty + l.RejectQty + l.FaultyQty = 0 THEN 1
+        WHEN l.DeliveryQty > l.BatchQty * l.BatchSize THEN 5
+        WHEN l.DeliveryQty + l.NonDeliveryQty + l.RejectQty + l.FaultyQty >= l.BatchQty * l.BatchSize THEN 2
+        ELSE 4 END
   WHERE l.PurchaseOrderID = PurchaseOrderID;
 END$$
 
@@ -731,7 +731,7 @@ BEGIN
   IF NOT EXISTS (SELECT 1 FROM PurchaseOrder po WHERE po.PurchaseOrderID = PurchaseOrderID AND po.OrderStatusID IN (4, 11, 12)) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Only a pending, confirmed or sent Purchase Order can be reopened';
   END IF;
-  IF EXISTS (SELECT 1 FROM PurchaseOrderLine l WHERE l.PurchaseOrderID = PurchaseOrderID AND l.DeliveryQty + l.NonDeliveryQty <> 0) THEN
+  IF EXISTS (SELECT 1 FROM PurchaseOrderLine l WHERE l.PurchaseOrderID = PurchaseOrderID AND l.DeliveryQty + l.NonDeliveryQty + l.RejectQty + l.FaultyQty <> 0) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*This Purchase Order has deliveries and cannot be reopened';
   END IF;
   UPDATE PurchaseOrder po SET po.OrderStatusID = 1, po.ConfirmedDateTime = NULL, po.SentDateTime = NULL
@@ -747,9 +747,6 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*This Purchase Order has deliveries and cannot be cancelled';
   END IF;
   UPDATE PurchaseOrder po SET po.OrderStatusID = 8 WHERE po.PurchaseOrderID = PurchaseOrderID;
-  -- Stock ordered for jobs on this order is no longer coming.
-  DELETE sa FROM StockAllocation sa JOIN PurchaseOrderLine l ON l.PurchaseOrderLineID = sa.PurchaseOrderLineID
-  WHERE l.PurchaseOrderID = PurchaseOrderID AND sa.StockAllocationTypeID = 1;
 END$$
 
 -- ---------------------------------------------------------------- PurchaseOrderLine
@@ -853,9 +850,9 @@ BEGIN
          sp.ProductCode, p.ProductName, p.Notes AS ProductNotes, opt.ProductOptionName, pt.ProductTypeName,
          l.BatchPrice, l.BatchQty, l.BatchSize, l.ItemQty, l.LinePrice,
          l.DeliveryQty, l.FaultyQty, l.RejectQty, l.NonDeliveryQty,
-         GREATEST(l.ItemQty - l.DeliveryQty - l.NonDeliveryQty, 0) AS OutstandingQty,
+         GREATEST(l.ItemQty - l.DeliveryQty - l.NonDeliveryQty - l.RejectQty - l.FaultyQty, 0) AS OutstandingQty,
          ds.DeliveryStatusName, dsl.StockLocationName AS DeliveryDefaultStockLocationName,
-         ufn_ToBit(po.OrderStatusID IN (4, 5, 12) AND l.DeliveryQty + l.NonDeliveryQty < l.ItemQty) AS IsDeliveryCheckIn,
+         ufn_ToBit(po.OrderStatusID IN (4, 5, 12) AND l.DeliveryQty + l.NonDeliveryQty + l.RejectQty + l.FaultyQty < l.ItemQty) AS IsDeliveryCheckIn,
          CASE l.DeliveryStatusID WHEN 1 THEN 3 WHEN 2 THEN 1 WHEN 3 THEN 6 WHEN 4 THEN 2 WHEN 5 THEN 9 END AS TrafficLightID
   FROM PurchaseOrderLine l
   JOIN PurchaseOrder po ON po.PurchaseOrderID = l.PurchaseOrderID
@@ -869,7 +866,7 @@ BEGIN
   LEFT JOIN StockLocation dsl ON dsl.StockLocationID = COALESCE(p.DefaultStockLocationID, loc.DefaultStockLocationID)
   WHERE (DeliveryFromDate IS NULL OR DATE(po.ScheduledDeliveryDateTime) >= DeliveryFromDate)
     AND (DeliveryToDate IS NULL OR DATE(po.ScheduledDeliveryDateTime) <= DeliveryToDate)
-    AND (COALESCE(IsDeliveryCheckIn, 0) = 0 OR (po.OrderStatusID IN (4, 5, 12) AND l.DeliveryQty + l.NonDeliveryQty < l.ItemQty))
+    AND (COALESCE(IsDeliveryCheckIn, 0) = 0 OR (po.OrderStatusID IN (4, 5, 12) AND l.DeliveryQty + l.NonDeliveryQty + l.RejectQty + l.FaultyQty < l.ItemQty))
     AND (PurchaseOrderID IS NULL OR l.PurchaseOrderID = PurchaseOrderID)
     AND (PurchaseOrderNo IS NULL OR po.PurchaseOrderNo = PurchaseOrderNo)
     AND (SupplierID IS NULL OR po.SupplierID = SupplierID)
@@ -930,7 +927,7 @@ BEGIN
   SELECT l.PurchaseOrderLineID, l.PurchaseOrderID, po.PurchaseOrderNo,
          CONCAT(ufn_PurchaseOrderNoText(po.PurchaseOrderNo), '/', l.PurchaseOrderLineNo) AS PurchaseOrderLineNoText,
          po.SupplierID, s.SupplierName, l.ProductID, p.ProductName, opt.ProductOptionName, l.ItemQty, l.Notes,
-         GREATEST(l.ItemQty - l.DeliveryQty - l.NonDeliveryQty, 0) AS OutstandingQty,
+         GREATEST(l.ItemQty - l.DeliveryQty - l.NonDeliveryQty - l.RejectQty - l.FaultyQty, 0) AS OutstandingQty,
          po.DeliveryLocationID,
          COALESCE(p.DefaultStockLocationID, loc.DefaultStockLocationID) AS DeliveryDefaultStockLocationID
   FROM PurchaseOrderLine l
@@ -948,7 +945,7 @@ BEGIN
          CONCAT(ufn_PurchaseOrderNoText(po.PurchaseOrderNo), '/', l.PurchaseOrderLineNo) AS PurchaseOrderLineNoText,
          p.ProductName, opt.ProductOptionName, pt.ProductTypeName, l.DeliveryStatusID,
          l.ItemQty, l.DeliveryQty, l.FaultyQty, l.RejectQty, l.ReturnQty, l.NonDeliveryQty,
-         GREATEST(l.ItemQty - l.DeliveryQty - l.NonDeliveryQty, 0) AS OutstandingQty,
+         GREATEST(l.ItemQty - l.DeliveryQty - l.NonDeliveryQty - l.RejectQty - l.FaultyQty, 0) AS OutstandingQty,
          CASE l.DeliveryStatusID WHEN 1 THEN 3 WHEN 2 THEN 1 WHEN 3 THEN 6 WHEN 4 THEN 2 WHEN 5 THEN 9 END AS TrafficLightID
   FROM PurchaseOrderLine l
   JOIN PurchaseOrder po ON po.PurchaseOrderID = l.PurchaseOrderID

@@ -17,6 +17,10 @@ CREATE FUNCTION fn_StockItemCostPrice(ProductID INT) RETURNS DECIMAL(19,4) NOT D
 RETURN (SELECT sp.BatchPrice / GREATEST(sp.BatchSize, 1) FROM SupplierProduct sp WHERE sp.ProductID = ProductID
         ORDER BY sp.IsCurrent DESC, sp.IsActive DESC, sp.SupplierProductID DESC LIMIT 1)//
 
+CREATE FUNCTION fn_StockCurrentStockID(ProductID INT, ProductOptionID INT, StockLocationID INT) RETURNS INT NOT DETERMINISTIC READS SQL DATA
+RETURN (SELECT c.CurrentStockID FROM CurrentStock c
+        WHERE c.ProductID = ProductID AND c.ProductOptionID <=> ProductOptionID AND c.StockLocationID = StockLocationID LIMIT 1)//
+
 CREATE FUNCTION fn_StockQty(ProductID INT, ProductOptionID INT, StockLocationID INT) RETURNS DECIMAL(18,4) NOT DETERMINISTIC READS SQL DATA
 RETURN (SELECT COALESCE(SUM(m.ItemQty), 0) FROM Movement m
         WHERE m.ProductID = ProductID AND m.ProductOptionID <=> ProductOptionID AND m.StockLocationID = StockLocationID AND m.IsCurrent = 1)//
@@ -467,10 +471,17 @@ BEGIN
                 AND i.ProductOptionID <=> m.ProductOptionID AND i.StockLocationID = m.StockLocationID);
 END//
 
--- Rebuilds CurrentStock from the current movements for the rows matching the filters.
-CREATE PROCEDURE usp_ProcessMovement_PopulateCurrentStock(IN LocationID INT, IN ProductID INT, IN PurchaseOrderID INT, IN StockLocationID INT)
+-- Brings CurrentStock up to date with the current movements for the rows matching the filters
+-- (rows keep their ids, so screens holding one can read it again); the overnight run first
+-- recalculates which movements are current.
+CREATE PROCEDURE usp_ProcessMovement_PopulateCurrentStock(IN LocationID INT, IN ProductID INT, IN PurchaseOrderID INT, IN StockLocationID INT,
+  IN IsOvernight TINYINT(1))
 BEGIN
-  DELETE c FROM CurrentStock c JOIN StockLocation s ON s.StockLocationID = c.StockLocationID
+  IF COALESCE(IsOvernight, 0) = 1 THEN
+    CALL usp_ProcessMovement_CalcIsCurrent(NULL);
+  END IF;
+  UPDATE CurrentStock c JOIN StockLocation s ON s.StockLocationID = c.StockLocationID
+  SET c.StockQty = fn_StockQty(c.ProductID, c.ProductOptionID, c.StockLocationID)
   WHERE (LocationID IS NULL OR s.LocationID = LocationID) AND (ProductID IS NULL OR c.ProductID = ProductID)
     AND (StockLocationID IS NULL OR c.StockLocationID = StockLocationID)
     AND (PurchaseOrderID IS NULL OR c.ProductID IN (SELECT l.ProductID FROM PurchaseOrderLine l WHERE l.PurchaseOrderID = PurchaseOrderID));
@@ -480,8 +491,9 @@ BEGIN
   WHERE m.IsCurrent = 1 AND (LocationID IS NULL OR s.LocationID = LocationID) AND (ProductID IS NULL OR m.ProductID = ProductID)
     AND (StockLocationID IS NULL OR m.StockLocationID = StockLocationID)
     AND (PurchaseOrderID IS NULL OR m.ProductID IN (SELECT l.ProductID FROM PurchaseOrderLine l WHERE l.PurchaseOrderID = PurchaseOrderID))
-  GROUP BY m.ProductID, m.ProductOptionID, m.StockLocationID
-  HAVING SUM(m.ItemQty) <> 0;
+    AND NOT EXISTS (SELECT 1 FROM CurrentStock c WHERE c.ProductID = m.ProductID AND c.ProductOptionID <=> m.ProductOptionID
+                    AND c.StockLocationID = m.StockLocationID)
+  GROUP BY m.ProductID, m.ProductOptionID, m.StockLocationID;
 END//
 
 CREATE PROCEDURE usp_GetMovement_CurrentStock(IN DBSearchText VARCHAR(255), IN CurrentStockID INT, IN ProductID INT, IN ProductTypeID INT,
@@ -518,10 +530,11 @@ END//
 CREATE PROCEDURE usp_StockRefreshCurrentStock(IN ProductID INT, IN ProductOptionID INT, IN StockLocationID INT)
 BEGIN
   DECLARE vQty DECIMAL(18,4) DEFAULT fn_StockQty(ProductID, ProductOptionID, StockLocationID);
-  DELETE FROM CurrentStock WHERE CurrentStock.ProductID = ProductID AND CurrentStock.ProductOptionID <=> ProductOptionID
-    AND CurrentStock.StockLocationID = StockLocationID;
-  IF vQty <> 0 THEN
+  IF fn_StockCurrentStockID(ProductID, ProductOptionID, StockLocationID) IS NULL THEN
     INSERT INTO CurrentStock (ProductID, ProductOptionID, StockLocationID, StockQty) VALUES (ProductID, ProductOptionID, StockLocationID, vQty);
+  ELSE
+    UPDATE CurrentStock c SET c.StockQty = vQty
+    WHERE c.ProductID = ProductID AND c.ProductOptionID <=> ProductOptionID AND c.StockLocationID = StockLocationID;
   END IF;
 END//
 
@@ -538,6 +551,8 @@ BEGIN
   END IF;
 END//
 
+-- Stock add / scrap / correction: the InputOutput value comes back as the current-stock row of
+-- the product / option / stock location, which the screens show next.
 CREATE PROCEDURE usp_ProcessMovement_StockAdd(INOUT MovementID INT, IN Notes TEXT, IN ProductID INT, IN ProductOptionID INT,
   IN StockLocationID INT, IN StockQty DECIMAL(18,4))
 BEGIN
@@ -546,6 +561,7 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The quantity to add must be greater than zero';
   END IF;
   CALL usp_StockAddMovement(13, ProductID, ProductOptionID, StockLocationID, StockQty, Notes, NULL, NULL, 1, MovementID);
+  SET MovementID = fn_StockCurrentStockID(ProductID, ProductOptionID, StockLocationID);
 END//
 
 CREATE PROCEDURE usp_ProcessMovement_StockScrap(INOUT MovementID INT, IN Notes TEXT, IN ProductID INT, IN ProductOptionID INT,
@@ -559,6 +575,7 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The quantity to scrap is more than the stock at this location';
   END IF;
   CALL usp_StockAddMovement(9, ProductID, ProductOptionID, StockLocationID, -StockQty, Notes, NULL, NULL, 1, MovementID);
+  SET MovementID = fn_StockCurrentStockID(ProductID, ProductOptionID, StockLocationID);
 END//
 
 -- Sets the stock at a location to the actual quantity counted.
@@ -575,13 +592,21 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The actual quantity is the same as the stock at this location';
   END IF;
   CALL usp_StockAddMovement(5, ProductID, ProductOptionID, StockLocationID, vDiff, Notes, NULL, NULL, 1, MovementID);
+  SET MovementID = fn_StockCurrentStockID(ProductID, ProductOptionID, StockLocationID);
 END//
 
--- Moves stock between two locations; ProductID comes back as the InputOutput value.
+-- Moves stock between two locations. Without a location to move from, the one (other than the
+-- destination) holding most of the product / option is used. The InputOutput value comes back as
+-- the current-stock row at the destination, which the screen shows next.
 CREATE PROCEDURE usp_ProcessMovement_StockMove(IN FromStockLocationID INT, IN Notes TEXT, INOUT ProductID INT, IN ProductOptionID INT,
   IN StockQty DECIMAL(18,4), IN ToStockLocationID INT)
 BEGIN
   DECLARE vID INT;
+  IF FromStockLocationID IS NULL THEN
+    SET FromStockLocationID = (SELECT c.StockLocationID FROM CurrentStock c
+                               WHERE c.ProductID = ProductID AND c.ProductOptionID <=> ProductOptionID AND c.StockLocationID <> COALESCE(ToStockLocationID, 0)
+                               ORDER BY c.StockQty DESC LIMIT 1);
+  END IF;
   CALL usp_StockCheckItem(ProductID, ProductOptionID, FromStockLocationID);
   CALL usp_StockCheckItem(ProductID, ProductOptionID, ToStockLocationID);
   IF FromStockLocationID = ToStockLocationID THEN
@@ -595,6 +620,7 @@ BEGIN
   END IF;
   CALL usp_StockAddMovement(8, ProductID, ProductOptionID, FromStockLocationID, -StockQty, Notes, NULL, NULL, 1, vID);
   CALL usp_StockAddMovement(7, ProductID, ProductOptionID, ToStockLocationID, StockQty, Notes, NULL, NULL, 1, vID);
+  SET ProductID = fn_StockCurrentStockID(ProductID, ProductOptionID, ToStockLocationID);
 END//
 
 CREATE PROCEDURE usp_SaveMovement(IN ItemQty DECIMAL(18,4), IN MovementDateTime DATETIME, INOUT MovementID INT, IN MovementTypeID INT,
@@ -858,18 +884,20 @@ BEGIN
   CLOSE cNeeds;
 END//
 
--- After a stock movement: rebalances the allocations of its product / option.
+-- After a stock change: rebalances the allocations of its product / option. The screens pass the
+-- current-stock row they show and the stocktake passes its movements, so the id is taken as
+-- either (rebalancing a product twice changes nothing).
 CREATE PROCEDURE usp_ProcessStockAllocation_Correction(INOUT MovementID INT)
 BEGIN
-  DECLARE vProduct INT; DECLARE vOption INT;
-  SELECT m.ProductID, m.ProductOptionID INTO vProduct, vOption FROM Movement m WHERE m.MovementID = MovementID;
-  IF vProduct IS NULL THEN
-    SELECT c.ProductID, c.ProductOptionID INTO vProduct, vOption FROM CurrentStock c WHERE c.CurrentStockID = MovementID;
-  END IF;
+  DECLARE vProduct INT; DECLARE vOption INT; DECLARE vLine INT;
+  SELECT m.ProductID, m.ProductOptionID, m.PurchaseOrderLineID INTO vProduct, vOption, vLine FROM Movement m WHERE m.MovementID = MovementID;
   IF vProduct IS NOT NULL THEN
-    CALL usp_StockAllocationBalance(vProduct, vOption, 4,
-      (SELECT m.PurchaseOrderLineID FROM Movement m WHERE m.MovementID = MovementID),
-      (SELECT m.MovementID FROM Movement m WHERE m.MovementID = MovementID));
+    CALL usp_StockAllocationBalance(vProduct, vOption, 4, vLine, MovementID);
+  END IF;
+  SET vProduct = NULL;
+  SELECT c.ProductID, c.ProductOptionID INTO vProduct, vOption FROM CurrentStock c WHERE c.CurrentStockID = MovementID;
+  IF vProduct IS NOT NULL THEN
+    CALL usp_StockAllocationBalance(vProduct, vOption, 4, NULL, NULL);
   END IF;
 END//
 
@@ -922,8 +950,9 @@ BEGIN
          CONCAT(ufn_PurchaseOrderNoText(o.PurchaseOrderNo), '/', l.PurchaseOrderLineNo) AS PurchaseOrderLineNoText, sup.SupplierName, ds.DeliveryStatusName,
          a.ItemQty, COALESCE(l.ItemPrice, fn_StockItemCostPrice(a.ProductID)) AS ItemPrice,
          CAST(a.ItemQty * COALESCE(l.ItemPrice, fn_StockItemCostPrice(a.ProductID)) AS DECIMAL(19,4)) AS LinePrice,
-         CAST(COALESCE((SELECT SUM(cl.CreditLinePrice) FROM PurchaseOrderCreditLine cl WHERE cl.PurchaseOrderLineID = l.PurchaseOrderLineID AND cl.CreditTypeID = 3), 0) AS DECIMAL(19,4)) AS DeliveryPrice,
-         CAST(a.ItemQty * COALESCE(l.ItemPrice, fn_StockItemCostPrice(a.ProductID)) AS DECIMAL(19,4)) AS TotalLinePrice
+         CAST(COALESCE(o.DeliveryExcVAT * l.LinePrice / NULLIF(o.GoodsExcVAT, 0) * a.ItemQty / NULLIF(l.ItemQty, 0), 0) AS DECIMAL(19,4)) AS DeliveryPrice,
+         CAST(a.ItemQty * COALESCE(l.ItemPrice, fn_StockItemCostPrice(a.ProductID))
+              + COALESCE(o.DeliveryExcVAT * l.LinePrice / NULLIF(o.GoodsExcVAT, 0) * a.ItemQty / NULLIF(l.ItemQty, 0), 0) AS DECIMAL(19,4)) AS TotalLinePrice
   FROM StockAllocation a
   LEFT JOIN Job j ON j.JobID = a.JobID
   JOIN Product p ON p.ProductID = a.ProductID
@@ -972,7 +1001,7 @@ BEGIN
   SELECT fn_Int(MIN(a.StockAllocationID)) AS RowID, a.JobID, CONCAT_WS(' - ', j.JobNo, c.ClientName) AS JobFullName, a.ProductID,
          a.ProductOptionID, CONCAT_WS(' - ', p.ProductName, po.ProductOptionName) AS ProductOptionFullName, a.PurchaseOrderLineID,
          MAX(CONCAT(ufn_PurchaseOrderNoText(o.PurchaseOrderNo), '/', l.PurchaseOrderLineNo)) AS PurchaseOrderLineNoText,
-         CAST(SUM(a.ItemQty) AS DECIMAL(18,4)) AS ItemQty, CAST(NULL AS SIGNED) AS ToJobID
+         CAST(SUM(a.ItemQty) AS DECIMAL(18,4)) AS ItemQty, fn_Int(NULL) AS ToJobID
   FROM StockAllocation a
   JOIN StockAllocation r ON r.StockAllocationID = RowID AND r.JobID = a.JobID AND r.ProductID = a.ProductID
        AND r.ProductOptionID <=> a.ProductOptionID AND r.PurchaseOrderLineID <=> a.PurchaseOrderLineID
@@ -1072,7 +1101,7 @@ BEGIN
       INSERT INTO StocktakeItem (StockTakeID, ProductID, ProductOptionID, StockLocationID, ExpectedItemQty)
       SELECT StockTakeID, c.ProductID, c.ProductOptionID, c.StockLocationID, c.StockQty
       FROM CurrentStock c JOIN StockLocation s ON s.StockLocationID = c.StockLocationID
-      WHERE s.LocationID = LocationID;
+      WHERE s.LocationID = LocationID AND c.StockQty <> 0;
     END IF;
   ELSE
     IF EXISTS (SELECT 1 FROM StockTake s WHERE s.StockTakeID = StockTakeID AND s.ConfirmedDateTime IS NOT NULL) THEN
@@ -1200,7 +1229,7 @@ BEGIN
   FROM StocktakeItem i WHERE i.StockTakeID = StockTakeID;
   UPDATE StockTake s SET s.ConfirmedDateTime = vNow, s.ConfirmedByUID = fn_CurrentDBUserID() WHERE s.StockTakeID = StockTakeID;
   CALL usp_ProcessMovement_CalcIsCurrent(StockTakeID);
-  CALL usp_ProcessMovement_PopulateCurrentStock((SELECT s.LocationID FROM StockTake s WHERE s.StockTakeID = StockTakeID), NULL, NULL, NULL);
+  CALL usp_ProcessMovement_PopulateCurrentStock((SELECT s.LocationID FROM StockTake s WHERE s.StockTakeID = StockTakeID), NULL, NULL, NULL, 0);
 END//
 
 DELIMITER ;

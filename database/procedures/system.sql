@@ -22,6 +22,7 @@ BEGIN
   WHERE (ConfigID IS NULL OR c.ConfigID = ConfigID);
 END//
 
+-- CurrentDateTime is the row version: the value read must still be the stored one.
 CREATE PROCEDURE usp_System_SaveConfig(IN CCEmailAddress VARCHAR(255), IN CompanyAddressDetails TEXT, IN CompanyContactDetails TEXT,
   IN CompanyFooter TEXT, INOUT ConfigID INT, IN CurrentDateTime DATETIME, IN DefaultSignature TEXT, IN JobFooterText TEXT,
   IN QuoteFooterText TEXT, IN TestEmailAddress VARCHAR(255))
@@ -32,9 +33,12 @@ BEGIN
   IF NOT EXISTS (SELECT 1 FROM Config c WHERE c.ConfigID = ConfigID) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The settings record was not found';
   END IF;
+  IF NOT EXISTS (SELECT 1 FROM Config c WHERE c.ConfigID = ConfigID AND c.CurrentDateTime <=> CurrentDateTime) THEN
+    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*This record has been updated by another user';
+  END IF;
   UPDATE Config c SET c.CCEmailAddress = CCEmailAddress, c.CompanyAddressDetails = CompanyAddressDetails,
          c.CompanyContactDetails = CompanyContactDetails, c.CompanyFooter = CompanyFooter,
-         c.CurrentDateTime = CurrentDateTime, c.DefaultSignature = DefaultSignature, c.JobFooterText = JobFooterText,
+         c.CurrentDateTime = NOW(), c.DefaultSignature = DefaultSignature, c.JobFooterText = JobFooterText,
          c.QuoteFooterText = QuoteFooterText, c.TestEmailAddress = TestEmailAddress
   WHERE c.ConfigID = ConfigID;
 END//
@@ -541,33 +545,36 @@ BEGIN
   CALL usp_System_ProcessEventLog_AutoComplete(NULL);
   DELETE FROM ErrorLog WHERE ErrorDateTime < NOW() - INTERVAL 90 DAY;
   DELETE FROM EventLog WHERE StartDateTime < NOW() - INTERVAL 90 DAY AND EventStatusID NOT IN (1, 6);
-  CALL usp_ProcessMovement_CalcIsCurrent(NULL);
-  CALL usp_ProcessMovement_PopulateCurrentStock(NULL, NULL, NULL, NULL);
+  CALL usp_ProcessMovement_PopulateCurrentStock(NULL, NULL, NULL, NULL, 1);
 END//
 
 -- Admin ---------------------------------------------------------------------------------------
 
--- Writes every table of this database as SQL INSERT rows to the server-side file given
--- (a folder path or a full file name); the server needs the FILE privilege and secure_file_priv.
+-- Writes the data of every table of this database as SQL INSERT statements to one file on the
+-- database server (the name given); the server's account must be able to write to its folder.
 CREATE PROCEDURE usp_Admin_ProcessDatabaseBackup(IN DatabaseBackupFileName VARCHAR(1000))
 BEGIN
-  DECLARE vTable VARCHAR(128);
+  DECLARE vTable VARCHAR(128); DECLARE vCols LONGTEXT; DECLARE vSql LONGTEXT;
   DECLARE vDone INT DEFAULT 0;
-  DECLARE vFile VARCHAR(1000);
-  DECLARE cTables CURSOR FOR SELECT TABLE_NAME FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_TYPE = 'BASE TABLE';
+  DECLARE cTables CURSOR FOR SELECT TABLE_NAME FROM information_schema.TABLES
+    WHERE TABLE_SCHEMA = DATABASE() AND TABLE_TYPE = 'BASE TABLE' ORDER BY TABLE_NAME;
   DECLARE CONTINUE HANDLER FOR NOT FOUND SET vDone = 1;
   IF DatabaseBackupFileName IS NULL OR DatabaseBackupFileName = '' THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The backup file name is required';
   END IF;
+  SET SESSION group_concat_max_len = 1048576;
   OPEN cTables;
   l1: LOOP
     FETCH cTables INTO vTable;
     IF vDone = 1 THEN LEAVE l1; END IF;
-    SET vFile = CONCAT(DatabaseBackupFileName, '.', vTable, '.tsv');
-    SET @sql = CONCAT('SELECT * FROM `', REPLACE(vTable, '`', '``'), '` INTO OUTFILE ', QUOTE(vFile));
-    PREPARE stmt FROM @sql; EXECUTE stmt; DEALLOCATE PREPARE stmt;
+    SELECT GROUP_CONCAT(CONCAT('COALESCE(QUOTE(`', REPLACE(COLUMN_NAME, '`', '``'), '`), ''NULL'')') ORDER BY ORDINAL_POSITION SEPARATOR ', '','', ')
+    INTO vCols FROM information_schema.COLUMNS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = vTable;
+    SET vSql = CONCAT_WS(' UNION ALL ', vSql, CONCAT('SELECT CONCAT(''INSERT INTO `', REPLACE(vTable, '`', '``'), '` VALUES ('', ', vCols,
+                                                      ', '');'') AS Line FROM `', REPLACE(vTable, '`', '``'), '`'));
   END LOOP;
   CLOSE cTables;
+  SET @sql = CONCAT('SELECT Line FROM (', vSql, ') AS d INTO OUTFILE ', QUOTE(DatabaseBackupFileName), ' FIELDS ESCAPED BY '''' LINES TERMINATED BY ''\n''');
+  PREPARE stmt FROM @sql; EXECUTE stmt; DEALLOCATE PREPARE stmt;
   UPDATE Config SET BackupDateTime = NOW();
 END//
 

@@ -20,10 +20,10 @@ INSERT INTO RemoteServer (RemoteServerID, AdminName, DisplayName, EmailSignature
 INSERT INTO Config (ConfigID, AppID, AppNamespace, DatabaseID, AlertEmailAddress, CCEmailAddress, TestEmailAddress, BackupFileFolder,
   BackupMaxNoOfUpload, BlobStorageRemoteServerID, SecurityRemoteServerID, CompanyAddressDetails, CompanyContactDetails, CompanyFooter,
   DefaultSignature, JobFooterText, QuoteFooterText, InitialJobNo, InitialPurchaseOrderNo, PasswordMinLength, PasswordMaxLength,
-  PasswordExpiryDays, TwoFactorExpiryDays, MaxInactivityMins)
+  PasswordExpiryDays, TwoFactorExpiryDays, MaxInactivityMins, CurrentDateTime)
 VALUES (1, 1, 'ZALRONOR', 54, 'alerts@localhost', NULL, 'test@localhost', '/tmp/ZALRONOR/Backups', 5, 2, 1,
   'Unit 1, Coachworks Way', 'Tel 01234 567890', 'Registered in England', 'Kind regards', 'Thank you for your order.',
-  'This quotation is valid for 30 days.', 1000, 1000, 8, 128, NULL, 30, 60);
+  'This quotation is valid for 30 days.', 1000, 1000, 8, 128, NULL, 30, 60, NOW());
 
 INSERT INTO ConfigSMSAlertRecipient (DisplayName, EmailAddress) VALUES ('Alerts', 'alerts@localhost');
 

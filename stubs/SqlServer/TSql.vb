@@ -1,5 +1,6 @@
 ' Stand-in for SQL Server: the few T-SQL forms that the program sends in plain SQL batches and
-' that MariaDB words differently. Everything else goes to MariaDB as it is.
+' that MariaDB words differently (a procedure call by name, a login's new password, CONVERT to a
+' character type, the server's edition). Everything else goes to MariaDB as it is.
 Imports System.Text.RegularExpressions
 
 Friend Module TSql
@@ -7,6 +8,13 @@ Friend Module TSql
     Friend ReadOnly AlterLoginPassword As New Regex(
         "^\s*ALTER\s+LOGIN\s+(\[(?<name>(?:[^\]]|\]\])*)\]|(?<name>\w+))\s+WITH\s+PASSWORD\s*=\s*N?'(?<new>(?:[^']|'')*)'" &
         "(\s*,?\s*OLD_PASSWORD\s*=\s*N?'(?<old>(?:[^']|'')*)')?\s*;?\s*$", RegexOptions.IgnoreCase)
+
+    ''' <summary>A procedure call: EXEC name @a = 'x', @b = 1, or the bare name first in the batch.</summary>
+    Private ReadOnly ExecProcedure As New Regex(
+        "^\s*(?:EXEC(?:UTE)?\s+(?<proc>[\w.\[\]]+)(?:\s+(?<args>\S.*?))?|(?!(?:SELECT|SET|DECLARE|PRINT|INSERT|UPDATE|DELETE)\s)(?<proc>[\w.\[\]]+)\s+(?<args>@.*?))\s*;?\s*$",
+        RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+    Private ReadOnly ExecArgument As New Regex(
+        "\G\s*,?\s*(?<name>@\w+)\s*=\s*(?:N?'(?<text>(?:[^']|'')*)'|(?<number>-?\d+(?:\.\d+)?)|(?<null>NULL))\s*", RegexOptions.IgnoreCase)
 
     Private ReadOnly CharConvert As New Regex("\bCONVERT\s*\(\s*N?(VAR)?CHAR\s*(\(\s*(MAX|\d+)\s*\))?\s*,", RegexOptions.IgnoreCase)
     Private ReadOnly Edition As New Regex("\bSERVERPROPERTY\s*\(\s*N?'edition'\s*\)", RegexOptions.IgnoreCase)
@@ -52,8 +60,33 @@ Friend Module TSql
         Return -1
     End Function
 
-    ''' <summary>A MariaDB account name for a login: a quoted user at localhost, where the stand-in connects from.</summary>
+    ''' <summary>
+    ''' The procedure and its named literal arguments when the batch is one procedure call;
+    ''' Nothing otherwise.
+    ''' </summary>
+    Friend Function ProcedureCall(sql As String, ByRef args As List(Of RpcParam)) As String
+        Dim m As Match = ExecProcedure.Match(sql)
+        If Not m.Success Then Return Nothing
+        args = New List(Of RpcParam)
+        Dim text As String = m.Groups("args").Value
+        Dim pos As Integer = 0
+        While pos < text.Length
+            Dim a As Match = ExecArgument.Match(text, pos)
+            If Not a.Success Then Return Nothing
+            Dim value As Object = DBNull.Value
+            If a.Groups("text").Success Then
+                value = a.Groups("text").Value.Replace("''", "'")
+            ElseIf a.Groups("number").Success Then
+                value = Decimal.Parse(a.Groups("number").Value, Globalization.CultureInfo.InvariantCulture)
+            End If
+            args.Add(New RpcParam With {.Ordinal = args.Count, .Name = a.Groups("name").Value, .Value = value})
+            pos = a.Index + a.Length
+        End While
+        Return m.Groups("proc").Value
+    End Function
+
+    ''' <summary>A MariaDB account name for a login: the quoted user at any host ('%'), as database/ makes them.</summary>
     Friend Function Account(login As String) As String
-        Return "'" & login.Replace("\", "\\").Replace("'", "''") & "'@'localhost'"
+        Return "'" & login.Replace("\", "\\").Replace("'", "''") & "'@'%'"
     End Function
 End Module

@@ -38,6 +38,8 @@ Friend Class TdsSession
     ' Set by the reading thread when the client sends an attention; cleared when it is answered.
     Private _attention As Boolean
     Private _running As MySqlCommand
+    ' Declared parameters (name, mode) by schema, procedure and the time it was created and altered.
+    Private Shared ReadOnly Parameters As New ConcurrentDictionary(Of String, List(Of KeyValuePair(Of String, String)))
 
     Public Sub New(client As TcpClient, spid As Integer)
         _client = client
@@ -302,10 +304,22 @@ Friend Class TdsSession
 
 #Region "SQL batch"
     Private Sub RunBatch(sql As String)
+        ' An empty batch does nothing, as on SQL Server (MariaDB would call it an error).
+        If String.IsNullOrWhiteSpace(sql) Then
+            _out.WriteDone(TdsWriter.TokenDone, 0, 0)
+            Return
+        End If
         Dim login As Match = TSql.AlterLoginPassword.Match(sql)
         If login.Success Then
             AlterLoginPassword(login.Groups("name").Value.Replace("]]", "]"), login.Groups("new").Value.Replace("''", "'"),
                                If(login.Groups("old").Success, login.Groups("old").Value.Replace("''", "'"), Nothing))
+            Return
+        End If
+        Dim args As List(Of RpcParam) = Nothing
+        Dim procedure As String = TSql.ProcedureCall(sql, args)
+        If procedure IsNot Nothing Then
+            RunProcedure(procedure, args, TdsWriter.DoneMore)
+            _out.WriteDone(TdsWriter.TokenDone, 0, 0)
             Return
         End If
         Dim count As Long = -1
@@ -316,7 +330,8 @@ Friend Class TdsSession
 
     ''' <summary>
     ''' A new password for a login (a MariaDB user); with OLD_PASSWORD, only when MariaDB accepts
-    ''' the old one for that user. A user sets its own password, other users' need the right to.
+    ''' the old one for that user. A user sets its own password; another user's needs the right to
+    ''' alter users.
     ''' </summary>
     Private Sub AlterLoginPassword(name As String, newPassword As String, oldPassword As String)
         If oldPassword IsNot Nothing Then
@@ -382,19 +397,34 @@ Friend Class TdsSession
     Private Sub RunProcedure(name As String, params As List(Of RpcParam), more As Integer)
         Dim bare As String = name.Substring(name.LastIndexOf("."c) + 1).Trim("["c, "]"c)
         Dim routine As String = Nothing
-        Dim declared As New List(Of KeyValuePair(Of String, String))
+        Dim declared As List(Of KeyValuePair(Of String, String)) = Nothing
         Try
-            Using cmd As New MySqlCommand("SELECT r.ROUTINE_NAME, p.PARAMETER_NAME, p.PARAMETER_MODE FROM information_schema.ROUTINES r " &
-                    "LEFT JOIN information_schema.PARAMETERS p ON p.SPECIFIC_SCHEMA = r.ROUTINE_SCHEMA AND p.SPECIFIC_NAME = r.ROUTINE_NAME AND p.ROUTINE_TYPE = 'PROCEDURE' " &
-                    "WHERE r.ROUTINE_SCHEMA = DATABASE() AND r.ROUTINE_NAME = @name AND r.ROUTINE_TYPE = 'PROCEDURE' ORDER BY p.ORDINAL_POSITION", _db)
+            Dim key As String = Nothing
+            Using cmd As New MySqlCommand("SELECT ROUTINE_SCHEMA, ROUTINE_NAME, CREATED, LAST_ALTERED FROM information_schema.ROUTINES " &
+                    "WHERE ROUTINE_SCHEMA = DATABASE() AND ROUTINE_NAME = @name AND ROUTINE_TYPE = 'PROCEDURE'", _db)
                 cmd.Parameters.AddWithValue("@name", bare)
                 Using reader As MySqlDataReader = cmd.ExecuteReader()
-                    While reader.Read()
-                        routine = reader.GetString(0)
-                        If Not reader.IsDBNull(1) Then declared.Add(New KeyValuePair(Of String, String)(reader.GetString(1), reader.GetString(2)))
-                    End While
+                    If reader.Read() Then
+                        routine = reader.GetString(1)
+                        key = String.Join("|", reader.GetString(0), routine, reader.GetValue(2), reader.GetValue(3))
+                    End If
                 End Using
             End Using
+            ' information_schema.PARAMETERS is slow to read, so each procedure's parameters are
+            ' read once for each version of it.
+            If routine IsNot Nothing AndAlso Not Parameters.TryGetValue(key, declared) Then
+                declared = New List(Of KeyValuePair(Of String, String))
+                Using cmd As New MySqlCommand("SELECT PARAMETER_NAME, PARAMETER_MODE FROM information_schema.PARAMETERS " &
+                        "WHERE SPECIFIC_SCHEMA = DATABASE() AND SPECIFIC_NAME = @name AND ROUTINE_TYPE = 'PROCEDURE' ORDER BY ORDINAL_POSITION", _db)
+                    cmd.Parameters.AddWithValue("@name", routine)
+                    Using reader As MySqlDataReader = cmd.ExecuteReader()
+                        While reader.Read()
+                            declared.Add(New KeyValuePair(Of String, String)(reader.GetString(0), reader.GetString(1)))
+                        End While
+                    End Using
+                End Using
+                Parameters(key) = declared
+            End If
         Catch ex As MySqlException
             WriteError(ex, bare)
             _out.WriteDone(TdsWriter.TokenDoneProc, more Or TdsWriter.DoneError, 0)

@@ -76,7 +76,7 @@ Namespace Telerik.WinControls.UI.Docking
         ''' <summary>A window disposed while docked leaves the dock without closing events.</summary>
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing Then
-                If _DockManager IsNot Nothing Then _DockManager.RemoveWindow(Me)
+                If _DockManager IsNot Nothing AndAlso Not _DockManager.Disposing AndAlso Not _DockManager.IsDisposed Then _DockManager.RemoveWindow(Me)
                 TabStripItem.Dispose()
             End If
             MyBase.Dispose(disposing)

@@ -106,6 +106,22 @@ Namespace Controls
         End Sub
 
         <Fact>
+        Public Sub TypingInTheEmptyLastLineAddsARow()
+            Dim form As Form = Nothing
+            Dim grid As Grid = NewGrid(PermissionType.FullAccess, form)
+            grid.IsInsertable = True
+            Dim view As DataGridView = grid.Controls.OfType(Of DataGridView).Single()
+
+            view.Rows(2).Cells("NAME").Value = "Dr"
+
+            Assert.Equal(3, grid.Data.Rows.Count)
+            Assert.Equal(DataRowState.Added, grid.Data.Rows(2).RowState)
+            Assert.True(grid.Data.Rows(2).Field(Of Boolean)("COLUMN_HASCHANGED"))
+            Assert.Equal(4, view.Rows.Count)
+            form.Dispose()
+        End Sub
+
+        <Fact>
         Public Sub ReadOnlyGridLocksCellsAndHidesDataActions()
             Dim form As Form = Nothing
             Dim grid As Grid = NewGrid(PermissionType.ReadOnly, form)

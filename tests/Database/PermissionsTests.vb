@@ -24,18 +24,18 @@ Namespace Database
 
         <Fact>
         Public Sub AdministratorHasFullAccessToEveryGroupButUniversalReadOnly()
-            Dim rows = New Silos.Permissions.API(_db.Credentials).Get(Nothing).Data.AsEnumerable()
+            Dim rows = New Silos.Permissions.API(_db.Credentials).Get(Nothing).Data.Rows.Cast(Of DataRow)()
 
             Assert.Equal(23, rows.Count())
-            Assert.All(rows.Where(Function(r) r.Field(Of String)("SECURITYGROUPNAME") <> "Universal Read Only"),
-                       Sub(r) Assert.Equal(1, r.Field(Of Integer)("PERMISSIONTYPEID")))
+            Assert.All(rows.Where(Function(r) CStr(r("SECURITYGROUPNAME")) <> "Universal Read Only"),
+                       Sub(r) Assert.Equal(1, CInt(r("PERMISSIONTYPEID"))))
         End Sub
 
         <Fact>
         Public Sub BuiltInRolePermissionCannotBeChanged()
             Dim adminStock = New Silos.DBUserRoleSecurity_List.API(_db.Credentials).Get(False, 298, 1).Data.Rows(0)
 
-            Dim result = New Silos.DBUserRoleSecurity.API(_db.Credentials).Save(3, adminStock.Field(Of Integer)("USERROLESECURITYID"))
+            Dim result = New Silos.DBUserRoleSecurity.API(_db.Credentials).Save(3, CInt(adminStock("USERROLESECURITYID")))
 
             Assert.False(result.Success)
             Assert.Contains("built in", result.ErrorMessage)
@@ -46,12 +46,12 @@ Namespace Database
             Dim role = New Silos.DBUserRole.API(_db.Credentials).Save(Nothing, "Stores Test")
             Assert.True(role.Success, role.ErrorMessage)
             Dim stock = New Silos.DBUserRoleSecurity_List.API(_db.Credentials).Get(False, 298, role.ReturnValue).Data.Rows(0)
-            Assert.Equal("Access Denied", stock.Field(Of String)("PERMISSIONTYPENAME"))
+            Assert.Equal("Access Denied", CStr(stock("PERMISSIONTYPENAME")))
 
-            Assert.True(New Silos.DBUserRoleSecurity.API(_db.Credentials).Save(2, stock.Field(Of Integer)("USERROLESECURITYID")).Success)
+            Assert.True(New Silos.DBUserRoleSecurity.API(_db.Credentials).Save(2, CInt(stock("USERROLESECURITYID"))).Success)
 
-            Dim rows = New Silos.Permissions.API(_db.Credentials).Get(role.ReturnValue).Data.AsEnumerable()
-            Assert.Equal(2, rows.Single(Function(r) r.Field(Of String)("SECURITYGROUPNAME") = "Stock").Field(Of Integer)("PERMISSIONTYPEID"))
+            Dim rows = New Silos.Permissions.API(_db.Credentials).Get(role.ReturnValue).Data.Rows.Cast(Of DataRow)()
+            Assert.Equal(2, CInt(rows.Single(Function(r) CStr(r("SECURITYGROUPNAME")) = "Stock")("PERMISSIONTYPEID")))
         End Sub
 
         <Fact>

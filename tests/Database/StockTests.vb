@@ -16,19 +16,20 @@ Namespace Database
         End Sub
 
         Private Function StockAt(stockLocationID As Integer) As Decimal
-            Dim rows = New Silos.Movement_CurrentStock.API(_db.Credentials).Get(Nothing, Nothing, 1, Nothing, stockLocationID).Data.AsEnumerable()
-            Return rows.Sum(Function(r) r.Field(Of Decimal)("STOCKQTY"))
+            Dim rows = New Silos.Movement_CurrentStock.API(_db.Credentials).Get(Nothing, Nothing, 1, Nothing, stockLocationID).Data.Rows.Cast(Of DataRow)()
+            Return rows.Sum(Function(r) CDec(r("STOCKQTY")))
         End Function
 
         <Fact>
-        Public Sub AddedStockShowsInCurrentStock()
+        Public Sub AddedStockShowsInTheCurrentStockRowReturned()
             Dim before As Decimal = StockAt(1)
 
             Dim result = New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, "test", 1, Nothing, 1, 7D)
 
             Assert.True(result.Success, result.ErrorMessage)
-            Assert.True(result.ReturnValue > 0)
-            Assert.Equal(before + 7D, StockAt(1))
+            Dim row = New Silos.Movement_CurrentStock.API(_db.Credentials).Get(Nothing, result.ReturnValue, Nothing, Nothing, Nothing).Data.Rows(0)
+            Assert.Equal(1, CInt(row("STOCKLOCATIONID")))
+            Assert.Equal(before + 7D, CDec(row("STOCKQTY")))
         End Sub
 
         <Fact>
@@ -40,15 +41,16 @@ Namespace Database
         End Sub
 
         <Fact>
-        Public Sub MovedStockLeavesOneLocationForTheOther()
-            Assert.True(New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, Nothing, 1, Nothing, 1, 4D).Success)
+        Public Sub MoveWithoutAFromLocationTakesTheLocationHoldingMost()
+            Assert.True(New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, Nothing, 1, Nothing, 1, StockAt(2) + 4D).Success)
             Dim from As Decimal = StockAt(1), [to] As Decimal = StockAt(2)
 
-            Dim result = New Silos.Movement_StockMove.API(_db.Credentials).Execute(1, Nothing, 1, Nothing, 3D, 2)
+            Dim result = New Silos.Movement_StockMove.API(_db.Credentials).Execute(Nothing, Nothing, 1, Nothing, 3D, 2)
 
             Assert.True(result.Success, result.ErrorMessage)
             Assert.Equal(from - 3D, StockAt(1))
             Assert.Equal([to] + 3D, StockAt(2))
+            Assert.Equal(2, CInt(New Silos.Movement_CurrentStock.API(_db.Credentials).Get(Nothing, result.ReturnValue, Nothing, Nothing, Nothing).Data.Rows(0)("STOCKLOCATIONID")))
         End Sub
 
         <Fact>
@@ -65,9 +67,29 @@ Namespace Database
 
             Assert.Equal(expected - 2D, StockAt(2))
             Dim corrections = New Silos.Movement.API(_db.Credentials).Get(Nothing, Nothing, False, Nothing, 4, Nothing, Nothing, Nothing, Nothing, Nothing, take.ReturnValue, Nothing).Data
-            Assert.Equal(-2D, corrections.Rows(0).Field(Of Decimal)("ITEMQTY"))
+            Assert.Equal(-2D, CDec(corrections.Rows(0)("ITEMQTY")))
             Assert.Contains("already been confirmed", confirm.Execute(take.ReturnValue).ErrorMessage)
         End Sub
+
+        <Fact>
+        Public Sub AddedStockIsAllocatedToTheFirstJobNeedingItAndCanBeTransferred()
+            Dim added = New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, Nothing, 2, Nothing, 1, 5D)
+            Assert.True(New Silos.StockAllocation_Correction.API(_db.Credentials).Execute(added.ReturnValue).Success)
+            Assert.Equal(4D, Allocated(1))
+            Assert.Equal(1D, Allocated(2))
+
+            Dim transfer As New Silos.StockAllocation_Transfer.API(_db.Credentials)
+            Assert.Contains("more than the Job holds", transfer.Execute(5D, 1, Nothing, 2).ErrorMessage)
+            Assert.True(transfer.Execute(2D, 1, Nothing, 2).Success)
+
+            Assert.Equal(2D, Allocated(1))
+            Assert.Equal(3D, Allocated(2))
+        End Sub
+
+        Private Function Allocated(jobID As Integer) As Decimal
+            Return New Silos.StockAllocation_Available_List.API(_db.Credentials).Get(Nothing, Nothing, jobID, 2, Nothing).Data.Rows.Cast(Of DataRow)().
+                Sum(Function(r) CDec(r("ALLOCATEDQTY")))
+        End Function
 
         <Fact>
         Public Sub OverlappingVatRateIsRefused()

@@ -1,14 +1,20 @@
 ' Fixture for the tests of the SQL Server stand-in (stubs/SqlServer): makes a small throwaway
 ' MariaDB database (CabType with its get and save procedures; no delete procedure) and a login for
 ' it through the mysql client as root, starts the built stand-in under Mono on its own port, and
-' points the DAL at it.
+' points the DAL at it while the collection runs on its own (RENNONOR.DataLayer is shared).
 Imports System.IO
 Imports System.Net.Sockets
+Imports Xunit
 Imports ZALRONOR.Common.DAL
 Imports ZALRONOR.Common.DAL.Framework
 Imports ZALRONOR.Common.Helpers
 
 Namespace SqlServer
+
+    <CollectionDefinition("SqlServer", DisableParallelization:=True)>
+    Public Class StandInCollection
+        Implements ICollectionFixture(Of StandInFixture)
+    End Class
 
     Public Class StandInFixture
         Implements IDisposable
@@ -43,6 +49,7 @@ DELIMITER ;
 "
 
         Private ReadOnly _standIn As Process
+        Private ReadOnly _dataLayer As AppDBService = RENNONOR.DataLayer
 
         Public ReadOnly Property Credentials As New AppDBCredentials With {
             .Server = "127.0.0.1," & Port, .Database = Database, .UserName = UserName, .Password = Password}
@@ -70,7 +77,7 @@ DELIMITER ;
                 End Try
             Loop
 
-            If RENNONOR.DataLayer Is Nothing Then RENNONOR.DataLayer = New AppDBService(Credentials)
+            RENNONOR.DataLayer = New AppDBService(Credentials)
         End Sub
 
         ''' <summary>The stand-in as built (stubs/SqlServer/bin/...), found from the test's folder upwards.</summary>
@@ -89,6 +96,7 @@ DELIMITER ;
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
+            RENNONOR.DataLayer = _dataLayer
             If Not _standIn.HasExited Then _standIn.Kill()
             _standIn.Dispose()
         End Sub

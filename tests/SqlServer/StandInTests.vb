@@ -7,8 +7,8 @@ Imports ZALRONOR.Common.DAL.Framework
 
 Namespace SqlServer
 
+    <Collection("SqlServer")>
     Public Class StandInTests
-        Implements IClassFixture(Of StandInFixture)
 
         Private ReadOnly _fixture As StandInFixture
 
@@ -23,9 +23,9 @@ Namespace SqlServer
             Dim result As ProcResult = api.Save(Nothing, "Day cab", True)
 
             Assert.True(result.Success, result.ErrorMessage)
-            Dim saved = api.Get(False).Data.AsEnumerable().Single(Function(r) r.Field(Of Integer)("CabTypeID") = result.ReturnValue.Value)
-            Assert.Equal("Day cab", saved.Field(Of String)("CabTypeName"))
-            Assert.True(saved.Field(Of Boolean)("IsActive"))
+            Dim saved As DataRow = api.Get(False).Data.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("CabTypeID")) = result.ReturnValue.Value)
+            Assert.Equal("Day cab", saved("CabTypeName"))
+            Assert.Equal(True, saved("IsActive"))
         End Sub
 
         <Fact>
@@ -60,7 +60,7 @@ Namespace SqlServer
             Dim result As ProcResult = service.ExecuteSqlScript("INSERT INTO CabType (CabTypeName, IsActive) SELECT 'Script cab', 1" & vbCrLf & "GO" & vbCrLf & "SELECT * FROM NoSuchTable")
 
             Assert.Equal(1146, result.ErrorNumber)
-            Assert.DoesNotContain(New Silos.CabType.API(_fixture.Credentials).Get(False).Data.AsEnumerable(), Function(r) r.Field(Of String)("CabTypeName") = "Script cab")
+            Assert.DoesNotContain(New Silos.CabType.API(_fixture.Credentials).Get(False).Data.Rows.Cast(Of DataRow)(), Function(r) CStr(r("CabTypeName")) = "Script cab")
         End Sub
 
         <Fact>

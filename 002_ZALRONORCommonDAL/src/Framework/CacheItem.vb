@@ -190,7 +190,7 @@ Namespace Framework
       End Get
       Set(value As Integer?)
         If value.HasValue Then
-          ExpiryDateTime = Date.Now.AddSeconds(value.Value)
+          ExpiryDateTime = Date.Now.AddMinutes(value.Value)
         End If
         _cacheExpiryMins = value
       End Set
@@ -251,7 +251,9 @@ Namespace Framework
     Friend Sub Finalise(Optional webUserName As String = Nothing, Optional startTimer As Long? = Nothing,
       Optional errorMessage As String = Nothing, Optional exception As Exception = Nothing, Optional sqlException As SqlException = Nothing)
       If sqlException IsNot Nothing Then
-        ErrorMessageText = sqlException.Message
+        ' Mono's SqlException.Message repeats every server error after the composed text, so the
+        ' text is built from the errors themselves, one per line, as .NET composes Message.
+        ErrorMessageText = String.Join(vbCrLf, sqlException.Errors.Cast(Of SqlError)().Select(Function(e) e.Message))
         ErrorNumber = sqlException.Number
         CacheExpiryMins = 0
         MasterData = Nothing

@@ -131,7 +131,9 @@ Public Class ProcResult
     ''' </summary>
     Friend Sub Finalise(Optional webUserName As String = Nothing, Optional startTimer As Long? = Nothing, Optional validationMessage As String = Nothing, Optional exception As Exception = Nothing, Optional sqlException As SqlClient.SqlException = Nothing)
         If sqlException IsNot Nothing Then
-            ErrorMessage = sqlException.Message
+            ' Mono's SqlException.Message repeats every server error after the composed text, so the
+            ' text is built from the errors themselves, one per line, as .NET composes Message.
+            ErrorMessage = String.Join(vbNewLine, sqlException.Errors.Cast(Of SqlClient.SqlError)().Select(Function(e) e.Message))
             ErrorNumber = sqlException.Number
             ' Error 50000 is what RAISERROR with message text produces. A leading "*" marks a
             ' validation message meant for the user.

@@ -56,7 +56,7 @@ Public Module ParameterHelper
                                 v = String.Format("'{0:yyyy-MM-dd HH:mm:ss}'", CType(sqlParam.Value, Date))
                             Else
                                 If sqlParam.SqlDbType = SqlDbType.Bit Then
-                                    v = String.Format("{0}", CType(sqlParam.Value, Integer))
+                                    v = String.Format("{0}", Convert.ToInt32(sqlParam.Value))
                                 Else
                                     v = String.Format("{0}", sqlParam.Value)
                                 End If

@@ -24,7 +24,7 @@ Public Class SpawnParameters
     ''' Becomes True once any property is set to a value. Setting a property back to Nothing does
     ''' not reset it to False.
     ''' </summary>
-    Public Property HasSpawnCallValue As Boolean
+    Public Property HasSpawnCallValue As Boolean Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
     Private _Main_PurchaseOrderID As Integer?
     Public Property Main_PurchaseOrderID() As Integer?
         Get

@@ -62,12 +62,25 @@ Namespace Controls.Buttons
         End Sub
 
         ''' <summary>
-        ''' Marks the button, so the user sees it is the one to press next, until it is clicked.
+        ''' Gives the button the focus and marks it, so the user sees it is the one to press next,
+        ''' until it is clicked or left.
         ''' </summary>
         Public Sub Highlight()
             _isHighlighted = True
             _button.BackColor = Color.Gold
             _button.UseVisualStyleBackColor = False
+            Me.Select()
+        End Sub
+
+        Private Sub ClearHighlight()
+            If Not _isHighlighted Then Exit Sub
+            _isHighlighted = False
+            _button.UseVisualStyleBackColor = True
+        End Sub
+
+        Protected Overrides Sub OnLeave(e As EventArgs)
+            ClearHighlight()
+            MyBase.OnLeave(e)
         End Sub
 
         Public Sub PerformClick()
@@ -80,10 +93,7 @@ Namespace Controls.Buttons
         End Sub
 
         Private Sub Button_Click(sender As Object, e As EventArgs)
-            If _isHighlighted Then
-                _isHighlighted = False
-                _button.UseVisualStyleBackColor = True
-            End If
+            ClearHighlight()
             RaiseEvent Click(Me, e)
         End Sub
 

@@ -220,9 +220,9 @@ Namespace Controls.Grids
             ApplyPermissionType()
         End Sub
 
-        Private Function CreateViewColumn(column As GridColumn) As DataGridViewColumn
+        Private Function CreateViewColumn(column As GridColumn, Optional isText As Boolean = False) As DataGridViewColumn
             Dim viewColumn As DataGridViewColumn
-            Select Case column.ColumnType
+            Select Case If(isText, ColumnType.Text, column.ColumnType)
                 Case ColumnType.Button, ColumnType.DeleteButton, ColumnType.DropDownButton
                     viewColumn = New DataGridViewButtonColumn With {.Text = column.HeaderText, .UseColumnTextForButtonValue = True, .FlatStyle = FlatStyle.Standard}
                 Case ColumnType.Boolean
@@ -245,13 +245,7 @@ Namespace Controls.Grids
                 viewColumn.MinimumWidth = 60
             End If
             viewColumn.DefaultCellStyle.Alignment = ToCellAlignment(column.Alignment)
-            If column.FormatString IsNot Nothing AndAlso Not column.FormatString.Contains("#") Then
-                viewColumn.DefaultCellStyle.Format = column.FormatString
-            ElseIf column.EditFormatString IsNot Nothing Then
-                viewColumn.DefaultCellStyle.Format = column.EditFormatString
-            ElseIf column.FormatString IsNot Nothing Then
-                viewColumn.DefaultCellStyle.Format = column.FormatString
-            End If
+            viewColumn.DefaultCellStyle.Format = If(column.FormatString, column.EditFormatString)
             If column.IsWorkingColumn Then viewColumn.Visible = False
             Return viewColumn
         End Function
@@ -282,7 +276,9 @@ Namespace Controls.Grids
                             Catch ex As ArgumentException
                             End Try
                         End If
-                        If Not column.IsAnyButton AndAlso column.ColumnType <> ColumnType.ComboBox Then _view.Columns(column.ColumnName).ValueType = data.Columns(column.ColumnName).DataType
+                        Dim dataType As Type = data.Columns(column.ColumnName).DataType
+                        If TypeOf _view.Columns(column.ColumnName) Is DataGridViewCheckBoxColumn AndAlso dataType IsNot GetType(Boolean) Then ReplaceWithTextColumn(column)
+                        If Not column.IsAnyButton AndAlso column.ColumnType <> ColumnType.ComboBox Then _view.Columns(column.ColumnName).ValueType = dataType
                     Next
                     For Each row As DataRow In data.Rows
                         If row.RowState <> DataRowState.Deleted Then AddViewRow(row)
@@ -296,6 +292,22 @@ Namespace Controls.Grids
             End Try
             UpdateSummary()
             ApplyPermissionType()
+        End Sub
+
+        ''' <summary>
+        ''' A tick box column whose data is not True/False shows its values as text instead.
+        ''' </summary>
+        Private Sub ReplaceWithTextColumn(column As GridColumn)
+            Dim old As DataGridViewColumn = _view.Columns(column.ColumnName)
+            Dim index As Integer = old.Index
+            Dim displayIndex As Integer = old.DisplayIndex
+            Dim frozen As Boolean = old.Frozen
+            _view.Columns.Remove(old)
+            Dim replacement As DataGridViewColumn = CreateViewColumn(column, isText:=True)
+            _view.Columns.Insert(index, replacement)
+            replacement.DisplayIndex = displayIndex
+            replacement.Frozen = frozen
+            ApplyColumnPermission(column)
         End Sub
 
         ''' <summary>
@@ -724,10 +736,18 @@ Namespace Controls.Grids
                 e.CellStyle.ForeColor = SystemColors.GrayText
             End If
 
+        End Sub
+
+        Private Sub View_CellPainting(sender As Object, e As DataGridViewCellPaintingEventArgs) Handles _view.CellPainting
+            ' A button whose row does not allow it (its EnabledColumn is not True) shows as an
+            ' empty cell; the empty last line shows no buttons.
+            If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Exit Sub
             Dim column As GridColumn = FindColumn(_view.Columns(e.ColumnIndex).Name)
-            If column IsNot Nothing AndAlso column.FormatString IsNot Nothing AndAlso column.FormatString.Contains("#") AndAlso TypeOf e.Value Is IFormattable Then
-                e.Value = CType(e.Value, IFormattable).ToString(column.FormatString, Nothing)
-                e.FormattingApplied = True
+            If column Is Nothing OrElse Not column.IsAnyButton Then Exit Sub
+            Dim row As New GridRow(Me, _view.Rows(e.RowIndex))
+            If row.DataRow Is Nothing OrElse (column.EnabledColumn IsNot Nothing AndAlso Not CBool(If(row.Value(column.EnabledColumn), False))) Then
+                e.PaintBackground(e.CellBounds, False)
+                e.Handled = True
             End If
         End Sub
 

@@ -18,11 +18,12 @@ Namespace Silos.Client_SimpleList
         Public Property IsActive As Boolean
 
         ''' <summary>
-        ''' Always empty: the procedure is called with no parameters.
+        ''' IsActive is sent to the procedure as a bit (merged from CacheItem.2.vb).
         ''' </summary>
         Public Overrides ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
                 Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
+                parameters.Add(ZALRONOR.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
                 Return parameters
             End Get
         End Property
@@ -30,8 +31,6 @@ Namespace Silos.Client_SimpleList
         Public ReadOnly Property LinqParameters As List(Of SqlParameter)
             Get
                 Dim parameters As List(Of SqlParameter) = New List(Of SqlParameter)
-                ' IsActive filters the cached rows in memory only (merged from CacheItem.2.vb).
-                parameters.Add(ZALRONOR.Common.DAL.Helpers.ParameterHelper.CreateParameter("IsActive", SqlDbType.Bit, ParameterDirection.Input, IsActive))
                 parameters.AddRange(Me.SQLParameters)
                 Return parameters
             End Get

@@ -16,14 +16,15 @@ Namespace Silos.Timesheet
         Public Property TeamMemberUID As Integer?
 
         ''' <summary>
-        ''' Built fresh on each read, since one SqlParameter cannot belong to two commands.
+        ''' Built fresh on each read, since one SqlParameter cannot belong to two commands. The
+        ''' order is the procedure's: the date range, then the filters.
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
                 Dim parameters As New List(Of SqlParameter)
-            parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
             parameters.Add(ParameterHelper.CreateParameter("DateFrom", SqlDbType.Date, ParameterDirection.Input, DateFrom))
             parameters.Add(ParameterHelper.CreateParameter("DateTo", SqlDbType.Date, ParameterDirection.Input, DateTo))
+            parameters.Add(ParameterHelper.CreateParameter("ClientID", SqlDbType.Int, ParameterDirection.Input, ClientID))
             parameters.Add(ParameterHelper.CreateParameter("ItemTypeID", SqlDbType.Int, ParameterDirection.Input, ItemTypeID))
             parameters.Add(ParameterHelper.CreateParameter("JobID", SqlDbType.Int, ParameterDirection.Input, JobID))
             parameters.Add(ParameterHelper.CreateParameter("TeamMemberUID", SqlDbType.Int, ParameterDirection.Input, TeamMemberUID))

@@ -3,7 +3,7 @@ Imports RalnoRo.WinForms.Security
 Namespace About.Editor
 'This is our declarative Controls enumeration. All the declarative initialization is done here.
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements IFields
 
     'configuration
     Private ReadOnly _cfg As Configuration
@@ -14,14 +14,14 @@ Public Class Fields
     ''' constructor, but HeaderPanelUserInfoLabel is not, so it stays Nothing until something
     ''' assigns it.
     ''' </summary>
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
     ''' <summary>
     ''' Nullable to match the interface. This screen starts with a fixed ID, and the public setter
     ''' can still replace it.
     ''' </summary>
-    Public Property AppScreenID As Integer? = 3807 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 3807 Implements IFields.AppScreenID
 #End Region
 
     ''' <summary>

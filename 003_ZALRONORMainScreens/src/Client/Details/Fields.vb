@@ -18,7 +18,7 @@ Namespace Client.Details
     ''' button, input field and grid column, and no event handling is shown in this class.
     ''' </summary>
     Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
         ''' <summary>
         ''' Read-only, so only this constructor can set it. It is used here only for the tab strip's
@@ -26,82 +26,82 @@ Namespace Client.Details
         ''' </summary>
         Private ReadOnly _cfg As RalnoRo.WinForms.Base.Configuration
 
-        Public Property HeaderPanelTitleLabel As Label Implements Interfaces.IFields.HeaderPanelTitleLabel
-        Public Property HeaderPanelSubTitleLabel As Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
         ''' <summary>
         ''' Preset when the object is created. As an Integer? exposed through IFields it can be set
         ''' to Nothing, so code reading it must allow for that.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 797 Implements Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 797 Implements IFields.AppScreenID
 
 
-        Public Property Tabs As TabStrip Implements Interfaces.IFields.Tabs
+        Public Property Tabs As TabStrip Implements IFields.Tabs
 
-        Public Property MainTab As Tab Implements Interfaces.IFields.MainTab
-        Public Property ContactTab As Tab Implements Interfaces.IFields.ContactTab
-        Public Property ContactLogTab As Tab Implements Interfaces.IFields.ContactLogTab
+        Public Property MainTab As Tab Implements IFields.MainTab
+        Public Property ContactTab As Tab Implements IFields.ContactTab
+        Public Property ContactLogTab As Tab Implements IFields.ContactLogTab
 
-        Public Property MainCancelButton As Buttons.Button Implements Interfaces.IFields.MainCancelButton
-        Public Property MainSaveButton As Buttons.Button Implements Interfaces.IFields.MainSaveButton
-        Public Property ContactCancelButton As Buttons.Button Implements Interfaces.IFields.ContactCancelButton
-        Public Property ContactSaveButton As Buttons.Button Implements Interfaces.IFields.ContactSaveButton
-        Public Property DeleteButton As Buttons.Button Implements Interfaces.IFields.DeleteButton
-        Public Property Main_EditAddressButton As Buttons.Button Implements Interfaces.IFields.Main_EditAddressButton
-        Public Property Contact_AddContactButton As Buttons.Button Implements Interfaces.IFields.Contact_AddContactButton
-        Public Property ContactLog_AddContactLog_ClientButton As Buttons.Button Implements Interfaces.IFields.ContactLog_AddContactLog_ClientButton
+        Public Property MainCancelButton As Buttons.Button Implements IFields.MainCancelButton
+        Public Property MainSaveButton As Buttons.Button Implements IFields.MainSaveButton
+        Public Property ContactCancelButton As Buttons.Button Implements IFields.ContactCancelButton
+        Public Property ContactSaveButton As Buttons.Button Implements IFields.ContactSaveButton
+        Public Property DeleteButton As Buttons.Button Implements IFields.DeleteButton
+        Public Property Main_EditAddressButton As Buttons.Button Implements IFields.Main_EditAddressButton
+        Public Property Contact_AddContactButton As Buttons.Button Implements IFields.Contact_AddContactButton
+        Public Property ContactLog_AddContactLog_ClientButton As Buttons.Button Implements IFields.ContactLog_AddContactLog_ClientButton
 
-        Public Property ContactLog_ContactIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements Interfaces.IFields.ContactLog_ContactIDFilterComboBox
-        Public Property ContactLog_ContactIDFilterComboBox_Label As Label Implements Interfaces.IFields.ContactLog_ContactIDFilterComboBox_Label
+        Public Property ContactLog_ContactIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ContactLog_ContactIDFilterComboBox
+        Public Property ContactLog_ContactIDFilterComboBox_Label As Label Implements IFields.ContactLog_ContactIDFilterComboBox_Label
 
         ''' <summary>
         ''' ClientID and MainAddressID start as Nothing. Until they are set, the screen holds no
         ''' client or address id, and readers must handle Nothing.
         ''' </summary>
-        Public Property ClientID As Integer? = Nothing Implements Interfaces.IFields.ClientID
-        Public Property MainAddressID As Integer? = Nothing Implements Interfaces.IFields.MainAddressID
+        Public Property ClientID As Integer? = Nothing Implements IFields.ClientID
+        Public Property MainAddressID As Integer? = Nothing Implements IFields.MainAddressID
 
-        Public Property AccountManagerUIDComboBox_Label As Label Implements Interfaces.IFields.AccountManagerUIDComboBox_Label
-        Public Property AccountManagerUIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements Interfaces.IFields.AccountManagerUIDComboBox
-        Public Property AccountRefTextBox_Label As Label Implements Interfaces.IFields.AccountRefTextBox_Label
-        Public Property AccountRefTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.AccountRefTextBox
-        Public Property ClientNameTextBox_Label As Label Implements Interfaces.IFields.ClientNameTextBox_Label
-        Public Property ClientNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.ClientNameTextBox
-        Public Property ClientShortNameTextBox_Label As Label Implements Interfaces.IFields.ClientShortNameTextBox_Label
-        Public Property ClientShortNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.ClientShortNameTextBox
-        Public Property ClientTypeIDComboBox_Label As Label Implements Interfaces.IFields.ClientTypeIDComboBox_Label
-        Public Property ClientTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements Interfaces.IFields.ClientTypeIDComboBox
-        Public Property IsActiveCheckBox_Label As Label Implements Interfaces.IFields.IsActiveCheckBox_Label
-        Public Property IsActiveCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox Implements Interfaces.IFields.IsActiveCheckBox
-        Public Property KeyContactEmailTextBox_Label As Label Implements Interfaces.IFields.KeyContactEmailTextBox_Label
-        Public Property KeyContactEmailTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.KeyContactEmailTextBox
-        Public Property KeyContactNameTextBox_Label As Label Implements Interfaces.IFields.KeyContactNameTextBox_Label
-        Public Property KeyContactNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.KeyContactNameTextBox
-        Public Property KeyContactPhoneTextBox_Label As Label Implements Interfaces.IFields.KeyContactPhoneTextBox_Label
-        Public Property KeyContactPhoneTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.KeyContactPhoneTextBox
-        Public Property MainFaxTextBox_Label As Label Implements Interfaces.IFields.MainFaxTextBox_Label
-        Public Property MainFaxTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.MainFaxTextBox
-        Public Property MainPhoneTextBox_Label As Label Implements Interfaces.IFields.MainPhoneTextBox_Label
-        Public Property MainPhoneTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.MainPhoneTextBox
-        Public Property NotesTextBox_Label As Label Implements Interfaces.IFields.NotesTextBox_Label
-        Public Property NotesTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.NotesTextBox
-        Public Property VATNoTextBox_Label As Label Implements Interfaces.IFields.VATNoTextBox_Label
-        Public Property VATNoTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.VATNoTextBox
-        Public Property Address1TextBox_Label As Label Implements Interfaces.IFields.Address1TextBox_Label
-        Public Property Address1TextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.Address1TextBox
+        Public Property AccountManagerUIDComboBox_Label As Label Implements IFields.AccountManagerUIDComboBox_Label
+        Public Property AccountManagerUIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.AccountManagerUIDComboBox
+        Public Property AccountRefTextBox_Label As Label Implements IFields.AccountRefTextBox_Label
+        Public Property AccountRefTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.AccountRefTextBox
+        Public Property ClientNameTextBox_Label As Label Implements IFields.ClientNameTextBox_Label
+        Public Property ClientNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.ClientNameTextBox
+        Public Property ClientShortNameTextBox_Label As Label Implements IFields.ClientShortNameTextBox_Label
+        Public Property ClientShortNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.ClientShortNameTextBox
+        Public Property ClientTypeIDComboBox_Label As Label Implements IFields.ClientTypeIDComboBox_Label
+        Public Property ClientTypeIDComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.ClientTypeIDComboBox
+        Public Property IsActiveCheckBox_Label As Label Implements IFields.IsActiveCheckBox_Label
+        Public Property IsActiveCheckBox As RalnoRo.WinForms.Controls.CheckBoxes.CheckBox Implements IFields.IsActiveCheckBox
+        Public Property KeyContactEmailTextBox_Label As Label Implements IFields.KeyContactEmailTextBox_Label
+        Public Property KeyContactEmailTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.KeyContactEmailTextBox
+        Public Property KeyContactNameTextBox_Label As Label Implements IFields.KeyContactNameTextBox_Label
+        Public Property KeyContactNameTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.KeyContactNameTextBox
+        Public Property KeyContactPhoneTextBox_Label As Label Implements IFields.KeyContactPhoneTextBox_Label
+        Public Property KeyContactPhoneTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.KeyContactPhoneTextBox
+        Public Property MainFaxTextBox_Label As Label Implements IFields.MainFaxTextBox_Label
+        Public Property MainFaxTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.MainFaxTextBox
+        Public Property MainPhoneTextBox_Label As Label Implements IFields.MainPhoneTextBox_Label
+        Public Property MainPhoneTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.MainPhoneTextBox
+        Public Property NotesTextBox_Label As Label Implements IFields.NotesTextBox_Label
+        Public Property NotesTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.NotesTextBox
+        Public Property VATNoTextBox_Label As Label Implements IFields.VATNoTextBox_Label
+        Public Property VATNoTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.VATNoTextBox
+        Public Property Address1TextBox_Label As Label Implements IFields.Address1TextBox_Label
+        Public Property Address1TextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.Address1TextBox
         Public Property Address2TextBox_Label As Label
-        Public Property Address2TextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.Address2TextBox
+        Public Property Address2TextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.Address2TextBox
         Public Property Address3TextBox_Label As Label
-        Public Property Address3TextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.Address3TextBox
-        Public Property CountyTextBox_Label As Label Implements Interfaces.IFields.CountyTextBox_Label
-        Public Property CountyTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.CountyTextBox
-        Public Property PostcodeTextBox_Label As Label Implements Interfaces.IFields.PostcodeTextBox_Label
-        Public Property PostcodeTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.PostcodeTextBox
-        Public Property TownTextBox_Label As Label Implements Interfaces.IFields.TownTextBox_Label
-        Public Property TownTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements Interfaces.IFields.TownTextBox
+        Public Property Address3TextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.Address3TextBox
+        Public Property CountyTextBox_Label As Label Implements IFields.CountyTextBox_Label
+        Public Property CountyTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.CountyTextBox
+        Public Property PostcodeTextBox_Label As Label Implements IFields.PostcodeTextBox_Label
+        Public Property PostcodeTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.PostcodeTextBox
+        Public Property TownTextBox_Label As Label Implements IFields.TownTextBox_Label
+        Public Property TownTextBox As RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox Implements IFields.TownTextBox
 
-        Public Property ContactGrid As Grid Implements Interfaces.IFields.ContactGrid
-        Public Property ContactLogGrid As Grid Implements Interfaces.IFields.ContactLogGrid
+        Public Property ContactGrid As Grid Implements IFields.ContactGrid
+        Public Property ContactLogGrid As Grid Implements IFields.ContactLogGrid
 
 
         ''' <summary>

@@ -13,7 +13,7 @@ Namespace Config.Editor
 ''' IFields. Every text box and its label is put in the "Admin" security group, so the screen's
 ''' editable content follows that one group.
 ''' </summary>
-Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields : Private ReadOnly _cfg As Configuration
+Public Class Fields : Implements IFields : Private ReadOnly _cfg As Configuration
   ''' <summary>
   ''' All controls are built here, so each property is set once the object exists. The exception is
   ''' HeaderPanelUserInfoLabel, which this class never assigns and which stays Nothing unless set
@@ -79,20 +79,20 @@ Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields : Private R
     TestEmailAddressTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label() With {.Caption = "Test Email Address:"}
     TestEmailAddressTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
   End Sub
-  Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-  Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-  Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+  Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+  Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+  Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
   ''' <summary>
   ''' This fixed screen identifier is exposed through IFields and is set by default rather than in
   ''' the constructor.
   ''' </summary>
-  Public Property AppScreenID As Int32? = 754 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-  Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-  Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+  Public Property AppScreenID As Int32? = 754 Implements IFields.AppScreenID
+  Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
+  Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
   ''' <summary>
   ''' This maps to IFields.ID and is Nothing until a record is chosen.
   ''' </summary>
-  Public Property ConfigID As Int32? = Nothing Implements RalnoRo.WinForms.Interfaces.IFields.ID
+  Public Property ConfigID As Int32? = Nothing Implements IFields.ID
   ''' <summary>
   ''' This is not part of IFields and starts as Nothing.
   ''' </summary>

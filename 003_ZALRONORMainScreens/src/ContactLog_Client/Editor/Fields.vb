@@ -22,12 +22,12 @@ Namespace ContactLog_Client.Editor
     ''' group, and the screen's inputs add their own design permission type.
     ''' </summary>
     Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
 #Region "Top Level"
 
         Private ReadOnly _cfg As Configuration
-        Public Property AppScreenID As Integer? = 3913 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 3913 Implements IFields.AppScreenID
         Public Property ClientID As Integer? = Nothing
         Public Property ContactLogID As Integer? = Nothing
 
@@ -144,14 +144,14 @@ Namespace ContactLog_Client.Editor
         End Sub
 
 
-        Public Property HeaderPanelTitleLabel() As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-        Public Property HeaderPanelSubTitleLabel() As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel() As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelTitleLabel() As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel() As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel() As Label Implements IFields.HeaderPanelUserInfoLabel
 
 
-        Public Property MainSaveButton() As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-        Public Property MainCancelButton() As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-        Public Property MainDeleteButton() As Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+        Public Property MainSaveButton() As Button Implements IFields.MainSaveButton
+        Public Property MainCancelButton() As Button Implements IFields.MainCancelButton
+        Public Property MainDeleteButton() As Button Implements IFields.MainDeleteButton
         Public Property Main_CompleteContactLogButton() As Button
 
 

@@ -4,23 +4,23 @@ Imports RalnoRo.WinForms.Security
 Namespace ErrorLog.Editor
 
     Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
         Private ReadOnly _cfg As Configuration
 
         Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label _
-            Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+            Implements IFields.HeaderPanelTitleLabel
 
         Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label _
-            Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+            Implements IFields.HeaderPanelSubTitleLabel
 
         Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label _
-            Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+            Implements IFields.HeaderPanelUserInfoLabel
 
-        Public Property AppScreenID As Integer? = 774 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 774 Implements IFields.AppScreenID
 
         Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button _
-            Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+            Implements IFields.MainCancelButton
         Public Property ErrorLogID As Integer? = Nothing
 
         Public Property ErrorDateTimeTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label

@@ -14,7 +14,7 @@ Imports DLA = ZALRONOR.Common.Helpers.RENNONOR.DataLayer
 Namespace ItemType.List
 
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements IFields
 
     Sub New(configuration As ZALRONOR.Main.Screens.ItemType.Configuration)
 
@@ -87,15 +87,15 @@ Public Class Fields
 
     Private ReadOnly _cfg As ZALRONOR.Main.Screens.ItemType.Configuration
 
-    Public Property HeaderPanelTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 
-    Public Property HeaderPanelSubTitleLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
 
-    Public Property HeaderPanelUserInfoLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? Implements IFields.AppScreenID
 
-    Public Property Tabs As TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+    Public Property Tabs As TabStrip Implements IFields.Tabs
 
     Public Property GridTab As Tab
 

@@ -1,6 +1,6 @@
 Namespace JobProduct.Details
     Partial Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
         Public Property StockAllocation_PurchaseOrderIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label
         ''' <summary>

@@ -1,6 +1,6 @@
 Namespace JobProduct.Details
 Partial Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements IFields
 
 #Region "Tabs, Grids, Columns"
 

@@ -3,7 +3,7 @@ Imports ZALRONOR.Common.Reports
 
 Namespace JobProduct.Details
 Partial Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements IFields
 
     ''' <summary>
     ''' ReadOnly, so only a constructor of Fields can assign it, and it cannot be swapped once the
@@ -14,49 +14,49 @@ Partial Public Class Fields
 
 #Region "Interface Properties"
     ''' <summary>Header Panel Title Label - Should be accessible.</summary> 
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
     ''' <summary>Header Panel SubTitle Label - Should be accessible.</summary> 
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
     ''' <summary>Header Panel UserInfo Label - Should be accessible.</summary> 
-    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
     ''' <summary>Filter Panel Clear Button - Should be accessible.</summary> 
-    Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
+    Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
     ''' <summary>Filter Panel Filter Button - Should be accessible.</summary> 
-    Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
+    Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
     ''' <summary>Filter Panel Expanded Filter Label - Should be accessible for any screen level validation.</summary> 
-    Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+    Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
     ''' <summary>Filter Panel Collapsed Filter Label - Should be accessible for any screen level validation.</summary> 
-    Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
+    Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
     ''' <summary>Filter Panel Collapse Button - Should be accessible.</summary> 
-    Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+    Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
     ''' <summary>Filter Panel Expand Button - Should be accessible.</summary> 
-    Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
+    Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
     ''' <summary>Filter_ValidationLabel. Can be used to report validation or other non-exception based messaging - Should be accessible for any screen level validation.</summary> 
-    Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+    Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
     ''' <summary>The ID of the Screen.</summary> 
-    Public Property AppScreenID As Int32? Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Int32? Implements IFields.AppScreenID
 
     ''' <summary>Tabs - Should be accessible for any screen level validation.</summary> 
-    Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+    Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements IFields.Tabs
     ''' <summary>MainTab - Should be accessible for any screen level validation.</summary> 
-    Public Property MainTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.MainTab
+    Public Property MainTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.MainTab
     ''' <summary>JobProduct_TotalTab - Should be accessible for any screen level validation.</summary> 
-    Public Property JobProduct_TotalTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.JobProduct_TotalTab
+    Public Property JobProduct_TotalTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.JobProduct_TotalTab
     ''' <summary>StockAllocationTab - Should be accessible for any screen level validation.</summary> 
-    Public Property StockAllocationTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.StockAllocationTab
+    Public Property StockAllocationTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.StockAllocationTab
     ''' <summary>BOMCostingReportTab - Should be accessible for any screen level validation.</summary> 
-    Public Property BOMCostingReportTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.BOMCostingReportTab
+    Public Property BOMCostingReportTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.BOMCostingReportTab
     ''' <summary>BOMSignOutSheetTab - Should be accessible for any screen level validation.</summary> 
-    Public Property BOMSignOutSheetTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.BOMSignOutSheetTab
+    Public Property BOMSignOutSheetTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.BOMSignOutSheetTab
     ''' <summary>BOMCostingTab - Should be accessible for any screen level validation.</summary> 
-    Public Property BOMCostingTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.BOMCostingTab
+    Public Property BOMCostingTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.BOMCostingTab
     ''' <summary>BOMSignOutTab - Should be accessible for any screen level validation.</summary> 
-    Public Property BOMSignOutTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements RalnoRo.WinForms.Interfaces.IFields.BOMSignOutTab
+    Public Property BOMSignOutTab As RalnoRo.WinForms.Layout.Tabs.Tab Implements IFields.BOMSignOutTab
 
     ''' <summary>MainSaveButton - Should be accessible.</summary> 
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
     ''' <summary>MainCancelButton - Should be accessible.</summary> 
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
     ''' <summary>BOMCostingReport_TabReport - Should be accessible.</summary> 
     Public Property BOMCostingReport_TabReport As BOMCosting.PDF.Report
     ''' <summary>BOMSignOutSheet_TabReport - Should be accessible.</summary> 
@@ -124,7 +124,7 @@ Partial Public Class Fields
     Public Property NewProductionListID As Int32?
 
     ''' <summary>Grid - The base grid on the form. (MainGrid.)</summary> 
-    Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements RalnoRo.WinForms.Interfaces.IFields.Grid
+    Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.Grid
     ''' <summary>JobProduct_TotalGrid - Must be accessible for setting the data source(s.)</summary> 
     Public Property JobProduct_TotalGrid As RalnoRo.WinForms.Controls.Grids.Grid
     ''' <summary>StockAllocationGrid - Must be accessible for setting the data source(s.)</summary> 

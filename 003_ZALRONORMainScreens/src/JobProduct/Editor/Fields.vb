@@ -18,9 +18,9 @@ Public Class Fields
 
     Private ReadOnly _cfg As Configuration
 
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
     Public Sub New(configuration As Configuration)
         _cfg = configuration
@@ -84,9 +84,9 @@ Public Class Fields
 
     End Sub
 
-    Public Property AppScreenID As Integer? = 2353 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+    Public Property AppScreenID As Integer? = 2353 Implements IFields.AppScreenID
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
 
     ''' <summary>
     ''' JobProductID is Nothing for a new line until Main_Save assigns the returned ID.

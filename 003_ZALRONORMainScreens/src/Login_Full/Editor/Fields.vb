@@ -86,16 +86,16 @@ Namespace Login_Full.Editor
     End Sub
 
     Public Property HeaderPanelTitleLabel() As RalnoRo.WinForms.Controls.Labels.Label _
-    Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Implements IFields.HeaderPanelTitleLabel
 
     Public Property HeaderPanelSubTitleLabel() As RalnoRo.WinForms.Controls.Labels.Label _
-    Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Implements IFields.HeaderPanelSubTitleLabel
 
     Public Property HeaderPanelUserInfoLabel() As RalnoRo.WinForms.Controls.Labels.Label _
-    Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Implements IFields.HeaderPanelUserInfoLabel
 
     Public Property AppScreenID() As Integer? _
-    Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Implements IFields.AppScreenID
 
     Public Property MainSaveButton() As Button
 

@@ -1,3 +1,4 @@
+Imports RalnoRo.WinForms
 Imports RalnoRo.WinForms.Interfaces
 Imports RalnoRo.WinForms.Security
 Imports RalnoRo.WinForms.Settings

@@ -1,3 +1,5 @@
+Imports RalnoRo.WinForms.Constants
+Imports Security = RalnoRo.WinForms.Security
 Namespace ProductSelection.Details
     ''' <summary>
     ''' Event handlers for the product kit details screen. Every handler works through the shared

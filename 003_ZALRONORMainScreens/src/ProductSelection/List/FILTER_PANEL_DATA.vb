@@ -5,7 +5,7 @@ Namespace ProductSelection.List
 		''' <summary>
 		''' Always returns True, so filter panel data is never treated as stale.
 		''' </summary>
-		Public Function IsValid(fields As ZALRONOR.Common.Fields) As Boolean
+		Public Function IsValid(fields As Fields) As Boolean
 			'This function should check for events that might change the filter panel (TenantContext change, logout/login, etc.)
 			Return True
 		End Function

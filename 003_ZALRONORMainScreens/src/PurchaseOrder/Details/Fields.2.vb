@@ -1,6 +1,6 @@
 Namespace PurchaseOrder.Details
 Partial Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements IFields
 
     ''' <summary>
     ''' The filter combo boxes are kept apart from the field controls below. Each has a matching

@@ -8,7 +8,7 @@ Imports RalnoRo.WinForms.Enumerators.Controls.Grids
 Namespace PurchaseOrder.Details
 
     Partial Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
 #Region "Grids"
 

@@ -1,7 +1,7 @@
 Namespace PurchaseOrder.Details
 
     Partial Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
         Friend Partial Structure PurchaseOrderLine_DeliveryGrid_Columns
 

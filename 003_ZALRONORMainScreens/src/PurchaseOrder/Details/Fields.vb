@@ -4,7 +4,7 @@ Imports RalnoRo.WinForms.Configuration
 
 Namespace PurchaseOrder.Details
     Partial Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
         ''' <summary>
         ''' Being ReadOnly, this field can be assigned only in a constructor of this class or in its
@@ -16,16 +16,16 @@ Namespace PurchaseOrder.Details
         ''' These header labels and AppScreenID implement IFields, so renaming or retyping them
         ''' breaks that contract.
         ''' </summary>
-        Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
 
-        Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 
-        Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
         ''' <summary>
         ''' Nullable, so a screen may have no ID.
         ''' </summary>
-        Public Property AppScreenID As Integer? Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
 
         ''' <summary>
         ''' This strip and the tab properties below are set independently; nothing here checks that

@@ -8,7 +8,7 @@ Namespace PurchaseOrder.Details
         ''' <summary>
         ''' Stays False until a PurchaseOrderID with a value is assigned.
         ''' </summary>
-        Public Property HasSpawnCallValue As Boolean = False
+        Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
 #End Region
 

@@ -57,7 +57,7 @@ Public Class Configuration
 
 #Region " Base Implementations "
 
-  Public Overrides Sub Initialise(spawnParameters As ISpawnParameters)
+  Public Overrides Sub Initialise(spawnParameters As RalnoRo.WinForms.Interfaces.ISpawnParameters)
     Me.SpawnParameters = CType(spawnParameters, SpawnParameters)
         ' Resetting this makes the next Refresh reload the filters from the cache.
         IsInitialised = False

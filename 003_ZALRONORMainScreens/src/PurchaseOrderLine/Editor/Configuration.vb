@@ -26,7 +26,7 @@ Namespace PurchaseOrderLine.Editor
 
 #Region "Main Window Astract Properties"
         Public Property IsInitialised As Boolean = False
-        Public Property SpawnParameters As ZALRONOR.Main.SpawnParameters
+        Public Property SpawnParameters As SpawnParameters
         Friend Property CustomMethodResult As ICustomMethodResult
         Friend Property IsCloseOnSave As Boolean = True
         Friend Property IsResetOnSave As Boolean = False
@@ -64,7 +64,7 @@ Namespace PurchaseOrderLine.Editor
         Public Overrides Sub Initialise(ByVal spawnParameters As ISpawnParameters)
             ' This cast runs before the Try block, so its exceptions reach the caller instead of
             ' SetAbortAndClose.
-            Me.SpawnParameters = CType(spawnParameters, ZALRONOR.Main.SpawnParameters)
+            Me.SpawnParameters = CType(spawnParameters, SpawnParameters)
             Me.IsInitialised = False
 
             ' Clears any abort flag left from an earlier run, so the Finally block reports only

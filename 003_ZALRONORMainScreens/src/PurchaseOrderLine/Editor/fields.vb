@@ -16,7 +16,7 @@ Namespace PurchaseOrderLine.Editor
 ''' input, its label, and the Save and Delete buttons belong to the "Purchasing" security group.
 ''' </summary>
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements IFields
 
     Private ReadOnly _cfg As Configuration
 
@@ -94,17 +94,17 @@ Public Class Fields
         ProductOptionIDComboBox_Label.ControlPermissions.SecurityGroup = "Purchasing"
     End Sub
 
-    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+    Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
 
-    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+    Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 
-    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-    Public Property AppScreenID As Integer? = 2341 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+    Public Property AppScreenID As Integer? = 2341 Implements IFields.AppScreenID
 
-    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
-    Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainDeleteButton
+    Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
+    Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
+    Public Property MainDeleteButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainDeleteButton
 
     ''' <summary>
     ''' Plain values with no controls of their own; they are not bound to any input in this class.

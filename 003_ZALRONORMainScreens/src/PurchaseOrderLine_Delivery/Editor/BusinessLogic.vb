@@ -1,3 +1,5 @@
+Imports RalnoRo.WinForms.Constants
+Imports Security = RalnoRo.WinForms.Security
 Namespace PurchaseOrderLine_Delivery.Editor
 
   Public Class BusinessLogic

@@ -34,76 +34,76 @@ Namespace PurchaseOrder_Delivery.List
         ''' Header Panel Title
         ''' </summary>
         ''' <returns></returns>
-        Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
 
         ''' <summary>
         ''' Header Panel Sub Title
         ''' </summary>
         ''' <returns></returns>
-        Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
 
         ''' <summary>
         ''' Header Panel User Info
         ''' </summary>
         ''' <returns></returns>
-        Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+        Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
         ''' <summary>
         ''' Filter Panel Clear Button
         ''' </summary>
         ''' <returns></returns>
-        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
+        Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
 
         ''' <summary>
         ''' Filter Panel Filter Button
         ''' </summary>
         ''' <returns></returns>
-        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
+        Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
 
 
         ''' <summary>
         ''' Filter Panel Expanded Filters Label
         ''' </summary>
         ''' <returns></returns>
-        Public Property FilterPanelExpandedFilterLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelExpandedFilterLabel As Label Implements IFields.FilterPanelExpandedFilterLabel
 
         ''' <summary>
         ''' Filter Panel Collapsed Filters Label
         ''' </summary>
         ''' <returns></returns>
-        Public Property FilterPanelCollapsedFilterLabel As Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As Label Implements IFields.FilterPanelCollapsedFilterLabel
 
         ''' <summary>
         ''' Filter Panel Collapse Buttonn
         ''' </summary>
         ''' <returns></returns>
-        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+        Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
 
         ''' <summary>
         ''' Filter Panel Expand Button
         ''' </summary>
         ''' <returns></returns>
-        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
+        Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
 
 
         ''' <summary>
         ''' "Filter Validation" label.
         ''' </summary>
         ''' <returns></returns>
-        Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+        Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
 
 
         ''' <summary>
         ''' Gets or sets the ID for this screen in the database.
         ''' </summary>
         ''' <returns></returns>
-        Public Property AppScreenID As Integer? = 2359 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 2359 Implements IFields.AppScreenID
 
         ''' <summary>
         ''' Tabs
         ''' </summary>
         ''' <returns></returns>
-        Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+        Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements IFields.Tabs
 
 
         ''' <summary>
@@ -127,56 +127,56 @@ Namespace PurchaseOrder_Delivery.List
         ''' SupplierIDFilterComboBox
         ''' </summary>
         ''' <returns></returns>
-        Public Property SupplierIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements RalnoRo.WinForms.Interfaces.IFields.SupplierIDFilterComboBox
+        Public Property SupplierIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox Implements IFields.SupplierIDFilterComboBox
 
 
         ''' <summary>
         ''' SupplierIDFilterComboBox - Label
         ''' </summary>
         ''' <returns></returns>
-        Public Property SupplierIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.SupplierIDFilterComboBox_Label
+        Public Property SupplierIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.SupplierIDFilterComboBox_Label
 
 
         ''' <summary>
         ''' PurchaseOrderNoFilterTextBox
         ''' </summary>
         ''' <returns></returns>
-        Public Property PurchaseOrderNoFilterTextBox As MaskedNumericTextBox(Of Integer) Implements RalnoRo.WinForms.Interfaces.IFields.PurchaseOrderNoFilterTextBox
+        Public Property PurchaseOrderNoFilterTextBox As MaskedNumericTextBox(Of Integer) Implements IFields.PurchaseOrderNoFilterTextBox
 
 
         ''' <summary>
         ''' PurchaseOrderNoFilterTextBox - Label
         ''' </summary>
         ''' <returns></returns>
-        Public Property PurchaseOrderNoFilterTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.PurchaseOrderNoFilterTextBox_Label
+        Public Property PurchaseOrderNoFilterTextBox_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.PurchaseOrderNoFilterTextBox_Label
 
 
         ''' <summary>
         ''' DeliveryDateFromFilterDatePicker
         ''' </summary>
         ''' <returns></returns>
-        Public Property DeliveryFromDateFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.DeliveryFromDateFilterDatePicker
+        Public Property DeliveryFromDateFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements IFields.DeliveryFromDateFilterDatePicker
 
 
         ''' <summary>
         ''' DeliveryDateFromFilterDatePicker - Label
         ''' </summary>
         ''' <returns></returns>
-        Public Property DeliveryFromDateFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.DeliveryFromDateFilterDatePicker_Label
+        Public Property DeliveryFromDateFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.DeliveryFromDateFilterDatePicker_Label
 
 
         ''' <summary>
         ''' DeliveryDateToFilterDatePicker
         ''' </summary>
         ''' <returns></returns>
-        Public Property DeliveryToDateFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements RalnoRo.WinForms.Interfaces.IFields.DeliveryToDateFilterDatePicker
+        Public Property DeliveryToDateFilterDatePicker As RalnoRo.WinForms.Controls.DateTimePickers.DatePicker Implements IFields.DeliveryToDateFilterDatePicker
 
 
         ''' <summary>
         ''' DeliveryToDateFilterDatePicker - Label
         ''' </summary>
         ''' <returns></returns>
-        Public Property DeliveryToDateFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.DeliveryToDateFilterDatePicker_Label
+        Public Property DeliveryToDateFilterDatePicker_Label As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.DeliveryToDateFilterDatePicker_Label
 
 
         ''' <summary>
@@ -189,7 +189,7 @@ Namespace PurchaseOrder_Delivery.List
         ''' Gets or sets the grid.
         ''' </summary>
         ''' <returns></returns>
-        Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements RalnoRo.WinForms.Interfaces.IFields.Grid
+        Public Property Grid As RalnoRo.WinForms.Controls.Grids.Grid Implements IFields.Grid
 
 #End Region
 

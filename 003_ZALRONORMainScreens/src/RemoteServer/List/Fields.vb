@@ -18,7 +18,7 @@ Namespace RemoteServer.List
     ''' and visible column is tied to the "System" security group.
     ''' </summary>
     Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
         Private ReadOnly _cfg As Configuration
         ''' <summary>
@@ -93,10 +93,10 @@ Namespace RemoteServer.List
             Tabs.UseCustomKeyHandlers(_cfg)
         End Sub
 
-        Public Property HeaderPanelTitleLabel As Label Implements Interfaces.IFields.HeaderPanelTitleLabel
-        Public Property HeaderPanelSubTitleLabel As Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property AppScreenID As Integer? Implements Interfaces.IFields.AppScreenID
+        Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
         Public Property Tabs As TabStrip
         Public Property GridTab As Tab
         Public Property AddRemoteServerButton As Button

@@ -9,7 +9,7 @@ Namespace StockAllocation_Available.List
 ''' formats and permission settings.
 ''' </summary>
 Public Class Fields
-	Implements RalnoRo.WinForms.Interfaces.IFields
+	Implements IFields
 
 
     ''' <summary>
@@ -17,18 +17,18 @@ Public Class Fields
     ''' code reads it nowhere else.
     ''' </summary>
     Private ReadOnly _cfg As Configuration
-	Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-	Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-	Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-	Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
-	Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
-	Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
-	Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
-	Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
-	Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
-	Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
-	Public Property AppScreenID As Integer? = 2393 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
-	Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+	Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+	Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+	Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+	Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
+	Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
+	Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
+	Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
+	Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
+	Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
+	Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
+	Public Property AppScreenID As Integer? = 2393 Implements IFields.AppScreenID
+	Public Property Tabs As RalnoRo.WinForms.Layout.Tabs.TabStrip Implements IFields.Tabs
     Public Property GridTab As RalnoRo.WinForms.Layout.Tabs.Tab
     Public Property ProductTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox
     Public Property ProductTypeIDFilterComboBox_Label As RalnoRo.WinForms.Controls.Labels.Label

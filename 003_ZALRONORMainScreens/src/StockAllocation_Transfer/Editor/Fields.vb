@@ -8,7 +8,7 @@ Namespace StockAllocation_Transfer.Editor
 	''' control.
 	''' </summary>
 	Public Class Fields
-		Implements WinForms.Interfaces.IFields
+		Implements IFields
 
 		Private ReadOnly _cfg As Configuration
 
@@ -102,12 +102,12 @@ Namespace StockAllocation_Transfer.Editor
 
 		End Sub
 
-		Public Property HeaderPanelTitleLabel As WinForms.Controls.Labels.Label Implements WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-		Public Property HeaderPanelSubTitleLabel As WinForms.Controls.Labels.Label Implements WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-		Public Property HeaderPanelUserInfoLabel As WinForms.Controls.Labels.Label Implements WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-		Public Property AppScreenID As Integer? = 2394 Implements WinForms.Interfaces.IFields.AppScreenID
-		Public Property MainSaveButton As WinForms.Controls.Buttons.Button Implements WinForms.Interfaces.IFields.MainSaveButton
-		Public Property MainCancelButton As WinForms.Controls.Buttons.Button Implements WinForms.Interfaces.IFields.MainCancelButton
+		Public Property HeaderPanelTitleLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+		Public Property AppScreenID As Integer? = 2394 Implements IFields.AppScreenID
+		Public Property MainSaveButton As WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
+		Public Property MainCancelButton As WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
 		''' <summary>
 		''' JobID is the source job. JobID and PurchaseOrderLineID are passed unchanged to the
 		''' transfer save.

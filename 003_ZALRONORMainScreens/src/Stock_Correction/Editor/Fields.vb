@@ -13,7 +13,7 @@ Namespace Stock_Correction.Editor
 	''' Holds the controls and record keys for the stock correction screen. DataBinder fills these
 	''' and reads them back.
 	''' </summary>
-	Public Class Fields: Implements RalnoRo.WinForms.Interfaces.IFields
+	Public Class Fields: Implements IFields
 
 		Private ReadOnly _cfg As Configuration
 
@@ -98,15 +98,15 @@ Namespace Stock_Correction.Editor
 #Region " Properties "
 
 		' header panel
-		Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-		Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-		Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+		Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-		Public Property AppScreenID As Integer? = 2283 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 2283 Implements IFields.AppScreenID
 
 		' buttons
-		Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainSaveButton
-		Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.MainCancelButton
+		Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainSaveButton
+		Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.MainCancelButton
 
 		' data entity primary keys
 		Public Property CurrentStockID As Integer? = Nothing

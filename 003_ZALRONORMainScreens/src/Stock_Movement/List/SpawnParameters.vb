@@ -14,7 +14,7 @@ Namespace Stock_Movement.List
         ''' Only the setters below change this, and only ever to True. Assigning Nothing later never
         ''' resets it.
         ''' </summary>
-        Property HasSpawnCallValue As Boolean = False
+        Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
 
         ''' <summary>
         ''' Defaults to False rather than Nothing, and False does not count as a supplied value.

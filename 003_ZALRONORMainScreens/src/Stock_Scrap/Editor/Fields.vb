@@ -5,7 +5,7 @@ Namespace Stock_Scrap.Editor
     ''' this object exists.
     ''' </summary>
     Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
 
 #Region "Constructor"
 
@@ -116,19 +116,19 @@ Namespace Stock_Scrap.Editor
 #Region "Default Style Fields"
 
         Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label _
-            Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+            Implements IFields.HeaderPanelTitleLabel
 
         Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label _
-            Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+            Implements IFields.HeaderPanelSubTitleLabel
 
         ''' <summary>
         ''' Not created in the constructor, so it stays Nothing unless it is assigned.
         ''' </summary>
         Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label _
-            Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+            Implements IFields.HeaderPanelUserInfoLabel
 
         Public Property AppScreenID As New Integer?(2285) _
-            Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+            Implements IFields.AppScreenID
         Public Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
         Public Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
 

@@ -6,7 +6,7 @@ Namespace Stock_Total.List
 		''' Either ID setter sets this when given a value. Assigning Nothing leaves it unchanged, so
 		''' once True it stays True.
 		''' </summary>
-		Public Property HasSpawnCallValue As Boolean = False
+		Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
 		Private _ProductID As Integer? = Nothing
 		Public Property ProductID() As Nullable(Of Integer)

@@ -12,7 +12,7 @@ Namespace Supplier.List
     ''' constructor.
     ''' </summary>
     Public Class Fields
-        Implements RalnoRo.WinForms.Interfaces.IFields
+        Implements IFields
         Private ReadOnly _cfg As Configuration
 
         Sub New([configuration] As Configuration)
@@ -174,18 +174,18 @@ Namespace Supplier.List
             Public Shared Property EditSupplierButton As Grids.GridColumn
         End Structure
 
-        Public Property HeaderPanelTitleLabel As Labels.Label Implements Interfaces.IFields.HeaderPanelTitleLabel
-        Public Property HeaderPanelSubTitleLabel As Labels.Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As Labels.Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
-        Public Property FilterPanelClearButton As Buttons.Button Implements Interfaces.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As Buttons.Button Implements Interfaces.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As Labels.Label Implements Interfaces.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As Labels.Label Implements Interfaces.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As Buttons.Button Implements Interfaces.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As Buttons.Button Implements Interfaces.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As Labels.Label Implements Interfaces.IFields.Filter_ValidationLabel
-        Public Property AppScreenID As Integer? Implements Interfaces.IFields.AppScreenID
-        Public Property Tabs As Layout.Tabs.TabStrip Implements Interfaces.IFields.Tabs
+        Public Property HeaderPanelTitleLabel As Labels.Label Implements IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property FilterPanelClearButton As Buttons.Button Implements IFields.FilterPanelClearButton
+        Public Property FilterPanelFilterButton As Buttons.Button Implements IFields.FilterPanelFilterButton
+        Public Property FilterPanelExpandedFilterLabel As Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapseButton As Buttons.Button Implements IFields.FilterPanelCollapseButton
+        Public Property FilterPanelExpandButton As Buttons.Button Implements IFields.FilterPanelExpandButton
+        Public Property Filter_ValidationLabel As Labels.Label Implements IFields.Filter_ValidationLabel
+        Public Property AppScreenID As Integer? Implements IFields.AppScreenID
+        Public Property Tabs As Layout.Tabs.TabStrip Implements IFields.Tabs
 
         ''' <summary>
         ''' GridTab, the add button and the filter controls are not IFields members. They are

@@ -7,7 +7,7 @@ Namespace SupplierType.List
 	''' Builds every control and grid column for the supplier type list, with editing limited to the
 	''' Admin security group.
 	''' </summary>
-	Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
+	Public Class Fields : Implements IFields
 
 #Region "CONSTRUCTOR AND SETUP"
 
@@ -129,11 +129,11 @@ Namespace SupplierType.List
 
 #Region "INTERFACE IMPLEMENTATION"
 
-		Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelTitleLabel
-		Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelSubTitleLabel
-		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements Interfaces.IFields.HeaderPanelUserInfoLabel
+		Public Property HeaderPanelTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+		Public Property HeaderPanelSubTitleLabel As Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+		Public Property HeaderPanelUserInfoLabel As Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
-		Public Property AppScreenID As Integer? = 2291 Implements Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 2291 Implements IFields.AppScreenID
 
 #End Region
 

@@ -14,7 +14,7 @@ Namespace Timesheet.List
 	''' until the constructor runs, so all properties are Nothing before then.
 	''' </summary>
 	Public Class Fields
-		Implements RalnoRo.WinForms.Interfaces.IFields
+		Implements IFields
 
 		''' <summary>
 		''' Kept only to hand to Tabs.UseCustomKeyHandlers at the end of the constructor.
@@ -24,48 +24,48 @@ Namespace Timesheet.List
 #Region " Main Form Fields "
 
 		Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label _
-			Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
+			Implements IFields.HeaderPanelTitleLabel
 
 		Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label _
-			Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
+			Implements IFields.HeaderPanelSubTitleLabel
 
 		Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label _
-			Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+			Implements IFields.HeaderPanelUserInfoLabel
 
 		Public Property FilterPanelClearButton As RalnoRo.WinForms.Controls.Buttons.Button _
-			Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelClearButton
+			Implements IFields.FilterPanelClearButton
 
 		Public Property FilterPanelFilterButton As RalnoRo.WinForms.Controls.Buttons.Button _
-			Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelFilterButton
+			Implements IFields.FilterPanelFilterButton
 
 		Public Property FilterPanelExpandedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label _
-			Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandedFilterLabel
+			Implements IFields.FilterPanelExpandedFilterLabel
 
 		Public Property FilterPanelCollapsedFilterLabel As RalnoRo.WinForms.Controls.Labels.Label _
-			Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapsedFilterLabel
+			Implements IFields.FilterPanelCollapsedFilterLabel
 
 		Public Property FilterPanelCollapseButton As RalnoRo.WinForms.Controls.Buttons.Button _
-			Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelCollapseButton
+			Implements IFields.FilterPanelCollapseButton
 
 		Public Property FilterPanelExpandButton As RalnoRo.WinForms.Controls.Buttons.Button _
-			Implements RalnoRo.WinForms.Interfaces.IFields.FilterPanelExpandButton
+			Implements IFields.FilterPanelExpandButton
 
 		Public Property Filter_ValidationLabel As RalnoRo.WinForms.Controls.Labels.Label _
-			Implements RalnoRo.WinForms.Interfaces.IFields.Filter_ValidationLabel
+			Implements IFields.Filter_ValidationLabel
 
-		Public Property AppScreenID As Integer? = 2371 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+		Public Property AppScreenID As Integer? = 2371 Implements IFields.AppScreenID
 
-		Public Property Tabs As TabStrip Implements RalnoRo.WinForms.Interfaces.IFields.Tabs
+		Public Property Tabs As TabStrip Implements IFields.Tabs
 
-		Public Property GridTab As Tab Implements RalnoRo.WinForms.Interfaces.IFields.GridTab
+		Public Property GridTab As Tab Implements IFields.GridTab
 
-		Public Property ReportTab As Tab Implements RalnoRo.WinForms.Interfaces.IFields.ReportTab
+		Public Property ReportTab As Tab Implements IFields.ReportTab
 
-		Public Property GridSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.GridSaveButton
+		Public Property GridSaveButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.GridSaveButton
 
-		Public Property GridCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements RalnoRo.WinForms.Interfaces.IFields.GridCancelButton
+		Public Property GridCancelButton As RalnoRo.WinForms.Controls.Buttons.Button Implements IFields.GridCancelButton
 
-		Public Property Report_TabReport As Report Implements RalnoRo.WinForms.Interfaces.IFields.Report_TabReport
+		Public Property Report_TabReport As Report Implements IFields.Report_TabReport
 
 		Public Property TeamMemberUIDFilterComboBox As ComboBox
 

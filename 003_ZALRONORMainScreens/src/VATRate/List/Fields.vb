@@ -7,7 +7,7 @@ Namespace VATRate.List
 ''' strip, all in the constructor.
 ''' </summary>
 Public Class Fields
-    Implements RalnoRo.WinForms.Interfaces.IFields
+    Implements IFields
 
     ''' <summary>
     ''' Kept only to pass to Tabs.UseCustomKeyHandlers at the end of the constructor.
@@ -16,9 +16,9 @@ Public Class Fields
 
     #Region " Header "
 
-    Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-    Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-    Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
+    Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+    Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+    Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
 
     #End Region
 

@@ -69,7 +69,7 @@ Namespace VATType.List
       If Not row Is Nothing Then _
         row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
 
-      Grid_RefreshControlPermissions(Constants.UserInteractionType.Editing,
+      Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Editing,
                                      CType(_cfg.Fields.Grid, Control).Name)
     End Sub
 
@@ -135,7 +135,7 @@ Namespace VATType.List
     ''' </summary>
     Private _questionInProgress As Boolean
 
-    Public Sub Grid_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType,
+    Public Sub Grid_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType,
                                               Optional gridName As String = Nothing)
       Dim isValidGrid = True
 

@@ -3,16 +3,16 @@ Namespace VATType.List
 ''' Builds every control of the screen once, in the constructor; the configuration is kept because
 ''' the tab strip's key handlers are given it.
 ''' </summary>
-Public Class Fields : Implements RalnoRo.WinForms.Interfaces.IFields
+Public Class Fields : Implements IFields
 
 #Region "Framework Screen Fields"
 
 	Private ReadOnly _cfg As Configuration
 
-	Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelTitleLabel
-	Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelSubTitleLabel
-	Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements RalnoRo.WinForms.Interfaces.IFields.HeaderPanelUserInfoLabel
-	Public Property AppScreenID As Integer? = 793 Implements RalnoRo.WinForms.Interfaces.IFields.AppScreenID
+	Public Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+	Public Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+	Public Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+	Public Property AppScreenID As Integer? = 793 Implements IFields.AppScreenID
 
 #End Region
 

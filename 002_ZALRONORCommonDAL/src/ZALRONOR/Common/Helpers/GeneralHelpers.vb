@@ -80,6 +80,15 @@ Namespace Global.ZALRONOR.Common.Helpers
             Return result
         End Function
 
+        ''' <summary>
+        ''' The distinct values of a column in the order they first appear; an empty list when the
+        ''' table is Nothing.
+        ''' </summary>
+        Public Function DistinctValues(Of T)(table As DataTable, fieldName As String) As List(Of T)
+            If table Is Nothing Then Return New List(Of T)
+            Return table.AsEnumerable().Select(Function(row) row.Field(Of T)(fieldName)).Distinct().ToList()
+        End Function
+
         Public Function Space(count As Integer) As String
             Return New String(" "c, count)
         End Function

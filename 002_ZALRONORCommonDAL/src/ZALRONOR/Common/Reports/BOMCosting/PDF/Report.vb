@@ -120,10 +120,10 @@ Public Class Report : Implements IReport
     Private Sub HeaderFooterSection()
 
         'header 
-        _report.AddHeaderSection(ZALRONOR.Common.GenericHeader(REPORT_TITLE, 13, Nothing, 10, Nothing, 9, 200, Nothing, 9, False))
+        _report.AddHeaderSection(ZALRONOR.Common.Reports.GenericHeader(REPORT_TITLE, 13, Nothing, 10, Nothing, 9, 200, Nothing, 9, False))
 
         'footer
-        _report.AddFooterSection(ZALRONOR.Common.GenericFooter(Nothing))
+        _report.AddFooterSection(ZALRONOR.Common.Reports.GenericFooter(Nothing))
 
     End Sub
 

@@ -61,7 +61,7 @@ Namespace Global.ZALRONOR.Common.Reports.CurrentStock.Excel
 
             ' Each call builds a fresh report over the same loaded data and replaces the one held
             ' in _report.
-            _report = New RalnoRoReport(Constants.PageTypes.A4_Landscape, _movement_CurrentStockCacheItem.Data)
+            _report = New RalnoRoReport(RalnoRo.Reporting.Constants.PageTypes.A4_Landscape, _movement_CurrentStockCacheItem.Data)
 
             Movement_CurrentStockGrid()
 
@@ -73,7 +73,7 @@ Namespace Global.ZALRONOR.Common.Reports.CurrentStock.Excel
 
             ' The grid reads the same data set given to the report, so its rows and its "Total"
             ' row come from one load.
-            Dim grid As New Sections.GridSection(_report.PageType, _movement_CurrentStockCacheItem.Data, Constants.AbstractBorderType.None,
+            Dim grid As New Sections.GridSection(_report.PageType, _movement_CurrentStockCacheItem.Data, RalnoRo.Reporting.Constants.AbstractBorderType.None,
                                                           countHeader:=False,
                                                           headerFontSize:=8,
                                                           hideColumnHeaders:=False,
@@ -85,27 +85,27 @@ Namespace Global.ZALRONOR.Common.Reports.CurrentStock.Excel
                                                           totalRowShadingColour:=Nothing)
 
             grid.AddColumn(DAL.Silos.Movement_CurrentStock.Fields.STOCKLOCATIONNAME,
-                                                                    Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                                    RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                                     headerText:="Stock Location")
 
             grid.AddColumn(DAL.Silos.Movement_CurrentStock.Fields.PRODUCTTYPENAME,
-                                                                    Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                                    RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                                     headerText:="Product Type")
 
             grid.AddColumn(DAL.Silos.Movement_CurrentStock.Fields.PRODUCTNAME,
-                                                                    Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                                    RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                                     headerText:="Product")
 
             grid.AddColumn(DAL.Silos.Movement_CurrentStock.Fields.PRODUCTCODE,
-                                                                    Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                                    RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                                     headerText:="Supplier Code")
 
             grid.AddColumn(DAL.Silos.Movement_CurrentStock.Fields.PRODUCTOPTIONNAME,
-                                                                    Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                                    RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                                     headerText:="Product Option")
 
             grid.AddColumn(DAL.Silos.Movement_CurrentStock.Fields.ISCONSUMABLE,
-                                                                    Constants.ColumnType.Bool, Nothing, Constants.AlignmentH.Centre,
+                                                                    RalnoRo.Reporting.Constants.ColumnType.Bool, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Centre,
                                                                     headerText:="Consumable?", defaultWidth:=60)
 
 
@@ -113,12 +113,12 @@ Namespace Global.ZALRONOR.Common.Reports.CurrentStock.Excel
             ' rounds to whole numbers with group separators; under an English culture, 1234.6
             ' shows as "1,235". The vbNewLine splits the header over two lines.
             grid.AddColumn(DAL.Silos.Movement_CurrentStock.Fields.STOCKQTY,
-                                                                    Constants.ColumnType.Numeric, Constants.ColumnSummaryType.Sum, Constants.AlignmentH.Right,
+                                                                    RalnoRo.Reporting.Constants.ColumnType.Numeric, RalnoRo.Reporting.Constants.ColumnSummaryType.Sum, RalnoRo.Reporting.Constants.AlignmentH.Right,
                                                                     headerText:="Stock" & vbNewLine & "Item Qty",
                                                                     defaultWidth:=60,
                                                                     format:="{0:n0}")
 
-            _report.AddSection(grid, Constants.SpacerType.FixedAmount)
+            _report.AddSection(grid, RalnoRo.Reporting.Constants.SpacerType.FixedAmount)
 
         End Sub
 

@@ -57,7 +57,7 @@ Namespace Global.ZALRONOR.Common.Reports.DBUser.Excel
         Public Function GenerateReport() As RalnoRoReport Implements Interfaces.IReport.GenerateReport
 
             ' Rebuilt on every call from the data loaded in the constructor.
-            _report = New RalnoRoReport(Constants.PageTypes.A4_Landscape, _dBUser_ListCacheItem.Data)
+            _report = New RalnoRoReport(RalnoRo.Reporting.Constants.PageTypes.A4_Landscape, _dBUser_ListCacheItem.Data)
 
             DBUser_ListGrid()
 
@@ -68,7 +68,7 @@ Namespace Global.ZALRONOR.Common.Reports.DBUser.Excel
         Private Sub DBUser_ListGrid()
 
             ' No column below requests a summary type, so nothing is summed for the "Total" row.
-            Dim grid As New Sections.GridSection(_report.PageType, _dBUser_ListCacheItem.Data, Constants.AbstractBorderType.None,
+            Dim grid As New Sections.GridSection(_report.PageType, _dBUser_ListCacheItem.Data, RalnoRo.Reporting.Constants.AbstractBorderType.None,
                                                           countHeader:=False,
                                                           headerFontSize:=8,
                                                           hideColumnHeaders:=False,
@@ -79,41 +79,41 @@ Namespace Global.ZALRONOR.Common.Reports.DBUser.Excel
                                                           totalRowHeight:=Nothing,
                                                           totalRowShadingColour:=Nothing)
             grid.AddColumn(DAL.Silos.DBUser_List.Fields.USERNAME,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Username", defaultWidth:=60)
 
             grid.AddColumn(DAL.Silos.DBUser_List.Fields.DISPLAYNAME,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Display Name", defaultWidth:=130)
 
             grid.AddColumn(DAL.Silos.DBUser_List.Fields.USERINITIALS,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Initials", defaultWidth:=60)
 
             grid.AddColumn(DAL.Silos.DBUser_List.Fields.USERROLENAME,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="User Role", defaultWidth:=100)
 
             ' Team Role and Email Address set no defaultWidth, so they take the grid's default;
             ' every other column sets its own width.
             grid.AddColumn(DAL.Silos.DBUser_List.Fields.TEAMROLENAME,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Team Role")
 
             grid.AddColumn(DAL.Silos.DBUser_List.Fields.EMAILADDRESS,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Email Address")
 
 
             grid.AddColumn(DAL.Silos.DBUser_List.Fields.OFFICEPHONE,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Office Phone", defaultWidth:=100)
 
             grid.AddColumn(DAL.Silos.DBUser_List.Fields.ISACTIVE,
-                                                            Constants.ColumnType.Bool, Nothing, Constants.AlignmentH.Centre,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Bool, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Centre,
                                                             headerText:="Active?", defaultWidth:=60)
 
-            _report.AddSection(grid, Constants.SpacerType.FixedAmount)
+            _report.AddSection(grid, RalnoRo.Reporting.Constants.SpacerType.FixedAmount)
 
         End Sub
 

@@ -33,14 +33,14 @@ Namespace Global.ZALRONOR.Common.Reports.DeliveryCheckInSheet.Custom
         ''' </summary>
         Public Sub New(supplierID As Integer?, purchaseOrderNo As Integer?, deliveryFromDate As Date?, deliveryToDate As Date?)
 
-            _supplierCacheItem = Supplier.Get(supplierID)
+            _supplierCacheItem = DataLayer.Supplier.Get(supplierID)
             If Not _supplierCacheItem.Success Then Throw New CacheItemException(_supplierCacheItem)
             If Not _supplierCacheItem.IsSingleRow Then Throw New CacheItemException(_supplierCacheItem, True)
 
-            _purchaseOrderLine_ListCacheItem = PurchaseOrderLine_List.Get(
+            _purchaseOrderLine_ListCacheItem = DataLayer.PurchaseOrderLine_List.Get(
                     DeliveryFromDate:=deliveryFromDate,
                     DeliveryToDate:=deliveryToDate,
-                    PurchaseOrderCancelled:=True,
+                    IsDeliveryCheckIn:=True,
                     PurchaseOrderID:=Nothing,
                     PurchaseOrderNo:=purchaseOrderNo,
                     SupplierID:=supplierID)

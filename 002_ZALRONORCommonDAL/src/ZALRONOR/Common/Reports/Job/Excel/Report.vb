@@ -106,7 +106,7 @@ Namespace Global.ZALRONOR.Common.Reports.Job.Excel
         Public Function GenerateReport() As RalnoRoReport Implements Interfaces.IReport.GenerateReport
 
             ' Rebuilt on each call from the data loaded in the constructor.
-            _report = New RalnoRoReport(Constants.PageTypes.A4_Landscape, _job_ListCacheItem.Data)
+            _report = New RalnoRoReport(RalnoRo.Reporting.Constants.PageTypes.A4_Landscape, _job_ListCacheItem.Data)
 
             Job_ListGrid()
 
@@ -116,7 +116,7 @@ Namespace Global.ZALRONOR.Common.Reports.Job.Excel
 
         Private Sub Job_ListGrid()
 
-            Dim grid As New Sections.GridSection(_report.PageType, _job_ListCacheItem.Data, Constants.AbstractBorderType.None,
+            Dim grid As New Sections.GridSection(_report.PageType, _job_ListCacheItem.Data, RalnoRo.Reporting.Constants.AbstractBorderType.None,
                                                           countHeader:=False,
                                                           headerFontSize:=8,
                                                           hideColumnHeaders:=False,
@@ -127,39 +127,39 @@ Namespace Global.ZALRONOR.Common.Reports.Job.Excel
                                                           totalRowHeight:=Nothing,
                                                           totalRowShadingColour:=Nothing)
             grid.AddColumn(DAL.Silos.Job_List.Fields.MANUFACTURERNAME,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Manufacturer", defaultWidth:=100)
 
             grid.AddColumn(DAL.Silos.Job_List.Fields.VEHICLEMODELNAME,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Vehicle Model", defaultWidth:=120)
 
             ' "f0" prints the number with no group separator, so job 10234 shows as "10234" rather
             ' than "10,234". The summary type is Nothing, so job numbers are never added into the
             ' totals.
             grid.AddColumn(DAL.Silos.Job_List.Fields.JOBNO,
-                                                            Constants.ColumnType.Numeric, Nothing, Constants.AlignmentH.Right,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Numeric, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Right,
                                                             headerText:="Job No", defaultWidth:=60,
                                                             format:="{0:f0}")
 
             grid.AddColumn(DAL.Silos.Job_List.Fields.CLIENTNAME,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Client", defaultWidth:=120)
 
             grid.AddColumn(DAL.Silos.Job_List.Fields.CHASSISNO,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                             headerText:="Chassis No", defaultWidth:=120)
 
             ' The format gives a two-digit day, an abbreviated month name, a four-digit year and
             ' the time of day in 24-hour form. The vbNewLine splits the header over two lines.
             grid.AddColumn(DAL.Silos.Job_List.Fields.ADDEDDATETIME,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Centre,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Centre,
                                                             headerText:="Date of" & vbNewLine & "Order", defaultWidth:=140,
                                                             format:="{0:dd MMM yyyy HH:mm}")
 
             ' Date only: the time part of the value is not shown.
             grid.AddColumn(DAL.Silos.Job_List.Fields.STARTDATE,
-                                                            Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Centre,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Centre,
                                                             headerText:="Start Date", defaultWidth:=90,
                                                             format:="{0:dd MMM yyyy}")
 
@@ -167,20 +167,20 @@ Namespace Global.ZALRONOR.Common.Reports.Job.Excel
             ' totals can be compared. "c2" uses the current culture's currency symbol with two
             ' decimals; under en-US, 1500 shows as "$1,500.00".
             grid.AddColumn(DAL.Silos.Job_List.Fields.QUOTEPRICE,
-                                                            Constants.ColumnType.Numeric, Constants.ColumnSummaryType.Sum, Constants.AlignmentH.Right,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Numeric, RalnoRo.Reporting.Constants.ColumnSummaryType.Sum, RalnoRo.Reporting.Constants.AlignmentH.Right,
                                                             headerText:="Quote" & vbNewLine & "Price", defaultWidth:=90,
                                                             format:="{0:c2}")
 
             grid.AddColumn(DAL.Silos.Job_List.Fields.JOBPRICE,
-                                                            Constants.ColumnType.Numeric, Constants.ColumnSummaryType.Sum, Constants.AlignmentH.Right,
+                                                            RalnoRo.Reporting.Constants.ColumnType.Numeric, RalnoRo.Reporting.Constants.ColumnSummaryType.Sum, RalnoRo.Reporting.Constants.AlignmentH.Right,
                                                             headerText:="Current" & vbNewLine & "Price", defaultWidth:=90,
                                                             format:="{0:c2}")
 
             grid.AddColumn(DAL.Silos.Job_List.Fields.JOBSTATUSNAME,
-                                                           Constants.ColumnType.Text, Nothing, Constants.AlignmentH.Left,
+                                                           RalnoRo.Reporting.Constants.ColumnType.Text, Nothing, RalnoRo.Reporting.Constants.AlignmentH.Left,
                                                            headerText:="Job Status", defaultWidth:=100)
 
-            _report.AddSection(grid, Constants.SpacerType.FixedAmount)
+            _report.AddSection(grid, RalnoRo.Reporting.Constants.SpacerType.FixedAmount)
 
         End Sub
 

@@ -142,23 +142,23 @@ Namespace Global.ZALRONOR.Common.Reports.JobCard.Custom
             Dim JobDetailsCol2 As ListSectionColumn = JobDetails.NewColumn(130)
 
             ' Column 1
-            JobDetailsCol1.AddItem("Job No:", Job.Fields.JOBNO, , , , , , , , True)
-            JobDetailsCol1.AddItem("Client:", Job.Fields.CLIENTNAME)
-            JobDetailsCol1.AddItem("Make:", Job.Fields.MANUFACTURERNAME)
-            JobDetailsCol1.AddItem("Cab Colour:", Job.Fields.CHASSISCOLOUR)
-            JobDetailsCol1.AddItem("Build Type:", Job.Fields.BUILDTYPENAME)
+            JobDetailsCol1.AddItem("Job No:", Silos.Job.Fields.JOBNO, , , , , , , , True)
+            JobDetailsCol1.AddItem("Client:", Silos.Job.Fields.CLIENTNAME)
+            JobDetailsCol1.AddItem("Make:", Silos.Job.Fields.MANUFACTURERNAME)
+            JobDetailsCol1.AddItem("Cab Colour:", Silos.Job.Fields.CHASSISCOLOUR)
+            JobDetailsCol1.AddItem("Build Type:", Silos.Job.Fields.BUILDTYPENAME)
             ' A numeric value such as 12345.678 renders as "12,345.68". The trailing .## drops
             ' zero decimals, so 2400 renders as "2,400".
-            JobDetailsCol1.AddItem("Length (mm):", Job.Fields.VEHICLELENGTHTEXT, , , "{0:###,0.##}")
-            JobDetailsCol1.AddItem("Width (mm):", Job.Fields.VEHICLEWIDTHTEXT, , , "{0:###,0.##}")
-            JobDetailsCol1.AddItem("Height (mm):", Job.Fields.VEHICLEHEIGHTTEXT, , , "{0:###,0.##}")
+            JobDetailsCol1.AddItem("Length (mm):", Silos.Job.Fields.VEHICLELENGTHTEXT, , , "{0:###,0.##}")
+            JobDetailsCol1.AddItem("Width (mm):", Silos.Job.Fields.VEHICLEWIDTHTEXT, , , "{0:###,0.##}")
+            JobDetailsCol1.AddItem("Height (mm):", Silos.Job.Fields.VEHICLEHEIGHTTEXT, , , "{0:###,0.##}")
 
             ' Column 2
-            JobDetailsCol2.AddItem("Start Date:", Job.Fields.STARTDATE, , , "{0:dd MMM yyyy}", , , , , True)
-            JobDetailsCol2.AddItem("PO No:", Job.Fields.POREF)
-            JobDetailsCol2.AddItem("Model:", Job.Fields.VEHICLEMODELNAME)
-            JobDetailsCol2.AddItem("Chassis Number:", Job.Fields.CHASSISNO)
-            JobDetailsCol2.AddItem("End User:", Job.Fields.ENDCLIENTNAME)
+            JobDetailsCol2.AddItem("Start Date:", Silos.Job.Fields.STARTDATE, , , "{0:dd MMM yyyy}", , , , , True)
+            JobDetailsCol2.AddItem("PO No:", Silos.Job.Fields.POREF)
+            JobDetailsCol2.AddItem("Model:", Silos.Job.Fields.VEHICLEMODELNAME)
+            JobDetailsCol2.AddItem("Chassis Number:", Silos.Job.Fields.CHASSISNO)
+            JobDetailsCol2.AddItem("End User:", Silos.Job.Fields.ENDCLIENTNAME)
 
             ' Add it to the report
             _report.AddSection(JobDetails, SpacerType.TripleSpace)
@@ -217,13 +217,13 @@ Namespace Global.ZALRONOR.Common.Reports.JobCard.Custom
         Private Sub Job_NotesSection()
 
             ' Exit If Notes is Empty
-            If (String.IsNullOrEmpty(_jobCacheItem.Data.Rows(0).Field(Of String)(Job.Fields.NOTES))) Then Exit Sub
+            If (String.IsNullOrEmpty(_jobCacheItem.Data.Rows(0).Field(Of String)(Silos.Job.Fields.NOTES))) Then Exit Sub
 
             ' Create Notes Label
             _report.AddTextSection("Notes", , , AbstractBorderType.Bottom,,, , , ,,, , 0, , SpacerType.Single)
             ' Rows(0) is safe here because the constructor rejects a job that is not a single row.
             ' Empty or null notes never reach this line.
-            _report.AddTextSection(_jobCacheItem.Data.Rows(0).Field(Of String)(Job.Fields.NOTES), , , AbstractBorderType.Bottom,,, , , ,,, , 0, , SpacerType.Single)
+            _report.AddTextSection(_jobCacheItem.Data.Rows(0).Field(Of String)(Silos.Job.Fields.NOTES), , , AbstractBorderType.Bottom,,, , , ,,, , 0, , SpacerType.Single)
 
             ' Exit the Section
             Exit Sub

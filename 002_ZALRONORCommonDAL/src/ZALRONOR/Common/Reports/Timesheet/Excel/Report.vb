@@ -54,7 +54,7 @@ Namespace Global.ZALRONOR.Common.Reports.Timesheet.Excel
 
         Public Function GenerateReport() As RalnoRoReport Implements Reporting.Interfaces.IReport.GenerateReport
             ' This must come before TimesheetGrid, which reads _report.PageType.
-            _report = New RalnoRoReport(Constants.PageTypes.A4_Landscape, _timesheetCacheItem.Data)
+            _report = New RalnoRoReport(RalnoRo.Reporting.Constants.PageTypes.A4_Landscape, _timesheetCacheItem.Data)
 
             'Place grid on report
             TimesheetGrid()

@@ -1,0 +1,25 @@
+Imports ZALRONOR.Common.Helpers
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.Grids
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Interfaces
+Imports RalnoRo.WinForms.Layout.Tabs
+Imports RalnoRo.WinForms.Security
+
+Namespace CabType.List
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property AppScreenID As Integer?
+        Property Tabs As TabStrip
+
+    End Interface
+
+End Namespace

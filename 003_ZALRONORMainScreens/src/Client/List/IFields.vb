@@ -1,0 +1,55 @@
+Imports ZALRONOR.Common.Reports.Client.Excel
+Imports RalnoRo.WinForms.Base
+Imports RalnoRo.WinForms.Controls.Base
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.CheckBoxes
+Imports RalnoRo.WinForms.Controls.ComboBoxes
+Imports RalnoRo.WinForms.Controls.Grids
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports RalnoRo.WinForms.Controls.Base.Editor
+Imports RalnoRo.WinForms.Controls
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Interfaces
+Imports RalnoRo.WinForms.Layout.Tabs
+Imports RalnoRo.WinForms.Security
+Imports RalnoRo.WinForms.Settings
+Imports PinnedColumnPosition = Telerik.WinControls.UI.PinnedColumnPosition
+
+Namespace Client.List
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property FilterPanelClearButton As Button
+        Property FilterPanelFilterButton As Button
+        Property FilterPanelExpandedFilterLabel As Label
+        Property FilterPanelCollapsedFilterLabel As Label
+        Property FilterPanelCollapseButton As Button
+        Property FilterPanelExpandButton As Button
+        Property Filter_ValidationLabel As Label
+        Property AppScreenID As Integer?
+        Property Tabs As TabStrip
+        Property GridTab As Tab
+        Property ReportTab As Tab
+        Property Report_TabReport As ZALRONOR.Common.Reports.Client.Excel.Report
+        Property AddClientButton As Button
+        Property ClientTypeIDFilterComboBox As ComboBox
+        Property ClientTypeIDFilterComboBox_Label As Label
+        Property AccountManagerUIDFilterComboBox As ComboBox
+        Property AccountManagerUIDFilterComboBox_Label As Label
+        Property IsActiveFilterCheckBox As CheckBox
+        Property IsActiveFilterCheckBox_Label As Label
+        Property DBSearchTextFilterTextBox As NonMaskedTextBox
+        Property DBSearchTextFilterTextBox_Label As Label
+        Property Grid As Grid
+
+    End Interface
+
+End Namespace

@@ -1,0 +1,49 @@
+Imports System.Drawing.Design
+Imports ZALRONOR.Common
+Imports ZALRONOR.Common.DAL.Silos
+Imports RalnoRo.WinForms
+Imports RalnoRo.WinForms.Base
+Imports RalnoRo.WinForms.Interfaces
+Imports RalnoRo.WinForms.Layout.Tabs
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.Calendars
+Imports RalnoRo.WinForms.Controls.ComboBoxes
+Imports RalnoRo.WinForms.Controls.CheckBoxes
+Imports RalnoRo.WinForms.Controls.Grids
+Imports RalnoRo.WinForms.Controls.Traveler
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports RalnoRo.WinForms.Controls.Toolbars
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Security
+Imports RalnoRo.WinForms.Settings
+Imports System.ComponentModel
+Imports RalnoRo.WinForms.Controls.Base
+
+Namespace DBUserRoleSecurity.List
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property FilterPanelClearButton As Button
+        Property FilterPanelFilterButton As Button
+        Property FilterPanelExpandedFilterLabel As Label
+        Property FilterPanelCollapsedFilterLabel As Label
+        Property FilterPanelCollapseButton As Button
+        Property FilterPanelExpandButton As Button
+        Property Filter_ValidationLabel As Label
+        Property AppScreenID As Integer?
+        Property Tabs As TabStrip
+        Property GridTab As Tab
+        Property IsUserDefinedFilter As Boolean
+        Property Grid As Grid
+
+    End Interface
+
+End Namespace

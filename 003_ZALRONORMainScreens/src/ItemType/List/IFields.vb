@@ -1,0 +1,30 @@
+Imports ZALRONOR.Common
+Imports ZALRONOR.Common.DAL.Silos
+Imports ZALRONOR.Main.Screens.ItemType
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.Grids
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Layout.Tabs
+Imports RalnoRo.WinForms.Security
+Imports RalnoRo.WinForms.Settings
+Imports PinnedColumnPosition = Telerik.WinControls.UI.PinnedColumnPosition
+Imports DLA = ZALRONOR.Common.Helpers.RENNONOR.DataLayer
+
+Namespace ItemType.List
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property AppScreenID As Integer?
+        Property Tabs As TabStrip
+
+    End Interface
+
+End Namespace

@@ -1,0 +1,27 @@
+Imports ZALRONOR.Common
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.ComboBoxes
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Interfaces
+
+Namespace ProductSelection.Editor
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property AppScreenID As Integer?
+        Property MainSaveButton As Button
+        Property MainCancelButton As Button
+        Property ProductID As Integer?
+
+    End Interface
+
+End Namespace

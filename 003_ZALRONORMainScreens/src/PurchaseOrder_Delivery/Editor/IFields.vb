@@ -1,0 +1,29 @@
+Imports RalnoRo.WinForms.Interfaces
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Constants
+Imports RalnoRo.WinForms.Security
+Imports ZALRONOR.Common.DAL.Framework
+Imports ZALRONOR.Common.Helpers
+Imports RalnoRo.WinForms.Controls.Base
+Imports RalnoRo.WinForms.Layout.Views
+Imports System.Windows.Forms
+Imports RalnoRo.WinForms.Layout.Panels
+
+Namespace PurchaseOrder_Delivery.Editor
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Property AppScreenID As Integer?
+        Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+
+    End Interface
+
+End Namespace

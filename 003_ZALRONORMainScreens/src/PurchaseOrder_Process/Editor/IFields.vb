@@ -1,0 +1,35 @@
+Imports System.Drawing
+Imports System.ComponentModel
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Enums
+Imports RalnoRo.WinForms.Interfaces
+Imports RalnoRo.WinForms.Controls.Base
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.ComboBoxes
+Imports RalnoRo.WinForms.Controls.DatePickers
+Imports RalnoRo.WinForms.Controls.GridViews
+Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports RalnoRo.WinForms.Controls.CheckBoxes
+Imports RalnoRo.WinForms.Controls.MaskedTextBox
+Imports RalnoRo.WinForms.Controls.Spinners
+Imports RalnoRo.WinForms.Security
+
+Namespace PurchaseOrder_Process.Editor
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property AppScreenID As Integer?
+        Property MainSaveButton As Button
+        Property MainCancelButton As Button
+
+    End Interface
+
+End Namespace

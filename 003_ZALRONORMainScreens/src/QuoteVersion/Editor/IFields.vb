@@ -1,0 +1,19 @@
+
+Namespace QuoteVersion.Editor
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Property HeaderPanelSubTitleLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Property HeaderPanelUserInfoLabel As RalnoRo.WinForms.Controls.Labels.Label
+        Property AppScreenID As Integer?
+        Property MainSaveButton As RalnoRo.WinForms.Controls.Buttons.Button
+        Property MainCancelButton As RalnoRo.WinForms.Controls.Buttons.Button
+
+    End Interface
+
+End Namespace

@@ -1,0 +1,29 @@
+Imports RalnoRo.WinForms
+Imports RalnoRo.WinForms.Controls
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Interfaces
+Imports RalnoRo.WinForms.Security
+Imports Telerik.WinControls.UI
+Imports RalnoRo.WinForms.Controls.ComboBoxes
+
+Namespace Stock_Add.Editor
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property AppScreenID As Nullable(Of Integer)
+        Property MainSaveButton As Button
+        Property MainCancelButton As Button
+
+    End Interface
+
+End Namespace

@@ -1,0 +1,40 @@
+Imports RalnoRo.WinForms.Base
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.CheckBoxes
+Imports RalnoRo.WinForms.Controls.ComboBoxes
+Imports RalnoRo.WinForms.Controls.Grids
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Interfaces
+Imports RalnoRo.WinForms.Layout.Tabs
+Imports RalnoRo.WinForms.Security
+Imports RalnoRo.WinForms.Settings
+Imports Telerik.WinControls.UI
+Imports ZALRONOR.Common.Reports
+Imports ZALRONOR.Common.DAL.Silos
+Imports ZALRONOR.Common
+
+Namespace Stocktake.Details
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property FilterPanelClearButton As Button
+        Property FilterPanelFilterButton As Button
+        Property FilterPanelExpandedFilterLabel As Label
+        Property FilterPanelCollapsedFilterLabel As Label
+        Property FilterPanelCollapseButton As Button
+        Property FilterPanelExpandButton As Button
+        Property Filter_ValidationLabel As Label
+        Property AppScreenID As Integer?
+        Property Tabs As TabStrip
+
+    End Interface
+
+End Namespace

@@ -1,0 +1,39 @@
+Imports RalnoRo.WinForms.Base
+Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.CheckBoxes
+Imports RalnoRo.WinForms.Controls.ComboBoxes
+Imports RalnoRo.WinForms.Controls.Grids
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Controls.TextBoxes
+Imports RalnoRo.WinForms.Interfaces
+Imports RalnoRo.WinForms.Layout.Tabs
+Imports RalnoRo.WinForms.Security
+Imports RalnoRo.WinForms.Settings
+Imports RalnoRo.WinForms.Helpers
+Imports ZALRONOR.Common.DAL
+Imports PinnedColumnPosition = Telerik.WinControls.UI.PinnedColumnPosition
+
+Namespace SupplierProduct.List
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Label
+        Property HeaderPanelSubTitleLabel As Label
+        Property HeaderPanelUserInfoLabel As Label
+        Property FilterPanelClearButton As Button
+        Property FilterPanelFilterButton As Button
+        Property FilterPanelExpandedFilterLabel As Label
+        Property FilterPanelCollapsedFilterLabel As Label
+        Property FilterPanelCollapseButton As Button
+        Property FilterPanelExpandButton As Button
+        Property Filter_ValidationLabel As Label
+        Property AppScreenID As Integer?
+        Property Tabs As TabStrip
+
+    End Interface
+
+End Namespace

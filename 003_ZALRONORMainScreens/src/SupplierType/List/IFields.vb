@@ -1,0 +1,18 @@
+Imports RalnoRo.WinForms
+
+Namespace SupplierType.List
+
+    ''' <summary>
+    ''' What this screen's Fields class exposes to the shared screen code.
+    ''' </summary>
+    Public Interface IFields
+        Inherits RalnoRo.WinForms.Interfaces.IFields
+
+        Property HeaderPanelTitleLabel As Controls.Labels.Label
+        Property HeaderPanelSubTitleLabel As Controls.Labels.Label
+        Property HeaderPanelUserInfoLabel As Controls.Labels.Label
+        Property AppScreenID As Integer?
+
+    End Interface
+
+End Namespace
