@@ -592,7 +592,7 @@ END$$
 
 -- Sets a quote's status; without one it follows from the quote: accepted once it has a job,
 -- sent once sent, else new. A rejected or cancelled quote keeps its status.
-CREATE PROCEDURE usp_ProcessQuote_SetStatus(IN QuoteID INT, IN QuoteStatusID INT)
+CREATE PROCEDURE usp_ProcessQuote_SetStatus(INOUT QuoteID INT, IN QuoteStatusID INT)
 BEGIN
   IF NOT EXISTS (SELECT 1 FROM Quote q WHERE q.QuoteID = QuoteID) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The Quote was not found';
@@ -611,7 +611,7 @@ BEGIN
   END IF;
 END$$
 
-CREATE PROCEDURE usp_ProcessQuote_MarkAsSent(IN QuoteID INT)
+CREATE PROCEDURE usp_ProcessQuote_MarkAsSent(INOUT QuoteID INT)
 BEGIN
   IF EXISTS (SELECT 1 FROM Quote q WHERE q.QuoteID = QuoteID AND q.QuoteStatusID = 5) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*A cancelled Quote cannot be sent';
@@ -909,7 +909,7 @@ BEGIN
 END$$
 
 -- Option totals, and the status of an open job from its progress.
-CREATE PROCEDURE usp_ProcessJob_CalcTotals(IN JobID INT)
+CREATE PROCEDURE usp_ProcessJob_CalcTotals(INOUT JobID INT)
 BEGIN
   UPDATE Job j SET j.TotalOptionPriceExcVAT = (SELECT COALESCE(SUM(o.PriceExcVAT), 0) FROM JobOption o WHERE o.JobID = j.JobID),
     j.JobStatusID = CASE
@@ -921,7 +921,7 @@ BEGIN
   WHERE j.JobID = JobID;
 END$$
 
-CREATE PROCEDURE usp_ProcessJob_Cancel(IN JobID INT)
+CREATE PROCEDURE usp_ProcessJob_Cancel(INOUT JobID INT)
 BEGIN
   DECLARE v_StatusID INT;
   SELECT j.JobStatusID INTO v_StatusID FROM Job j WHERE j.JobID = JobID;
@@ -937,7 +937,7 @@ BEGIN
   UPDATE Job j SET j.JobStatusID = 4 WHERE j.JobID = JobID;
 END$$
 
-CREATE PROCEDURE usp_ProcessJob_MarkAsComplete(IN JobID INT)
+CREATE PROCEDURE usp_ProcessJob_MarkAsComplete(INOUT JobID INT)
 BEGIN
   IF NOT EXISTS (SELECT 1 FROM Job j WHERE j.JobID = JobID AND j.JobStatusID NOT IN (3, 4)) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Only an open Job can be marked as complete';
@@ -948,7 +948,7 @@ BEGIN
   UPDATE Job j SET j.JobStatusID = 3, j.CompletionDate = CURDATE() WHERE j.JobID = JobID;
 END$$
 
-CREATE PROCEDURE usp_ProcessJob_UnMarkAsComplete(IN JobID INT)
+CREATE PROCEDURE usp_ProcessJob_UnMarkAsComplete(INOUT JobID INT)
 BEGIN
   IF NOT EXISTS (SELECT 1 FROM Job j WHERE j.JobID = JobID AND j.JobStatusID = 3) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Only a completed Job can be reopened';
@@ -958,7 +958,8 @@ BEGIN
 END$$
 
 -- Makes a job from a quote: its vehicle, items and confirmed options; the quote is accepted.
-CREATE PROCEDURE usp_ProcessJob_CreateFromQuote(IN JobByUID INT, INOUT JobID INT, IN QuoteID INT, IN StartDate DATE)
+-- The silo sends JobID in only and reads QuoteID back.
+CREATE PROCEDURE usp_ProcessJob_CreateFromQuote(IN JobByUID INT, IN JobID INT, INOUT QuoteID INT, IN StartDate DATE)
 BEGIN
   DECLARE v_StatusID INT;
   SELECT q.QuoteStatusID INTO v_StatusID FROM Quote q WHERE q.QuoteID = QuoteID;
