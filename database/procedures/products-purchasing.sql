@@ -587,6 +587,33 @@ BEGIN
            DeliveryLocationID, ScheduledDeliveryDateTime, COALESCE(DeliveryExcVAT, 0), COALESCE(IsAutoPopulate, 0), PrivateNotes, PublicNotes
     FROM PurchaseOrder x;
     SET PurchaseOrderID = LAST_INSERT_ID();
+    -- Auto-populate: a line for each product this supplier is the preferred supplier of, for
+    -- what open jobs still need plus the target stock, less the stock and what is on order.
+    IF COALESCE(IsAutoPopulate, 0) = 1 THEN
+      INSERT INTO PurchaseOrderLine (PurchaseOrderID, PurchaseOrderLineNo, SupplierProductID, ProductID, ProductOptionID,
+                                     BatchPrice, BatchQty, BatchSize, ItemQty, ItemPrice, LinePrice, DeliveryStatusID)
+      SELECT PurchaseOrderID, ROW_NUMBER() OVER (ORDER BY p.ProductName, r.ProductOptionID), sp.SupplierProductID, r.ProductID,
+             r.ProductOptionID, COALESCE(sp.BatchPrice, 0), CEILING(r.Qty / sp.BatchSize), sp.BatchSize,
+             CEILING(r.Qty / sp.BatchSize) * sp.BatchSize, COALESCE(sp.BatchPrice, 0) / sp.BatchSize,
+             CEILING(r.Qty / sp.BatchSize) * COALESCE(sp.BatchPrice, 0), 3
+      FROM (SELECT n.ProductID, n.ProductOptionID,
+                   SUM(n.NeedQty) - ufn_StockQty(n.ProductID, n.ProductOptionID, NULL)
+                   - (SELECT COALESCE(SUM(GREATEST(l.ItemQty - l.DeliveryQty - l.NonDeliveryQty - l.RejectQty - l.FaultyQty, 0)), 0)
+                      FROM PurchaseOrderLine l JOIN PurchaseOrder o ON o.PurchaseOrderID = l.PurchaseOrderID
+                      WHERE l.ProductID = n.ProductID AND l.ProductOptionID <=> n.ProductOptionID AND o.OrderStatusID IN (1, 4, 5, 11, 12)) AS Qty
+            FROM (SELECT b.ProductID, b.ProductOptionID, GREATEST(b.BOMQty - ufn_JobUsedQty(b.JobID, b.ProductID, b.ProductOptionID), 0) AS NeedQty
+                  FROM (SELECT jp.JobID, i.ProductID, i.ProductOptionID, SUM(i.ItemQty) AS BOMQty
+                        FROM JobProductItem i JOIN JobProduct jp ON jp.JobProductID = i.JobProductID
+                        JOIN Job j ON j.JobID = jp.JobID WHERE j.JobStatusID NOT IN (3, 4)
+                        GROUP BY jp.JobID, i.ProductID, i.ProductOptionID) b
+                  UNION ALL
+                  SELECT t.ProductID, NULL, t.TargetQty FROM Product t WHERE t.IsActive = 1 AND t.TargetQty > 0) n
+            GROUP BY n.ProductID, n.ProductOptionID) r
+      JOIN Product p ON p.ProductID = r.ProductID
+      JOIN SupplierProduct sp ON sp.SupplierProductID = (SELECT s2.SupplierProductID FROM SupplierProduct s2 WHERE s2.ProductID = r.ProductID
+                                                         AND s2.IsActive = 1 ORDER BY s2.IsCurrent DESC, s2.SupplierProductID DESC LIMIT 1)
+      WHERE r.Qty > 0 AND sp.SupplierID = SupplierID AND sp.BatchSize > 0;
+    END IF;
   ELSE
     SELECT po.OrderStatusID INTO v_StatusID FROM PurchaseOrder po WHERE po.PurchaseOrderID = PurchaseOrderID;
     IF v_StatusID = 8 THEN

@@ -214,11 +214,8 @@ END$$
 
 CREATE PROCEDURE usp_SaveContact(IN AddressID INT, IN ClientID INT, INOUT ContactID INT, IN Department VARCHAR(100), IN EmailAddress VARCHAR(200), IN FaxNo VARCHAR(50), IN FirstName VARCHAR(100), IN HomePhone VARCHAR(50), IN IsActive TINYINT(1), IN IsKeyContact TINYINT(1), IN IsPurchaseOrderContact TINYINT(1), IN LastName VARCHAR(100), IN MobilePhone VARCHAR(50), IN Notes TEXT, IN OfficePhone VARCHAR(50), IN Position VARCHAR(100), IN SupplierID INT, IN TitleID INT)
 BEGIN
-  IF TRIM(CONCAT(COALESCE(FirstName, ''), COALESCE(LastName, ''))) = '' THEN
-    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*A First Name or Last Name is required';
-  END IF;
-  IF (ClientID IS NULL) = (SupplierID IS NULL) THEN
-    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*A Contact belongs to either a Client or a Supplier';
+  IF ClientID IS NOT NULL AND SupplierID IS NOT NULL THEN
+    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*A Contact belongs to either a Client or a Supplier, not both';
   END IF;
   IF COALESCE(ContactID, 0) = 0 THEN
     INSERT INTO Contact (ClientID, SupplierID, TitleID, FirstName, LastName, Position, Department, EmailAddress, FaxNo,

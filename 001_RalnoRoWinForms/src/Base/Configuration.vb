@@ -51,6 +51,12 @@ Namespace Base
         ''' </summary>
         Public Property DialogForm As DialogForm
 
+        ''' <summary>
+        ''' The screen's name (area.kind, e.g. "Login_TwoFactorValidate.Editor"), where the screen
+        ''' sets it.
+        ''' </summary>
+        Public Property ScreenName As String
+
         Public Property DialogWidth As Integer = 800
         Public Property DialogHeight As Integer = 600
 
@@ -135,18 +141,34 @@ Namespace Base
 
         ''' <summary>
         ''' Marks the screen as failed: MainForm stops opening it and ScreenCriticalError reports
-        ''' the error.
+        ''' the error. The screens call it as (errorType, message[, parameterText[,
+        ''' userErrorMessage]]), as (errorType, message, exception, parameterText, userErrorMessage)
+        ''' with the exception possibly left out, and as (errorType, exception); an exception gives
+        ''' the message and stack trace that are not passed.
         ''' </summary>
-        Public Sub SetAbortAndClose(errorType As Integer, message As String, Optional parameterText As String = Nothing, Optional userErrorMessage As String = Nothing)
+        Public Sub SetAbortAndClose(Optional errorType As Integer = Constants.ErrorType.Exception,
+                                    Optional message As Object = Nothing,
+                                    Optional parameterText As Object = Nothing,
+                                    Optional userErrorMessage As String = Nothing,
+                                    Optional lastUserErrorMessage As String = Nothing)
+            Dim ex As Exception = TryCast(message, Exception)
+
+            If ex Is Nothing AndAlso Not TypeOf parameterText Is String Then
+                ' The five-argument form: the third argument is the exception.
+                ex = TryCast(parameterText, Exception)
+                parameterText = userErrorMessage
+                userErrorMessage = lastUserErrorMessage
+            End If
+
             IsAbortAndClose = True
             AbortErrorType = errorType
-            AbortErrorMessage = message
-            AbortParameterText = parameterText
+            AbortErrorMessage = If(ex IsNot Nothing AndAlso (message Is Nothing OrElse message Is ex), ex.Message, CStr(message))
+            AbortParameterText = If(ex IsNot Nothing AndAlso parameterText Is Nothing, ex.StackTrace, CStr(parameterText))
             UserAbortErrorMessage = userErrorMessage
         End Sub
 
         Public Sub SetAbortAndClose(ex As Exception)
-            SetAbortAndClose(Constants.ErrorType.Exception, ex.Message, ex.StackTrace)
+            SetAbortAndClose(Constants.ErrorType.Exception, ex)
         End Sub
 
         Public Sub ClearAbortAndClose()

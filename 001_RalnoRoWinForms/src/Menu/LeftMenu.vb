@@ -1,24 +1,21 @@
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
+Imports RalnoRo.WinForms.Controls.Base
 
 Namespace Menu
     ''' <summary>
     ''' The side menu: a tree of sections, sub-sections and options under their left captions,
     ''' leaving out entries marked IsExcludeLeftMenu. Clicking an option (or Enter on it) raises
-    ''' MenuOptionSelected with the option's Name.
+    ''' MenuOptionSelected with the option's Name. Its permission (ControlPermissions) locks the
+    ''' whole menu, e.g. while a screen has unsaved changes.
     ''' </summary>
     Public Class LeftMenu
-        Inherits UserControl
-        Implements IPermissionable
+        Inherits BaseControl
 
-        Private ReadOnly _controlPermissions As ControlPermissionHelper
         Private ReadOnly _tree As TreeView
 
         Public Event MenuOptionSelected(optionName As String)
 
         Public Sub New()
             MyBase.New()
-            _controlPermissions = New ControlPermissionHelper(Me)
 
             _tree = New TreeView With {
                 .Dock = DockStyle.Fill,
@@ -36,18 +33,6 @@ Namespace Menu
             Me.Dock = DockStyle.Fill
         End Sub
 
-        Public ReadOnly Property ControlPermissions As ControlPermissionHelper
-            Get
-                Return _controlPermissions
-            End Get
-        End Property
-
-        Public ReadOnly Property ControlPermissionHelper As ControlPermissionHelper Implements IPermissionable.ControlPermissionHelper
-            Get
-                Return _controlPermissions
-            End Get
-        End Property
-
         ''' <summary>
         ''' The menu's tree: sections at the root, options as the leaves whose Name is the
         ''' option's Name.
@@ -57,11 +42,6 @@ Namespace Menu
                 Return _tree
             End Get
         End Property
-
-        Public Sub ApplyPermissionType() Implements IPermissionable.ApplyPermissionType
-            _controlPermissions.LastPermissionType = _controlPermissions.CurrentPermissionType
-            ApplyMenuPermission(Me, _controlPermissions.LastPermissionType)
-        End Sub
 
         ''' <summary>
         ''' Replaces the menu's entries with the given sections, all expanded.

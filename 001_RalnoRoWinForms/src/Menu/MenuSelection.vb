@@ -1,5 +1,3 @@
-Imports RalnoRo.WinForms.Security
-
 Namespace Menu
     ''' <summary>
     ''' Which entries each menu shows, shared by the side and the top menu. Sub-sections without
@@ -39,22 +37,6 @@ Namespace Menu
             If entry.TopCaption Is Nothing Then Return entry.Name
             Return entry.TopCaption.Replace("&&", ChrW(0)).Replace("&", "").Replace(ChrW(0), "&")
         End Function
-
-        ''' <summary>
-        ''' Shows, disables or hides a whole menu as its effective permission says.
-        ''' </summary>
-        Friend Sub ApplyMenuPermission(menuControl As Control, permissionType As PermissionType)
-            Select Case permissionType
-                Case PermissionType.AccessDenied
-                    menuControl.Visible = False
-                Case PermissionType.FullAccess
-                    menuControl.Visible = True
-                    menuControl.Enabled = True
-                Case Else
-                    menuControl.Visible = True
-                    menuControl.Enabled = False
-            End Select
-        End Sub
 
     End Module
 End Namespace

@@ -1,48 +1,41 @@
-Imports RalnoRo.WinForms.Helpers
-Imports RalnoRo.WinForms.Security
+Imports RalnoRo.WinForms.Controls.Base
 
 Namespace Menu
     ''' <summary>
     ''' The menu bar across the top of the main window: one menu per section, holding its
     ''' sub-sections and options under their top captions. A section's shortcut (Alt plus a key)
     ''' opens it; an option's shortcut chooses it. Choosing an option raises MenuOptionSelected
-    ''' with the option's Name.
+    ''' with the option's Name. Its permission (ControlPermissions) locks the whole menu, e.g.
+    ''' while a screen has unsaved changes.
     ''' </summary>
     Public Class TopMenu
-        Inherits MenuStrip
-        Implements IPermissionable
+        Inherits BaseControl
 
-        Private ReadOnly _controlPermissions As ControlPermissionHelper
+        Private ReadOnly _menuStrip As MenuStrip
 
         Public Event MenuOptionSelected(optionName As String)
 
         Public Sub New()
             MyBase.New()
-            _controlPermissions = New ControlPermissionHelper(Me)
+            _menuStrip = New MenuStrip With {.Dock = DockStyle.Fill}
+            Me.Controls.Add(_menuStrip)
+            Me.Height = _menuStrip.Height
         End Sub
 
-        Public ReadOnly Property ControlPermissions As ControlPermissionHelper
+        ''' <summary>
+        ''' The section menus, in order.
+        ''' </summary>
+        Public ReadOnly Property Items As ToolStripItemCollection
             Get
-                Return _controlPermissions
+                Return _menuStrip.Items
             End Get
         End Property
-
-        Public ReadOnly Property ControlPermissionHelper As ControlPermissionHelper Implements IPermissionable.ControlPermissionHelper
-            Get
-                Return _controlPermissions
-            End Get
-        End Property
-
-        Public Sub ApplyPermissionType() Implements IPermissionable.ApplyPermissionType
-            _controlPermissions.LastPermissionType = _controlPermissions.CurrentPermissionType
-            ApplyMenuPermission(Me, _controlPermissions.LastPermissionType)
-        End Sub
 
         ''' <summary>
         ''' Replaces the menu's items with the given sections.
         ''' </summary>
         Public Sub Create(sections As MenuList(Of MenuSection))
-            Me.SuspendLayout()
+            _menuStrip.SuspendLayout()
             Me.Items.Clear()
 
             For Each section As MenuSection In sections
@@ -66,7 +59,7 @@ Namespace Menu
                 Me.Items.Add(sectionItem)
             Next
 
-            Me.ResumeLayout()
+            _menuStrip.ResumeLayout()
         End Sub
 
         Private Function CreateOptionItem(menuOption As MenuOption) As ToolStripMenuItem

@@ -59,15 +59,15 @@ Namespace Controls.ComboBoxes
             CheckValueChanged()
         End Sub
 
-        Public Property SelectedValue As Object
+        Public Property SelectedValue As Integer?
             Get
                 If _comboBox.SelectedIndex < 0 OrElse _comboBox.SelectedValue Is DBNull.Value Then Return Nothing
-                Return _comboBox.SelectedValue
+                Return CInt(_comboBox.SelectedValue)
             End Get
-            Set(value As Object)
+            Set(value As Integer?)
                 _isLoading = True
                 Try
-                    If value Is Nothing OrElse value Is DBNull.Value Then
+                    If Not value.HasValue Then
                         _comboBox.SelectedIndex = -1
                     Else
                         _comboBox.SelectedValue = value

@@ -4,9 +4,9 @@ Imports RalnoRo.WinForms.Settings
 Namespace Layout.Tabs
     ''' <summary>
     ''' A screen's tabs: the tab dock (the control placed in the screen's layout) with one page per
-    ''' Tab, in the order given. Selecting a tab in code never raises TabChanged; the user's
-    ''' selection, SelectNext, SelectPrevious and SelectDefaultTab(False) do, when the tab changes
-    ''' and events are not suppressed (WFSV.IsSuppressEvents).
+    ''' Tab, in the order given, starting on the default tab. Selecting a tab in code never raises
+    ''' TabChanged; the user's selection, SelectNext, SelectPrevious and SelectDefaultTab (unless
+    ''' initialising) do, when the tab changes and events are not suppressed (WFSV.IsSuppressEvents).
     ''' </summary>
     Public Class TabStrip
 
@@ -27,6 +27,9 @@ Namespace Layout.Tabs
             For Each t As Tab In _tabs
                 AddPage(t)
             Next
+
+            ' The strip starts on its default tab.
+            SelectTab(_defaultTabName)
 
             AddHandler _tabDock.Selecting, AddressOf TabDock_Selecting
             AddHandler _tabDock.SelectedIndexChanged, AddressOf TabDock_SelectedIndexChanged
@@ -101,14 +104,14 @@ Namespace Layout.Tabs
         End Sub
 
         ''' <summary>
-        ''' Goes back to the default tab. Unless isSuppressTabChanged is set, TabChanged is raised
-        ''' when this moves to another tab.
+        ''' Goes back to the default tab. While a screen initialises (initialise = True) this is
+        ''' silent; otherwise TabChanged is raised when this moves to another tab.
         ''' </summary>
-        Public Sub SelectDefaultTab(isSuppressTabChanged As Boolean)
+        Public Sub SelectDefaultTab(Optional initialise As Boolean = False)
             Dim previousTab As String = SelectedTab
             SelectTab(_defaultTabName)
 
-            If Not isSuppressTabChanged AndAlso previousTab <> SelectedTab Then OnTabChanged()
+            If Not initialise AndAlso previousTab <> SelectedTab Then OnTabChanged()
         End Sub
 
         Public Sub SelectNext()

@@ -5,7 +5,7 @@ Namespace Layout.Views
     Public Class ViewColumn
         Inherits BaseViewItem
 
-        Public Property ViewRows As New List(Of ViewRow)
+        Public Property ViewRows As New ViewItemList(Of ViewRow)
 
         Public Sub AddViewRow(viewRow As ViewRow)
             ViewRows.Add(viewRow)

@@ -5,6 +5,6 @@ Namespace Layout.Views
     Public Class ViewRow
         Inherits BaseViewItem
 
-        Public Property ViewCells As New List(Of ViewCell)
+        Public Property ViewCells As New ViewItemList(Of ViewCell)
     End Class
 End Namespace

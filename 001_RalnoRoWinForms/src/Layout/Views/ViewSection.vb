@@ -5,7 +5,7 @@ Namespace Layout.Views
     Public Class ViewSection
         Inherits BaseViewItem
 
-        Public Property ViewColumns As New List(Of ViewColumn)
+        Public Property ViewColumns As New ViewItemList(Of ViewColumn)
 
         Public Sub AddViewColumn(viewColumn As ViewColumn)
             ViewColumns.Add(viewColumn)

@@ -5,6 +5,7 @@ Imports RalnoRo.WinForms.Base
 Imports RalnoRo.WinForms.Security
 Imports RalnoRo.WinForms.Helpers
 Imports RalnoRo.WinForms.Base.Filtering
+Imports Layout = RalnoRo.WinForms.Layout
 
 Namespace BuildType.List
 ''' <summary>
@@ -43,7 +44,7 @@ Public Class View
                          })
 
         viewSections(0).AddViewColumn(New Layout.Views.ViewColumn With {
-                                      .Id = Constants.View.HEADER_PANEL,
+                                      .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                                       .BackColor = MAINFORMSV.ApplicationColor,
                                       .ForeColor = MAINFORMSV.ForeColor,
                                       .Padding = New Padding(10, 10, 10, 10)
@@ -87,7 +88,7 @@ Public Class View
         ' CONTENT
         viewSections.Add(New Layout.Views.ViewSection())
         viewSections(1).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {
-                                                                      .Id = Constants.View.CONTENT_PANEL
+                                                                      .Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
                                                                       })
 
         ' Registers the grid panel under "Grid". Initialise and the key handlers compare
@@ -103,7 +104,7 @@ Public Class View
 
 
         Return New Layout.Panels.LayoutPanel(viewSections) With {
-            .Id = Constants.View.SCREEN_PANEL
+            .Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL
         }
 
     End Function

@@ -26,7 +26,7 @@ Namespace ClientType.List
             Get
                 ' Returns the content panel, which SelectNextControl uses as the container for tab
                 ' navigation.
-                Return Me.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+                Return Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
             End Get
         End Property
 
@@ -145,7 +145,7 @@ Namespace ClientType.List
                         End If
 
                         ' Applied after the reload so permissions match the fresh grid state.
-                        Me.BusinessLogic.Grid_RefreshControlPermissions(Constants.UserInteractionType.ReadnAdd, Nothing)
+                        Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ReadnAdd, Nothing)
 
                 End Select
 
@@ -168,7 +168,7 @@ Namespace ClientType.List
                         .IsDirty = False
                     End With
 
-                    Me.BusinessLogic.Grid_RefreshControlPermissions(Constants.UserInteractionType.ReadnAdd, Nothing)
+                    Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ReadnAdd, Nothing)
                     MainForm.ScreenCriticalError(Me, Nothing)
                 End If
             End Try

@@ -5,7 +5,7 @@ Public Class SpawnParameters
 	''' <summary>
 	''' Becomes True once any ID gets a value; setting IDs back to Nothing never clears it.
 	''' </summary>
-	Public Property HasSpawnCallValue As Boolean = False
+	Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
 
 	Private _ClientID As Integer?
 	Public Property ClientID As Integer?

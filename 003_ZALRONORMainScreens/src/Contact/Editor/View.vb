@@ -40,7 +40,7 @@ Public Class View
         'Header Panel
         '-----------------------------------------
 
-        sections(0).AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+        sections(0).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
 
         ' The title and subtitle rows are 32 each. With the column's 10 top and bottom padding
         ' they take 84 of the header's fixed 88.
@@ -57,7 +57,7 @@ Public Class View
         sections.Add(New ViewSection())
 
         ' Unlike the header, the content section gets no height setting.
-        sections(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+        sections(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 
         '-----------------------------------------
         'Screen Panel
@@ -70,7 +70,7 @@ Public Class View
 
         ' The screen panel is tagged with its own Id, separate from the header and content Ids set
         ' above.
-        Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
     End Function
 

@@ -32,7 +32,7 @@ Public Class View
 
         viewSections(0).AddViewColumn(New ViewColumn With
            {
-               .Id = Constants.View.HEADER_PANEL,
+               .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                .BackColor = MAINFORMSV.ApplicationColor,
                .ForeColor = MAINFORMSV.ForeColor,
                .Padding = New Windows.Forms.Padding(10, 10, 10, 10)
@@ -48,7 +48,7 @@ Public Class View
         viewSections.Add(New ViewSection)
         viewSections(1).AddViewColumn(New ViewColumn With
                 {
-                    .Id = Constants.View.CONTENT_PANEL
+                    .Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
                 })
 
         ' Unlike the header, the content section is given no height. The main panel sits in it
@@ -65,7 +65,7 @@ Public Class View
             })
 
 
-        Return New LayoutPanel(viewSections) With {.Id = Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
     End Function
 

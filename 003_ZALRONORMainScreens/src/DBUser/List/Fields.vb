@@ -14,27 +14,27 @@ Namespace DBUser.List
     ''' shared screen framework.
     ''' </summary>
     Public Class Fields
-        Implements WinForms.IFields
+        Implements IFields
 
         Private ReadOnly _cfg As Configuration
 
 #Region " Interface Properties "
 
-        Public Property HeaderPanelTitleLabel As WinForms.Controls.Labels.Label Implements WinForms.IFields.HeaderPanelTitleLabel
-        Public Property HeaderPanelSubTitleLabel As WinForms.Controls.Labels.Label Implements WinForms.IFields.HeaderPanelSubTitleLabel
-        Public Property HeaderPanelUserInfoLabel As WinForms.Controls.Labels.Label Implements WinForms.IFields.HeaderPanelUserInfoLabel
-        Public Property FilterPanelClearButton As WinForms.Controls.Buttons.Button Implements WinForms.IFields.FilterPanelClearButton
-        Public Property FilterPanelFilterButton As WinForms.Controls.Buttons.Button Implements WinForms.IFields.FilterPanelFilterButton
-        Public Property FilterPanelExpandedFilterLabel As WinForms.Controls.Labels.Label Implements WinForms.IFields.FilterPanelExpandedFilterLabel
-        Public Property FilterPanelCollapsedFilterLabel As WinForms.Controls.Labels.Label Implements WinForms.IFields.FilterPanelCollapsedFilterLabel
-        Public Property FilterPanelCollapseButton As WinForms.Controls.Buttons.Button Implements WinForms.IFields.FilterPanelCollapseButton
-        Public Property FilterPanelExpandButton As WinForms.Controls.Buttons.Button Implements WinForms.IFields.FilterPanelExpandButton
-        Public Property Filter_ValidationLabel As WinForms.Controls.Labels.Label Implements WinForms.IFields.Filter_ValidationLabel
+        Public Property HeaderPanelTitleLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelTitleLabel
+        Public Property HeaderPanelSubTitleLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelSubTitleLabel
+        Public Property HeaderPanelUserInfoLabel As WinForms.Controls.Labels.Label Implements IFields.HeaderPanelUserInfoLabel
+        Public Property FilterPanelClearButton As WinForms.Controls.Buttons.Button Implements IFields.FilterPanelClearButton
+        Public Property FilterPanelFilterButton As WinForms.Controls.Buttons.Button Implements IFields.FilterPanelFilterButton
+        Public Property FilterPanelExpandedFilterLabel As WinForms.Controls.Labels.Label Implements IFields.FilterPanelExpandedFilterLabel
+        Public Property FilterPanelCollapsedFilterLabel As WinForms.Controls.Labels.Label Implements IFields.FilterPanelCollapsedFilterLabel
+        Public Property FilterPanelCollapseButton As WinForms.Controls.Buttons.Button Implements IFields.FilterPanelCollapseButton
+        Public Property FilterPanelExpandButton As WinForms.Controls.Buttons.Button Implements IFields.FilterPanelExpandButton
+        Public Property Filter_ValidationLabel As WinForms.Controls.Labels.Label Implements IFields.Filter_ValidationLabel
         ''' <summary>
         ''' The screen ID is fixed for this screen, but callers can still overwrite it because the
         ''' property has a setter.
         ''' </summary>
-        Public Property AppScreenID As Integer? = 750 Implements WinForms.IFields.AppScreenID
+        Public Property AppScreenID As Integer? = 750 Implements IFields.AppScreenID
 #End Region
 
 #Region " Declared Controls "

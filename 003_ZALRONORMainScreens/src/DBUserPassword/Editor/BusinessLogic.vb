@@ -55,7 +55,7 @@ End With
 			Try
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.FieldBoundSelfControlledValidation)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.FieldBoundSelfControlledValidation)
 				End With
 			Catch ex_ScreenData As Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
@@ -72,7 +72,7 @@ End With
 			Try
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.FieldBoundSelfControlledValidation)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.FieldBoundSelfControlledValidation)
 				End With
 			Catch ex_ScreenData As Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
@@ -87,7 +87,7 @@ End With
 			Try
 				With _cfg.Fields
 					_cfg.DataBinder.IsDirty = True
-					Main_RefreshControlPermissions(Constants.UserInteractionType.FieldBoundSelfControlledValidation)
+					Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.FieldBoundSelfControlledValidation)
 				End With
 			Catch ex_ScreenData As Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
@@ -104,7 +104,7 @@ End With
 		''' is always enabled; it reads "&amp;Cancel" while dirty and gets its default caption back
 		''' otherwise.
 		''' </summary>
-		Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+		Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 			Dim checkPermissions As Boolean = True
 			Dim enablePermissionType As Security.PermissionType
 			Dim disablePermissionType As Security.PermissionType

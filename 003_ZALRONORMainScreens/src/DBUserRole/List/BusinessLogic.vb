@@ -88,7 +88,7 @@ Public Class BusinessLogic
         If Not row Is Nothing Then row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
 
         '  refresh the control permissions accordingly
-        Grid_RefreshControlPermissions(Constants.UserInteractionType.Update, _cfg.Fields.Grid.Name)
+        Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Update, _cfg.Fields.Grid.Name)
     End Sub
 
     Public Sub Grid_CellEditorInitialised(
@@ -215,7 +215,7 @@ Public Class BusinessLogic
       e As EventArgs)
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' Moves focus into the content panel, searching forward from its first child.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(
@@ -241,7 +241,7 @@ Public Class BusinessLogic
     ''' and Cancel is available. When not modal, Save and Cancel are disabled.
     ''' </summary>
     Public Sub Grid_RefreshControlPermissions(
-      ByVal userInteractionType As Constants.UserInteractionType,
+      ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType,
       Optional ByVal gridName As String = Nothing)
 
         With _cfg.Fields

@@ -28,7 +28,7 @@ Public Class Configuration
 
     Friend ReadOnly Property Screen As Object
         Get
-            Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+            Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
         End Get
     End Property
 
@@ -162,7 +162,7 @@ Public Class Configuration
                     If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
 
                     'refresh the control permissions accordingly
-                    _businessLogic.Grid_RefreshControlPermissions(Constants.UserInteractionType.Refresh)
+                    _businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
             End Select
 
             'select first control
@@ -183,7 +183,7 @@ Public Class Configuration
                 ' Clearing the binder's dirty flag stops it from keeping the screen modal before
                 ' the error is reported.
                 Me.DataBinder.IsDirty = False
-                Me.BusinessLogic.Grid_RefreshControlPermissions(Constants.UserInteractionType.Refresh)
+                Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                 MainForm.ScreenCriticalError(Me, Nothing)
             End If
         End Try
@@ -241,7 +241,7 @@ Public Class Configuration
     'selects the first control in the filter panel
     Friend Sub SelectFirstFilter()
         ' Searching forward from the collapse button lands on the first filter control after it.
-        CType(ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
+        CType(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
 #End Region
@@ -251,7 +251,7 @@ Public Class Configuration
     Friend Sub SetContentPanelVisibility(
       isVisible As Boolean)
         With Fields
-            Dim panel As Layout.Panels.LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+            Dim panel As Layout.Panels.LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             ' Does nothing when the content panel is not docked. The collapse button is usable
             ' only while the content is shown.
             If panel Is Nothing Then Return

@@ -32,7 +32,7 @@ Public Class Configuration
   ''' </summary>
   Friend ReadOnly Property Screen
     Get
-      Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+      Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
     End Get
   End Property
 
@@ -155,7 +155,7 @@ Public Class Configuration
       End Select
             
       ' Reset the filter panel scrollbars
-      ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
+      ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
 
       SelectInitialControl()
       
@@ -220,7 +220,7 @@ Public Class Configuration
 
   Friend Sub SelectFirstFilter()
     Dim filterPanel As System.Windows.Forms.Control = ScreenWindow.ScreenPanel.
-      FindPanelById(Constants.View.EXPANDED_FILTER_PANEL, Nothing)
+      FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing)
     ' Starts after the collapse button and moves forward through tab stops, including nested
     ' controls and wrapping, to the first filter control.
     filterPanel.SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
@@ -230,7 +230,7 @@ Public Class Configuration
 
     With Fields
       Dim contentPanel As Layout.Panels.LayoutPanel = Base.App.MainForm.ScreenDock.
-        GetLayoutPanel(Constants.View.CONTENT_PANEL)
+        GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 
       ' If the content panel is not docked yet, nothing changes, including the collapse button's
       ' state.

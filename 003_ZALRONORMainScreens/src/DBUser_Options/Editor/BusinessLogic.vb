@@ -51,7 +51,7 @@ Public Class BusinessLogic
                 ' Cancel caption in Main_RefreshControlPermissions.
                 _cfg.DataBinder.IsDirty = True
                 '' Apply any control level permissions
-                Main_RefreshControlPermissions(Constants.UserInteractionType.System)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.System)
 
             End With
         Catch dataException As Common.Structures.ScreenDataException
@@ -69,7 +69,7 @@ Public Class BusinessLogic
             With _cfg.Fields
                 _cfg.DataBinder.IsDirty = True
                 '' Apply any control level permissions
-                Main_RefreshControlPermissions(Constants.UserInteractionType.System)
+                Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.System)
 
             End With
         Catch dataException As Common.Structures.ScreenDataException
@@ -84,7 +84,7 @@ Public Class BusinessLogic
 #End Region
 #Region "Refresh Control Permissions"
 #Region "Main_RefreshControlPermissions"
-    Public Sub Main_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
         ' A Static local keeps its value between calls for this instance. It holds the dirty state
         ' from the previous call so a change of state can be detected.
         Static lastIsDirty As Boolean

@@ -148,7 +148,7 @@ Public Class Configuration
             '' Show screen content
             Me.IsContentShowing = True
             '' Refresh any control states
-            Me._businessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.Render)
+            Me._businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Render)
             '' Refresh any active states
             Me._businessLogic.RefreshState()
             '' Set the default focus

@@ -61,7 +61,7 @@ Namespace DimensionType.List
             Dim sections As New List(Of Layout.Views.ViewSection) From {New Layout.Views.ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 118}}
 
             With sections
-                .Item(0).AddViewColumn(New Layout.Views.ViewColumn() With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+                .Item(0).AddViewColumn(New Layout.Views.ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
                 .Item(0).ViewColumns(0).AddViewRow(New Layout.Views.ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32})
                 ' The title takes the remaining width, and the user info label keeps a fixed 300.
                 .Item(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New Layout.Views.ViewCell() With {.Control = _cfg.Fields.HeaderPanelTitleLabel, .WidthSizeType = SizeType.Percent, .Width = 100})
@@ -75,7 +75,7 @@ Namespace DimensionType.List
                 ' Sections are addressed by position below, so Item(0) is the header and Item(1)
                 ' is the content. Inserting a section earlier shifts these indexes.
                 .Add(New Layout.Views.ViewSection())
-                .Item(1).AddViewColumn(New Layout.Views.ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+                .Item(1).AddViewColumn(New Layout.Views.ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 
 
                 ' The tab is registered as "Grid", the same name Initialise selects.
@@ -86,7 +86,7 @@ Namespace DimensionType.List
                 .Item(1).ViewColumns(0).AddViewRow(New Layout.Views.ViewRow With {.ViewCells = New List(Of Layout.Views.ViewCell) From {New Layout.Views.ViewCell() With {.Control = _cfg.Fields.Tabs.TabDock}}})
             End With
 
-            Return New Layout.Panels.LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New Layout.Panels.LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
 
         End Function

@@ -100,7 +100,7 @@ Namespace EndClient.List
             If row Is Nothing = False Then row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
 
             ' Ensure permissions are refreshed
-            Grid_RefreshControlPermissions(Constants.UserInteractionType.CellEdit, _cfg.Fields.Grid.Name)
+            Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.CellEdit, _cfg.Fields.Grid.Name)
 
         End Sub
 
@@ -175,7 +175,7 @@ CleanExit:
         ''' different controls are validated we need to do our best to ensure save and cancel buttons remain
         ''' enabled once data has been input. If not these buttons can become disabled as the validating control events
         ''' can fire when the cursor is clicked on elsewhere.</param>
-        Public Sub Grid_RefreshControlPermissions(ByVal userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+        Public Sub Grid_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
 
             ' isBound is always True, so buttonContext equals Grid_IsValid().
             Dim isBound As Boolean = True

@@ -73,7 +73,7 @@ Namespace ErrorLog.List
                             ' A filter column width of 0 means the panel is collapsed, so F4
                             ' highlights the expand button. Otherwise it highlights the collapse
                             ' button.
-                            If (App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0) Then
+                            If (App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0) Then
                                 _cfg.Fields.FilterPanelExpandButton.Highlight()
                             Else
                                 _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -202,7 +202,7 @@ Namespace ErrorLog.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' After collapsing, focus moves to the control after the first control in the content
             ' panel, so it does not stay on the hidden filters.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -55,7 +55,7 @@ Public Class BusinessLogic
 			If e.KeyCode = Keys.F4 Then
 				' A filter column width of 0 means the panel is collapsed, so F4 highlights
 				' Expand. Otherwise it highlights Collapse.
-				If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+				If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 					.Fields.FilterPanelExpandButton.Highlight()
 				Else
 					.Fields.FilterPanelCollapseButton.Highlight()
@@ -196,7 +196,7 @@ Public Class BusinessLogic
 		App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
 		' After collapsing, focus moves on from the first control in the content panel.
-		_cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing).Controls.Item(0), True)
+		_cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing).Controls.Item(0), True)
 
 	End Sub
 

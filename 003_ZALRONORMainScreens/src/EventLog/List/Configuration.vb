@@ -40,7 +40,7 @@ Namespace EventLog.List
         ''' </summary>
         Friend ReadOnly Property Screen
             Get
-                Return Me.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+                Return Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
 
@@ -262,14 +262,14 @@ Namespace EventLog.List
         Friend Sub SelectFirstFilter()
             ' Starting from the collapse button with wrap on, focus moves to the next tab stop in
             ' the expanded filter panel.
-            CType(Me.ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(ctl:=Me.Fields.FilterPanelCollapseButton, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
+            CType(Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(ctl:=Me.Fields.FilterPanelCollapseButton, forward:=True, tabStopOnly:=True, nested:=True, wrap:=True)
         End Sub
 
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
 
             With Me.Fields
 
-                Dim layoutPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+                Dim layoutPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 
                 ' With no content layout panel, neither visibility nor the collapse button
                 ' permission changes.

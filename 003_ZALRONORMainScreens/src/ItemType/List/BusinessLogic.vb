@@ -64,7 +64,7 @@ Public Class BusinessLogic
             ' re-validating each one.
             row.Value(Fields.Grid_Columns.COLUMN_ISVALID) = Grid_RowIsValid(row)
         End If
-        Grid_RefreshControlPermissions(Constants.UserInteractionType.Edit, _cfg.Fields.Grid.Name)
+        Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Edit, _cfg.Fields.Grid.Name)
     End Sub
 
     Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As Grids.GridRow)
@@ -113,7 +113,7 @@ Public Class BusinessLogic
 
     Dim _IsModal As Boolean
 
-    Public Sub Grid_RefreshControlPermissions(userInteractionType As Constants.UserInteractionType, Optional gridName As String = Nothing)
+    Public Sub Grid_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional gridName As String = Nothing)
         Dim c_Edit_Viewable_Valid_Enabled As Boolean = True
         Dim isModal As Boolean
         Dim isValid As Boolean

@@ -20,7 +20,7 @@ Public Class Configuration
 
     Friend ReadOnly Property Screen As Object
         Get
-            Return Me.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+            Return Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
         End Get
     End Property
 
@@ -108,7 +108,7 @@ Public Class Configuration
                         Me._businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                     End If
                     ' Permissions are recomputed even when the grid load was skipped.
-                    Me._businessLogic.Grid_RefreshControlPermissions(Constants.UserInteractionType.View)
+                    Me._businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.View)
             End Select
             Me.SelectInitialControl()
             If Helpers.RENNONOR.IsRefreshMenuCount Then
@@ -124,7 +124,7 @@ Public Class Configuration
                 ' Clearing the binder's dirty flag first means the permission refresh does not
                 ' keep other windows locked on its account.
                 Me.DataBinder.IsDirty = False
-                Me.BusinessLogic.Grid_RefreshControlPermissions(Constants.UserInteractionType.View)
+                Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.View)
                 MainForm.ScreenCriticalError(Me, Nothing)
             End If
         End Try

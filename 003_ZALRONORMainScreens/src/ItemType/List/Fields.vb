@@ -16,7 +16,7 @@ Namespace ItemType.List
 Public Class Fields
     Implements IFields
 
-    Sub New(configuration As ZALRONOR.Main.Screens.ItemType.Configuration)
+    Sub New(configuration As ZALRONOR.Main.Screens.ItemType.List.Configuration)
 
         Me.AppScreenID = 853
 
@@ -85,7 +85,7 @@ Public Class Fields
 
     End Sub
 
-    Private ReadOnly _cfg As ZALRONOR.Main.Screens.ItemType.Configuration
+    Private ReadOnly _cfg As ZALRONOR.Main.Screens.ItemType.List.Configuration
 
     Public Property HeaderPanelTitleLabel As Label Implements IFields.HeaderPanelTitleLabel
 

@@ -68,7 +68,7 @@ Public Class BusinessLogic
 
                 ' A filter panel column width of 0 means the panel is collapsed. F4 then
                 ' highlights the expand button; otherwise it highlights the collapse button.
-                If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                     _cfg.Fields.FilterPanelExpandButton.Highlight()
                 Else
                     _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -238,7 +238,7 @@ Public Class BusinessLogic
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' After collapsing, focus moves to the first control in the content panel. This assumes
         ' that panel is a TableLayoutPanel with at least one control.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)

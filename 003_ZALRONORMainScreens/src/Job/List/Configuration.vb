@@ -36,7 +36,7 @@ Namespace Job.List
         '----------------------------------------------------------------------------------------------------------------
         Friend ReadOnly Property Screen As Object
             Get
-                Return Me.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+                Return Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
             End Get
         End Property
 
@@ -222,7 +222,7 @@ Namespace Job.List
                         End If
                 End Select
 
-                Me.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
+                Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
 
                 Me.SelectInitialControl()
 
@@ -295,7 +295,7 @@ Namespace Job.List
         Friend Sub SelectFirstFilter()
             ' Starting from the collapse button gives focus to the next tab stop after it, which
             ' is the first filter.
-            CType(Me.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
+            CType(Me.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
         End Sub
 
         '----------------------------------------------------------------------------------------------------------------
@@ -305,7 +305,7 @@ Namespace Job.List
             ' If the content panel is not docked, nothing changes, including the collapse button's
             ' permission.
             With Me.Fields
-                Dim l As LayoutPanel = RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+                Dim l As LayoutPanel = RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
                 If l Is Nothing Then Exit Sub
                 l.Visible = isVisible
                 If isVisible Then

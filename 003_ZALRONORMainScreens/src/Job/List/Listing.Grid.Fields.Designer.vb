@@ -27,7 +27,7 @@ Partial Public Class Fields
     Implements RalnoRo.WinForms.Interfaces.IFields
 
 #Region "Code"
-    Private ReadOnly _cfg As Base.Configuration
+    Private ReadOnly _cfg As RalnoRo.WinForms.Base.Configuration
 
 #End Region
 

@@ -13,6 +13,9 @@ Imports RalnoRo.WinForms.Settings
 Imports Telerik.WinControls.Primitives
 Imports Telerik.WinControls.UI
 Imports Telerik.WinControls.UI.Docking
+Imports Controls = RalnoRo.WinForms.Controls
+Imports Grids = RalnoRo.WinForms.Controls.Grids
+Imports Helpers = RalnoRo.WinForms.Helpers
 
 Namespace Job.List
 
@@ -26,7 +29,7 @@ Namespace Job.List
 Partial Public Class Fields
 
 #Region "Code"
-    Public Sub New(configuration As Base.Configuration)
+    Public Sub New(configuration As RalnoRo.WinForms.Base.Configuration)
 
         _cfg = configuration
 

@@ -9,7 +9,7 @@ Namespace JobProduct.Details
         ''' Either setter makes this True once given a value, and nothing here sets it back to
         ''' False.
         ''' </summary>
-        Property HasSpawnCallValue As Boolean = False
+        Property HasSpawnCallValue As Boolean = False Implements ISpawnParameters.HasSpawnCallValue
 
         Private _ClientID As System.Nullable(Of Integer) = Nothing
 

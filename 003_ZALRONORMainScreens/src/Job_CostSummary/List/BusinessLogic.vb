@@ -44,7 +44,7 @@ Namespace Job_CostSummary.List
 
 					' A zero-width expanded filter panel means the panel is collapsed. F4 then
 					' points the user at Expand, otherwise at Collapse.
-					If RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+					If RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 						.Fields.FilterPanelExpandButton.Highlight()
 					Else
 						.Fields.FilterPanelCollapseButton.Highlight()
@@ -167,7 +167,7 @@ Namespace Job_CostSummary.List
 
 			' After collapsing, focus moves into the content panel, starting from its first
 			' control, so it is not left on a hidden filter.
-			_cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+			_cfg.SelectNextControl(DirectCast(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 
 		End Sub
 

@@ -42,7 +42,7 @@ Namespace Job_CostSummary.List
 			' The header takes its colours from MAINFORMSV, as do both filter columns, so they
 			' share one colour scheme.
 			sections(0).AddViewColumn(New Views.ViewColumn With {
-				        .Id = Constants.View.HEADER_PANEL,
+				        .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
 				        .BackColor = MAINFORMSV.ApplicationColor,
 				        .ForeColor = MAINFORMSV.ForeColor,
 				        .Padding = New Padding(10, 10, 10, 10)
@@ -95,7 +95,7 @@ Namespace Job_CostSummary.List
 			' The filter area is two side-by-side columns, an expanded one 215 px wide and a
 			' collapsed one at index 1. Both are always present and are told apart by their Ids.
 			sections(1).AddViewColumn(New Views.ViewColumn With {
-				                          .Id = Constants.View.EXPANDED_FILTER_PANEL,
+				                          .Id = RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL,
 				                          .BackColor = MAINFORMSV.ApplicationColor,
 				                          .ForeColor = MAINFORMSV.ForeColor,
 				                          .WidthSizeType = SizeType.Absolute,
@@ -121,7 +121,7 @@ Namespace Job_CostSummary.List
 			' No height is set on this row; the filter fields sit in a nested panel that
 			' GetFilterPanel builds once, here.
 			sections(1).ViewColumns(0).AddViewRow(New Views.ViewRow With {
-				                                      .Id = Constants.View.FILTER_PANEL,
+				                                      .Id = RalnoRo.WinForms.Constants.View.FILTER_PANEL,
 				                                      .ViewCells = New List(Of Views.ViewCell) From {
 					                                      New Views.ViewCell With {
 						                                      .Control = GetFilterPanel()
@@ -162,7 +162,7 @@ Namespace Job_CostSummary.List
 			' The collapsed column starts 0 px wide, so the screen opens with the expanded filter
 			' panel showing.
 			sections(1).AddViewColumn(New Views.ViewColumn With {
-				                          .Id = Constants.View.COLLAPSED_FILTER_PANEL,
+				                          .Id = RalnoRo.WinForms.Constants.View.COLLAPSED_FILTER_PANEL,
 				                          .BackColor = MAINFORMSV.ApplicationColor,
 				                          .ForeColor = MAINFORMSV.ForeColor,
 				                          .Padding = New Padding(5, 0, 2, 10),
@@ -198,7 +198,7 @@ Namespace Job_CostSummary.List
 			                                      })
 
 			sections(1).AddViewColumn(New Views.ViewColumn With {
-				                          .Id = Constants.View.CONTENT_PANEL
+				                          .Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
 			                          })
 
 			' Initialise selects the tab by the same "Grid" key, so it relies on CreateScreen
@@ -216,7 +216,7 @@ Namespace Job_CostSummary.List
 				                                      }
 			                                      })
 
-			Return New Panels.LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+			Return New Panels.LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 		End Function
 
         ''' <summary>

@@ -24,7 +24,7 @@ Namespace Location.List
 
 		Friend ReadOnly Property Screen() As Object
 			Get
-				Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+				Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
 			End Get
 		End Property
 

@@ -40,7 +40,7 @@ Namespace Login_Full.Editor
             ' Two 32-pixel rows plus 10 pixels of padding above and below come to 84, inside the
             ' 88 given to the section.
             pSections(0).AddViewColumn(New ViewColumn() With {
-                    .Id = Constants.View.HEADER_PANEL,
+                    .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                     .BackColor = MAINFORMSV.ApplicationColor,
                     .ForeColor = MAINFORMSV.ForeColor,
                     .Padding = New Padding(10, 10, 10, 10)})
@@ -66,7 +66,7 @@ Namespace Login_Full.Editor
             ''' MAIN CONTENT PANEL
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             pSections.Add(New ViewSection())
-            pSections(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+            pSections(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
             ' The fields and buttons are built by GetMainPanel and placed in this single cell,
             ' with 5 pixels of padding on either side.
             pSections(1).ViewColumns(0).AddViewRow(New ViewRow() With {
@@ -78,7 +78,7 @@ Namespace Login_Full.Editor
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''
             ''' FINAL SCREEN ASSEMBLY
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-            Return New LayoutPanel(pSections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(pSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
         End Function
 
 #Region " Panel(s) "

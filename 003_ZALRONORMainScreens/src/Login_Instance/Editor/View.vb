@@ -22,7 +22,7 @@ Public Class View
         ' Sections, columns and rows are read back by position, so each index depends on the order
         ' of the Add calls above it.
         sections(0).AddViewColumn(New ViewColumn With
-                                      {.Id = Constants.View.HEADER_PANEL,
+                                      {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                                        .BackColor = MAINFORMSV.ApplicationColor,
                                        .ForeColor = MAINFORMSV.ForeColor,
                                        .Padding = New Padding(10, 10, 10, 10)})
@@ -32,13 +32,13 @@ Public Class View
         sections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.HeaderPanelSubTitleLabel, .WidthSizeType = SizeType.Percent, .Width = 100})
 
         sections.Add(New ViewSection)
-        sections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+        sections(1).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
         sections(1).ViewColumns(0).AddViewRow(New ViewRow With {
                                     .ViewCells = New List(Of ViewCell) From {
                                         New ViewCell With {.Control = GetMainPanel, .Padding = New Padding(5, 0, 5, 0)}
                                     }})
 
-        Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
     End Function
 
     Private Function GetMainPanel() As Panel

@@ -3,7 +3,7 @@ Namespace Login_TwoFactor.Editor
         Implements RalnoRo.WinForms.Interfaces.ISpawnParameters
 #Region " Public Properties"
         Public Property HasSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasSpawnCallValue
-        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements RalnoRo.WinForms.Interfaces.ISpawnParameters.HasVisibleFilterSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False
         Public Property TwoFactorTypeID As Integer?
             Get
                 Return _TwoFactorTypeID

@@ -98,7 +98,7 @@ Namespace Login_TwoFactorValidate.Editor
         ''' No property in this class sets this flag, so it stays False unless a caller sets it
         ''' directly.
         ''' </summary>
-        Public Property HasVisibleFilterSpawnCallValue As Boolean = False Implements ISpawnParameters.HasVisibleFilterSpawnCallValue
+        Public Property HasVisibleFilterSpawnCallValue As Boolean = False
 
         Public Property CompositeUserName As String
             Get

@@ -187,10 +187,10 @@ Namespace Product.Details
                 ' the tab names exactly, or nothing is refreshed.
                 Select Case Fields.Tabs.SelectedTab
                     Case "Main"
-                        _businessLogic.Main_RefreshControlPermissions()
+                        _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                     Case "ProductOption"
-                        If IsContentShowing Then _businessLogic.RefreshGrids_ProductOptionTab() 'Only refresh the grids if the tab is shown.
-                        _businessLogic.ProductOption_RefreshControlPermissions()
+                        If IsContentShowing Then _businessLogic.RefreshGrids_ProductOptionTab(Nothing, Nothing) 'Only refresh the grids if the tab is shown.
+                        _businessLogic.ProductOption_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                 End Select
 
                 Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
@@ -219,7 +219,7 @@ Namespace Product.Details
                 ' the main form handles the critical error.
                 If IsAbortAndClose Then
                     DataBinder.IsDirty = False
-                    BusinessLogic.Main_RefreshControlPermissions()
+                    BusinessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                     MainForm.ScreenCriticalError(Me)
                 End If
 

@@ -1,3 +1,7 @@
+Imports RalnoRo.WinForms.Base
+Imports RalnoRo.WinForms.Helpers
+Imports ZALRONOR.Common.Helpers
+Imports ZALRONOR.Common.Structures
 Imports RalnoRo.WinForms.Constants
 Imports Security = RalnoRo.WinForms.Security
 Namespace ProductSelection.Details

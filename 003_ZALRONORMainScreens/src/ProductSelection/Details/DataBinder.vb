@@ -118,15 +118,15 @@ Namespace ProductSelection.Details
 
 				' refresh record-specific cache-items from the datalayer if we have a record identity
 
-				If .ProductID.HasValue Then .DefaultStockLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.DEFAULTSTOCKLOCATIONID)
-				If .ProductID.HasValue Then .IsConsumable = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISCONSUMABLE)
+				If .ProductID.HasValue Then .DefaultStockLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.Product.Fields.DEFAULTSTOCKLOCATIONID)
+				If .ProductID.HasValue Then .IsConsumable = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(ZALRONOR.Common.DAL.Silos.Product.Fields.ISCONSUMABLE)
 				' Defaults apply only to a new record on first initialisation. Later refreshes of
 				' an unsaved record keep what the user entered.
 				If Not .ProductID.HasValue AndAlso Not _cfg.IsInitialised Then .IsConsumable = False
-				If .ProductID.HasValue Then .ProductFullName = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.PRODUCTFULLNAME)
-				If .ProductID.HasValue Then .ProductTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.PRODUCTTYPEID)
+				If .ProductID.HasValue Then .ProductFullName = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Product.Fields.PRODUCTFULLNAME)
+				If .ProductID.HasValue Then .ProductTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.Product.Fields.PRODUCTTYPEID)
 				If Not .ProductID.HasValue AndAlso Not _cfg.IsInitialised Then .ProductTypeID = 3
-				If .ProductID.HasValue Then .TargetQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Product.Fields.TARGETQTY)
+				If .ProductID.HasValue Then .TargetQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(ZALRONOR.Common.DAL.Silos.Product.Fields.TARGETQTY)
 
 				' The flag passed is True only when there is no record identity.
 				SCREENDATA.ClientIDComboBox_CACHEITEM = RENNONOR.DataLayer.Client_SimpleList.Get(Not .ProductID.HasValue)
@@ -137,22 +137,22 @@ Namespace ProductSelection.Details
 				' The selection is set after Initialize because Initialize replaces the combo's
 				' items.
 				If (.ProductID.HasValue) Then
-					.ClientIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.CLIENTID)
+					.ClientIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.Product.Fields.CLIENTID)
 				End If
 
 				SCREENDATA.EndClientIDComboBox_CACHEITEM = RENNONOR.DataLayer.EndClient.Get(Not .ProductID.HasValue)
 				If Not SCREENDATA.EndClientIDComboBox_CACHEITEM.Success Then
 					Throw New ScreenDataException(SCREENDATA.EndClientIDComboBox_CACHEITEM, False)
 				End If
-				.EndClientIDComboBox.Initialize(SCREENDATA.EndClientIDComboBox_CACHEITEM.Data, EndClient.Fields.ENDCLIENTID, EndClient.Fields.ENDCLIENTNAME)
+				.EndClientIDComboBox.Initialize(SCREENDATA.EndClientIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.EndClient.Fields.ENDCLIENTID, ZALRONOR.Common.DAL.Silos.EndClient.Fields.ENDCLIENTNAME)
 				If (.ProductID.HasValue) Then
-					.EndClientIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Product.Fields.ENDCLIENTID)
+					.EndClientIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.Product.Fields.ENDCLIENTID)
 				End If
 
-				If .ProductID.HasValue Then .IsActiveCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Product.Fields.ISACTIVE)
+				If .ProductID.HasValue Then .IsActiveCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(ZALRONOR.Common.DAL.Silos.Product.Fields.ISACTIVE)
 				If Not .ProductID.HasValue AndAlso Not _cfg.IsInitialised Then .IsActiveCheckBox.IsChecked = True
-				If .ProductID.HasValue Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.NOTES)
-				If .ProductID.HasValue Then .ProductNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Product.Fields.PRODUCTNAME)
+				If .ProductID.HasValue Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Product.Fields.NOTES)
+				If .ProductID.HasValue Then .ProductNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Product.Fields.PRODUCTNAME)
 
 				WFSV.IsSuppressEvents = False
 
@@ -359,7 +359,7 @@ Namespace ProductSelection.Details
 					WFSV.IsSuppressEvents = True
 					' Events are suppressed so that loading the filter items does not run change
 					' handling.
-					.ProductSelectionItem_ProductTypeIDFilterComboBox.Initialize(TAB_PRODUCTSELECTIONITEM_FILTER_DATA.ProductTypeID_CACHEITEM.Data, ProductType.Fields.PRODUCTTYPEID, ProductType.Fields.PRODUCTTYPENAME)
+					.ProductSelectionItem_ProductTypeIDFilterComboBox.Initialize(TAB_PRODUCTSELECTIONITEM_FILTER_DATA.ProductTypeID_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPEID, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPENAME)
 					WFSV.IsSuppressEvents = False
 
 				End With

@@ -23,21 +23,21 @@ Namespace ProductSelection.Editor
             End If
 
             ' Checks if the cache is expired
-            If Not DAL.Product.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
+            If Not ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Product.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= DateTime.Now Then
                 CacheItem = Nothing
                 Return False
             End If
 
 
             If ClientIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not DAL.Client_SimpleList.CacheExists(ClientIDComboBox_CACHEITEM.CacheItemID) Or ClientIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If Not ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Client_SimpleList.CacheExists(ClientIDComboBox_CACHEITEM.CacheItemID) Or ClientIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     ClientIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If
             End If
 
             If EndClientIDComboBox_CACHEITEM IsNot Nothing Then
-                If Not DAL.EndClient.CacheExists(EndClientIDComboBox_CACHEITEM.CacheItemID) Or EndClientIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                If Not ZALRONOR.Common.Helpers.RENNONOR.DataLayer.EndClient.CacheExists(EndClientIDComboBox_CACHEITEM.CacheItemID) Or EndClientIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     EndClientIDComboBox_CACHEITEM = Nothing
                     Return False
                 End If

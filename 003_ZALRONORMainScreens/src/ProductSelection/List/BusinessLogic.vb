@@ -77,7 +77,7 @@ Namespace ProductSelection.List
 		Public Sub Grid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As RalnoRo.WinForms.Controls.Grids.GridRow)
 			With _cfg.Fields
 				Select Case buttonName
-					Case CType(.Grid_Columns.EditProductSelectionButton, RalnoRo.WinForms.Controls.Base.BaseControl).Name
+					Case .Grid_Columns.EditProductSelectionButton.Name
 						' Rows with no ProductID are ignored instead of opening an empty edit.
 						If (row.Value(Fields.Grid_Columns.ProductID) Is Nothing) Then Exit Sub
 						App.MainForm.OpenScreen(GetType(Screens.ProductSelection.Details.Configuration), New Screens.ProductSelection.Details.SpawnParameters With {.ProductID = CType(row.Value(Fields.Grid_Columns.ProductID), System.Nullable(Of Integer))}, False)

@@ -24,7 +24,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
   Public Property SpawnParameters As SpawnParameters
   Friend ReadOnly Property Screen As Object
     Get
-      Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+      Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
     End Get
   End Property
   Friend ReadOnly Property BusinessLogic As BusinessLogic
@@ -108,7 +108,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
         Case "Grid" : If IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
         Case "Report" : If IsContentShowing Then _dataBinder.ReportTab_BindReport() : _view.DisplayReportReportPanel()
       End Select
-      ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
+      ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
       SelectInitialControl()
       If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
       ' The panel collapses only when content is showing and the auto-collapse setting is on.
@@ -155,11 +155,11 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
   Friend Sub SelectFirstFilter()
     ' Searching forward from the collapse button lands on the first tab-stop control after it,
     ' normally the first filter.
-    CType(ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+    CType(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
   End Sub
   Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
     With Fields
-      Dim contentPanel As RalnoRo.WinForms.Layout.Panels.LayoutPanel = RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+      Dim contentPanel As RalnoRo.WinForms.Layout.Panels.LayoutPanel = RalnoRo.WinForms.Base.App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
       ' Without a content panel, the collapse button's permission is left unchanged.
       If contentPanel Is Nothing Then Return
       contentPanel.Visible = isVisible

@@ -83,7 +83,7 @@ Namespace ProductionList.Details
         ElseIf e.KeyCode = Keys.F4 Then
           ' A filter column width of zero means the panel is collapsed, so the expand button is
           ' highlighted.
-          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+          If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
             _cfg.Fields.FilterPanelExpandButton.Highlight()
           Else
             _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -336,7 +336,7 @@ Namespace ProductionList.Details
     Public Sub CollapseFilterButton_Click(sender As System.Object, e As System.EventArgs)
       App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
       ' After collapsing, focus moves to the first control in the content panel.
-      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0))
+      _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
     End Sub
 
 

@@ -51,7 +51,7 @@ Public Class Configuration
 
     Friend ReadOnly Property Screen As Object
         Get
-            Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+            Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
         End Get
     End Property
 
@@ -239,7 +239,7 @@ Public Class Configuration
                     If IsContentShowing Then
                         _businessLogic.RefreshGrids_MainTab(Nothing, Nothing)
                     End If
-                    _businessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.Refresh, Nothing)
+                    _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh, Nothing)
                 Case "Report"
                     ' The report is bound only when content is showing, which avoids running it
                     ' with invalid filters.
@@ -253,7 +253,7 @@ Public Class Configuration
             Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
 
             'Force the filter panel to resize itself in order to update its scrollbar visibility.
-            ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
+            ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
 
             _businessLogic.RefreshState()
             SelectInitialControl()
@@ -279,7 +279,7 @@ Public Class Configuration
             ' unsaved changes before it closes.
             If IsAbortAndClose Then
                 DataBinder.IsDirty = False
-                BusinessLogic.Main_RefreshControlPermissions(Constants.UserInteractionType.Refresh, Nothing)
+                BusinessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh, Nothing)
                 MainForm.ScreenCriticalError(Me, Nothing)
             End If
         End Try
@@ -357,7 +357,7 @@ Public Class Configuration
     Friend Sub SelectFirstFilter()
         ' Moving forward from the collapse button lands on the first tab stop after it, which is
         ' the first filter.
-        ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL, Nothing).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+        ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
     ''' <summary>
@@ -366,7 +366,7 @@ Public Class Configuration
     ''' </summary>
     Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
         With Fields
-            Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+            Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 
             If contentPanel Is Nothing Then
                 Exit Sub

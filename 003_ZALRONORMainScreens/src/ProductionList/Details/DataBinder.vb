@@ -233,7 +233,7 @@ Namespace ProductionList.Details
         ''' </summary>
         Private Sub RefreshGridCombos_ProductionListItemGrid()
             With _cfg.Fields
-                Dim resultControl As ProcResult
+                Dim resultControl As CacheItem
                 'Set grid.Combo
                 ProductionListItemGrid_DATA.ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType.Get(False)
                 resultControl = ProductionListItemGrid_DATA.ProductTypeID_CACHEITEM
@@ -279,7 +279,7 @@ Namespace ProductionList.Details
                     .DBSearchTextFilterTextBox.Value = Nothing
                 End If
 
-                Dim result As ProcResult
+                Dim result As CacheItem
                 'get the combobox data
                 FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType.Get(False, False)
                 result = FILTER_PANEL_DATA.ProductTypeID_CACHEITEM

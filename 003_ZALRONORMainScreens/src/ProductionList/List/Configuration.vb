@@ -124,9 +124,9 @@ Public Class Configuration
         Fields.Tabs.SuspendDrawing()
         WFSV.IsSuppressEvents = True
         ' Dropping the cached filter items and grid data makes the Refresh below rebuild them.
-        ProductionList_DATA.ProductionListTypeID_CACHEITEM = Nothing
-        ProductionList_DATA.ClientID_CACHEITEM = Nothing
-        ProductionList_DATA.JobID_CACHEITEM = Nothing
+        FILTER_PANEL_DATA.ProductionListTypeID_CACHEITEM = Nothing
+        FILTER_PANEL_DATA.ClientID_CACHEITEM = Nothing
+        FILTER_PANEL_DATA.JobID_CACHEITEM = Nothing
         Grid_DATA.CacheItem = Nothing
         Fields.Grid.Clear()
         WFSV.IsSuppressEvents = False
@@ -141,7 +141,7 @@ Public Class Configuration
 
             'Main Filters and Cache
             If Not IsInitialised OrElse _dataBinder.IsDirty OrElse
-                    Not ProductionList_DATA.IsValid(Fields) Then
+                    Not FILTER_PANEL_DATA.IsValid(Fields) Then
                 _dataBinder.RefreshMainFilters()
             End If
 
@@ -161,7 +161,7 @@ Public Class Configuration
             Select Case Fields.Tabs.SelectedTab
 
                 Case "Grid"
-                    If IsContentShowing Then BusinessLogic.RefreshGrids_GridTab()
+                    If IsContentShowing Then BusinessLogic.RefreshGrids_GridTab(Nothing, Nothing)
             End Select
             ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
             SelectInitialControl()

@@ -708,7 +708,7 @@ Namespace PurchaseOrder.Details
                 Dim screenFields As Fields = _cfg.Fields
 
                 ' Load Job_ByPurchaseOrder ID cache data for StockAllocation_JobIDFilterComboBox.
-                TAB_STOCKALLOCATION_FILTER_DATA.JobID_CACHEITEM = RENNONOR.DataLayer.Job_ByPurchaseOrder.Get(filterPurchaseOrderId:=screenFields.PurchaseOrderID)
+                TAB_STOCKALLOCATION_FILTER_DATA.JobID_CACHEITEM = RENNONOR.DataLayer.Job_ByPurchaseOrder.Get(screenFields.PurchaseOrderID)
                 If Not TAB_STOCKALLOCATION_FILTER_DATA.JobID_CACHEITEM.Success Then Throw New ScreenDataException(TAB_STOCKALLOCATION_FILTER_DATA.JobID_CACHEITEM)
 
                 ' Setting filter combobox options.
@@ -717,7 +717,7 @@ Namespace PurchaseOrder.Details
                 WFSV.IsSuppressEvents = False
 
                 ' Load Product_SimpleList ID cache data for StockAllocation_ProductIDFilterComboBox.
-                TAB_STOCKALLOCATION_FILTER_DATA.ProductID_CACHEITEM = RENNONOR.DataLayer.Product_SimpleList.Get(filterInstrumentOnly:=False)
+                TAB_STOCKALLOCATION_FILTER_DATA.ProductID_CACHEITEM = RENNONOR.DataLayer.Product_SimpleList.Get(False)
                 If Not TAB_STOCKALLOCATION_FILTER_DATA.ProductID_CACHEITEM.Success Then Throw New ScreenDataException(TAB_STOCKALLOCATION_FILTER_DATA.ProductID_CACHEITEM)
 
                 ' Setting filter combobox options.

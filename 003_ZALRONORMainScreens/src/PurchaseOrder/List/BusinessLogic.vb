@@ -108,7 +108,7 @@ Namespace PurchaseOrder.List
 					' A filter-panel column width of 0 means the panel is collapsed. F4 then
 					' highlights the expand button, otherwise the collapse button; it does not
 					' press either.
-					If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+					If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 
 						_cfg.Fields.FilterPanelExpandButton.Highlight()
 
@@ -280,7 +280,7 @@ Namespace PurchaseOrder.List
 			App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 			' Focus moves to the first control of the content panel so it does not stay in the
 			' collapsed filter panel. The content panel must contain at least one control.
-			_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+			_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 
 		End Sub
 

@@ -2,6 +2,9 @@ Option Explicit On
 
 
 Imports RalnoRo.WinForms
+Imports RalnoRo.WinForms.Base
+Imports RalnoRo.WinForms.Settings
+Imports ZALRONOR.Common
 Imports ZALRONOR.Common.BCEnums
 Imports RalnoRo.WinForms.BaseControls
 
@@ -28,7 +31,7 @@ Public Class Configuration
 
   Friend ReadOnly Property Screen As Object
     Get
-      Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL)
+      Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
     End Get
   End Property
 
@@ -160,7 +163,7 @@ Public Class Configuration
 
         Case Fields.GridTab.Key
             If IsContentShowing = True Then
-                _businessLogic.RefreshGrids_GridTab()
+                _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
             End If
 
         Case Fields.ReportTab.Key
@@ -172,10 +175,10 @@ Public Class Configuration
       End Select
 
       'Restore scrollbars in FilterPanel
-      ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL).ResetScrollbars()
+      ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
       SelectInitialControl()
-      If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
+      If ZALRONOR.Common.Helpers.RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
 
       ' The filter panel collapses only when content is showing and auto-collapse is enabled. In
       ' every other case it is expanded.
@@ -241,12 +244,12 @@ Public Class Configuration
   Friend Sub SelectFirstFilter()
     ' The search starts at the collapse button and moves forward with wrap, so focus lands on the
     ' first tab stop after it in the expanded filter panel.
-    CType(ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+    CType(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
   End Sub
 
   Friend Sub SetContentPanelVisibility(isVisible As Boolean)
     With fields
-            Dim layoutPanel As RalnoRo.WinForms.Layout.Panels.LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+            Dim layoutPanel As RalnoRo.WinForms.Layout.Panels.LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 
             ' If the content panel is not in the dock, neither its visibility nor the collapse
             ' button permission changes.

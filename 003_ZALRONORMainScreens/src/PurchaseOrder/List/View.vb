@@ -64,7 +64,7 @@ Namespace PurchaseOrder.List
                 'The List of View Columns hold the fields that will potentially be visible to the user.
                 'To begin with, there is a single fixed column holding the Header Panel
                 'This column always exists thus it is also fixed.
-                .Item(0).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = Global.MAINFORMSV.ApplicationColor, .ForeColor = Global.MAINFORMSV.ForeColor, .Padding = New Windows.Forms.Padding(10, 10, 10, 10)})
+                .Item(0).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = Global.ZALRONOR.Main.MAINFORMSV.ApplicationColor, .ForeColor = Global.ZALRONOR.Main.MAINFORMSV.ForeColor, .Padding = New Windows.Forms.Padding(10, 10, 10, 10)})
 
 
                 'The figures are: Section > Column > Row.
@@ -106,7 +106,7 @@ Namespace PurchaseOrder.List
                 .Add(New RalnoRo.WinForms.Layout.Views.ViewSection)
 
                 'The 1st column houses the FILTER PANEL - Note 1 expandable row between fixed rows.
-                .Item(1).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .BackColor = Global.MAINFORMSV.ApplicationColor, .ForeColor = Global.MAINFORMSV.ForeColor, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 215, .Padding = New Windows.Forms.Padding(5, 0, 0, 10)})
+                .Item(1).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .BackColor = Global.ZALRONOR.Main.MAINFORMSV.ApplicationColor, .ForeColor = Global.ZALRONOR.Main.MAINFORMSV.ForeColor, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 215, .Padding = New Windows.Forms.Padding(5, 0, 0, 10)})
 
                 '1st fixed Row holds the FILTER label and the COLLAPSE button
                 .Item(1).ViewColumns(0).AddViewRow(New RalnoRo.WinForms.Layout.Views.ViewRow With {.Padding = New Windows.Forms.Padding(0, 0, 2, 0), .HeightSizeType = Windows.Forms.SizeType.Absolute, .Height = 41, .ViewCells = New List(Of RalnoRo.WinForms.Layout.Views.ViewCell) From _
@@ -128,7 +128,7 @@ Namespace PurchaseOrder.List
                     New RalnoRo.WinForms.Layout.Views.ViewCell With {.Control = [_cfg].Fields.FilterPanelFilterButton}}})
 
                 'The 1st column can be fixed or collapsed. Collapsing it adds a thinner column containing just an Expand button
-                .Item(1).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = Global.MAINFORMSV.ApplicationColor, .ForeColor = Global.MAINFORMSV.ForeColor, .Padding = New Windows.Forms.Padding(5, 0, 2, 10), .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 0})
+                .Item(1).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = Global.ZALRONOR.Main.MAINFORMSV.ApplicationColor, .ForeColor = Global.ZALRONOR.Main.MAINFORMSV.ForeColor, .Padding = New Windows.Forms.Padding(5, 0, 2, 10), .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 0})
                 'First row will house the Expand button
                 .Item(1).ViewColumns(1).AddViewRow(New RalnoRo.WinForms.Layout.Views.ViewRow With {.HeightSizeType = Windows.Forms.SizeType.Absolute, .Height = 41, .ViewCells = New List(Of RalnoRo.WinForms.Layout.Views.ViewCell) From _
                     {New RalnoRo.WinForms.Layout.Views.ViewCell With {.Control = [_cfg].Fields.FilterPanelExpandButton, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 30}, _

@@ -126,7 +126,7 @@ Namespace PurchaseOrderAnalysis.List
 						If row.Value(.Grid_Columns.PurchaseOrderLineID) Is Nothing Then Return
 
 						'--- open a screen to edit the row
-						App.MainForm.OpenScreen(GetType(PurchaseOrder.Details.Configuration), New PurchaseOrder.Details.SpawnParameters(CType(row.Value(.Grid_Columns.PurchaseOrderID), Int32?)), False)
+						App.MainForm.OpenScreen(GetType(PurchaseOrder.Details.Configuration), New PurchaseOrder.Details.SpawnParameters With {.PurchaseOrderID = CType(row.Value(Fields.Grid_Columns.PurchaseOrderID), Int32?)}, False)
 
 				End Select
 			End With

@@ -57,7 +57,7 @@ Namespace PurchaseOrderAnalysis.List
             ' high, and with 10 above and 10 below that makes 113, which fits inside the 118
             ' section.
             viewSections(0).AddViewColumn(New ViewColumn() With {
-                    .Id = Constants.View.HEADER_PANEL,
+                    .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                     .BackColor = MAINFORMSV.ApplicationColor,
                     .ForeColor = MAINFORMSV.ForeColor,
                     .Padding = New Padding(10, 10, 10, 10)
@@ -125,7 +125,7 @@ Namespace PurchaseOrderAnalysis.List
                 ' The expanded filter column has a fixed width of 215. The filter fields, buttons
                 ' and validation label below all have to fit in that width.
                 .AddViewColumn(New ViewColumn() With {
-                                   .Id = Constants.View.EXPANDED_FILTER_PANEL,
+                                   .Id = RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL,
                                    .BackColor = MAINFORMSV.ApplicationColor,
                                    .ForeColor = MAINFORMSV.ForeColor,
                                    .WidthSizeType = SizeType.Absolute,
@@ -161,7 +161,7 @@ Namespace PurchaseOrderAnalysis.List
                 ' heights. It holds the whole field list built by GetFilterPanel, which is built
                 ' anew on each CreateScreen call.
                 .AddViewRow(New ViewRow() With {
-                                            .Id = Constants.View.FILTER_PANEL,
+                                            .Id = RalnoRo.WinForms.Constants.View.FILTER_PANEL,
                                             .ViewCells = New List(Of ViewCell) From {
                                                 New ViewCell With {
                                                     .Control = GetFilterPanel
@@ -212,7 +212,7 @@ Namespace PurchaseOrderAnalysis.List
                 ' The collapsed column starts at width 0, so the screen opens with only the
                 ' expanded filter visible.
                 .AddViewColumn(New ViewColumn() With {
-                                   .Id = Constants.View.COLLAPSED_FILTER_PANEL,
+                                   .Id = RalnoRo.WinForms.Constants.View.COLLAPSED_FILTER_PANEL,
                                    .BackColor = MAINFORMSV.ApplicationColor,
                                    .ForeColor = MAINFORMSV.ForeColor,
                                    .Padding = New Padding(5, 0, 2, 10),
@@ -263,7 +263,7 @@ Namespace PurchaseOrderAnalysis.List
                 ' The content column has no width set, unlike the two filter columns, which both
                 ' have absolute widths.
                 .AddViewColumn(New ViewColumn() With {
-                                   .Id = Constants.View.CONTENT_PANEL
+                                   .Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL
                                }
                               )
 
@@ -293,7 +293,7 @@ Namespace PurchaseOrderAnalysis.List
             ' EXPANDED_FILTER_PANEL, COLLAPSED_FILTER_PANEL, CONTENT_PANEL and FILTER_PANEL are
             ' the ids of the parts inside it.
             Return New LayoutPanel(viewSections) With {
-                       .Id = Constants.View.SCREEN_PANEL
+                       .Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL
                    }
         End Function
 

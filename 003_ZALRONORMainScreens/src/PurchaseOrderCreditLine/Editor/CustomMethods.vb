@@ -30,7 +30,7 @@ Namespace PurchaseOrderCreditLine.Editor
             ' Unit price is derived only when quantity is above zero, which avoids dividing by
             ' zero, and is rounded to four decimals, so a line total of 10 over quantity 3 gives
             ' 3.3333.
-            flds.CreditItemPriceTextBox.Value = Math.Round(flds.CreditLinePriceTextBox.Value / flds.CreditItemQtyTextBox.Value, 4)
+            flds.CreditItemPriceTextBox.Value = Math.Round(CDec(flds.CreditLinePriceTextBox.Value / flds.CreditItemQtyTextBox.Value), 4)
           Else
             flds.CreditItemPriceTextBox.Value = Nothing
           End If
@@ -45,7 +45,7 @@ Namespace PurchaseOrderCreditLine.Editor
       ElseIf sender Is flds.CreditLinePriceTextBox Then
         'Adjust price
         If flds.CreditLinePriceTextBox.Value IsNot Nothing AndAlso flds.CreditItemQtyTextBox.Value IsNot Nothing AndAlso flds.CreditItemQtyTextBox.Value > 0 Then
-          flds.CreditItemPriceTextBox.Value = Math.Round(flds.CreditLinePriceTextBox.Value / flds.CreditItemQtyTextBox.Value, 4)
+          flds.CreditItemPriceTextBox.Value = Math.Round(CDec(flds.CreditLinePriceTextBox.Value / flds.CreditItemQtyTextBox.Value), 4)
         Else
           flds.CreditItemPriceTextBox.Value = Nothing
         End If

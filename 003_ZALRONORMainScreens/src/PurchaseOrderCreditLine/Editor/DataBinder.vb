@@ -1,3 +1,4 @@
+Imports Security = RalnoRo.WinForms.Security
 Imports ZALRONOR.Common
 Imports ZALRONOR.Common.Structures
 Imports ZALRONOR.Common.DAL
@@ -126,7 +127,7 @@ Namespace PurchaseOrderCreditLine.Editor
                 ' the change handler is called directly.
                 If (.PurchaseOrderCreditLineID Is Nothing) AndAlso (.CreditTypeIDComboBox.SelectedValue IsNot Nothing) Then
                     _cfg.CustomMethodResult = _cfg.CustomMethods.CreditTypeIDComboBox_SelectedValueChanged(.CreditTypeIDComboBox, Nothing)
-                    If (_cfg.CustomMethodResult.HasUserErrorMessage) Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserErrorMessage)
+                    If (_cfg.CustomMethodResult.HasUserErrorMessage) Then RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserErrorMessage)
                 End If
 
 
@@ -166,7 +167,7 @@ Namespace PurchaseOrderCreditLine.Editor
                 ' line price.
                 If (.PurchaseOrderCreditLineID Is Nothing) AndAlso (.CreditItemPriceTextBox.Value IsNot Nothing) Then
                     _cfg.CustomMethodResult = _cfg.CustomMethods.CalcPrice(.CreditItemPriceTextBox, Nothing)
-                    If (_cfg.CustomMethodResult.HasUserErrorMessage) Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserErrorMessage)
+                    If (_cfg.CustomMethodResult.HasUserErrorMessage) Then RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserErrorMessage)
                 End If
 
                 If (.PurchaseOrderCreditLineID IsNot Nothing) Then .CreditItemQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.PurchaseOrderCreditLine.Fields.CREDITITEMQTY)
@@ -174,7 +175,7 @@ Namespace PurchaseOrderCreditLine.Editor
                     .CreditItemQtyTextBox.Value = RENNONOR.DataLayer.PurchaseOrderLine.Get(.PurchaseOrderLineID).GetSingleValue(Of Decimal?)(Silos.PurchaseOrderLine.Fields.ITEMQTY)
                 If (.PurchaseOrderCreditLineID Is Nothing) AndAlso (.CreditItemQtyTextBox.Value IsNot Nothing) Then
                     _cfg.CustomMethodResult = _cfg.CustomMethods.CalcPrice(.CreditItemQtyTextBox, Nothing)
-                    If (_cfg.CustomMethodResult.HasUserErrorMessage) Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserErrorMessage)
+                    If (_cfg.CustomMethodResult.HasUserErrorMessage) Then RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserErrorMessage)
                 End If
 
                 If (.PurchaseOrderCreditLineID IsNot Nothing) Then .CreditLinePriceTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.PurchaseOrderCreditLine.Fields.CREDITLINEPRICE)
@@ -182,7 +183,7 @@ Namespace PurchaseOrderCreditLine.Editor
                     .CreditLinePriceTextBox.Value = RENNONOR.DataLayer.PurchaseOrderLine.Get(.PurchaseOrderLineID).GetSingleValue(Of Decimal?)(Silos.PurchaseOrderLine.Fields.LINEPRICE)
                 If (.PurchaseOrderCreditLineID Is Nothing) AndAlso (.CreditLinePriceTextBox.Value IsNot Nothing) Then
                     _cfg.CustomMethodResult = _cfg.CustomMethods.CalcPrice(.CreditLinePriceTextBox, Nothing)
-                    If (_cfg.CustomMethodResult.HasUserErrorMessage) Then Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserErrorMessage)
+                    If (_cfg.CustomMethodResult.HasUserErrorMessage) Then RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(_cfg.CustomMethodResult.UserErrorMessage)
                 End If
 
                 If (.PurchaseOrderCreditLineID IsNot Nothing) Then .OrderLineSummaryTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.PurchaseOrderCreditLine.Fields.ORDERLINESUMMARY)
@@ -275,7 +276,7 @@ Namespace PurchaseOrderCreditLine.Editor
                 If (.CreditLinePriceTextBox.Value IsNot Nothing) AndAlso (.CreditLinePriceTextBox.Value > .CreditLinePriceTextBox.MaxValue) Then errors.Add(String.Format("* Line Credit is greater than the maximum value ({0})", .CreditLinePriceTextBox.MaxValue))
 
                 If errors.Count > 0 Then
-                    Helpers.MessageBoxHelper.ShowOK(String.Join(vbNewLine, errors))
+                    RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(String.Join(vbNewLine, errors))
                 End If
 
                 Return (errors.Count = 0)
@@ -311,7 +312,7 @@ Namespace PurchaseOrderCreditLine.Editor
                     ' Validation failures are shown but not logged; other failures are both logged
                     ' and shown.
                     If (p.IsNotValidation) Then MainForm.LogScreenProcResultError(p)
-                    Helpers.MessageBoxHelper.ShowOK(p.UserErrorMessage)
+                    RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(p.UserErrorMessage)
                 End If
 
                 ' The row version flag is copied on success and on failure alike.
@@ -334,7 +335,7 @@ Namespace PurchaseOrderCreditLine.Editor
 
                 If (p.Success) Then Return True
                 If (p.IsNotValidation) Then MainForm.LogScreenProcResultError(p)
-                Helpers.MessageBoxHelper.ShowOK(p.UserErrorMessage)
+                RalnoRo.WinForms.Helpers.MessageBoxHelper.ShowOK(p.UserErrorMessage)
 
                 Return False
 

@@ -82,7 +82,7 @@ Public Class BusinessLogic
                                     .DataLayer _
                                     .PurchaseOrder _
                                     .Get(.PurchaseOrderID) _
-                                    .GetSingleValue(Of Boolean)(PurchaseOrder.Fields.ISCANCELLED)
+                                    .GetSingleValue(Of Boolean)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.ISCANCELLED)
                 Else
                     .IsCancelled = False
                 End If
@@ -92,7 +92,7 @@ Public Class BusinessLogic
                                     .DataLayer _
                                     .PurchaseOrder _
                                     .Get(.PurchaseOrderID) _
-                                    .GetSingleValue(Of Boolean)(PurchaseOrder.Fields.ISCONFIRMED)
+                                    .GetSingleValue(Of Boolean)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.ISCONFIRMED)
                 Else
                     .IsConfirmed = False
                 End If
@@ -102,7 +102,7 @@ Public Class BusinessLogic
                                     .DataLayer _
                                     .PurchaseOrder _
                                     .Get(.PurchaseOrderID) _
-                                    .GetSingleValue(Of Boolean)(PurchaseOrder.Fields.ISPENDING)
+                                    .GetSingleValue(Of Boolean)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.ISPENDING)
                 Else
                     .IsPending = False
                 End If
@@ -314,8 +314,8 @@ Public Class BusinessLogic
                     ' lines, suppression is still on.
                     WFSV.IsSuppressEvents = True
                     .ProductOptionIDComboBox.Initialize(SCREENDATA.ProductOptionIDComboBox_CACHEITEM.Data, _
-                                                                     ProductOption.Fields.PRODUCTOPTIONID, _
-                                                                     ProductOption.Fields.PRODUCTOPTIONNAME)
+                                                                     ZALRONOR.Common.DAL.Silos.ProductOption.Fields.PRODUCTOPTIONID, _
+                                                                     ZALRONOR.Common.DAL.Silos.ProductOption.Fields.PRODUCTOPTIONNAME)
                     WFSV.IsSuppressEvents = False
                 Else
                     .ProductOptionIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Disabled

@@ -180,7 +180,7 @@ Public Class Configuration
             End If
 
             IsContentShowing = True
-            _businessLogic.Main_RefreshControlPermissions()
+            _businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
             _businessLogic.RefreshState()
             SelectInitialControl()
 

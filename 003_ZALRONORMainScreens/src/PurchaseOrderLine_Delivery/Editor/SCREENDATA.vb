@@ -31,7 +31,7 @@ Module SCREENDATA
             ' validity.
             If Not DeliveryStockLocationIDComboBox_CACHEITEM Is Nothing Then
 
-                If Not StockLocation.CacheExists(DeliveryStockLocationIDComboBox_CACHEITEM.CacheItemID) Or DeliveryStockLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+                If Not ZALRONOR.Common.Helpers.RENNONOR.DataLayer.StockLocation.CacheExists(DeliveryStockLocationIDComboBox_CACHEITEM.CacheItemID) Or DeliveryStockLocationIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
 
                     DeliveryStockLocationIDComboBox_CACHEITEM = Nothing
 

@@ -81,11 +81,11 @@ Namespace PurchaseOrder_Delivery.Editor
 				End If
 
 				' Each read is guarded because CacheItem is Nothing when there is no ID.
-				If .PurchaseOrderID.HasValue Then .DeliveryLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrder.Fields.DELIVERYLOCATIONID)
-				If .PurchaseOrderID.HasValue Then .PurchaseOrderNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrder.Fields.PURCHASEORDERNO)
-				If .PurchaseOrderID.HasValue Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(PurchaseOrder.Fields.SUPPLIERID)
-				If .PurchaseOrderID.HasValue Then .PurchaseOrderNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(PurchaseOrder.Fields.PURCHASEORDERNOTEXT)
-				If .PurchaseOrderID.HasValue Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(PurchaseOrder.Fields.SUPPLIERNAME)
+				If .PurchaseOrderID.HasValue Then .DeliveryLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.DELIVERYLOCATIONID)
+				If .PurchaseOrderID.HasValue Then .PurchaseOrderNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.PURCHASEORDERNO)
+				If .PurchaseOrderID.HasValue Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.SUPPLIERID)
+				If .PurchaseOrderID.HasValue Then .PurchaseOrderNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.PURCHASEORDERNOTEXT)
+				If .PurchaseOrderID.HasValue Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.SUPPLIERNAME)
 
 				WFSV.IsSuppressEvents = False
 				' Freshly loaded values count as unchanged.

@@ -45,7 +45,7 @@ Public Class Configuration
 
     Friend ReadOnly Property Screen() As Object
         Get
-            Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL)
+            Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
         End Get
     End Property
 
@@ -124,12 +124,12 @@ Public Class Configuration
         WinForms.Settings.WFSV.IsSuppressEvents = True
 
         'Clear supplier combo cache item so that Supplier combo does not call the database again on the initial filter binding.
-        Structures.FILTER_PANEL_DATA.SupplierID_CACHEITEM = Nothing
+        FILTER_PANEL_DATA.SupplierID_CACHEITEM = Nothing
 
         ' Dropping the grid caches means the next grid refresh cannot reuse rows from an earlier
         ' showing.
-        Structures.Grid_DATA.CacheItem = Nothing
-        Structures.Grid_DATA.ChildCacheItem = Nothing
+        Grid_DATA.CacheItem = Nothing
+        Grid_DATA.ChildCacheItem = Nothing
 
         Fields.Grid.Clear()
 
@@ -148,7 +148,7 @@ Public Class Configuration
             Fields.Tabs.SuspendDrawing()
 
             'Screen will be re-initialised if isDirty
-            If Not IsInitialised OrElse _dataBinder.IsDirty OrElse Not Structures.FILTER_PANEL_DATA.IsValid(Fields) Then
+            If Not IsInitialised OrElse _dataBinder.IsDirty OrElse Not FILTER_PANEL_DATA.IsValid(Fields) Then
                 _dataBinder.RefreshMainFilters()
             End If
 
@@ -177,7 +177,7 @@ Public Class Configuration
                     End If
             End Select
 
-            ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL).ResetScrollbars()
+            ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
             SelectInitialControl()
 
@@ -243,14 +243,14 @@ Public Class Configuration
     Friend Sub SelectFirstFilter()
         ' The search starts just after the collapse button, so the first tab-stop control
         ' following it in the expanded filter panel gets focus.
-        CType(ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL), Windows.Forms.Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
+        CType(ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Windows.Forms.Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
     End Sub
 
     Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
         With Fields
             Dim _LayoutPanel As WinForms.Layout.Panels.LayoutPanel
 
-            _LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+            _LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             ' If the content panel is not docked, the method returns early and the collapse button
             ' permission is left unchanged.
             If _LayoutPanel Is Nothing Then Exit Sub

@@ -15,7 +15,7 @@ Namespace PurchaseOrder_Delivery.List
                 If SupplierID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If Not DataLayer.Supplier_SimpleList.CacheExists(cacheItemID:=SupplierID_CACHEITEM.CacheItemID) Or SupplierID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
+                    If Not DataLayer.Supplier_SimpleList.CacheExists(SupplierID_CACHEITEM.CacheItemID) Or SupplierID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                         ' Cleared so later calls fail straight away until the supplier list is
                         ' cached again.
                         SupplierID_CACHEITEM = Nothing

@@ -198,7 +198,7 @@ Namespace Quote.Details
         Public Sub KeyDown(ByVal e As KeyEventArgs)
             With _cfg
                 If e.KeyCode = Keys.F7 Then
-                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl)
+                    _cfg.SelectNextControl(_cfg.Screen.ActiveControl, False)
                 ElseIf e.KeyCode = Keys.F8 Then
                     _cfg.SelectNextControl(_cfg.Screen.ActiveControl, True)
                 ElseIf e.KeyCode = Keys.F12 Then

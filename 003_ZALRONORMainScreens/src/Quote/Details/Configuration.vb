@@ -311,18 +311,18 @@ Public Class Configuration
 
 			' Only the selected tab's grids, report and permissions are refreshed here.
 			Select Case Fields.Tabs.SelectedTab
-				Case TabName.Main
+				Case TAB_MAIN
 					_businessLogic.Main_RefreshControlPermissions(UserInteractionType.Refresh, Nothing)
 
-				Case TabName.QuoteItem
+				Case TAB_QUOTEITEM
 					If IsContentShowing Then _businessLogic.RefreshGrids_QuoteItemTab(Nothing, Nothing)
 					_businessLogic.QuoteItem_RefreshControlPermissions(UserInteractionType.Refresh, Nothing)
 
-				Case TabName.QuoteOption
+				Case TAB_QUOTEOPTION
 					If IsContentShowing Then _businessLogic.RefreshGrids_QuoteOptionTab(Nothing, Nothing)
 					_businessLogic.QuoteOption_RefreshControlPermissions(UserInteractionType.Refresh, Nothing)
 
-				Case TabName.Quotation
+				Case TAB_QUOTATION
 					If IsContentShowing Then
 						_dataBinder.QuotationTab_BindReport()
 						_view.DisplayQuotationReportPanel()

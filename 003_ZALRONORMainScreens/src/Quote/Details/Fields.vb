@@ -343,7 +343,7 @@ Namespace Quote.Details
 
             QuoteItemGrid_Columns.QuoteID = New GridColumn(QuoteItem.Fields.QUOTEID, ColumnType.numeric)
             QuoteItemGrid_Columns.QuoteItemID = New GridColumn(QuoteItem.Fields.QUOTEITEMID, ColumnType.numeric)
-            QuoteItemGrid_Columns.ItemTypeID = New GridColumn(QuoteItem.Fields.ITEMTYPEID, ColumnType.combo, "Item Type", , , PermissionType.Update, False, False, False, True, , , , "Quotes", , , , , ContentAlignment.MiddleLeft, ItemType.Fields.ITEMTYPEID, ItemType.Fields.ITEMTYPENAME)
+            QuoteItemGrid_Columns.ItemTypeID = New GridColumn(QuoteItem.Fields.ITEMTYPEID, ColumnType.combo, "Item Type", , , PermissionType.Update, False, False, False, True, , , , "Quotes", , , , , ContentAlignment.MiddleLeft, ZALRONOR.Common.DAL.Silos.ItemType.Fields.ITEMTYPEID, ZALRONOR.Common.DAL.Silos.ItemType.Fields.ITEMTYPENAME)
             QuoteItemGrid_Columns.Notes = New GridColumn(QuoteItem.Fields.NOTES, ColumnType.text, "Notes", , , PermissionType.Update, False, , , , 250, , , "Quotes", , , , , ContentAlignment.MiddleLeft)
             ' This delete column's name carries the grid prefix, unlike the shared COLUMN_ names,
             ' so it differs from the option grid's delete column.

@@ -57,7 +57,7 @@ Namespace Quote.Details
 
             ' Header
             sections(0).AddViewColumn(New ViewColumn With {
-                .Id = Constants.View.HEADER_PANEL,
+                .Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL,
                 .BackColor = MAINFORMSV.ApplicationColor,
                 .ForeColor = MAINFORMSV.ForeColor,
                 .Padding = New Windows.Forms.Padding(10, 10, 10, 10)
@@ -164,7 +164,7 @@ Namespace Quote.Details
             sections.Add(New ViewSection)
             ' The content section has no height set, unlike the 118 px header. It holds a single
             ' row with one cell, and that cell is the tab dock.
-            sections(1).AddViewColumn(New ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+            sections(1).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 
             ' -- Tab items
             _cfg.Fields.Tabs.AddTabToTabDock("Main", GetMainPanel)
@@ -182,7 +182,7 @@ Namespace Quote.Details
 
             ' The whole screen is returned as one LayoutPanel: header section first, then content
             ' section.
-            Return New LayoutPanel(sections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
         End Function
 
         ' TabDock Panels
@@ -790,7 +790,7 @@ Namespace Quote.Details
             })
             ' With AutoScroll on, a panel smaller than 1150 × 447 px is meant to scroll rather
             ' than squeeze its fixed-width cells.
-            Return New Panels.Panel(sections) With {.AutoScrollMinSize = New Drawing.Size(1150, 447), .AutoScroll = True}
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(sections) With {.AutoScrollMinSize = New Drawing.Size(1150, 447), .AutoScroll = True}
         End Function
 
 
@@ -870,7 +870,7 @@ Namespace Quote.Details
             })
 
             ' Uses the same 1150 × 447 scroll minimum as the main tab.
-            Return New Panels.Panel(sections) With {.AutoScrollMinSize = New Drawing.Size(1150, 447), .AutoScroll = True}
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(sections) With {.AutoScrollMinSize = New Drawing.Size(1150, 447), .AutoScroll = True}
         End Function
 
         ''' <summary>
@@ -927,7 +927,7 @@ Namespace Quote.Details
             })
             ' The minimum height is 240 rather than 447, because this tab has just the grid and
             ' the footer, so it can shrink further before scrolling.
-            Return New Panels.Panel(sections) With {.AutoScrollMinSize = New Drawing.Size(1150, 240), .AutoScroll = True}
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(sections) With {.AutoScrollMinSize = New Drawing.Size(1150, 240), .AutoScroll = True}
         End Function
 
 
@@ -942,7 +942,7 @@ Namespace Quote.Details
                 New ViewRow With {.ViewCells = New List(Of ViewCell) From {
                                       New ViewCell With {.Report = _cfg.Fields.Quotation_TabReport}
                                      }})
-            Return New Panels.Panel(sections)
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(sections)
         End Function
 
 

@@ -83,7 +83,7 @@ Public Class BusinessLogic
       If e.KeyCode = Keys.F4 Then
         ' A zero-width expanded filter column means the filter panel is collapsed. F4 therefore
         ' highlights the expand button when collapsed and the collapse button otherwise.
-        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
+        If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
           _cfg.Fields.FilterPanelExpandButton.Highlight()
         Else
           _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -291,7 +291,7 @@ Public Class BusinessLogic
     'In Screen design mode, the first control in execution order of the Command Panel has focus
     'In other modes, the first control in execution order of the ContentPanel/Workspace Panel should
     'have focus.
-    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
+    _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
   End Sub
 
   ''' <summary>

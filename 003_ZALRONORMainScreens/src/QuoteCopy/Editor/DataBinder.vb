@@ -90,7 +90,7 @@ Namespace QuoteCopy.Editor
                 ' CacheItem is Nothing and the box stays unselected.
                 If fields.QuoteID IsNot Nothing Then fields.ClientIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Quote_Editor.Fields.CLIENTID)
                 'Initialise QuoteByUIDComboBox with all data rows.
-                SCREENDATA.QuoteByUIDComboBox_CACHEITEM = RENNONOR.DataLayer.DBUser_List.Get(Nothing, HideCurrentUser:=True, HideSystemUsers:=True, LinkedEmployeeID:=Nothing, ShowAllUsers:=False, HideDeletedRows:=False)
+                SCREENDATA.QuoteByUIDComboBox_CACHEITEM = RENNONOR.DataLayer.DBUser_List.Get(Nothing, True, True, Nothing, False, False)
         If Not SCREENDATA.QuoteByUIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.QuoteByUIDComboBox_CACHEITEM)
         fields.QuoteByUIDComboBox.Initialize(SCREENDATA.QuoteByUIDComboBox_CACHEITEM.Data, DBUser_List.Fields.DBUSERID, DBUser_List.Fields.DISPLAYNAME)
                 If fields.QuoteID IsNot Nothing Then fields.QuoteByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Quote_Editor.Fields.QUOTEBYUID)
@@ -103,7 +103,7 @@ Namespace QuoteCopy.Editor
                         If fields.ClientIDComboBox.SelectedValue IsNot Nothing Then
                             fields.ClientContactIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
                             'Initialise ClientContactIDComboBox with cfg specific data rows as based on the assigned database filter parameters.
-                            SCREENDATA.ClientContactIDComboBox_CACHEITEM = RENNONOR.DataLayer.Contact_SimpleList.Get(clientID:=fields.ClientIDComboBox.SelectedValue, parentID:=Nothing, isInsertMode:=Not fields.QuoteID IsNot Nothing)
+                            SCREENDATA.ClientContactIDComboBox_CACHEITEM = RENNONOR.DataLayer.Contact_SimpleList.Get(fields.ClientIDComboBox.SelectedValue, Nothing, Not fields.QuoteID IsNot Nothing)
                             If Not SCREENDATA.ClientContactIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ClientContactIDComboBox_CACHEITEM)
                             fields.ClientContactIDComboBox.Initialize(SCREENDATA.ClientContactIDComboBox_CACHEITEM.Data, Contact_SimpleList.Fields.CONTACTID, Contact_SimpleList.Fields.CONTACTSHORTNAME)
                         Else
@@ -159,7 +159,7 @@ Namespace QuoteCopy.Editor
       Else
         ' Only failures that are not validation failures are logged. The user sees the message
         ' either way.
-        If spResult.IsNotValidation Then LogScreenProcResultError(spResult)
+        If spResult.IsNotValidation Then MainForm.LogScreenProcResultError(spResult)
         MessageBoxHelper.ShowOK(spResult.UserErrorMessage)
       End If
       ' Copied on both success and failure.

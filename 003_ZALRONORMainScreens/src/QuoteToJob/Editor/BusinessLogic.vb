@@ -263,7 +263,7 @@ End Sub
 			Dim isSuccess As Boolean = True
 
 			' A failed status change blocks the save.
-			result = Quote_SetStatus.Execute(.QuoteID, 3)
+			result = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Quote_SetStatus.Execute(.QuoteID, 3)
 			If Not result.Success Then
 				isSuccess = False
 				' Only non-validation failures are logged. Every failure shows its user message.

@@ -244,7 +244,7 @@ Public Class BusinessLogic
                     _cfg.DialogForm.DialogResult = DialogResult.OK
                 ElseIf Not _cfg.IsResetOnSave
 
-                    _cfg.Initialise (False)
+                    _cfg.Initialise(_cfg.SpawnParameters)
                     ' The saved QuoteID goes into SpawnParameters after Initialise(False) and
                     ' before Refresh, so the reloaded screen shows the same quote.
                     _cfg.SpawnParameters.QuoteID = .QuoteID
@@ -260,7 +260,7 @@ Public Class BusinessLogic
             ' The full reset runs only after Main_PostSave, which still needs .QuoteID from the
             ' saved record.
             If (validationPassed) AndAlso (inputPassed) AndAlso (_cfg.IsResetOnSave)
-                _cfg.Initialise()
+                _cfg.Initialise(_cfg.SpawnParameters)
                 _cfg.Refresh()
             End If
 

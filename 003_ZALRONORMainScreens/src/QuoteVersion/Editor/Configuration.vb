@@ -140,7 +140,7 @@ Namespace QuoteVersion.Editor
 
 				IsContentShowing = True
 
-				_businessLogic.Main_RefreshControlPermissions()
+				_businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 				_businessLogic.RefreshState()
 
 				SelectInitialControl()

@@ -187,7 +187,7 @@ Public Class Configuration
 
 			IsContentShowing = True
 
-			_businessLogic.Main_RefreshControlPermissions()
+			_businessLogic.Main_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 			' The subtitle shows the current server name and is set after any reload.
 			Fields.HeaderPanelSubTitleLabel.Caption = DataBinder.GetScreenSubTitle()
 			_businessLogic.RefreshState()

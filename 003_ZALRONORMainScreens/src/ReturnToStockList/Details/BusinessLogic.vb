@@ -93,7 +93,7 @@ Namespace ReturnToStockList.Details
                 ElseIf e.KeyCode = Keys.F4 Then
                     ' A filter-panel column width of zero means the panel is collapsed, so F4
                     ' highlights whichever button would toggle it.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -307,7 +307,7 @@ Namespace ReturnToStockList.Details
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' After collapsing, focus moves to the first control of the content panel so keyboard
             ' input stays on the screen.
-            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), System.Windows.Forms.TableLayoutPanel).Controls.Item(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), System.Windows.Forms.TableLayoutPanel).Controls.Item(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As System.Object, e As System.EventArgs)

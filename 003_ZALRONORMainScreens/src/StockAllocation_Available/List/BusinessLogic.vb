@@ -38,7 +38,7 @@ Namespace StockAllocation_Available.List
                Case e.KeyCode = Keys.F4
                   ' A zero-width expanded filter column means the panel is collapsed, so F4
                   ' highlights Expand; otherwise it highlights Collapse.
-                  If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                  If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                      _cfg.Fields.FilterPanelExpandButton.Highlight()
                   Else
                      _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -173,7 +173,7 @@ Namespace StockAllocation_Available.List
       Public Sub CollapseFilterButton_Click(ByVal sender As Object, ByVal e As EventArgs)
          App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
          ' trigger events
-         _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
+         _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), TableLayoutPanel).Controls(0), True)
 
       End Sub
 

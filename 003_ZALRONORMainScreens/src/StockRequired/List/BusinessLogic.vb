@@ -64,7 +64,7 @@ Public Class BusinessLogic
 			If e.KeyCode = Keys.F4 Then
 				' A layout column width of 0 means the filter panel is collapsed, so F4 points the
 				' user to whichever button is currently usable.
-				If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+				If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
 					_cfg.Fields.FilterPanelExpandButton.Highlight()
 				Else
 					_cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -185,7 +185,7 @@ Public Class BusinessLogic
 		App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 		' After collapsing, move focus to the first control in the content panel so the keyboard
 		' is not left on a hidden filter.
-		_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
+		_cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), True)
 	End Sub
 	
 	Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

@@ -31,7 +31,7 @@ Namespace StockRequired.List
             aListOfSections.Add(New Views.ViewSection With {.HeightSizeType = SizeType.Absolute, .Height = 118})
             ' The header section is 118 high: its rows total 32 + 32 + 29 = 93, plus 10 top and 10
             ' bottom padding makes 113.
-            aListOfSections(0).AddViewColumn(New Views.ViewColumn With {.Id = Constants.View.HEADER_PANEL, _
+            aListOfSections(0).AddViewColumn(New Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, _
                                                                                     .BackColor = MAINFORMSV.ApplicationColor, _
                                                                                     .ForeColor = MAINFORMSV.ForeColor, _
                                                                                     .Padding = New Padding(10, 10, 10, 10)
@@ -59,7 +59,7 @@ Namespace StockRequired.List
             aListOfSections.Add(New Views.ViewSection)
 
             'Filter Panel
-            aListOfSections(1).AddViewColumn(New Views.ViewColumn With {.Id = Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)})
+            aListOfSections(1).AddViewColumn(New Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .WidthSizeType = SizeType.Absolute, .Width = 215, .Padding = New Padding(5, 0, 0, 10)})
 
             '------Expanded Filter Panel Header Row
             aListOfSections(1).ViewColumns(0).AddViewRow(New Views.ViewRow With {.Padding = New Padding(0, 0, 2, 0), .HeightSizeType = SizeType.Absolute, .Height = 41, .ViewCells =
@@ -68,7 +68,7 @@ Namespace StockRequired.List
                                                                             New Views.ViewCell With {.Control = _cfg.Fields.FilterPanelCollapseButton, .WidthSizeType = SizeType.Absolute, .Width = 30}}})
 
             '------Expanded Filter Panel Filter Row
-            aListOfSections(1).ViewColumns(0).AddViewRow(New Views.ViewRow With {.Id = Constants.View.FILTER_PANEL, .ViewCells = New List(Of Views.ViewCell) From {
+            aListOfSections(1).ViewColumns(0).AddViewRow(New Views.ViewRow With {.Id = RalnoRo.WinForms.Constants.View.FILTER_PANEL, .ViewCells = New List(Of Views.ViewCell) From {
                                                                             New Views.ViewCell With {.Control = GetFilterPanel()}}})
 
             '------Expanded Filter Panel Validation Row 
@@ -84,7 +84,7 @@ Namespace StockRequired.List
                                                                              New Views.ViewCell With {.Control = _cfg.Fields.FilterPanelFilterButton}}})
 
             '----Collapsed Filter Panel
-            aListOfSections(1).AddViewColumn(New Views.ViewColumn With {.Id = Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = SizeType.Absolute, .Width = 0})
+            aListOfSections(1).AddViewColumn(New Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.COLLAPSED_FILTER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(5, 0, 2, 10), .WidthSizeType = SizeType.Absolute, .Width = 0})
 
             '------Collapsed Filter Panel Expand Button Row
             aListOfSections(1).ViewColumns(1).AddViewRow(New Views.ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 41, .ViewCells =
@@ -96,7 +96,7 @@ Namespace StockRequired.List
                                                                             New Views.ViewCell With {.Control = _cfg.Fields.FilterPanelCollapsedFilterLabel, .WidthSizeType = SizeType.Absolute, .Width = 36}}})
 
             'Content Panel
-            aListOfSections(1).AddViewColumn(New Views.ViewColumn With {.Id = Constants.View.CONTENT_PANEL})
+            aListOfSections(1).AddViewColumn(New Views.ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
             ' The name "Grid" must match the one Initialise selects.
             _cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel())
             ' Index 2 is the content column. Index 0 is the expanded filter column (215 wide) and
@@ -107,7 +107,7 @@ Namespace StockRequired.List
 
 
             'Screen
-            Return New Panels.LayoutPanel(aListOfSections) With {.Id = Constants.View.SCREEN_PANEL}
+            Return New Panels.LayoutPanel(aListOfSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
         End Function
         ''' <summary>
         ''' Puts the grid in a scrolling panel, so a narrow window scrolls instead of squeezing the

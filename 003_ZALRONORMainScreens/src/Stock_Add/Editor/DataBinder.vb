@@ -71,8 +71,8 @@ Namespace Stock_Add.Editor
                 SCREENDATA.ProductTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ProductType.Get(Not .CurrentStockID.HasValue, False)
                 If Not SCREENDATA.ProductTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ProductTypeIDComboBox_CACHEITEM, False)
                 .ProductTypeIDComboBox.Initialize(SCREENDATA.ProductTypeIDComboBox_CACHEITEM.Data, _
-            ProductType.Fields.ProductTypeID, _
-            ProductType.Fields.ProductTypeName)
+            ZALRONOR.Common.DAL.Silos.ProductType.Fields.ProductTypeID, _
+            ZALRONOR.Common.DAL.Silos.ProductType.Fields.ProductTypeName)
 
                 'Select an entry in this combo, if relevant field has value and either IsAddMode Or  Dynamic Combo depends on a primary source combo 
                 If .CurrentStockID IsNot Nothing Then _
@@ -82,8 +82,8 @@ Namespace Stock_Add.Editor
                 SCREENDATA.StockLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(Not .CurrentStockID.HasValue, Nothing)
                 If Not SCREENDATA.StockLocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.StockLocationIDComboBox_CACHEITEM, False)
                 .StockLocationIDComboBox.Initialize(SCREENDATA.StockLocationIDComboBox_CACHEITEM.Data, _
-            StockLocation.Fields.StockLocationID, _
-            StockLocation.Fields.StockLocationName)
+            ZALRONOR.Common.DAL.Silos.StockLocation.Fields.StockLocationID, _
+            ZALRONOR.Common.DAL.Silos.StockLocation.Fields.StockLocationName)
 
                 'Select an entry in this combo, if relevant field has value and either IsAddMode Or  Dynamic Combo depends on a primary source combo 
                 If .CurrentStockID IsNot Nothing Then _

@@ -16,7 +16,7 @@ Module SCREENDATA
         End If
 
         ' persisted object 
-        If Not Helpers.RENNONOR.DataLayer.Movement_CurrentStock.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= DateTime.Now Then
+        If Not ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Movement_CurrentStock.CacheExists(CacheItem.CacheItemID) OrElse CacheItem.ExpiryDateTime <= DateTime.Now Then
             CacheItem = Nothing
             Return False
         End If

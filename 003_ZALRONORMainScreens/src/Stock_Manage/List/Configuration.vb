@@ -30,7 +30,7 @@ Namespace Stock_Manage.List
 
         Friend ReadOnly Property Screen() As Object
             Get
-                Return ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL)
+                Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
 
@@ -189,7 +189,7 @@ Namespace Stock_Manage.List
                         End If
                 End Select
 
-                ScreenWindow.ScreenPanel.FindPanelById(Constants.View.FILTER_PANEL).ResetScrollbars()
+                ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 Me.SelectInitialControl()
 
@@ -259,14 +259,14 @@ Namespace Stock_Manage.List
         Friend Sub SelectFirstFilter()
             ' The search starts at the collapse button so that focus lands on the first filter
             ' control after it.
-            ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
+            ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
         End Sub
 
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
 
             With Me.Fields
 
-                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 
                 ' If the content panel is not docked, nothing changes, including the collapse
                 ' button's permission.

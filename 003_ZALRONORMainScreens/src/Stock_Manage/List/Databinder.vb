@@ -128,13 +128,13 @@ Namespace Stock_Manage.List
                 If Not FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.StockLocationID_CACHEITEM)
                 End If
-                .StockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                .StockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, ZALRONOR.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
 
                 FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType.Get(False, False)
                 If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then
                     Throw New ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM)
                 End If
-                .ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ProductType.Fields.PRODUCTTYPEID, ProductType.Fields.PRODUCTTYPENAME)
+                .ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPEID, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPENAME)
 
                 ' The spawn product type must be set before the product list loads, because that
                 ' list is filtered by the type.

@@ -100,7 +100,7 @@ Public Class DataBinder
       Dim serviceResult_ToStockLocationIDComboBox = RENNONOR.DataLayer.StockLocation.Get((.CurrentStockID Is Nothing), Nothing)
       SCREENDATA.ToStockLocationIDComboBox_CACHEITEM = serviceResult_ToStockLocationIDComboBox
       If Not SCREENDATA.ToStockLocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ToStockLocationIDComboBox_CACHEITEM, False)
-      .ToStockLocationIDComboBox.Initialize(SCREENDATA.ToStockLocationIDComboBox_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+      .ToStockLocationIDComboBox.Initialize(SCREENDATA.ToStockLocationIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, ZALRONOR.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
 
       'Suppress Events - Off
       RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False

@@ -70,7 +70,7 @@ Namespace Stock_Movement.List
                     ' A width of zero on the expanded filter panel column means the panel is
                     ' collapsed. F4 then highlights the expand button; otherwise it highlights the
                     ' collapse button. Highlighting does not run either click handler.
-                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                    If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -201,7 +201,7 @@ Namespace Stock_Movement.List
 
             Call App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
-            _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing).Controls(0), True)
+            _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing).Controls(0), True)
 
         End Sub
 

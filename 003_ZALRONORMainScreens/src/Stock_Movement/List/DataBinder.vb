@@ -27,7 +27,7 @@ Public Class DataBinder
 
 			' IsCurrentFilterCheckBox.IsChecked must hold a value here, because reading .Value on
 			' an empty nullable throws.
-			Grid_DATA.CacheItem = Movement.Get(.DateFromFilterDatePicker.Value, .DateToFilterDatePicker.Value, .IsCurrentFilterCheckBox.IsChecked.Value, .LocationIDFilter, .MovementTypeIDFilterComboBox.SelectedValue, .ProductIDFilterComboBox.SelectedValue, .ProductionListNoFilterTextBox.Value, .ProductTypeIDFilterComboBox.SelectedValue, .PurchaseOrderNoFilterTextBox.Value, .StockLocationIDFilterComboBox.SelectedValue, Nothing, .StockTakeNoFilterTextBox.Value)
+			Grid_DATA.CacheItem = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Movement.Get(.DateFromFilterDatePicker.Value, .DateToFilterDatePicker.Value, .IsCurrentFilterCheckBox.IsChecked.Value, .LocationIDFilter, .MovementTypeIDFilterComboBox.SelectedValue, .ProductIDFilterComboBox.SelectedValue, .ProductionListNoFilterTextBox.Value, .ProductTypeIDFilterComboBox.SelectedValue, .PurchaseOrderNoFilterTextBox.Value, .StockLocationIDFilterComboBox.SelectedValue, Nothing, .StockTakeNoFilterTextBox.Value)
 
 			' Throwing here happens before ErrorData is cleared, so failed rows survive for the
 			' next refresh attempt.
@@ -136,7 +136,7 @@ Public Class DataBinder
 				.LocationIDFilter = Nothing
 			End If
 
-			FILTER_PANEL_DATA.StockLocationID_CACHEITEM = StockLocation.Get(False, Nothing)
+			FILTER_PANEL_DATA.StockLocationID_CACHEITEM = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.StockLocation.Get(False, Nothing)
 
 			If Not FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.StockLocationID_CACHEITEM, False)
 
@@ -146,7 +146,7 @@ Public Class DataBinder
 			' list's data source.
 			If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then .StockLocationIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.StockLocationID
 
-			FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = ProductType.Get(False, False)
+			FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ProductType.Get(False, False)
 
 			If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM, False)
 
@@ -154,7 +154,7 @@ Public Class DataBinder
 
 			If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then .ProductTypeIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.ProductTypeID
 
-			FILTER_PANEL_DATA.MovementTypeID_CACHEITEM = MovementType.Get
+			FILTER_PANEL_DATA.MovementTypeID_CACHEITEM = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.MovementType.Get
 
 			If Not FILTER_PANEL_DATA.MovementTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.MovementTypeID_CACHEITEM, False)
 
@@ -177,7 +177,7 @@ Public Class DataBinder
 			' The product list depends on the product type. Without a type it is not reloaded and
 			' is made read-only.
 			If .ProductTypeIDFilterComboBox.SelectedValue IsNot Nothing Then
-				FILTER_PANEL_DATA.ProductID_CACHEITEM = Product_SimpleList.Get(False, .ProductTypeIDFilterComboBox.SelectedValue)
+				FILTER_PANEL_DATA.ProductID_CACHEITEM = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Product_SimpleList.Get(False, .ProductTypeIDFilterComboBox.SelectedValue)
 
 				If Not FILTER_PANEL_DATA.ProductID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductID_CACHEITEM, False)
 

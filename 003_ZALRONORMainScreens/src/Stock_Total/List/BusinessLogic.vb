@@ -47,7 +47,7 @@ Namespace Stock_Total.List
                     ' A zero-width filter column means the panel is collapsed, so F4 highlights
                     ' the expand button. Otherwise it highlights the collapse button.
                     If App.MainForm.ScreenDock.GetColumnByLayoutPanel( _
-                     View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                     RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                         _cfg.Fields.FilterPanelExpandButton.Highlight()
                     Else
                         _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -173,7 +173,7 @@ Namespace Stock_Total.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
 
             ' Focus moves to the next tab stop after the first control in the content panel.
-            _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL).Controls(0), True)
+            _cfg.SelectNextControl(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL).Controls(0), True)
         End Sub
 
         Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

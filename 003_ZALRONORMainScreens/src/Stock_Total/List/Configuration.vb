@@ -34,7 +34,7 @@ Namespace Stock_Total.List
 
         Friend ReadOnly Property Screen() As Object
             Get
-                Return ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+                Return ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
 
@@ -154,7 +154,7 @@ Namespace Stock_Total.List
                 End Select
 
                 'RESET FILTER PANEL SCROLL
-                ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+                ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 SelectInitialControl()
 
@@ -216,12 +216,12 @@ Namespace Stock_Total.List
         Friend Sub SelectFirstFilter()
             ' The search starts after the collapse button, so the first tab stop following it
             ' receives focus.
-            ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+            ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
         End Sub
 
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
             With Me.Fields
-                Dim instance As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+                Dim instance As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
                 ' Without a content panel in the dock there is nothing to show or hide, and the
                 ' collapse button is left as it was.
                 If instance Is Nothing Then

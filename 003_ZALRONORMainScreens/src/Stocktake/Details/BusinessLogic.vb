@@ -622,8 +622,8 @@ Public Class BusinessLogic
         App.MainForm.SetNonActiveWindows(modal, unmodal)
 
         '-- Top and Left Menu 
-        CType(App.MainForm.LeftMenu, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.ModalPermissionType = modal
-        CType(App.MainForm.TopMenu, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.ModalPermissionType = modal
+        App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = modal
+        App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = modal
 
         '-- Main Tab
         SetScreenTabModalPermissionType("Main", modal)

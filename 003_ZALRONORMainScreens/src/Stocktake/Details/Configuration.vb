@@ -48,7 +48,7 @@ Namespace Stocktake.Details
 		''' </summary>
 		Friend ReadOnly Property Screen
 			Get
-				Return MyBase.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.CONTENT_PANEL, Nothing)
+				Return MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing)
 			End Get
 		End Property
 
@@ -323,12 +323,12 @@ Namespace Stocktake.Details
 		Friend Sub SelectFirstFilter()
 			' Starts the search from the collapse button, so focus lands on the first selectable
 			' control after it.
-			MyBase.ScreenWindow.ScreenPanel.FindPanelById(Constants.View.EXPANDED_FILTER_PANEL, Nothing).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
+			MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL, Nothing).SelectNextControl(Fields.FilterPanelCollapseButton, True, True, True, True)
 		End Sub
 
 		Friend Sub SetContentPanelVisibility(isVisible As Boolean)
 			With Fields
-				Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(Constants.View.CONTENT_PANEL)
+				Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 				' A missing content panel makes this a no-op, and the collapse button is left
 				' unchanged.
 				If contentPanel Is Nothing Then Exit Sub

@@ -42,7 +42,7 @@ Namespace Stocktake.Details
                     If Not (cacheItem.IsSingleRow) Then Throw New ScreenDataException(cacheItem, True)
                     ' A stocktake without a LocationID is rejected here. Later steps load stock
                     ' locations by this LocationID.
-                    If Not (cacheItem.Data.Rows(0).Field(Of Integer?)(StockTake.Fields.LOCATIONID).HasValue) Then Throw New ScreenDataException("An error occurred filtering results for 'StockLocationIDFilterComboBox': 'LocationID' is NULL", True, Nothing, cacheItem.ParameterText)
+                    If Not (cacheItem.Data.Rows(0).Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.StockTake.Fields.LOCATIONID).HasValue) Then Throw New ScreenDataException("An error occurred filtering results for 'StockLocationIDFilterComboBox': 'LocationID' is NULL", True, Nothing, cacheItem.ParameterText)
                     SCREENDATA.CacheItem = cacheItem
                 Else
                     ' With no StocktakeID the cache is cleared and RefreshControls reads no row.
@@ -89,7 +89,7 @@ Namespace Stocktake.Details
                 If Not (.StocktakeID Is Nothing) Then
                     ' Row values are read only when a stocktake was loaded. Without one,
                     ' SCREENDATA.CacheItem is Nothing.
-                    .IsUnconfirmed = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(StockTake.Fields.ISUNCONFIRMED, True)
+                    .IsUnconfirmed = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(ZALRONOR.Common.DAL.Silos.StockTake.Fields.ISUNCONFIRMED, True)
                 End If
                 If (.StocktakeID Is Nothing) Then
                     ' Without a stocktake, later refreshes leave IsUnconfirmed as it is. Only the
@@ -97,10 +97,10 @@ Namespace Stocktake.Details
                     If Not (_cfg.IsInitialised) Then .IsUnconfirmed = False
                 End If
                 If Not (.StocktakeID Is Nothing) Then
-                    .LocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(StockTake.Fields.LOCATIONID, True)
+                    .LocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.StockTake.Fields.LOCATIONID, True)
                 End If
-                If Not (.StocktakeID Is Nothing) Then .StocktakeNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(StockTake.Fields.STOCKTAKENO, True)
-                If Not (.StocktakeID Is Nothing) Then .StockTakeSubTitle = SCREENDATA.CacheItem.GetSingleValue(Of String)(StockTake.Fields.STOCKTAKESUBTITLE, True)
+                If Not (.StocktakeID Is Nothing) Then .StocktakeNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.StockTake.Fields.STOCKTAKENO, True)
+                If Not (.StocktakeID Is Nothing) Then .StockTakeSubTitle = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.StockTake.Fields.STOCKTAKESUBTITLE, True)
 
                 ' Restore events
 
@@ -386,11 +386,11 @@ Namespace Stocktake.Details
                 If Not (FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Success) Then Throw New ScreenDataException(FILTER_PANEL_DATA.StockLocationID_CACHEITEM)
                 ' The location list is limited to the screen's LocationID, so RefreshControls must
                 ' have set LocationID before this runs.
-                .StockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Data, StockLocation.Fields.STOCKLOCATIONID, StockLocation.Fields.STOCKLOCATIONNAME)
+                .StockLocationIDFilterComboBox.Initialize(FILTER_PANEL_DATA.StockLocationID_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, ZALRONOR.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
 
                 FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType.Get(False, False)
                 If Not (FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success) Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM)
-                .ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ProductType.Fields.PRODUCTTYPEID, ProductType.Fields.PRODUCTTYPENAME)
+                .ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPEID, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPENAME)
                 ' The spawned product type is preselected only on first load, and only when the
                 ' spawn call carried values.
                 If Not (_cfg.IsInitialised) Then If (_cfg.SpawnParameters.HasSpawnCallValue) Then .ProductTypeIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.ProductTypeID

@@ -13,7 +13,7 @@ Friend Module Grid_DATA
 
         ' An item expiring exactly now counts as expired; a stale item is cleared so later calls
         ' return False without checking the server.
-        If StockTake_List.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= Date.Now Then
+        If ZALRONOR.Common.Helpers.RENNONOR.DataLayer.StockTake_List.CacheExists(CacheItem.CacheItemID) = False OrElse CacheItem.ExpiryDateTime <= Date.Now Then
             CacheItem = Nothing
             Return False
         End If

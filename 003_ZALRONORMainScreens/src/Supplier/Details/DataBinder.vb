@@ -55,7 +55,7 @@ Namespace Supplier.Details
             Throw New ZALRONOR.Common.Structures.ScreenDataException(cacheItem, True)
 
           ' OPTIONAL:
-          If Not cacheItem.Data.Rows(0).Field(Of Integer?)(Supplier.Fields.SUPPLIERID).HasValue Then _
+          If Not cacheItem.Data.Rows(0).Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.SUPPLIERID).HasValue Then _
             Throw New ZALRONOR.Common.Structures.ScreenDataException("An error occurred filtering results for " &
                                         "'ContactLog_ContactIDFilterComboBox': 'SupplierID' is NULL",
                                         True, ParameterText:=cacheItem.ParameterText)
@@ -130,9 +130,9 @@ Namespace Supplier.Details
 
         ' --------------- DATAFIELD CONTROLS ----------------
 
-        If .SupplierID.HasValue Then .MainAddressID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Supplier.Fields.MAINADDRESSID, True)
+        If .SupplierID.HasValue Then .MainAddressID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.MAINADDRESSID, True)
 
-        If .SupplierID.HasValue Then .IsActiveCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Supplier.Fields.ISACTIVE, True)
+        If .SupplierID.HasValue Then .IsActiveCheckBox.IsChecked = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.ISACTIVE, True)
 
         If Not .SupplierID.HasValue Then
           ' A new supplier starts active only on first load; on later refreshes of an unsaved
@@ -140,21 +140,21 @@ Namespace Supplier.Details
           If Not _cfg.IsInitialised Then .IsActiveCheckBox.IsChecked = True
         End If
 
-        If .SupplierID.HasValue Then .KeyContactEmailTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.KEYCONTACTEMAIL, True)
+        If .SupplierID.HasValue Then .KeyContactEmailTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.KEYCONTACTEMAIL, True)
 
-        If .SupplierID.HasValue Then .KeyContactNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.KEYCONTACTNAME, True)
+        If .SupplierID.HasValue Then .KeyContactNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.KEYCONTACTNAME, True)
 
-        If .SupplierID.HasValue Then .KeyContactPhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.KEYCONTACTPHONE, True)
+        If .SupplierID.HasValue Then .KeyContactPhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.KEYCONTACTPHONE, True)
 
-        If .SupplierID.HasValue Then .MainFaxTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.MAINFAX, True)
+        If .SupplierID.HasValue Then .MainFaxTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.MAINFAX, True)
 
-        If .SupplierID.HasValue Then .MainPhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.MAINPHONE, True)
+        If .SupplierID.HasValue Then .MainPhoneTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.MAINPHONE, True)
 
-        If .SupplierID.HasValue Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.NOTES, True)
+        If .SupplierID.HasValue Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.NOTES, True)
 
-        If .SupplierID.HasValue Then .SageAccountRefTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.SAGEACCOUNTREF, True)
+        If .SupplierID.HasValue Then .SageAccountRefTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.SAGEACCOUNTREF, True)
 
-        If .SupplierID.HasValue Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.SUPPLIERNAME, True)
+        If .SupplierID.HasValue Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.SUPPLIERNAME, True)
 
         ' ---------------------------------------------------------------------
         ' SupplierTypeIDComboBox TABLE: SupplierType
@@ -165,52 +165,52 @@ Namespace Supplier.Details
         If Not SCREENDATA.SupplierTypeIDComboBox_CACHEITEM.Success Then Throw New ZALRONOR.Common.Structures.ScreenDataException(SCREENDATA.SupplierTypeIDComboBox_CACHEITEM)
 
         .SupplierTypeIDComboBox.Initialize(SCREENDATA.SupplierTypeIDComboBox_CACHEITEM.Data,
-            SupplierType.Fields.SUPPLIERTYPEID, SupplierType.Fields.SUPPLIERTYPENAME)
+            ZALRONOR.Common.DAL.Silos.SupplierType.Fields.SUPPLIERTYPEID, ZALRONOR.Common.DAL.Silos.SupplierType.Fields.SUPPLIERTYPENAME)
 
         ' Set after Initialize so the list of supplier types is in place before the stored type is
         ' selected.
-        If .SupplierID.HasValue Then .SupplierTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Supplier.Fields.SUPPLIERTYPEID, True)
+        If .SupplierID.HasValue Then .SupplierTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.SUPPLIERTYPEID, True)
 
-        If .SupplierID.HasValue Then .VATNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.VATNO, True)
+        If .SupplierID.HasValue Then .VATNoTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.VATNO, True)
 
         ' --------------- ADDRESS SECTION FILL ----------------
 
-        If .SupplierID.HasValue Then .Address1TextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.ADDRESS1, True)
+        If .SupplierID.HasValue Then .Address1TextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.ADDRESS1, True)
         If Not .SupplierID.HasValue Then
           ' Runs only for an unsaved supplier that already has a MainAddressID; each address field
           ' makes its own Address.Get call for the same ID.
           If .MainAddressID.HasValue Then .Address1TextBox.Value = _
-            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.ADDRESS1, True)
+            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.ADDRESS1, True)
         End If
 
-        If .SupplierID.HasValue Then .Address2TextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.ADDRESS2, True)
+        If .SupplierID.HasValue Then .Address2TextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.ADDRESS2, True)
         If Not .SupplierID.HasValue Then
           If .MainAddressID.HasValue Then .Address2TextBox.Value = _
-            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.ADDRESS2, True)
+            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.ADDRESS2, True)
         End If
 
-        If .SupplierID.HasValue Then .Address3TextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.ADDRESS3, True)
+        If .SupplierID.HasValue Then .Address3TextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.ADDRESS3, True)
         If Not .SupplierID.HasValue Then
           If .MainAddressID.HasValue Then .Address3TextBox.Value = _
-            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.ADDRESS3, True)
+            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.ADDRESS3, True)
         End If
 
-        If .SupplierID.HasValue Then .CountyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.COUNTY, True)
+        If .SupplierID.HasValue Then .CountyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.COUNTY, True)
         If Not .SupplierID.HasValue Then
           If .MainAddressID.HasValue Then .CountyTextBox.Value = _
-            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.COUNTY, True)
+            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.COUNTY, True)
         End If
 
-        If .SupplierID.HasValue Then .PostcodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.POSTCODE, True)
+        If .SupplierID.HasValue Then .PostcodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.POSTCODE, True)
         If Not .SupplierID.HasValue Then
           If .MainAddressID.HasValue Then .PostcodeTextBox.Value = _
-            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.POSTCODE, True)
+            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.POSTCODE, True)
         End If
 
-        If .SupplierID.HasValue Then .TownTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Supplier.Fields.TOWN, True)
+        If .SupplierID.HasValue Then .TownTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.TOWN, True)
         If Not .SupplierID.HasValue Then
           If .MainAddressID.HasValue Then .TownTextBox.Value = _
-            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.TOWN, True)
+            RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.TOWN, True)
         End If
 
 
@@ -651,7 +651,7 @@ Namespace Supplier.Details
 
             ' GetValueOrDefault turns a Nothing in the three Boolean flags into False before they
             ' are sent.
-            objResult = RENNONOR.DataLayer.Contact.Save(changedRow.Field(Of Integer?)(Contact.Fields.ADDRESSID), changedRow.Field(Of Integer?)(Contact.Fields.CLIENTID), changedRow.Field(Of Integer?)(Contact.Fields.CONTACTID), changedRow.Field(Of String)(Contact.Fields.DEPARTMENT), changedRow.Field(Of String)(Contact.Fields.EMAILADDRESS), changedRow.Field(Of String)(Contact.Fields.FAXNO), changedRow.Field(Of String)(Contact.Fields.FIRSTNAME), changedRow.Field(Of String)(Contact.Fields.HOMEPHONE), changedRow.Field(Of Boolean?)(Contact.Fields.ISACTIVE).GetValueOrDefault(), changedRow.Field(Of Boolean?)(Contact.Fields.ISKEYCONTACT).GetValueOrDefault(), changedRow.Field(Of Boolean?)(Contact.Fields.ISPURCHASEORDERCONTACT).GetValueOrDefault(), changedRow.Field(Of String)(Contact.Fields.LASTNAME), changedRow.Field(Of String)(Contact.Fields.MOBILEPHONE), changedRow.Field(Of String)(Contact.Fields.NOTES), changedRow.Field(Of String)(Contact.Fields.OFFICEPHONE), changedRow.Field(Of String)(Contact.Fields.POSITION), changedRow.Field(Of Integer?)(Contact.Fields.SUPPLIERID), changedRow.Field(Of Integer?)(Contact.Fields.TITLEID))
+            objResult = RENNONOR.DataLayer.Contact.Save(changedRow.Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Contact.Fields.ADDRESSID), changedRow.Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Contact.Fields.CLIENTID), changedRow.Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Contact.Fields.CONTACTID), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.DEPARTMENT), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.EMAILADDRESS), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.FAXNO), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.FIRSTNAME), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.HOMEPHONE), changedRow.Field(Of Boolean?)(ZALRONOR.Common.DAL.Silos.Contact.Fields.ISACTIVE).GetValueOrDefault(), changedRow.Field(Of Boolean?)(ZALRONOR.Common.DAL.Silos.Contact.Fields.ISKEYCONTACT).GetValueOrDefault(), changedRow.Field(Of Boolean?)(ZALRONOR.Common.DAL.Silos.Contact.Fields.ISPURCHASEORDERCONTACT).GetValueOrDefault(), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.LASTNAME), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.MOBILEPHONE), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.NOTES), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.OFFICEPHONE), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.POSITION), changedRow.Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Contact.Fields.SUPPLIERID), changedRow.Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Contact.Fields.TITLEID))
 
             If objResult.Success Then
 

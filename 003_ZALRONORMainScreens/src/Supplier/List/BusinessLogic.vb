@@ -88,7 +88,7 @@ Public Class BusinessLogic
                     If row.Value(.Grid_Columns.SupplierID) Is Nothing Then
                         Exit Sub
                     Else
-                        App.MainForm.OpenScreen(GetType(Supplier.Details.Configuration), New Supplier.Details.SpawnParameters With {.SupplierID = CType(row.Value(.Grid_Columns.SupplierID), Integer?)}, False)
+                        App.MainForm.OpenScreen(GetType(Supplier.Details.Configuration), New Supplier.Details.SpawnParameters With {.SupplierID = CType(row.Value(Fields.Grid_Columns.SupplierID), Integer?)}, False)
                     End If
             End Select
         End With

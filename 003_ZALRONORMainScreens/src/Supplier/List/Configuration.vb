@@ -165,7 +165,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
             SetContentPanelVisibility(CBool(IsContentShowing))
             ' Only the grid tab loads data, and only while results are showing.
             Select Case Fields.Tabs.SelectedTab
-                Case Views.Cards.Grid
+                Case TAB_GRID
                     'Main grid data
                     If CBool(IsContentShowing) Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
             End Select

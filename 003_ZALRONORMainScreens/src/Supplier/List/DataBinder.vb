@@ -26,7 +26,7 @@ Namespace Supplier.List
 
 
                 '#Call the BLL functions to fetch your data
-                Grid_DATA.CacheItem = Supplier_List.Get(CStr(.DBSearchTextFilterTextBox.Value), .IsActiveFilterCheckBox.IsChecked.Value, .SupplierTypeIDFilterComboBox.SelectedValue)
+                Grid_DATA.CacheItem = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Supplier_List.Get(CStr(.DBSearchTextFilterTextBox.Value), .IsActiveFilterCheckBox.IsChecked.Value, .SupplierTypeIDFilterComboBox.SelectedValue)
                 ' Throw before touching Data, because a failed fetch gives no table to add columns
                 ' to.
                 If Not Grid_DATA.CacheItem.Success Then Throw New ZALRONOR.Common.Structures.ScreenDataException(Grid_DATA.CacheItem, False)
@@ -137,7 +137,7 @@ Namespace Supplier.List
 
 
                 '#Fetch Primary Lookup Data (there will only be one primary filter - the one that always fetches all)
-                FILTER_PANEL_DATA.SupplierTypeID_CACHEITEM = SupplierType.Get(True)
+                FILTER_PANEL_DATA.SupplierTypeID_CACHEITEM = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.SupplierType.Get(True)
                 If Not FILTER_PANEL_DATA.SupplierTypeID_CACHEITEM.Success Then Throw New ZALRONOR.Common.Structures.ScreenDataException(FILTER_PANEL_DATA.SupplierTypeID_CACHEITEM, False)
 
 

@@ -17,7 +17,7 @@ Namespace Supplier.List
                 If SupplierTypeID_CACHEITEM Is Nothing Then Return False
 
                 ' An expiry equal to now counts as expired.
-                If Not RENNONOR.SupplierType.CacheExists(SupplierTypeID_CACHEITEM.CacheItemID) Or _
+                If Not ZALRONOR.Common.Helpers.RENNONOR.DataLayer.SupplierType.CacheExists(SupplierTypeID_CACHEITEM.CacheItemID) Or _
                     Not SupplierTypeID_CACHEITEM.ExpiryDateTime > DateTime.Now Then
                     SupplierTypeID_CACHEITEM = Nothing
                     Return False

@@ -15,7 +15,7 @@ Namespace Supplier.List
 
             ' An expiry equal to now counts as expired. A stale item is cleared, so later checks
             ' fail at the Nothing test.
-            If Not RENNONOR.Supplier_List.CacheExists(CacheItem.CacheItemID) Or _
+            If Not ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Supplier_List.CacheExists(CacheItem.CacheItemID) Or _
                 Not CacheItem.ExpiryDateTime > DateTime.Now Then
                 CacheItem = Nothing
                 Return False

@@ -206,8 +206,8 @@ Namespace SupplierProduct.List
                     Case "Grid"
                         ' The grid reloads only while the content is showing, but its control
                         ' permissions are refreshed either way.
-                        If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
-                        _businessLogic.Grid_RefreshControlPermissions()
+                        If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
+                        _businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                     Case "Report"
                         If Me.IsContentShowing Then
                             ' The report is bound before its panel is displayed.
@@ -254,7 +254,7 @@ Namespace SupplierProduct.List
 
                     ' ensure grid control permissions are removed since some things are not refreshed
                     '---------------------------------------------------------------------------------
-                    Me.BusinessLogic.Grid_RefreshControlPermissions()
+                    Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 
                     ' Same critical error path as in Initialise.
                     My.Forms.MainForm.ScreenCriticalError(Me)

@@ -165,7 +165,7 @@ Namespace SupplierProduct.List
 
 				FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = DataLayer.ProductType.Get(False, True)
 				If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then Throw New Structures.ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM)
-				.ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ProductType.Fields.PRODUCTTYPEID, ProductType.Fields.PRODUCTTYPENAME)
+				.ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPEID, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPENAME)
 				' Handle spawn calls...
 				If Not _cfg.IsInitialised Then If _cfg.SpawnParameters.HasSpawnCallValue Then .ProductTypeIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.ProductTypeID
 

@@ -37,7 +37,7 @@ Namespace SupplierProduct.List
                 Else
                     ' Valid only while the cache still holds the entry and its expiry is later
                     ' than now. A stale entry is cleared so the next call also reports a reload.
-                    If Not (Supplier_SimpleList.CacheExists(SupplierID_CACHEITEM.CacheItemID) _
+                    If Not (ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Supplier_SimpleList.CacheExists(SupplierID_CACHEITEM.CacheItemID) _
                             And Date.Compare(SupplierID_CACHEITEM.ExpiryDateTime, Date.Now) > 0) Then
                         SupplierID_CACHEITEM = Nothing
                         Return False
@@ -49,7 +49,7 @@ Namespace SupplierProduct.List
                 If ProductTypeID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If Not (ProductType.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
+                    If Not (ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ProductType.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
                             And Date.Compare(ProductTypeID_CACHEITEM.ExpiryDateTime, Date.Now) > 0) Then
                         ProductTypeID_CACHEITEM = Nothing
                         Return False
@@ -61,7 +61,7 @@ Namespace SupplierProduct.List
                 If ProductID_CACHEITEM Is Nothing Then
                     Return False
                 Else
-                    If Not (Product_SimpleList.CacheExists(ProductID_CACHEITEM.CacheItemID) _
+                    If Not (ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Product_SimpleList.CacheExists(ProductID_CACHEITEM.CacheItemID) _
                             And Date.Compare(ProductID_CACHEITEM.ExpiryDateTime, Date.Now) > 0) Then
                         ProductID_CACHEITEM = Nothing
                         Return False

@@ -53,7 +53,7 @@ Namespace SupplierProduct.List
             ' Lookup entries are optional, and Nothing skips the check. The first failure returns
             ' at once, so later entries are neither checked nor cleared.
             If SupplierID_CACHEITEM IsNot Nothing Then
-                If Not (Supplier_SimpleList.CacheExists(SupplierID_CACHEITEM.CacheItemID) _
+                If Not (ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Supplier_SimpleList.CacheExists(SupplierID_CACHEITEM.CacheItemID) _
                         And Date.Compare(SupplierID_CACHEITEM.ExpiryDateTime, Date.Now) > 0) Then
                     SupplierID_CACHEITEM = Nothing
                     Return False
@@ -61,7 +61,7 @@ Namespace SupplierProduct.List
             End If
 
             If ProductTypeID_CACHEITEM IsNot Nothing Then
-                If Not (ProductType.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
+                If Not (ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ProductType.CacheExists(ProductTypeID_CACHEITEM.CacheItemID) _
                         And Date.Compare(ProductTypeID_CACHEITEM.ExpiryDateTime, Date.Now) > 0) Then
                     ProductTypeID_CACHEITEM = Nothing
                     Return False
@@ -69,7 +69,7 @@ Namespace SupplierProduct.List
             End If
 
             If ProductID_CACHEITEM IsNot Nothing Then
-                If Not (Product_SimpleList.CacheExists(ProductID_CACHEITEM.CacheItemID) _
+                If Not (ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Product_SimpleList.CacheExists(ProductID_CACHEITEM.CacheItemID) _
                         And Date.Compare(ProductID_CACHEITEM.ExpiryDateTime, Date.Now) > 0) Then
                     ProductID_CACHEITEM = Nothing
                     Return False

@@ -169,6 +169,20 @@ Namespace SupplierType.List
 
 		End Structure
 
+		''' <summary>
+		''' The tab names the business logic compares with Tabs.SelectedTab.
+		''' </summary>
+		Friend Structure Tabs_Tab
+			Public Const Grid As String = TAB_GRID
+		End Structure
+
+		''' <summary>
+		''' The grid button names that ButtonClick receives.
+		''' </summary>
+		Friend Structure Grid_Buttons
+			Public Const GRID_DELETEBUTTON As String = Constants.GRID_DELETEBUTTON
+		End Structure
+
 	End Class
 
 	''' <summary>

@@ -27,7 +27,7 @@ Namespace SupplierType.List
 				New ViewSection() With {.HeightSizeType = Windows.Forms.SizeType.Absolute, .Height = 118}
 			}
 
-			header(0).AddViewColumn(New ViewColumn With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+			header(0).AddViewColumn(New ViewColumn With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
 			' ViewRows are indexed in the order they are added, so each AddViewRow must come
 			' before the index it is referenced by.
 			header(0).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = Windows.Forms.SizeType.Absolute, .Height = 32})
@@ -41,13 +41,13 @@ Namespace SupplierType.List
 			header(0).ViewColumns(0).ViewRows(2).ViewCells.Add(New ViewCell())
 
 			header.Add(New ViewSection())
-			header(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+			header(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 
 			' The tab has to be added here, before the TabDock is placed in the content row.
 			_cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel)
 			header(1).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
-			Return New LayoutPanel(header) With {.Id = Constants.View.SCREEN_PANEL}
+			Return New LayoutPanel(header) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 		End Function
 
 		Private Function GetGridPanel() As Panel

@@ -73,7 +73,7 @@ Public Class BusinessLogic
 
                 ' A width of 0 means the filter panel is collapsed, so F4 highlights Expand;
                 ' otherwise it highlights Collapse.
-                If App.MainForm.ScreenDock.GetColumnByLayoutPanel(View.EXPANDED_FILTER_PANEL).Width = 0 Then
+                If App.MainForm.ScreenDock.GetColumnByLayoutPanel(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL).Width = 0 Then
                     _cfg.Fields.FilterPanelExpandButton.Highlight()
                 Else
                     _cfg.Fields.FilterPanelCollapseButton.Highlight()
@@ -278,7 +278,7 @@ Public Class BusinessLogic
             .ClientIDFilterComboBox.SelectedValue = Nothing
             .JobIDFilterComboBox.SelectedValue = Nothing
             .ItemTypeIDFilterComboBox.SelectedValue = Nothing
-            .DateFromFilterDatePicker.Value = SysDate.AddDays(-7)
+            .DateFromFilterDatePicker.Value = ZALRONOR.Common.Helpers.RENNONOR.SysDate.AddDays(-7)
             .DateToFilterDatePicker.Value = Nothing
 
             _cfg.IsFilterButtonClicked = False
@@ -289,7 +289,7 @@ Public Class BusinessLogic
     Public Sub CollapseFilterButton_Click(sender As Object, e As EventArgs)
         App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         ' After collapsing, focus moves to the first control inside the content panel.
-        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
+        _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls.Item(0), True)
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As EventArgs)

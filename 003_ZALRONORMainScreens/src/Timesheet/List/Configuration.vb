@@ -42,7 +42,7 @@ Namespace Timesheet.List
         ''' </summary>
         Friend ReadOnly Property Screen()
             Get
-                Return MyBase.ScreenWindow.ScreenPanel.FindPanelById(View.CONTENT_PANEL)
+                Return MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
             End Get
         End Property
 
@@ -203,11 +203,11 @@ Namespace Timesheet.List
 
                     Case "Grid"
                         If MyBase.IsContentShowing Then
-                            _businessLogic.RefreshGrids_GridTab()
+                            _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                         End If
 
                         ' Grid permissions are refreshed even while the content is hidden.
-                        _businessLogic.Grid_RefreshControlPermissions()
+                        _businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 
                     Case "Report"
                         If MyBase.IsContentShowing Then
@@ -217,7 +217,7 @@ Namespace Timesheet.List
 
                 End Select
 
-                MyBase.ScreenWindow.ScreenPanel.FindPanelById(View.FILTER_PANEL).ResetScrollbars()
+                MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL).ResetScrollbars()
 
                 SelectInitialControl()
 
@@ -247,7 +247,7 @@ Namespace Timesheet.List
                     ' On abort the dirty flag is cleared and grid permissions are refreshed before
                     ' the screen is reported.
                     _dataBinder.IsDirty = False
-                    _businessLogic.Grid_RefreshControlPermissions()
+                    _businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                     MainForm.ScreenCriticalError(Me)
                 End If
 
@@ -296,13 +296,13 @@ Namespace Timesheet.List
             ' This focuses the first tab stop after the collapse button in the expanded filter
             ' panel, which is the first filter. With wrap on, it loops round if nothing follows
             ' the button.
-            CType(MyBase.ScreenWindow.ScreenPanel.FindPanelById(View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
+            CType(MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.EXPANDED_FILTER_PANEL), Control).SelectNextControl(Me.Fields.FilterPanelCollapseButton, True, True, True, True)
         End Sub
 
         Friend Sub SetContentPanelVisibility(ByVal isVisible As Boolean)
             With Me.Fields
 
-                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(View.CONTENT_PANEL)
+                Dim contentPanel As LayoutPanel = App.MainForm.ScreenDock.GetLayoutPanel(RalnoRo.WinForms.Constants.View.CONTENT_PANEL)
 
                 ' If the content panel is not in the dock yet, both its visibility and the
                 ' collapse button permission stay unchanged.

@@ -285,7 +285,7 @@ Namespace Timesheet.List
 			' other changed too.
 			Me.Tabs = New TabStrip(
 				New List(Of Tab) From {Me.GridTab, Me.ReportTab} _
-					, selectedTabName:="Grid")
+					, "Grid")
 
 			' This call must follow the TabStrip assignment, because Me.Tabs is Nothing until the
 			' line above runs.

@@ -234,10 +234,10 @@ Namespace Title.List
 
 					Case "Grid"
 						If IsContentShowing Then
-							_businessLogic.RefreshGrids_GridTab()
+							_businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
 						End If
 
-						_businessLogic.Grid_RefreshControlPermissions()
+						_businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 				End Select
 
 
@@ -257,7 +257,7 @@ Namespace Title.List
 				With Me
 					If .IsAbortAndClose Then
 						.DataBinder.IsDirty = False
-						.BusinessLogic.Grid_RefreshControlPermissions()
+						.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 
 						MainForm.ScreenCriticalError(Me)
 					End If

@@ -181,7 +181,7 @@ Namespace VATRate.List
                 Select Case Fields.Tabs.SelectedTab
 
                     Case Fields.GridTab.Name
-                        If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
+                        If Me.IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                         _businessLogic.Grid_RefreshControlPermissions(UserInteractionType.Initial)
                 End Select
 

@@ -28,7 +28,7 @@ Namespace VATRate.List
       }
 
       'header panel
-      viewSections(0).AddViewColumn(New ViewColumn() With {.Id = Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
+      viewSections(0).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.HEADER_PANEL, .BackColor = MAINFORMSV.ApplicationColor, .ForeColor = MAINFORMSV.ForeColor, .Padding = New Padding(10, 10, 10, 10)})
       viewSections(0).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 32})
       ' The title takes the full width left over after the fixed 300-wide user info cell beside
       ' it.
@@ -44,7 +44,7 @@ Namespace VATRate.List
       viewSections.Add(New ViewSection())
       ' The content section sets no height, so it takes whatever sizing the layout defaults to
       ' below the fixed header.
-      viewSections(1).AddViewColumn(New ViewColumn() With {.Id = Constants.View.CONTENT_PANEL})
+      viewSections(1).AddViewColumn(New ViewColumn() With {.Id = RalnoRo.WinForms.Constants.View.CONTENT_PANEL})
 
       'grid tab
       _cfg.Fields.Tabs.AddTabToTabDock("Grid", GetGridPanel)
@@ -57,7 +57,7 @@ Namespace VATRate.List
       })
 
       'screen panel
-      Return New LayoutPanel(viewSections) With {.Id = Constants.View.SCREEN_PANEL}
+      Return New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
     End Function
 

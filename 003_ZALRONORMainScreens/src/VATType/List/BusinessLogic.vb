@@ -167,8 +167,8 @@ Namespace VATType.List
 
         App.MainForm.SetNonActiveWindows(leftPermission, topPermission)
 
-        CType(App.MainForm.LeftMenu, Controls.Base.BaseControl).ControlPermissions.ModalPermissionType = leftPermission
-        CType(App.MainForm.TopMenu, Controls.Base.BaseControl).ControlPermissions.ModalPermissionType = leftPermission
+        App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = leftPermission
+        App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = leftPermission
 
 Skip:
 

@@ -118,9 +118,9 @@ Public Class Configuration
                 Select Case Fields.Tabs.SelectedTab
                     Case "Grid"
                         If IsContentShowing Then
-                            _businessLogic.RefreshGrids_GridTab()
+                            _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                         End If
-                        _businessLogic.Grid_RefreshControlPermissions()
+                        _businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                 End Select
                 SelectInitialControl()
                 If ZALRONOR.Common.Helpers.RENNONOR.IsRefreshMenuCount Then
@@ -137,7 +137,7 @@ Public Class Configuration
                 ' On failure the screen is marked clean and permissions are reapplied before the
                 ' critical error is raised.
                 DataBinder.IsDirty = False
-                BusinessLogic.Grid_RefreshControlPermissions()
+                BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                 MainForm.ScreenCriticalError(Me)
             End If
         End Try

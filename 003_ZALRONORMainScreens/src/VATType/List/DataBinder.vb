@@ -18,7 +18,7 @@ Public Class DataBinder
 
     Public Sub Refresh_Grid()
         With _cfg.Fields
-            Grid_DATA.CacheItem = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.VATType.Get(withHistoryOf:=False)
+            Grid_DATA.CacheItem = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.VATType.Get(False)
 
             ' A failed load throws, and Configuration.Refresh turns that into abort and close.
             If Not Grid_DATA.CacheItem.Success Then
@@ -106,7 +106,7 @@ Public Class DataBinder
                 For Each deletedRow In (From row As DataRow In .Grid.Data Where row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName).GetValueOrDefault() Select row)
                     ' Deletes run before updates. A row flagged both deleted and changed is only
                     ' deleted.
-                    Dim r = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.VATType.Delete(ID:=deletedRow.Field(Of Integer?)(silos.VATType.Fields.VATTYPEID))
+                    Dim r = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.VATType.Delete(deletedRow.Field(Of Integer?)(silos.VATType.Fields.VATTYPEID))
 
                     If Not r.Success Then
                         ' Only non-validation failures are logged, but every failure message is

@@ -134,8 +134,8 @@ Namespace VehicleModel.List
         Select Case Fields.Tabs.SelectedTab
 
           Case "Grid"
-            If IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
-            _businessLogic.Grid_RefreshControlPermissions()
+            If IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
+            _businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 
         End Select
 
@@ -154,7 +154,7 @@ Namespace VehicleModel.List
           ' When aborting, the dirty flag is cleared and permissions are refreshed before the
           ' critical error is shown.
           DataBinder.IsDirty = False
-          BusinessLogic.Grid_RefreshControlPermissions()
+          BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
           MainForm.ScreenCriticalError(Me)
         End If
       End Try

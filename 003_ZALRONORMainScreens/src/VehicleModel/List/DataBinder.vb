@@ -76,7 +76,7 @@ Namespace VehicleModel.List
         For Each errorRow As DataRow In f.Grid.ErrorData.Rows
           Dim vehicleModelId As Int32? = errorRow.Field(Of Int32?)(Fields.Grid_Columns.VehicleModelID.ColumnName)
           If vehicleModelId.HasValue Then
-            Dim matchingRows = From row As DataRow In dt.Rows Where row.Field(Of Int32?)(Fields.Grid_Columns.VehicleModelID.ColumnName) = vehicleModelId Select row
+            Dim matchingRows = From row As DataRow In dt.AsEnumerable() Where row.Field(Of Int32?)(Fields.Grid_Columns.VehicleModelID.ColumnName) = vehicleModelId Select row
             ' The failed row's ID is no longer in the fresh data, so the row is reported in a
             ' message rather than shown.
             If Not matchingRows.Any() Then

@@ -66,6 +66,18 @@ Namespace Global.ZALRONOR.Main
             End Select
         End Sub
 
+        ''' <summary>
+        ''' Logs a failed call a screen made, with the screen's file and method, beside the row the
+        ''' data layer logged for the call itself.
+        ''' </summary>
+        Public Sub LogScreenProcResultError(procResult As ProcResult, Optional fileName As String = Nothing, Optional methodName As String = Nothing)
+            RENNONOR.DataLayer.ErrorLog.Save(Nothing, procResult.ErrorNumber, procResult.ExtendedErrorMessage, ErrorType.ScreenProcResultError, If(methodName, procResult.EventName), procResult.ExecutionTime, fileName, Nothing)
+        End Sub
+
+        Public Sub LogCustomMethodException(ex As Exception, Optional fileName As String = Nothing, Optional methodName As String = Nothing)
+            RENNONOR.DataLayer.ErrorLog.Save(Nothing, ex.HResult, ex.ToString, ErrorType.CustomMethodUnhandledError, methodName, Nothing, fileName, Nothing)
+        End Sub
+
 #Region " Login "
 
         ''' <summary>

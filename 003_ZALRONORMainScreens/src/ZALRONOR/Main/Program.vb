@@ -3,14 +3,14 @@ Imports ZALRONOR.Common.Helpers
 
 Namespace Global.ZALRONOR.Main
 
-    Public Module Program
+    Public NotInheritable Class Program
 
         ''' <summary>
         ''' The start: hands the data layer the hooks it calls back into the screens with, then runs
         ''' the main window, which opens the login before it shows itself.
         ''' </summary>
         <STAThread>
-        Public Sub Main()
+        Public Shared Sub Main()
             Application.EnableVisualStyles()
             Application.SetCompatibleTextRenderingDefault(False)
 
@@ -28,6 +28,6 @@ Namespace Global.ZALRONOR.Main
             Application.Run(My.Forms.MainForm)
         End Sub
 
-    End Module
+    End Class
 
 End Namespace

@@ -562,8 +562,9 @@ Namespace Global.ZALRONOR.Common.Helpers
                 ' Set the value for the EnableSsl property
                 smtp.EnableSsl = isSecure
 
-                ' Clean any previous established connection
-                smtp.ServicePoint.MaxIdleTime = 1
+                ' Clean any previous established connection (Mono's SmtpClient has no ServicePoint
+                ' and opens a new connection for every message anyway)
+                Try : smtp.ServicePoint.MaxIdleTime = 1 : Catch ex As NotImplementedException : End Try
 
                 ' Set the value of the Port property
                 smtp.Port = If(port, 25)

@@ -172,7 +172,7 @@ Public Class JobExecutionResult
 
         ' The text form picks App or Scheduler from IsLocal, whereas the HTML form uses
         ' SchedulerServerName.
-        sb.AppendLine(String.Format("{0} Version: {1}", If(_jobExecution.IsLocal, "App", "Scheduler"), VersionNumber))
+        sb.AppendLine(String.Format("{0} Version: {1}", If(_jobExecution?.IsLocal, "App", "Scheduler"), VersionNumber))
 
         If ScheduleDateTime.HasValue Then sb.AppendLine(String.Format("Schedule Date/Time: {0}", ScheduleDateTime))
         If Not String.IsNullOrEmpty(SchedulerServerName) Then sb.AppendLine(String.Format("Scheduler Server: {0}", SchedulerServerName))
