@@ -20,3 +20,6 @@ if ! mysqladmin -uroot status >/dev/null 2>&1; then
   service mariadb start >/dev/null
 fi
 "$root/database/load.sh" ZALRONOR
+
+# Blob storage (azurite) and the SMTP sink (maildev) for the background jobs.
+source "$root/scripts/services.sh"

@@ -1,6 +1,7 @@
 ' Fixture for the background job tests: runs scripts/services.sh (starts azurite and the maildev
 ' SMTP sink unless they already listen), loads database/ into a throwaway database, gives each
-' seeded job its own backup folder and blob container, starts the built SQL Server stand-in on its
+' seeded job its own backup folder (393's, the database backup's, writable by the MariaDB server)
+' and blob container, starts the built SQL Server stand-in on its
 ' own port and points the DAL (RENNONOR.DataLayer, which the jobs use) at it while the collection
 ' runs on its own.
 Imports System.IO
