@@ -283,7 +283,8 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*A Product Selection cannot contain a Product Selection';
   END IF;
   IF ProductOptionID IS NULL AND EXISTS (SELECT 1 FROM Product p JOIN ProductType pt ON pt.ProductTypeID = p.ProductTypeID
-                                         WHERE p.ProductID = ProductID AND pt.HasProductOption = 1) THEN
+                                         WHERE p.ProductID = ProductID AND pt.HasProductOption = 1
+                                           AND EXISTS (SELECT 1 FROM ProductOption o WHERE o.ProductID = p.ProductID AND o.IsActive = 1)) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Product Option is required for this Product';
   END IF;
   IF COALESCE(ProductSelectionItemID, 0) = 0 THEN
@@ -556,9 +557,9 @@ BEGIN
          (SELECT COALESCE(SUM(cl.CreditItemQty), 0) FROM PurchaseOrderCreditLine cl WHERE cl.PurchaseOrderID = po.PurchaseOrderID) AS TotalCreditItemQty,
          (SELECT c.EmailAddress FROM Contact c WHERE c.SupplierID = po.SupplierID AND c.IsActive = 1
             AND COALESCE(c.EmailAddress, '') <> '' ORDER BY c.IsPurchaseOrderContact DESC, c.IsKeyContact DESC, c.ContactID LIMIT 1) AS SupplierContactEmail,
-         CONCAT_WS('\n', s.SupplierName, NULLIF(sa2.Address1, ''), NULLIF(sa2.Address2, ''), NULLIF(sa2.Address3, ''),
+         CONCAT_WS('\r\n', s.SupplierName, NULLIF(sa2.Address1, ''), NULLIF(sa2.Address2, ''), NULLIF(sa2.Address3, ''),
                    NULLIF(sa2.Town, ''), NULLIF(sa2.County, ''), NULLIF(sa2.Postcode, '')) AS PurchaseOrderToAddressText,
-         CONCAT_WS('\n', loc.LocationName, NULLIF(la.Address1, ''), NULLIF(la.Address2, ''), NULLIF(la.Address3, ''),
+         CONCAT_WS('\r\n', loc.LocationName, NULLIF(la.Address1, ''), NULLIF(la.Address2, ''), NULLIF(la.Address3, ''),
                    NULLIF(la.Town, ''), NULLIF(la.County, ''), NULLIF(la.Postcode, '')) AS PurchaseOrderDeliveryAddressText,
          CONCAT(ufn_PurchaseOrderNoText(po.PurchaseOrderNo), ' - ', s.SupplierName, ' (', os.OrderStatusName, ')') AS SubTitleText,
          CASE po.OrderStatusID WHEN 1 THEN 6 WHEN 11 THEN 5 WHEN 4 THEN 4 WHEN 12 THEN 2 WHEN 5 THEN 2
@@ -590,6 +591,7 @@ BEGIN
     -- Auto-populate: a line for each product this supplier is the preferred supplier of, for
     -- what open jobs still need plus the target stock, less the stock and what is on order.
     IF COALESCE(IsAutoPopulate, 0) = 1 THEN
+      SET STATEMENT optimizer_switch = 'split_materialized=off' FOR
       INSERT INTO PurchaseOrderLine (PurchaseOrderID, PurchaseOrderLineNo, SupplierProductID, ProductID, ProductOptionID,
                                      BatchPrice, BatchQty, BatchSize, ItemQty, ItemPrice, LinePrice, DeliveryStatusID)
       SELECT PurchaseOrderID, ROW_NUMBER() OVER (ORDER BY p.ProductName, r.ProductOptionID), sp.SupplierProductID, r.ProductID,
@@ -803,7 +805,9 @@ BEGIN
   IF NOT EXISTS (SELECT 1 FROM PurchaseOrder po WHERE po.PurchaseOrderID = PurchaseOrderID AND po.OrderStatusID IN (1, 11)) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Lines can only be changed while the Purchase Order is open';
   END IF;
-  SELECT sp.ProductID, sp.SupplierID, pt.HasProductOption INTO v_ProductID, v_SupplierID, v_HasOption
+  SELECT sp.ProductID, sp.SupplierID,
+         pt.HasProductOption AND EXISTS (SELECT 1 FROM ProductOption o WHERE o.ProductID = p.ProductID AND o.IsActive = 1)
+  INTO v_ProductID, v_SupplierID, v_HasOption
   FROM SupplierProduct sp JOIN Product p ON p.ProductID = sp.ProductID JOIN ProductType pt ON pt.ProductTypeID = p.ProductTypeID
   WHERE sp.SupplierProductID = SupplierProductID;
   IF v_ProductID IS NULL THEN
@@ -971,7 +975,9 @@ BEGIN
   SELECT l.PurchaseOrderLineID, l.PurchaseOrderID,
          CONCAT(ufn_PurchaseOrderNoText(po.PurchaseOrderNo), '/', l.PurchaseOrderLineNo) AS PurchaseOrderLineNoText,
          p.ProductName, opt.ProductOptionName, pt.ProductTypeName, l.DeliveryStatusID,
-         l.ItemQty, l.DeliveryQty, l.FaultyQty, l.RejectQty, l.ReturnQty, l.NonDeliveryQty,
+         l.ItemQty, l.DeliveryQty, l.FaultyQty, l.RejectQty, l.NonDeliveryQty,
+         (SELECT COALESCE(SUM(cl.CreditItemQty), 0) FROM PurchaseOrderCreditLine cl
+          WHERE cl.PurchaseOrderLineID = l.PurchaseOrderLineID AND cl.CreditTypeID = 3) AS ReturnQty,
          GREATEST(l.ItemQty - l.DeliveryQty - l.NonDeliveryQty - l.RejectQty - l.FaultyQty, 0) AS OutstandingQty,
          CASE l.DeliveryStatusID WHEN 1 THEN 3 WHEN 2 THEN 1 WHEN 3 THEN 6 WHEN 4 THEN 2 WHEN 5 THEN 9 END AS TrafficLightID
   FROM PurchaseOrderLine l

@@ -1,6 +1,8 @@
 -- Procedures of the sales-jobs domain, named and with parameters as the DAL silos call them.
 -- Uses ufn_ToBit / ufn_ToInt / ufn_StockQty / ufn_ProductCode (products-purchasing.sql) and
 -- fn_CurrentDBUserID() (permissions.sql).
+-- Statements that join a grouped derived table run with split_materialized off: with it on,
+-- MariaDB 10.11 was seen to return no rows where there were some (pick list generation).
 DELIMITER $$
 
 -- ---------------------------------------------------------------- helpers
@@ -31,6 +33,13 @@ RETURN COALESCE((SELECT sp.BatchPrice / sp.BatchSize FROM SupplierProduct sp
 CREATE FUNCTION ufn_JobBOMQty(p_JobID INT, p_ProductID INT, p_ProductOptionID INT)
 RETURNS DECIMAL(18,4) NOT DETERMINISTIC READS SQL DATA
 RETURN (SELECT COALESCE(SUM(i.ItemQty), 0) FROM JobProductItem i JOIN JobProduct jp ON jp.JobProductID = i.JobProductID
+        WHERE jp.JobID = p_JobID AND i.ProductID = p_ProductID AND i.ProductOptionID <=> p_ProductOptionID)$$
+
+-- The number that ties a bill-of-materials total row (job, product, option) to the pick list
+-- items under it in the grids (their ROWNO): the first of its bill-of-materials items' IDs.
+CREATE FUNCTION ufn_BOMRowNo(p_JobID INT, p_ProductID INT, p_ProductOptionID INT)
+RETURNS INT NOT DETERMINISTIC READS SQL DATA
+RETURN (SELECT MIN(i.JobProductItemID) FROM JobProductItem i JOIN JobProduct jp ON jp.JobProductID = i.JobProductID
         WHERE jp.JobID = p_JobID AND i.ProductID = p_ProductID AND i.ProductOptionID <=> p_ProductOptionID)$$
 
 -- Quantity taken into production for a job: confirmed pick lists less confirmed returns.
@@ -70,11 +79,16 @@ RETURN (SELECT COALESCE(SUM(t.TimesheetHours * COALESCE(t.HourlyRate, 0)), 0) FR
 -- A purchase order's delivery charge shared over its jobs by the value of the stock allocated to each.
 CREATE FUNCTION ufn_JobDeliveryCost(p_JobID INT)
 RETURNS DECIMAL(19,4) NOT DETERMINISTIC READS SQL DATA
-RETURN (SELECT COALESCE(SUM(po.DeliveryExcVAT * x.JobValue / NULLIF(po.GoodsExcVAT, 0)), 0)
-        FROM (SELECT l.PurchaseOrderID, SUM(sa.ItemQty * l.ItemPrice) AS JobValue
-              FROM StockAllocation sa JOIN PurchaseOrderLine l ON l.PurchaseOrderLineID = sa.PurchaseOrderLineID
-              WHERE sa.JobID = p_JobID GROUP BY l.PurchaseOrderID HAVING SUM(sa.ItemQty) > 0) x
-        JOIN PurchaseOrder po ON po.PurchaseOrderID = x.PurchaseOrderID WHERE po.OrderStatusID <> 8)$$
+BEGIN
+  DECLARE v_Cost DECIMAL(19,4);
+  SET STATEMENT optimizer_switch = 'split_materialized=off' FOR
+  SELECT COALESCE(SUM(po.DeliveryExcVAT * x.JobValue / NULLIF(po.GoodsExcVAT, 0)), 0) INTO v_Cost
+  FROM (SELECT l.PurchaseOrderID, SUM(sa.ItemQty * l.ItemPrice) AS JobValue
+        FROM StockAllocation sa JOIN PurchaseOrderLine l ON l.PurchaseOrderLineID = sa.PurchaseOrderLineID
+        WHERE sa.JobID = p_JobID GROUP BY l.PurchaseOrderID HAVING SUM(sa.ItemQty) > 0) x
+  JOIN PurchaseOrder po ON po.PurchaseOrderID = x.PurchaseOrderID WHERE po.OrderStatusID <> 8;
+  RETURN v_Cost;
+END$$
 
 -- ---------------------------------------------------------------- Address
 CREATE PROCEDURE usp_GetAddress(IN AddressID INT)
@@ -385,14 +399,16 @@ BEGIN
   WHERE cl.CompletedDateTime IS NULL AND cl.ActionDate <= CURDATE() AND cl.ActionByUID = fn_CurrentDBUserID();
 END$$
 
--- How a purchase order may go out: by e-mail only where the supplier has an e-mail contact.
+-- How a purchase order may go out: by e-mail only where the supplier has a purchase order
+-- contact with an e-mail address (the recipients of usp_GetPurchaseOrder_RecipientList).
 CREATE PROCEDURE usp_GetCommType_ByPurchaseOrder(IN PurchaseOrderID INT)
 BEGIN
   SELECT ct.CommTypeID, ct.CommTypeName, PurchaseOrderID AS PurchaseOrderID
   FROM CommType ct
   WHERE ct.CommTypeID = 2
      OR EXISTS (SELECT 1 FROM PurchaseOrder po JOIN Contact c ON c.SupplierID = po.SupplierID
-                WHERE po.PurchaseOrderID = PurchaseOrderID AND c.IsActive = 1 AND COALESCE(c.EmailAddress, '') <> '')
+                WHERE po.PurchaseOrderID = PurchaseOrderID AND c.IsActive = 1 AND c.IsPurchaseOrderContact = 1
+                  AND COALESCE(c.EmailAddress, '') <> '')
   ORDER BY ct.CommTypeID;
 END$$
 
@@ -565,7 +581,7 @@ CREATE PROCEDURE usp_GetQuote_Report(IN QuoteID INT)
 BEGIN
   SELECT q.QuoteID, q.QuoteNo, q.VersionNo, ufn_QuoteNoText(q.QuoteNo, q.VersionNo) AS QuoteNoText, q.QuoteDate,
          CONCAT_WS(' ', t.TitleName, ct.FirstName, ct.LastName) AS QuoteContactName,
-         CONCAT_WS('\n', c.ClientName, NULLIF(a.Address1, ''), NULLIF(a.Address2, ''), NULLIF(a.Address3, ''),
+         CONCAT_WS('\r\n', c.ClientName, NULLIF(a.Address1, ''), NULLIF(a.Address2, ''), NULLIF(a.Address3, ''),
                    NULLIF(a.Town, ''), NULLIF(a.County, ''), NULLIF(a.Postcode, '')) AS FullAddress,
          e.EndClientName, bt.BuildTypeName, cb.CabTypeName, m.ManufacturerName, vm.VehicleModelName, q.ProductionYear,
          q.NoOfAxles, q.GVW, q.VehicleHeight, q.VehicleLength, q.VehicleWidth,
@@ -816,9 +832,11 @@ BEGIN
   IF EXISTS (SELECT 1 FROM ProductionList pl WHERE pl.JobID = JobID AND pl.ProductionListStatusID = 2) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*This Job has confirmed Production Lists and cannot be deleted';
   END IF;
-  IF EXISTS (SELECT 1 FROM Timesheet t WHERE t.JobID = JobID) OR EXISTS (SELECT 1 FROM StockAllocation sa WHERE sa.JobID = JobID) THEN
-    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*This Job has timesheets or allocated stock and cannot be deleted';
+  IF EXISTS (SELECT 1 FROM Timesheet t WHERE t.JobID = JobID) THEN
+    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*This Job has timesheets and cannot be deleted';
   END IF;
+  -- Stock held for the job is free again.
+  DELETE FROM StockAllocation WHERE StockAllocation.JobID = JobID;
   DELETE pli FROM ProductionListItem pli JOIN ProductionList pl ON pl.ProductionListID = pli.ProductionListID WHERE pl.JobID = JobID;
   DELETE FROM ProductionList WHERE ProductionList.JobID = JobID;
   DELETE i FROM JobProductItem i JOIN JobProduct jp ON jp.JobProductID = i.JobProductID WHERE jp.JobID = JobID;
@@ -1119,7 +1137,8 @@ BEGIN
   IF NOT EXISTS (SELECT 1 FROM Job j WHERE j.JobID = JobID AND j.JobStatusID NOT IN (3, 4)) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The Bill of Materials of a completed or cancelled Job cannot be changed';
   END IF;
-  SELECT p.ProductTypeID, pt.HasProductOption INTO v_TypeID, v_HasOption
+  SELECT p.ProductTypeID, pt.HasProductOption AND EXISTS (SELECT 1 FROM ProductOption o WHERE o.ProductID = p.ProductID AND o.IsActive = 1)
+  INTO v_TypeID, v_HasOption
   FROM Product p JOIN ProductType pt ON pt.ProductTypeID = p.ProductTypeID WHERE p.ProductID = ProductID;
   IF v_TypeID IS NULL THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Product is required';
@@ -1212,7 +1231,8 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Quantity cannot be negative';
   END IF;
   IF ProductOptionID IS NULL AND EXISTS (SELECT 1 FROM Product p JOIN ProductType pt ON pt.ProductTypeID = p.ProductTypeID
-                                         WHERE p.ProductID = ProductID AND pt.HasProductOption = 1) THEN
+                                         WHERE p.ProductID = ProductID AND pt.HasProductOption = 1
+                                           AND EXISTS (SELECT 1 FROM ProductOption o WHERE o.ProductID = p.ProductID AND o.IsActive = 1)) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Product Option is required for this Product';
   END IF;
   IF COALESCE(JobProductItemID, 0) = 0 THEN
@@ -1238,10 +1258,11 @@ END$$
 -- on order for the job, and the costs at the preferred supplier's price.
 CREATE PROCEDURE usp_GetJobProduct_Total(IN DBSearchText VARCHAR(200), IN ClientID INT, IN IsCurrent TINYINT(1), IN IsInStock TINYINT(1), IN IsNotConsumable TINYINT(1), IN IsOnOrder TINYINT(1), IN IsPurchaseReq TINYINT(1), IN JobID INT, IN ProductTypeID INT)
 BEGIN
-  SELECT ufn_ToInt(ROW_NUMBER() OVER (ORDER BY t.JobID, t.ProductTypeName, t.ProductName)) AS RowNo, t.*,
+  SET STATEMENT optimizer_switch = 'split_materialized=off' FOR
+  SELECT ufn_BOMRowNo(t.JobID, t.ProductID, t.ProductOptionID) AS RowNo, t.*,
          ufn_ToBit(t.IsConsumable = 0) AS IsNotConsumable, ufn_ToBit(t.JobStatusID NOT IN (3, 4)) AS IsCurrent,
          t.BOMQty * t.ItemPrice AS TotalCost, t.RequiredQty * t.ItemPrice AS RequiredCost, t.UsedQty * t.ItemPrice AS AllocatedCost,
-         ufn_ToBit(t.RequiredQty > 0 AND t.AvailableQty >= t.RequiredQty) AS IsInStock,
+         ufn_ToBit(t.RequiredQty > 0 AND t.AvailableQty > 0) AS IsInStock,
          ufn_ToBit(t.PurchaseQty > 0) AS IsOnOrder,
          ufn_ToBit(t.RequiredQty > t.AvailableQty + t.PurchaseQty) AS IsPurchaseReq,
          CASE WHEN t.RequiredQty = 0 THEN 1 WHEN t.AvailableQty >= t.RequiredQty THEN 2
@@ -1270,21 +1291,22 @@ BEGIN
       AND (ProductTypeID IS NULL OR p.ProductTypeID = ProductTypeID)
       AND (COALESCE(DBSearchText, '') = '' OR p.ProductName LIKE CONCAT('%', DBSearchText, '%'))
   ) t
-  WHERE (COALESCE(IsInStock, 0) = 0 OR (t.RequiredQty > 0 AND t.AvailableQty >= t.RequiredQty))
+  WHERE (COALESCE(IsInStock, 0) = 0 OR (t.RequiredQty > 0 AND t.AvailableQty > 0))
     AND (COALESCE(IsOnOrder, 0) = 0 OR t.PurchaseQty > 0)
     AND (COALESCE(IsPurchaseReq, 0) = 0 OR t.RequiredQty > t.AvailableQty + t.PurchaseQty)
   ORDER BY t.JobID, t.ProductTypeName, t.ProductName;
 END$$
 
--- What open jobs still need, for buying: one row a job and product with a required quantity.
+-- What each open job still needs of a product (option), under the stock requirement rows
+-- (usp_GetMovement_CurrentStockReq) in the grid: ROWNO is the number of that product's row there,
+-- counted over the same products in the same order (name, option name).
 CREATE PROCEDURE usp_GetJobProduct_StockRequiredList(IN ClientID INT, IN IsConsumable TINYINT(1), IN JobID INT, IN ProductID INT, IN ProductTypeID INT, IN SupplierID INT)
 BEGIN
-  SELECT ufn_ToInt(ROW_NUMBER() OVER (ORDER BY t.StartDate, t.JobNo, t.ProductID)) AS RowNo, t.*,
+  SET STATEMENT optimizer_switch = 'split_materialized=off' FOR
+  SELECT r.RowNo, r.SupplierID, t.*,
          CASE WHEN t.AvailableQty >= t.RequiredQty THEN 2 WHEN t.AvailableQty + t.PurchaseQty >= t.RequiredQty THEN 5 ELSE 3 END AS TrafficLightID
   FROM (
-    SELECT b.JobID, j.JobNo, j.StartDate, j.ClientID, c.ClientName, b.ProductID, p.ProductTypeID, p.IsConsumable,
-           (SELECT sp.SupplierID FROM SupplierProduct sp WHERE sp.ProductID = b.ProductID AND sp.IsActive = 1
-            ORDER BY sp.IsCurrent DESC, sp.SupplierProductID LIMIT 1) AS SupplierID,
+    SELECT b.JobID, j.JobNo, j.StartDate, j.ClientID, c.ClientName, b.ProductID, b.ProductOptionID, p.ProductTypeID, p.IsConsumable,
            b.BOMQty, ufn_JobUsedQty(b.JobID, b.ProductID, b.ProductOptionID) AS UsedQty,
            ufn_JobPendingQty(b.JobID, b.ProductID, b.ProductOptionID) AS PendingQty,
            GREATEST(b.BOMQty - ufn_JobUsedQty(b.JobID, b.ProductID, b.ProductOptionID)
@@ -1297,20 +1319,35 @@ BEGIN
     JOIN Job j ON j.JobID = b.JobID
     LEFT JOIN Client c ON c.ClientID = j.ClientID
     JOIN Product p ON p.ProductID = b.ProductID
-    WHERE j.JobStatusID NOT IN (3, 4)
+    WHERE j.JobStatusID NOT IN (3, 4) AND b.BOMQty > ufn_JobUsedQty(b.JobID, b.ProductID, b.ProductOptionID)
       AND (ClientID IS NULL OR j.ClientID = ClientID)
-      AND (COALESCE(IsConsumable, 0) = 0 OR p.IsConsumable = 1)
       AND (JobID IS NULL OR b.JobID = JobID)
-      AND (ProductID IS NULL OR b.ProductID = ProductID)
-      AND (ProductTypeID IS NULL OR p.ProductTypeID = ProductTypeID)
   ) t
-  WHERE t.RequiredQty > 0 AND (SupplierID IS NULL OR t.SupplierID = SupplierID)
-  ORDER BY t.StartDate, t.JobNo, t.ProductID;
+  JOIN (SELECT ufn_ToInt(ROW_NUMBER() OVER (ORDER BY p.ProductName, po.ProductOptionName)) AS RowNo, k.ProductID, k.ProductOptionID,
+               (SELECT sp.SupplierID FROM SupplierProduct sp WHERE sp.ProductID = k.ProductID
+                ORDER BY sp.IsCurrent DESC, sp.IsActive DESC, sp.SupplierProductID DESC LIMIT 1) AS SupplierID
+        FROM (SELECT DISTINCT i.ProductID, i.ProductOptionID
+              FROM JobProductItem i JOIN JobProduct jp ON jp.JobProductID = i.JobProductID JOIN Job j ON j.JobID = jp.JobID
+              WHERE j.JobStatusID NOT IN (3, 4) AND (ClientID IS NULL OR j.ClientID = ClientID) AND (JobID IS NULL OR j.JobID = JobID)
+              UNION ALL
+              SELECT p2.ProductID, NULL FROM Product p2
+              WHERE p2.IsActive = 1 AND COALESCE(p2.TargetQty, 0) > 0 AND ClientID IS NULL AND JobID IS NULL
+                AND NOT EXISTS (SELECT 1 FROM JobProductItem i2 JOIN JobProduct jp2 ON jp2.JobProductID = i2.JobProductID JOIN Job j2 ON j2.JobID = jp2.JobID
+                                WHERE i2.ProductID = p2.ProductID AND i2.ProductOptionID IS NULL AND j2.JobStatusID NOT IN (3, 4))) k
+        JOIN Product p ON p.ProductID = k.ProductID
+        LEFT JOIN ProductOption po ON po.ProductOptionID = k.ProductOptionID
+        WHERE (ProductID IS NULL OR k.ProductID = ProductID) AND (ProductTypeID IS NULL OR p.ProductTypeID = ProductTypeID)
+          AND (COALESCE(IsConsumable, 0) = 0 OR p.IsConsumable = 1)
+          AND (SupplierID IS NULL OR (SELECT sp.SupplierID FROM SupplierProduct sp WHERE sp.ProductID = k.ProductID
+                                      ORDER BY sp.IsCurrent DESC, sp.IsActive DESC, sp.SupplierProductID DESC LIMIT 1) = SupplierID)) r
+    ON r.ProductID = t.ProductID AND r.ProductOptionID <=> t.ProductOptionID
+  ORDER BY r.RowNo, t.StartDate, t.JobNo;
 END$$
 
 -- The open jobs that still require a product (option).
 CREATE PROCEDURE usp_GetJobProduct_Required(IN ProductID INT, IN ProductOptionID INT)
 BEGIN
+  SET STATEMENT optimizer_switch = 'split_materialized=off' FOR
   SELECT b.JobID, b.ProductID, b.ProductOptionID,
          CONCAT(ufn_JobFullName(b.JobID), ' (', TRIM(TRAILING '.' FROM TRIM(TRAILING '0' FROM
                 CAST(b.BOMQty - ufn_JobUsedQty(b.JobID, b.ProductID, b.ProductOptionID) AS CHAR))), ' required)') AS JobText
@@ -1383,8 +1420,7 @@ RETURN ufn_StockQty(p_ProductID, p_ProductOptionID, p_StockLocationID)
 
 CREATE PROCEDURE usp_GetProductionListItem(IN DBSearchText VARCHAR(200), IN JobID INT, IN ProductionListID INT, IN ProductTypeID INT)
 BEGIN
-  SELECT ufn_ToInt(ROW_NUMBER() OVER (ORDER BY pl.ProductionListNo, pt.ProductTypeName, p.ProductName)) AS RowNo,
-         pli.ProductionListItemID, pli.ProductionListID, pl.ProductionListNo, pl.JobID, pl.ProductionDate,
+  SELECT ufn_BOMRowNo(pl.JobID, pli.ProductID, pli.ProductOptionID) AS RowNo, pli.ProductionListItemID, pli.ProductionListID, pl.ProductionListNo, pl.JobID, pl.ProductionDate,
          s.ProductionListStatusName, t.ProductionListTypeName,
          ufn_ToBit(pl.ProductionListTypeID = 1) AS IsPickToProduction, ufn_ToBit(pl.ProductionListTypeID <> 1) AS IsNotPickToProduction,
          pli.ProductID, p.ProductName, pli.ProductOptionID, po.ProductOptionName, p.ProductTypeID, pt.ProductTypeName,
@@ -1512,29 +1548,37 @@ BEGIN
   END IF;
   SET ProductionListID = (SELECT pl.ProductionListID FROM ProductionList pl WHERE pl.JobID = JobID
                           AND pl.ProductionListStatusID = 1 AND pl.ProductionListTypeID = 1 ORDER BY pl.ProductionListID LIMIT 1);
-  DROP TEMPORARY TABLE IF EXISTS tmp_Pick;
+  -- What the job still needs, the free stock of those products by location, then what to take
+  -- from where (worked in steps through temporary tables).
+  DROP TEMPORARY TABLE IF EXISTS tmp_PickNeed, tmp_PickFree, tmp_Pick;
+  CREATE TEMPORARY TABLE tmp_PickNeed AS
+  SELECT b.ProductID, b.ProductOptionID, b.BOMQty - ufn_JobUsedQty(JobID, b.ProductID, b.ProductOptionID) AS RequiredQty
+  FROM (SELECT i.ProductID, i.ProductOptionID, SUM(i.ItemQty) AS BOMQty
+        FROM JobProductItem i JOIN JobProduct jp ON jp.JobProductID = i.JobProductID
+        WHERE jp.JobID = JobID GROUP BY i.ProductID, i.ProductOptionID) b;
+  DELETE FROM tmp_PickNeed WHERE RequiredQty <= 0;
+  CREATE TEMPORARY TABLE tmp_PickFree AS
+  SELECT m.ProductID, m.ProductOptionID, m.StockLocationID, SUM(m.ItemQty) AS FreeQty
+  FROM Movement m
+  WHERE m.IsCurrent = 1 AND EXISTS (SELECT 1 FROM tmp_PickNeed n WHERE n.ProductID = m.ProductID AND n.ProductOptionID <=> m.ProductOptionID)
+  GROUP BY m.ProductID, m.ProductOptionID, m.StockLocationID;
+  UPDATE tmp_PickFree f SET f.FreeQty = f.FreeQty
+    - (SELECT COALESCE(SUM(COALESCE(pli.ActualItemQty, 0)), 0)
+       FROM ProductionListItem pli JOIN ProductionList pl ON pl.ProductionListID = pli.ProductionListID
+       WHERE pl.ProductionListStatusID = 1 AND pl.ProductionListTypeID = 1 AND NOT (pl.ProductionListID <=> ProductionListID)
+         AND pli.ProductID = f.ProductID AND pli.ProductOptionID <=> f.ProductOptionID AND pli.StockLocationID = f.StockLocationID);
+  DELETE FROM tmp_PickFree WHERE FreeQty <= 0;
   CREATE TEMPORARY TABLE tmp_Pick AS
   SELECT a.ProductID, a.ProductOptionID, a.StockLocationID, LEAST(a.FreeQty, a.RequiredQty - a.BeforeQty) AS PickQty
-  FROM (SELECT r.ProductID, r.ProductOptionID, s.StockLocationID, s.FreeQty, r.RequiredQty,
-               SUM(s.FreeQty) OVER (PARTITION BY r.ProductID, r.ProductOptionID
-                                    ORDER BY (s.StockLocationID <=> p.DefaultStockLocationID) DESC, s.FreeQty DESC, s.StockLocationID
-                                    ROWS UNBOUNDED PRECEDING) - s.FreeQty AS BeforeQty
-        FROM (SELECT b.ProductID, b.ProductOptionID, b.BOMQty - ufn_JobUsedQty(JobID, b.ProductID, b.ProductOptionID) AS RequiredQty
-              FROM (SELECT i.ProductID, i.ProductOptionID, SUM(i.ItemQty) AS BOMQty
-                    FROM JobProductItem i JOIN JobProduct jp ON jp.JobProductID = i.JobProductID
-                    WHERE jp.JobID = JobID GROUP BY i.ProductID, i.ProductOptionID) b) r
-        JOIN Product p ON p.ProductID = r.ProductID
-        JOIN (SELECT m.ProductID, m.ProductOptionID, m.StockLocationID,
-                     SUM(m.ItemQty) - (SELECT COALESCE(SUM(COALESCE(pli.ActualItemQty, 0)), 0)
-                                       FROM ProductionListItem pli JOIN ProductionList pl ON pl.ProductionListID = pli.ProductionListID
-                                       WHERE pl.ProductionListStatusID = 1 AND pl.ProductionListTypeID = 1
-                                         AND NOT (pl.ProductionListID <=> ProductionListID) AND pli.ProductID = m.ProductID
-                                         AND pli.ProductOptionID <=> m.ProductOptionID AND pli.StockLocationID = m.StockLocationID) AS FreeQty
-              FROM Movement m WHERE m.IsCurrent = 1
-              GROUP BY m.ProductID, m.ProductOptionID, m.StockLocationID) s
-          ON s.ProductID = r.ProductID AND s.ProductOptionID <=> r.ProductOptionID
-        WHERE r.RequiredQty > 0 AND s.FreeQty > 0) a
+  FROM (SELECT n.ProductID, n.ProductOptionID, f.StockLocationID, f.FreeQty, n.RequiredQty,
+               SUM(f.FreeQty) OVER (PARTITION BY n.ProductID, n.ProductOptionID
+                                    ORDER BY (f.StockLocationID <=> p.DefaultStockLocationID) DESC, f.FreeQty DESC, f.StockLocationID
+                                    ROWS UNBOUNDED PRECEDING) - f.FreeQty AS BeforeQty
+        FROM tmp_PickNeed n
+        JOIN tmp_PickFree f ON f.ProductID = n.ProductID AND f.ProductOptionID <=> n.ProductOptionID
+        JOIN Product p ON p.ProductID = n.ProductID) a
   WHERE a.RequiredQty - a.BeforeQty > 0;
+  DROP TEMPORARY TABLE tmp_PickNeed, tmp_PickFree;
   IF NOT EXISTS (SELECT 1 FROM tmp_Pick) THEN
     DROP TEMPORARY TABLE tmp_Pick;
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*There is no stock available for what this Job still requires';
@@ -1560,6 +1604,7 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The Job was not found';
   END IF;
   DROP TEMPORARY TABLE IF EXISTS tmp_Return;
+  SET STATEMENT optimizer_switch = 'split_materialized=off' FOR
   CREATE TEMPORARY TABLE tmp_Return AS
   SELECT u.ProductID, u.ProductOptionID, u.UsedQty,
          COALESCE(p.DefaultStockLocationID,
@@ -1741,6 +1786,7 @@ END$$
 -- of purchase order delivery charges.
 CREATE PROCEDURE usp_GetJob_Cost(IN ClientID INT, IN CostTypeID INT, IN JobID INT)
 BEGIN
+  SET STATEMENT optimizer_switch = 'split_materialized=off' FOR
   SELECT x.*, ct.CostTypeName
   FROM (
     SELECT 1 AS CostTypeID, u.JobID, j.ClientID, p.ProductName, po.ProductOptionName, pt.ProductTypeName,

@@ -132,7 +132,8 @@ CREATE TABLE PurchaseOrder (
 );
 
 -- One line of a purchase order. ItemQty = BatchQty * BatchSize; ItemPrice = BatchPrice / BatchSize;
--- LinePrice = BatchQty * BatchPrice. The delivery quantities are those checked in against the line.
+-- LinePrice = BatchQty * BatchPrice. The delivery quantities are those checked in against the line
+-- (usp_ProcessMovement_PurchaseStockDelivery adds to them).
 CREATE TABLE PurchaseOrderLine (
   PurchaseOrderLineID INT AUTO_INCREMENT PRIMARY KEY,
   PurchaseOrderID INT NOT NULL,
@@ -151,7 +152,6 @@ CREATE TABLE PurchaseOrderLine (
   DeliveryQty DECIMAL(18,4) NOT NULL DEFAULT 0,
   FaultyQty DECIMAL(18,4) NOT NULL DEFAULT 0,
   RejectQty DECIMAL(18,4) NOT NULL DEFAULT 0,
-  ReturnQty DECIMAL(18,4) NOT NULL DEFAULT 0,
   NonDeliveryQty DECIMAL(18,4) NOT NULL DEFAULT 0,
   LastDeliveryDateTime DATETIME NULL,
   CONSTRAINT FK_PurchaseOrderLine_PurchaseOrder FOREIGN KEY (PurchaseOrderID) REFERENCES PurchaseOrder (PurchaseOrderID),

@@ -92,6 +92,19 @@ Namespace Database
         End Sub
 
         <Fact>
+        Public Sub AnAutoPopulatedOrderBuysWholeBatchesUpToTheTargetStock()
+            Dim supplierID = NewSupplier()
+            Dim productID = Saved(New Silos.Product.API(_db.Credentials).Save(Nothing, 1, Nothing, True, False, Nothing, Nothing, "Bolt " & Guid.NewGuid().ToString("N"), 1, 25D))
+            NewPrice(supplierID, productID, "B1", True)
+
+            Dim orderID = Saved(New Silos.PurchaseOrder.API(_db.Credentials).Save(0D, 1, True, Nothing, Nothing, Nothing, Nothing, Date.Today, supplierID))
+
+            Dim line = New Silos.PurchaseOrderLine_GridList.API(_db.Credentials).Get(orderID).Data.Rows.Cast(Of DataRow)().Single()
+            Assert.Equal(3D, CDec(line("BATCHQTY")))
+            Assert.Equal(30D, CDec(line("ITEMQTY")))
+        End Sub
+
+        <Fact>
         Public Sub TheCurrentSupplierGivesTheProductItsCode()
             Dim productID = NewProduct(1)
             NewPrice(NewSupplier(), productID, "FIRST", True)

@@ -696,6 +696,11 @@ Namespace Constants
             Confirmed = 2
         End Enum
 
+        Public Enum TwoFactorType
+            Email = 1
+            Authenticator_App = 2
+        End Enum
+
         Public Enum ProductionListType
             PickToProduction = 1
             ReturntoStock = 2

@@ -94,7 +94,7 @@ Public Class Configuration
     Catch DataEx As ScreenDataException
       SetAbortAndClose(DataEx.ErrorType, DataEx.Message, DataEx.ParameterText, DataEx.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(ExceptionTypes.Initialisation, ex.Message, ex.StackTrace, Nothing)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       'Terminate if necessary
       ' ReSharper disable once AssignNullToNotNullAttribute
@@ -195,7 +195,7 @@ Public Class Configuration
     Catch DataEx As ScreenDataException
       SetAbortAndClose(DataEx.ErrorType, DataEx.Message, DataEx.ParameterText, DataEx.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(ExceptionTypes.Initialisation, ex.Message, ex.StackTrace, Nothing)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       'Terminate if necessary
       ' ReSharper disable once AssignNullToNotNullAttribute

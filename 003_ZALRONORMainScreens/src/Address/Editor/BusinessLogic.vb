@@ -77,7 +77,7 @@ Namespace Address.Editor
 				' exception is reported as unexpected, with its stack trace.
 				_cfg.SetAbortAndClose(ex.ErrorType,ex.Message,ex.ParameterText,ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(UserInterfaceType.ErrorUnexpected,ex.Message,ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,ex.Message,ex.StackTrace)
 			Finally
 				' The critical error is shown whenever the abort flag is set, including a flag set
 				' before this handler ran.
@@ -98,7 +98,7 @@ Namespace Address.Editor
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType,ex.Message,ex.ParameterText,ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(UserInterfaceType.ErrorUnexpected,ex.Message,ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,ex.Message,ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg)
@@ -117,7 +117,7 @@ Namespace Address.Editor
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType,ex.Message,ex.ParameterText,ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(UserInterfaceType.ErrorUnexpected,ex.Message,ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,ex.Message,ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg)
@@ -136,7 +136,7 @@ Namespace Address.Editor
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType,ex.Message,ex.ParameterText,ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(UserInterfaceType.ErrorUnexpected,ex.Message,ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,ex.Message,ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg)
@@ -155,7 +155,7 @@ Namespace Address.Editor
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType,ex.Message,ex.ParameterText,ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(UserInterfaceType.ErrorUnexpected,ex.Message,ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,ex.Message,ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg)
@@ -177,7 +177,7 @@ Namespace Address.Editor
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType,ex.Message,ex.ParameterText,ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(UserInterfaceType.ErrorUnexpected,ex.Message,ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,ex.Message,ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg)
@@ -196,7 +196,7 @@ Namespace Address.Editor
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType,ex.Message,ex.ParameterText,ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(UserInterfaceType.ErrorUnexpected,ex.Message,ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,ex.Message,ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg)
@@ -301,7 +301,7 @@ Namespace Address.Editor
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType,ex.Message,ex.ParameterText,ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(UserInterfaceType.ErrorUnexpected,ex.Message,ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,ex.Message,ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg)

@@ -39,7 +39,7 @@ Public Class Configuration
         Catch ex1 As Structures.ScreenDataException
             SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            SetAbortAndClose(ErrorTypes.OtherError, ex2.Message, ex2.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex2.Message, ex2.StackTrace)
         Finally
             ' Runs after either catch, so both error kinds report the critical error.
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
@@ -74,7 +74,7 @@ Public Class Configuration
                 Case "Grid"
                     ' IsContentShowing is set just above, so the grid always reloads when the Grid
                     ' tab is selected.
-                    If IsContentShowing Then _businessLogic.RefreshGrids_GridTab()
+                    If IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                     _businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ScreenRefresh)
             End Select
             SelectInitialControl()
@@ -83,7 +83,7 @@ Public Class Configuration
         Catch ex1 As Structures.ScreenDataException
             SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            SetAbortAndClose(ErrorTypes.OtherError, ex2.Message, ex2.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex2.Message, ex2.StackTrace)
         Finally
             If IsAbortAndClose Then
                 ' Clearing IsDirty stops the aborted screen from counting as holding unsaved grid

@@ -132,7 +132,7 @@ Namespace Client.Details
 
                 SCREENDATA.ClientTypeIDComboBox_CACHEITEM = RENNONOR.DataLayer.ClientType.Get(.ClientID Is Nothing)
                 If Not SCREENDATA.ClientTypeIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ClientTypeIDComboBox_CACHEITEM)
-                .ClientTypeIDComboBox.Initialize(SCREENDATA.ClientTypeIDComboBox_CACHEITEM.Data, ClientType.Fields.ClientTypeID, ClientType.Fields.ClientTypeName)
+                .ClientTypeIDComboBox.Initialize(SCREENDATA.ClientTypeIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.ClientType.Fields.ClientTypeID, ZALRONOR.Common.DAL.Silos.ClientType.Fields.ClientTypeName)
                 If .ClientID IsNot Nothing Then
                     .ClientTypeIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.Client.Fields.ClientTypeID)
                 End If
@@ -173,7 +173,7 @@ Namespace Client.Details
                 ' MainAddressID is set. The first pass clears MainAddressID, so this only applies
                 ' on a later pass.
                 If .ClientID Is Nothing AndAlso .MainAddressID IsNot Nothing Then
-                    .Address1TextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.Address1)
+                    .Address1TextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.Address1)
                 End If
 
                 If .ClientID IsNot Nothing Then
@@ -181,7 +181,7 @@ Namespace Client.Details
                 End If
 
                 If .ClientID Is Nothing AndAlso .MainAddressID IsNot Nothing Then
-                    .Address2TextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.Address2)
+                    .Address2TextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.Address2)
                 End If
 
                 If .ClientID IsNot Nothing Then
@@ -189,7 +189,7 @@ Namespace Client.Details
                 End If
 
                 If .ClientID Is Nothing AndAlso .MainAddressID IsNot Nothing Then
-                    .Address3TextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.Address3)
+                    .Address3TextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.Address3)
                 End If
 
                 If .ClientID IsNot Nothing Then
@@ -197,7 +197,7 @@ Namespace Client.Details
                 End If
 
                 If .ClientID Is Nothing AndAlso .MainAddressID IsNot Nothing Then
-                    .CountyTextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.County)
+                    .CountyTextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.County)
                 End If
 
                 If .ClientID IsNot Nothing Then
@@ -205,7 +205,7 @@ Namespace Client.Details
                 End If
 
                 If .ClientID Is Nothing AndAlso .MainAddressID IsNot Nothing Then
-                    .PostcodeTextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.Postcode)
+                    .PostcodeTextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.Postcode)
                 End If
 
                 If .ClientID IsNot Nothing Then
@@ -213,7 +213,7 @@ Namespace Client.Details
                 End If
 
                 If .ClientID Is Nothing AndAlso .MainAddressID IsNot Nothing Then
-                    .TownTextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(Address.Fields.Town)
+                    .TownTextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.Town)
                 End If
 
                 WFSV.IsSuppressEvents = False
@@ -545,7 +545,7 @@ Namespace Client.Details
                                                                                                                       End Function)
 
                         ' Empty Boolean cells are saved as False.
-                        Dim _result As ProcResult = RENNONOR.DataLayer.Contact.Save(changedRow.Field(Of Nullable(Of Integer))(Contact.Fields.AddressID), changedRow.Field(Of Nullable(Of Integer))(Contact.Fields.ClientID), changedRow.Field(Of Nullable(Of Integer))(Contact.Fields.ContactID), changedRow.Field(Of String)(Contact.Fields.Department), changedRow.Field(Of String)(Contact.Fields.EmailAddress), changedRow.Field(Of String)(Contact.Fields.FaxNo), changedRow.Field(Of String)(Contact.Fields.FirstName), changedRow.Field(Of String)(Contact.Fields.HomePhone), changedRow.Field(Of Nullable(Of Boolean))(Contact.Fields.IsActive).GetValueOrDefault, changedRow.Field(Of Nullable(Of Boolean))(Contact.Fields.IsKeyContact).GetValueOrDefault, changedRow.Field(Of Nullable(Of Boolean))(Contact.Fields.IsPurchaseOrderContact).GetValueOrDefault, changedRow.Field(Of String)(Contact.Fields.LastName), changedRow.Field(Of String)(Contact.Fields.MobilePhone), changedRow.Field(Of String)(Contact.Fields.Notes), changedRow.Field(Of String)(Contact.Fields.OfficePhone), changedRow.Field(Of String)(Contact.Fields.Position), changedRow.Field(Of Nullable(Of Integer))(Contact.Fields.SupplierID), changedRow.Field(Of Nullable(Of Integer))(Contact.Fields.TitleID))
+                        Dim _result As ProcResult = RENNONOR.DataLayer.Contact.Save(changedRow.Field(Of Nullable(Of Integer))(ZALRONOR.Common.DAL.Silos.Contact.Fields.AddressID), changedRow.Field(Of Nullable(Of Integer))(ZALRONOR.Common.DAL.Silos.Contact.Fields.ClientID), changedRow.Field(Of Nullable(Of Integer))(ZALRONOR.Common.DAL.Silos.Contact.Fields.ContactID), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.Department), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.EmailAddress), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.FaxNo), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.FirstName), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.HomePhone), changedRow.Field(Of Nullable(Of Boolean))(ZALRONOR.Common.DAL.Silos.Contact.Fields.IsActive).GetValueOrDefault, changedRow.Field(Of Nullable(Of Boolean))(ZALRONOR.Common.DAL.Silos.Contact.Fields.IsKeyContact).GetValueOrDefault, changedRow.Field(Of Nullable(Of Boolean))(ZALRONOR.Common.DAL.Silos.Contact.Fields.IsPurchaseOrderContact).GetValueOrDefault, changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.LastName), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.MobilePhone), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.Notes), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.OfficePhone), changedRow.Field(Of String)(ZALRONOR.Common.DAL.Silos.Contact.Fields.Position), changedRow.Field(Of Nullable(Of Integer))(ZALRONOR.Common.DAL.Silos.Contact.Fields.SupplierID), changedRow.Field(Of Nullable(Of Integer))(ZALRONOR.Common.DAL.Silos.Contact.Fields.TitleID))
                         If Not _result.Success Then
                             If _result.IsNotValidation Then
                                 MainForm.LogScreenProcResultError(_result)

@@ -113,7 +113,7 @@ Namespace Client.Details
                 ' exception is reported as General with its stack trace.
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ZALRONOR.Common.Structures.ErrorType.General, ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' Checked in Finally so that either catch path ends in the critical-error handler.
                 If IsAbortAndClose Then
@@ -265,7 +265,7 @@ Namespace Client.Details
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ZALRONOR.Common.Structures.ErrorType.General, ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' On abort, the dirty flag is cleared and permissions are refreshed before
                 ' reporting, so the screen is not left holding unsaved edits.

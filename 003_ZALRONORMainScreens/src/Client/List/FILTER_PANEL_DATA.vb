@@ -21,7 +21,7 @@ Module FILTER_PANEL_DATA
 
 
         'ClientTypeIDFilterComboBox
-        Dim ClientTypeIDFilterComboBox As RalnoRo.WinForms.ComboBox = fields.ClientTypeIDFilterComboBox
+        Dim ClientTypeIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox = fields.ClientTypeIDFilterComboBox
         ' Returns on the first failure, so the account manager item is not checked or cleared in
         ' the same call.
         If ClientTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.List Then
@@ -36,7 +36,7 @@ Module FILTER_PANEL_DATA
         End If
 
         'AccountManagerUIDFilterComboBox
-        Dim AccountManagerUIDFilterComboBox As RalnoRo.WinForms.ComboBox = fields.AccountManagerUIDFilterComboBox
+        Dim AccountManagerUIDFilterComboBox As RalnoRo.WinForms.Controls.ComboBoxes.ComboBox = fields.AccountManagerUIDFilterComboBox
         If AccountManagerUIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.List Then
             If AccountManagerUID_CACHEITEM Is Nothing Then Return False
             If Not Common.Helpers.RENNONOR.DataLayer.DBUser_List.CacheExists(AccountManagerUID_CACHEITEM.CacheItemID) Or _

@@ -83,7 +83,7 @@ Namespace ClientType.List
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
                 ' Other exceptions pass their stack trace as the parameter text.
-                Me.SetAbortAndClose(Common.ProcResult.DependentException, ex.Message, ex.StackTrace, Nothing)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' Both catch blocks set the abort flag, so either kind of failure is reported to
                 ' the main form here.
@@ -159,7 +159,7 @@ Namespace ClientType.List
             Catch ex As Common.Structures.ScreenDataException
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(Common.ProcResult.DependentException, ex.Message, ex.StackTrace, Nothing)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' On failure the dirty flag is cleared and read-and-add permissions are reapplied
                 ' before the critical error is raised.

@@ -75,7 +75,7 @@ Public Class BusinessLogic
             ' exception is logged as UnhandledException with its stack trace.
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' The critical-error handler runs whenever the abort flag is set, whether or not this
             ' handler raised it.
@@ -94,7 +94,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -111,7 +111,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -128,7 +128,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -145,7 +145,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -162,7 +162,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -179,7 +179,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -196,7 +196,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -290,7 +290,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(CInt(ErrorType.UnhandledException), ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try

@@ -89,7 +89,7 @@ Namespace Config.Editor
             SetAbortAndClose(sdEx.ErrorType, sdEx.Message, sdEx.ParameterText, sdEx.UserErrorMessage)
 
          Catch ex As Exception
-            SetAbortAndClose(ErrorHelper.ErrorType.UnspecifiedError, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
          Finally
             ' Either catch sets the abort state, so any failure above ends in a single
@@ -172,7 +172,7 @@ Namespace Config.Editor
             SetAbortAndClose(sdEx.ErrorType, sdEx.Message, sdEx.ParameterText, sdEx.UserErrorMessage)
 
          Catch ex As Exception
-            SetAbortAndClose(ErrorHelper.ErrorType.UnspecifiedError, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
          Finally
             If IsAbortAndClose Then

@@ -1,3 +1,5 @@
+Imports RalnoRo.WinForms.Constants
+
 Namespace Contact.Editor
 ''' <summary>
 ''' Event handlers and state rules for the contact editor. Every handler reaches the screen through
@@ -124,7 +126,7 @@ Public Class BusinessLogic
             ' as Not_Supported with the stack trace and no user message.
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Runs whenever the abort flag is set, including when it was set before this handler
             ' ran.
@@ -150,7 +152,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -168,7 +170,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -186,7 +188,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -204,7 +206,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -222,7 +224,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -240,7 +242,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -258,7 +260,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -276,7 +278,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -294,7 +296,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -312,7 +314,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -330,7 +332,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -348,7 +350,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -366,7 +368,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -384,7 +386,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try
@@ -490,7 +492,7 @@ Public Class BusinessLogic
         Catch ex As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.Not_Supported, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
         End Try

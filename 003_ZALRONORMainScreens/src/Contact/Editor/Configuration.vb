@@ -75,7 +75,7 @@ Namespace Contact.Editor
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As System.Exception
-                SetAbortAndClose(ExceptionTypes.UndefinedError, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try
@@ -185,7 +185,7 @@ Namespace Contact.Editor
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As System.Exception
-                SetAbortAndClose(ExceptionTypes.UndefinedError, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 ' A failure in any step above skips the remaining steps and closes the screen
                 ' through the main form.

@@ -13,7 +13,7 @@ Module SCREENDATA
             If CacheItem Is Nothing Then Return False
 
             ' An expiry equal to the current time counts as expired.
-            If Not Common.Helpers.RENNONOR.DataLayer.DataLayer.Instance.Contact.CacheExists(CacheItem.CacheItemID) _
+            If Not Common.Helpers.RENNONOR.DataLayer.Contact.CacheExists(CacheItem.CacheItemID) _
            Or CacheItem.ExpiryDateTime <= DateTime.Now Then
                 CacheItem = Nothing
                 Return False
@@ -21,7 +21,7 @@ Module SCREENDATA
 
             If TitleIDComboBox_CACHEITEM IsNot Nothing Then
 
-                If Not Common.Helpers.RENNONOR.DataLayer.DataLayer.Instance.Title.CacheExists(TitleIDComboBox_CACHEITEM.CacheItemID) _
+                If Not Common.Helpers.RENNONOR.DataLayer.Title.CacheExists(TitleIDComboBox_CACHEITEM.CacheItemID) _
                Or TitleIDComboBox_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
                     TitleIDComboBox_CACHEITEM = Nothing
                     Return False

@@ -168,7 +168,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)

@@ -113,7 +113,7 @@ Namespace ContactLog_Client.Editor
                     If .ClientID.HasValue Then
                         ' The client name is read for display only and is looked up again on every
                         ' client change.
-                        .ClientNameTextBox.Value = RENNONOR.DataLayer.Client.Get(.ClientID).GetSingleValue(Of System.String)(Client.Fields.CLIENTNAME, True)
+                        .ClientNameTextBox.Value = RENNONOR.DataLayer.Client.Get(.ClientID).GetSingleValue(Of System.String)(ZALRONOR.Common.DAL.Silos.Client.Fields.CLIENTNAME, True)
                     Else
                         .ClientNameTextBox.Value = Nothing
                     End If
@@ -125,7 +125,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 ' This runs on every path and shows the critical error whenever the abort flag is
@@ -155,7 +155,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -182,7 +182,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -205,7 +205,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -228,7 +228,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -251,7 +251,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -274,7 +274,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -297,7 +297,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -320,7 +320,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -343,7 +343,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -366,7 +366,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -399,7 +399,7 @@ Namespace ContactLog_Client.Editor
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, Nothing)

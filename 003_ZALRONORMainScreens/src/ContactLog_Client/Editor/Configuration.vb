@@ -103,7 +103,7 @@ Namespace ContactLog_Client.Editor
 
       Catch ex As Exception
 
-        SetAbortAndClose(Structures.ErrorTypeEnum.GeneralException, ex.Message, ex.StackTrace)
+        SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
       Finally
         If IsAbortAndClose Then
@@ -204,7 +204,7 @@ Namespace ContactLog_Client.Editor
 
       Catch ex As Exception
 
-        SetAbortAndClose(Structures.ErrorTypeEnum.GeneralException, ex.Message, ex.StackTrace)
+        SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
       Finally
         If IsAbortAndClose Then

@@ -292,7 +292,7 @@ Namespace ContactLog_Client.Editor
 
 					If Not .ContactLogID.HasValue AndAlso .ClientID.HasValue() Then
 
-						.ClientNameTextBox.Value = RENNONOR.DataLayer.Client.Get(.ClientID).GetSingleValue(Of String)(Client.Fields.CLIENTNAME, True)
+						.ClientNameTextBox.Value = RENNONOR.DataLayer.Client.Get(.ClientID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Client.Fields.CLIENTNAME, True)
 
 					End If
 

@@ -92,7 +92,7 @@ Public Class BusinessLogic
         If .SupplierID.HasValue Then
           ' The name is read from the supplier record for the current ID each time, and cleared
           ' when there is no supplier.
-          .SupplierNameTextBox.Value = RENNONOR.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(Supplier.Fields.SUPPLIERNAME, True)
+          .SupplierNameTextBox.Value = RENNONOR.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.SUPPLIERNAME, True)
         Else
           .SupplierNameTextBox.Value = Nothing
         End If
@@ -100,7 +100,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' This runs on every path, so a critical error is reported whenever the abort flag is set.
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
@@ -118,7 +118,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -133,7 +133,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -148,7 +148,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -163,7 +163,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -178,7 +178,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -193,7 +193,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -208,7 +208,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -223,7 +223,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -238,7 +238,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -253,7 +253,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -273,7 +273,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try
@@ -411,7 +411,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(ErrorTypes.UnspecifiedError, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
     End Try

@@ -100,7 +100,7 @@ Namespace ContactLog_Supplier.Editor
 
                 ' An existing entry takes its supplier from the loaded row. A new one takes it
                 ' from the spawn parameters, and only on first load.
-                If .ContactLogID IsNot Nothing Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(RENNONOR.DataLayer.ContactLog.[Fields].SUPPLIERID)
+                If .ContactLogID IsNot Nothing Then .SupplierID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.SUPPLIERID)
                 If .ContactLogID Is Nothing Then If Not _cfg.IsInitialised Then .SupplierID = _cfg.SpawnParameters.SupplierID
 
                 ' The flag passed here depends on whether the entry is new. The user lists for the
@@ -109,10 +109,10 @@ Namespace ContactLog_Supplier.Editor
                 If Not SCREENDATA.ActionByUIDComboBox_CACHEITEM.Success Then
                     Throw New ZALRONOR.Common.Structures.ScreenDataException(SCREENDATA.ActionByUIDComboBox_CACHEITEM)
                 End If
-                .ActionByUIDComboBox.Initialize(SCREENDATA.ActionByUIDComboBox_CACHEITEM.Data, RENNONOR.DataLayer.DBUser_List.[Fields].DBUSERID, RENNONOR.DataLayer.DBUser_List.[Fields].DISPLAYNAME)
-                If .ContactLogID IsNot Nothing Then .ActionByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(RENNONOR.DataLayer.ContactLog.[Fields].ACTIONBYUID)
+                .ActionByUIDComboBox.Initialize(SCREENDATA.ActionByUIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.DBUser_List.Fields.DBUSERID, ZALRONOR.Common.DAL.Silos.DBUser_List.Fields.DISPLAYNAME)
+                If .ContactLogID IsNot Nothing Then .ActionByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.ACTIONBYUID)
 
-                If .ContactLogID IsNot Nothing Then .ActionDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(RENNONOR.DataLayer.ContactLog.[Fields].ACTIONDATE)
+                If .ContactLogID IsNot Nothing Then .ActionDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.ACTIONDATE)
                 ' Events are suppressed, so a preset action date on a new entry would not reach
                 ' its handler. The business logic is called directly instead.
                 If .ContactLogID Is Nothing Then If .ActionDateDatePicker.Value IsNot Nothing Then _cfg.BusinessLogic.ActionDateDatePicker_ValueChanged_Action()
@@ -121,34 +121,34 @@ Namespace ContactLog_Supplier.Editor
                 If Not SCREENDATA.ActionPriorityIDComboBox_CACHEITEM.Success Then
                     Throw New ZALRONOR.Common.Structures.ScreenDataException(SCREENDATA.ActionPriorityIDComboBox_CACHEITEM)
                 End If
-                .ActionPriorityIDComboBox.Initialize(SCREENDATA.ActionPriorityIDComboBox_CACHEITEM.Data, RENNONOR.DataLayer.ActionPriority.[Fields].ACTIONPRIORITYID, RENNONOR.DataLayer.ActionPriority.[Fields].ACTIONPRIORITYNAME)
-                If .ContactLogID IsNot Nothing Then .ActionPriorityIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(RENNONOR.DataLayer.ContactLog.[Fields].ACTIONPRIORITYID)
+                .ActionPriorityIDComboBox.Initialize(SCREENDATA.ActionPriorityIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.ActionPriority.Fields.ACTIONPRIORITYID, ZALRONOR.Common.DAL.Silos.ActionPriority.Fields.ACTIONPRIORITYNAME)
+                If .ContactLogID IsNot Nothing Then .ActionPriorityIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.ACTIONPRIORITYID)
 
                 SCREENDATA.AddedByUIDComboBox_CACHEITEM = RENNONOR.DataLayer.DBUser_List.Get(Nothing, .ContactLogID Is Nothing, True)
                 If Not SCREENDATA.AddedByUIDComboBox_CACHEITEM.Success Then
                     Throw New ZALRONOR.Common.Structures.ScreenDataException(SCREENDATA.AddedByUIDComboBox_CACHEITEM)
                 End If
-                .AddedByUIDComboBox.Initialize(SCREENDATA.AddedByUIDComboBox_CACHEITEM.Data, RENNONOR.DataLayer.DBUser_List.[Fields].DBUSERID, RENNONOR.DataLayer.DBUser_List.[Fields].DISPLAYNAME)
-                If .ContactLogID IsNot Nothing Then .AddedByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(RENNONOR.DataLayer.ContactLog.[Fields].ADDEDBYUID)
+                .AddedByUIDComboBox.Initialize(SCREENDATA.AddedByUIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.DBUser_List.Fields.DBUSERID, ZALRONOR.Common.DAL.Silos.DBUser_List.Fields.DISPLAYNAME)
+                If .ContactLogID IsNot Nothing Then .AddedByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.ADDEDBYUID)
                 ' Defaults for a new entry are set only on first load, so a refresh does not
                 ' overwrite the user's choice.
                 If .ContactLogID Is Nothing Then If Not _cfg.IsInitialised Then .AddedByUIDComboBox.SelectedValue = WFSV.CurrentUser.UserID
 
-                If .ContactLogID IsNot Nothing Then .AddedDateTimeDateTimePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(RENNONOR.DataLayer.ContactLog.[Fields].ADDEDDATETIME)
+                If .ContactLogID IsNot Nothing Then .AddedDateTimeDateTimePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.ADDEDDATETIME)
                 If .ContactLogID Is Nothing Then If Not _cfg.IsInitialised Then .AddedDateTimeDateTimePicker.Value = RENNONOR.SysDateTime
 
                 SCREENDATA.CompletedByUIDComboBox_CACHEITEM = RENNONOR.DataLayer.DBUser_List.Get(Nothing, .ContactLogID Is Nothing, True)
                 If Not SCREENDATA.CompletedByUIDComboBox_CACHEITEM.Success Then
                     Throw New ZALRONOR.Common.Structures.ScreenDataException(SCREENDATA.CompletedByUIDComboBox_CACHEITEM)
                 End If
-                .CompletedByUIDComboBox.Initialize(SCREENDATA.CompletedByUIDComboBox_CACHEITEM.Data, RENNONOR.DataLayer.DBUser_List.[Fields].DBUSERID, RENNONOR.DataLayer.DBUser_List.[Fields].DISPLAYNAME)
-                If .ContactLogID IsNot Nothing Then .CompletedByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(RENNONOR.DataLayer.ContactLog.[Fields].COMPLETEDBYUID)
+                .CompletedByUIDComboBox.Initialize(SCREENDATA.CompletedByUIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.DBUser_List.Fields.DBUSERID, ZALRONOR.Common.DAL.Silos.DBUser_List.Fields.DISPLAYNAME)
+                If .ContactLogID IsNot Nothing Then .CompletedByUIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.COMPLETEDBYUID)
 
-                If .ContactLogID IsNot Nothing Then .CompletedDateTimeDateTimePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(RENNONOR.DataLayer.ContactLog.[Fields].COMPLETEDDATETIME)
+                If .ContactLogID IsNot Nothing Then .CompletedDateTimeDateTimePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.COMPLETEDDATETIME)
 
-                If .ContactLogID IsNot Nothing Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(RENNONOR.DataLayer.ContactLog.[Fields].NOTES)
+                If .ContactLogID IsNot Nothing Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.NOTES)
 
-                If .ContactLogID IsNot Nothing Then .SubjectTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(RENNONOR.DataLayer.ContactLog.[Fields].SUBJECT)
+                If .ContactLogID IsNot Nothing Then .SubjectTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.SUBJECT)
 
                 ' The contact list depends on the supplier. Without a supplier it is not loaded,
                 ' and the combo goes back to its default permission state.
@@ -158,16 +158,16 @@ Namespace ContactLog_Supplier.Editor
                     If Not SCREENDATA.ContactIDComboBox_CACHEITEM.Success Then
                         Throw New ZALRONOR.Common.Structures.ScreenDataException(SCREENDATA.ContactIDComboBox_CACHEITEM)
                     End If
-                    .ContactIDComboBox.Initialize(SCREENDATA.ContactIDComboBox_CACHEITEM.Data, RENNONOR.DataLayer.Contact_SimpleList.[Fields].CONTACTID, RENNONOR.DataLayer.Contact_SimpleList.[Fields].CONTACTSHORTNAME)
+                    .ContactIDComboBox.Initialize(SCREENDATA.ContactIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.Contact_SimpleList.Fields.CONTACTID, ZALRONOR.Common.DAL.Silos.Contact_SimpleList.Fields.CONTACTSHORTNAME)
                 Else
                     .ContactIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.DefaultState
 
                 End If
-                If .ContactLogID IsNot Nothing Then .ContactIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(RENNONOR.DataLayer.ContactLog.[Fields].CONTACTID)
+                If .ContactLogID IsNot Nothing Then .ContactIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.CONTACTID)
 
-                If .ContactLogID IsNot Nothing Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(RENNONOR.DataLayer.ContactLog.[Fields].SUPPLIERNAME)
+                If .ContactLogID IsNot Nothing Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.ContactLog.Fields.SUPPLIERNAME)
                 ' A new entry has no stored supplier name, so it is read from the supplier record.
-                If .ContactLogID Is Nothing Then If .SupplierID IsNot Nothing Then .SupplierNameTextBox.Value = RENNONOR.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(RENNONOR.DataLayer.Supplier.[Fields].SUPPLIERNAME)
+                If .ContactLogID Is Nothing Then If .SupplierID IsNot Nothing Then .SupplierNameTextBox.Value = RENNONOR.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.SUPPLIERNAME)
 
                 WFSV.IsSuppressEvents = False
                 ' Values set during a refresh are not user edits.

@@ -63,7 +63,7 @@ Public Class BusinessLogic
             ' the screen to MainForm's critical error handling.
             _cfg.SetAbortAndClose(scrnDataEx.ErrorType, scrnDataEx.Message, scrnDataEx.ParameterText, scrnDataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.BusinessLogicError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try

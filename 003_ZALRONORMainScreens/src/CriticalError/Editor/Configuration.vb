@@ -64,7 +64,7 @@ Public Class Configuration
         Catch scrnDataEx As ScreenDataException
             SetAbortAndClose(scrnDataEx.ErrorType, scrnDataEx.Message, scrnDataEx.ParameterText, scrnDataEx.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorType.BusinessLogicError, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
@@ -113,7 +113,7 @@ Public Class Configuration
         Catch scrnDataEx As ScreenDataException
             SetAbortAndClose(scrnDataEx.ErrorType, scrnDataEx.Message, scrnDataEx.ParameterText, scrnDataEx.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorType.BusinessLogicError, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             ' Failures are recorded rather than thrown. The screen is then passed to MainForm's
             ' critical error handling.

@@ -17,7 +17,7 @@ Namespace DBUser.Editor
     Public Function IsValid() As Boolean
       If CacheItem Is Nothing Then
         Return False
-      ElseIf Not RENNONOR.DBUser.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then 'worry about expiry date here, instead of with each usage of script
+      ElseIf Not RENNONOR.DataLayer.DBUser.CacheExists(CacheItem.CacheItemID) Or CacheItem.ExpiryDateTime <= Date.Now Then 'worry about expiry date here, instead of with each usage of script
         CacheItem = Nothing
         Return False
       End If
@@ -25,14 +25,14 @@ Namespace DBUser.Editor
       ' The combo box caches are optional: Nothing passes here, and only an existing but stale
       ' item fails.
       If Not TeamRoleIDComboBox_CACHEITEM Is Nothing Then
-        If Not RENNONOR.TeamRole.CacheExists(TeamRoleIDComboBox_CACHEITEM.CacheItemID) Or TeamRoleIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+        If Not RENNONOR.DataLayer.TeamRole.CacheExists(TeamRoleIDComboBox_CACHEITEM.CacheItemID) Or TeamRoleIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
           TeamRoleIDComboBox_CACHEITEM = Nothing
           Return False
         End If
       End If
 
       If Not UserRoleIDComboBox_CACHEITEM Is Nothing Then
-        If Not RENNONOR.DBUserRole.CacheExists(UserRoleIDComboBox_CACHEITEM.CacheItemID) Or UserRoleIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
+        If Not RENNONOR.DataLayer.DBUserRole.CacheExists(UserRoleIDComboBox_CACHEITEM.CacheItemID) Or UserRoleIDComboBox_CACHEITEM.ExpiryDateTime <= Date.Now Then
           UserRoleIDComboBox_CACHEITEM = Nothing
           Return False
         End If

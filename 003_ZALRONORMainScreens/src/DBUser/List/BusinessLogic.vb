@@ -160,7 +160,7 @@ Namespace DBUser.List
                         If row.Value(.Grid_Columns.DBUserID) Is Nothing Then Exit Sub ' Ignore
                         ' Passing DBUserID opens the editor on that user. Spawn parameters without
                         ' it, as used by the Add button, open a new user.
-                        Dim openResult As ScreenResult = App.MainForm.OpenDialog(GetType(Editor.Configuration), New Editor.SpawnParameters With {.DBUserID = row.Value(.Grid_Columns.DBUserID)})
+                        Dim openResult As ScreenResult = App.MainForm.OpenDialog(GetType(Editor.Configuration), New Editor.SpawnParameters With {.DBUserID = row.Value(Fields.Grid_Columns.DBUserID)})
                         If openResult.Result <> DialogResult.Cancel OrElse openResult.HasRowVersionValidation Then _cfg.Refresh() ' After concurrent update or validation or cancel if currently editing
 
                     Case "GRID_RESETPASSWORDBUTTON"
@@ -302,7 +302,7 @@ Namespace DBUser.List
                 ' through ScreenCriticalError.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ApplicationExceptionCodes.ScreenApplicationCoding, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -341,7 +341,7 @@ Namespace DBUser.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ApplicationExceptionCodes.ScreenApplicationCoding, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -380,7 +380,7 @@ Namespace DBUser.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ApplicationExceptionCodes.ScreenApplicationCoding, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try

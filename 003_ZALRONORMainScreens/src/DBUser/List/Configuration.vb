@@ -112,7 +112,7 @@ Namespace DBUser.List
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ApplicationExceptionCodes.ScreenApplicationCoding, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try
@@ -261,7 +261,7 @@ Namespace DBUser.List
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ApplicationExceptionCodes.ScreenApplicationCoding, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

@@ -50,7 +50,7 @@ Namespace DBUser.List
                         If DBUserID.HasValue Then
 
                             ' Rows are matched on DBUserID; only the first match is overwritten.
-                            Dim FILTER As IEnumerable(Of DataRow) = From row As DataRow In DATA_CORRECTION.Rows
+                            Dim FILTER As IEnumerable(Of DataRow) = From row As DataRow In DATA_CORRECTION.AsEnumerable()
                                                                     Where row.Field(Of Int32?)(Fields.Grid_Columns.DBUserID.ColumnName) = DBUserID
                                                                     Select row
                             If Not FILTER.Any Then

@@ -60,7 +60,7 @@ End With
 			Catch ex_ScreenData As Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorTypes.CriticalApplicationError, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				' Finally runs after either Catch, so an abort set there is always reported before
 				' the handler returns.
@@ -77,7 +77,7 @@ End With
 			Catch ex_ScreenData As Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorTypes.CriticalApplicationError, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 			End Try
@@ -92,7 +92,7 @@ End With
 			Catch ex_ScreenData As Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorTypes.CriticalApplicationError, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 			End Try
@@ -173,7 +173,7 @@ End Function
 		Catch ex_ScreenData As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(ErrorTypes.CriticalApplicationError, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 		End Try

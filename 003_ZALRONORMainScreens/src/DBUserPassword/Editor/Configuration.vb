@@ -87,7 +87,7 @@ Public Class Configuration
         Catch ex_ScreenData As Common.Structures.ScreenDataException
             SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypes.CriticalApplicationError, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
         End Try
@@ -164,7 +164,7 @@ Public Class Configuration
         Catch ex_ScreenData As Common.Structures.ScreenDataException
             SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypes.CriticalApplicationError, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
         End Try

@@ -93,7 +93,7 @@ Public Class Configuration
         Catch ex As ScreenDataException
             Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            Me.SetAbortAndClose(Structures.ErrorType.Screen, ex.Message, ex.StackTrace, Nothing)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Any failure caught above flags the screen to abort, and it is reported here.
             If IsAbortAndClose = True Then
@@ -177,7 +177,7 @@ Public Class Configuration
         Catch ex As ScreenDataException
             Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            Me.SetAbortAndClose(Structures.ErrorType.Screen, ex.Message, ex.StackTrace, Nothing)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If IsAbortAndClose = True Then
                 ' Clearing the binder's dirty flag stops it from keeping the screen modal before

@@ -56,7 +56,7 @@ Inherits RalnoRo.WinForms.Base.Configuration
         Catch ex2 As Exception
             Me.SetAbortAndClose(19, ex2.Message, ex2.StackTrace)
         Finally
-            If Me.IsAbortAndClose Then Form.MainForm.ScreenCriticalError(DialogForm:=Me)
+            If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
 
     End Sub
@@ -111,14 +111,14 @@ Inherits RalnoRo.WinForms.Base.Configuration
 
             Me.SelectInitialControl()
 
-            If RENNONOR.IsRefreshMenuCount Then Form.MainForm.RefreshMenuItems()
+            If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
 
         Catch ex1 As ScreenDataException
             Me.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
             Me.SetAbortAndClose(19, ex2.Message, ex2.StackTrace)
         Finally
-            If Me.IsAbortAndClose Then Form.MainForm.ScreenCriticalError(DialogForm:=Me)
+            If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
 
     End Sub

@@ -53,7 +53,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrors.UnCategorised, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -135,7 +135,7 @@ Public Class BusinessLogic
         Catch ex As ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(GeneralErrors.UnCategorised, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try

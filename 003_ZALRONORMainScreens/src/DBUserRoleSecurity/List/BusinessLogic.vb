@@ -84,7 +84,7 @@ Namespace DBUserRoleSecurity.List
                         ' HasSpawnCallValue on the editor parameters.
                         If row.Value(Fields.Grid_Columns.UserRoleSecurityID) Is Nothing Then Exit Sub
                         Dim screenResult As RalnoRo.WinForms.Layout.Screens.ScreenResult = RalnoRo.WinForms.Base.App.MainForm.OpenDialog(GetType(DBUserRoleSecurity.Editor.Configuration), New ZALRONOR.Main.Screens.DBUserRoleSecurity.Editor.SpawnParameters() With {
-                            .UserRoleSecurityID = CType(row.Value(.Grid_Columns.UserRoleSecurityID), Integer?)
+                            .UserRoleSecurityID = CType(row.Value(Fields.Grid_Columns.UserRoleSecurityID), Integer?)
                         })
                         ' The list reloads unless the editor was cancelled without a row-version
                         ' validation.
@@ -211,7 +211,7 @@ Namespace DBUserRoleSecurity.List
                 ' Finally.
                 _cfg.SetAbortAndClose(exDse.ErrorType, exDse.Message, exDse.ParameterText, exDse.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(RalnoRo.WinForms.Base.ApplicationException.ErrorType.Unknown, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 '
                 ' If an abort and close request has occured during the filter validation phase of the screen initialisation,
@@ -257,7 +257,7 @@ Namespace DBUserRoleSecurity.List
             Catch exDse As ZALRONOR.Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(exDse.ErrorType, exDse.Message, exDse.ParameterText, exDse.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(RalnoRo.WinForms.Base.ApplicationException.ErrorType.Unknown, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 '
                 ' If an abort and close request has occured during the filter validation phase of the screen initialisation,

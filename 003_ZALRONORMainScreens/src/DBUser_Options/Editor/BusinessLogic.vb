@@ -57,7 +57,7 @@ Public Class BusinessLogic
         Catch dataException As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(dataException.ErrorType, dataException.Message, dataException.ParameterText, dataException.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(enumScreenErrorTypes.Exception, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -75,7 +75,7 @@ Public Class BusinessLogic
         Catch dataException As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(dataException.ErrorType, dataException.Message, dataException.ParameterText, dataException.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(enumScreenErrorTypes.Exception, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -158,7 +158,7 @@ Public Class BusinessLogic
         Catch dataException As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(dataException.ErrorType, dataException.Message, dataException.ParameterText, dataException.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(enumScreenErrorTypes.Exception, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try

@@ -95,7 +95,7 @@ Public Class Configuration
             Me.SetAbortAndClose(dataException.ErrorType, dataException.Message, dataException.ParameterText, dataException.UserErrorMessage)
         Catch ex As Exception
             '' A general error or unknown failure has occurred
-            Me.SetAbortAndClose(enumScreenErrorTypes.Exception, ex.Message, ex.StackTrace)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             '' Deal with error conditions
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(DirectCast(Me, RalnoRo.WinForms.Base.Configuration))
@@ -158,7 +158,7 @@ Public Class Configuration
         Catch dataException As Common.Structures.ScreenDataException
             Me.SetAbortAndClose(dataException.ErrorType, dataException.Message, dataException.ParameterText, dataException.UserErrorMessage)
         Catch ex As Exception
-            Me.SetAbortAndClose(enumScreenErrorTypes.Exception, ex.Message, ex.StackTrace)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(DirectCast(Me, RalnoRo.WinForms.Base.Configuration))
         End Try

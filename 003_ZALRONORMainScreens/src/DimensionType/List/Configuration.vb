@@ -102,7 +102,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
 
-            SetAbortAndClose(ErrorType.Unhandled, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Any failure above, whether caught here or set earlier, ends in the main form's
             ' critical-error handling.
@@ -167,7 +167,7 @@ Public Class Configuration
         Catch ex As Structs.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorType.Unhandled, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
 
             If IsAbortAndClose Then

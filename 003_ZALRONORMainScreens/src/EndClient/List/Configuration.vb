@@ -79,7 +79,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(ProcResultErrorType.Fatal_Exception, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
         Finally
             ' Runs for both catch paths, so any failure during setup is reported as a critical
@@ -142,7 +142,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(ProcResultErrorType.Fatal_Exception, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
         Finally
             ' On abort, the dirty flag is cleared and permissions refreshed before the error is

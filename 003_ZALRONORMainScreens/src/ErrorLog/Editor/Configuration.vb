@@ -123,7 +123,7 @@ Namespace ErrorLog.Editor
 			Catch ex1 As Structures.ScreenDataException
 				Me.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
 			Catch ex As Exception
-				Me.SetAbortAndClose(Enums.ErrorTypeEnum.ScreenError, ex.Message, ex.StackTrace)
+				Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				' Runs after either catch and reports only when one of them set the abort flag.
 				If Me.IsAbortAndClose Then
@@ -197,7 +197,7 @@ Namespace ErrorLog.Editor
 			Catch ex1 As Structures.ScreenDataException
 				Me.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
 			Catch ex As Exception
-				Me.SetAbortAndClose(Enums.ErrorTypeEnum.ScreenError, ex.Message, ex.StackTrace)
+				Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If Me.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(Me, , "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ErrorLog\ErrorLog.Editor\Configuration.vb", "Refresh")

@@ -91,7 +91,7 @@ Public Class Configuration
       ' main form on every path, including one caught here.
       MyBase.SetAbortAndClose(dex.ErrorType, dex.Message, dex.ParameterText, dex.UserErrorMessage)
     Catch ex As Exception
-      MyBase.SetAbortAndClose(ErrorTypes.Undefined, ex.Message, ex.StackTrace)
+      MyBase.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If MyBase.IsAbortAndClose Then
         MainForm.ScreenCriticalError(Me)
@@ -168,7 +168,7 @@ Public Class Configuration
     Catch dex As Common.Structures.ScreenDataException
       MyBase.SetAbortAndClose(dex.ErrorType, dex.Message, dex.ParameterText, dex.UserErrorMessage)
     Catch ex As Exception
-      MyBase.SetAbortAndClose(ErrorTypes.Undefined, ex.Message, ex.StackTrace)
+      MyBase.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If MyBase.IsAbortAndClose Then
         MainForm.ScreenCriticalError(Me)

@@ -240,7 +240,7 @@ Public Class BusinessLogic
 		Catch ex As ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(ErrorType.WindowsException, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			' The handler name is passed so the critical error report shows which event failed.
 			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "EventDateFilterDatePicker_ValueChanged")
@@ -269,7 +269,7 @@ Public Class BusinessLogic
 		Catch ex As ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(ErrorType.WindowsException, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "FilterEventStatusIDFilterComboBox_SelectedValueChanged")
 		End Try
@@ -323,7 +323,7 @@ Public Class BusinessLogic
 		Catch ex As ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(ErrorType.WindowsException, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "SchedulerIDFilterComboBox_SelectedValueChanged")
 		End Try
@@ -351,7 +351,7 @@ Public Class BusinessLogic
 		Catch ex As ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(ErrorType.WindowsException, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "ScheduleIDFilterComboBox_SelectedValueChanged")
 		End Try
@@ -379,7 +379,7 @@ Public Class BusinessLogic
 		Catch ex As ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(ErrorType.WindowsException, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "JobIDFilterComboBox_SelectedValueChanged")
 		End Try
@@ -407,7 +407,7 @@ Public Class BusinessLogic
 		Catch ex As ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(ErrorType.WindowsException, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "IsScheduledFilterCheckBox_ToggleStateChanged")
 		End Try
@@ -435,7 +435,7 @@ Public Class BusinessLogic
 		Catch ex As ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(ErrorType.WindowsException, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "DBSearchTextFilterTextBox_TextChanged")
 		End Try

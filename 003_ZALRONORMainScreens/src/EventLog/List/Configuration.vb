@@ -188,7 +188,7 @@ Namespace EventLog.List
                     Case "Grid"
                         ' Only the Grid tab is refreshed, and only while its content is visible.
                         If Me.IsContentShowing Then
-                            _businessLogic.RefreshGrids_GridTab()
+                            _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
                         End If
                 End Select
 

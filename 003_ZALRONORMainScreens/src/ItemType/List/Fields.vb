@@ -9,7 +9,7 @@ Imports RalnoRo.WinForms.Layout.Tabs
 Imports RalnoRo.WinForms.Security
 Imports RalnoRo.WinForms.Settings
 Imports PinnedColumnPosition = Telerik.WinControls.UI.PinnedColumnPosition
-Imports DLA = ZALRONOR.Common.Helpers.RENNONOR.DataLayer
+Imports DLA = ZALRONOR.Common.Helpers.RENNONOR
 
 Namespace ItemType.List
 
@@ -144,7 +144,7 @@ Friend Module Grid_DATA
 
         ' Or evaluates both sides, so the expiry test runs even when CacheExists is false. An
         ' expiry time equal to now already counts as expired.
-        If (Not DLA.ItemType.CacheExists(CacheItem.CacheItemID)) Or (CacheItem.ExpiryDateTime <= Date.Now) Then
+        If (Not DLA.DataLayer.ItemType.CacheExists(CacheItem.CacheItemID)) Or (CacheItem.ExpiryDateTime <= Date.Now) Then
             ' Clearing the item makes later calls return False at the first check without asking
             ' the data layer again, until a new CacheItem is set.
             CacheItem = Nothing

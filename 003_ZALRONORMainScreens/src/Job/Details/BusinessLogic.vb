@@ -202,6 +202,14 @@ Namespace Job.Details
 
     End Sub
 
+    ''' <summary>
+    ''' The job card tab holds no grid: DataBinder.JobCardTab_BindReport binds its report, so only
+    ''' the tab's permission is applied again here.
+    ''' </summary>
+    Public Sub RefreshGrids_JobCardTab()
+      _cfg.Fields.JobCardTab.ControlPermissions.ApplyPermissionType()
+    End Sub
+
 #End Region
 
 #End Region
@@ -248,7 +256,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -295,7 +303,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -483,7 +491,7 @@ Namespace Job.Details
       Catch ex As Common.Structures.ScreenDataException
         ' A ScreenDataException brings its own error type, parameter text and user message. Any
         ' other exception is recorded with fixed error type 19 and its stack trace.
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -510,7 +518,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -535,7 +543,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -560,7 +568,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -607,7 +615,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -632,7 +640,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -657,7 +665,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -682,7 +690,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -707,7 +715,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -732,7 +740,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -757,7 +765,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -782,7 +790,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -807,7 +815,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -832,7 +840,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -880,7 +888,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -905,7 +913,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -930,7 +938,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -955,7 +963,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -980,7 +988,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1005,7 +1013,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1030,7 +1038,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1055,7 +1063,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1080,7 +1088,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1105,7 +1113,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1130,7 +1138,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1155,7 +1163,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1180,7 +1188,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1206,7 +1214,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
@@ -1219,7 +1227,7 @@ Namespace Job.Details
       End Try
     End Sub
 
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As WinForms.Constants.UserInteractionType = WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
       Dim isModality As Boolean = True
       Dim isValid As Boolean
       ' Static in an instance method keeps one value per screen instance, starting False. The
@@ -1284,7 +1292,7 @@ Namespace Job.Details
     End Sub
 
 #Region "Screen Levels Permissions"
-    Public Sub JobItem_RefreshControlPermissions(ByVal userInteractionType As WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub JobItem_RefreshControlPermissions(Optional ByVal userInteractionType As WinForms.Constants.UserInteractionType = WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
       Dim isModality As Boolean = True
       Dim isValid As Boolean
       Static lastIsModal As Boolean
@@ -1348,7 +1356,7 @@ Namespace Job.Details
         .JobItemGrid.ApplyPermissionType()
       End With
     End Sub
-    Public Sub JobOption_RefreshControlPermissions(ByVal userInteractionType As WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub JobOption_RefreshControlPermissions(Optional ByVal userInteractionType As WinForms.Constants.UserInteractionType = WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
       Dim isModality As Boolean = True
       Dim isValid As Boolean
       Static lastIsModal As Boolean
@@ -1727,7 +1735,7 @@ Namespace Job.Details
           If .Tabs.SelectedTab = .JobCardTab.Name Then .JobCardTab.ControlPermissions.ApplyPermissionType()
         End With
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, Common.Constants.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)

@@ -306,10 +306,10 @@ Namespace Job.Details
                         Case "Main"
                             .BusinessLogic.Main_RefreshControlPermissions()
                         Case "JobItem"
-                            If IsContentShowing Then .BusinessLogic.RefreshGrids_JobItemTab()
+                            If IsContentShowing Then .BusinessLogic.RefreshGrids_JobItemTab(Nothing, Nothing)
                             .BusinessLogic.JobItem_RefreshControlPermissions()
                         Case "JobOption"
-                            If IsContentShowing Then .BusinessLogic.RefreshGrids_JobOptionTab()
+                            If IsContentShowing Then .BusinessLogic.RefreshGrids_JobOptionTab(Nothing, Nothing)
                             .BusinessLogic.JobOption_RefreshControlPermissions()
                         Case "JobCard"
                             If IsContentShowing Then

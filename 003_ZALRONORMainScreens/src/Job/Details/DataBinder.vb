@@ -461,7 +461,7 @@ Public Class DataBinder
             'ItemTypeID
             JobItemGrid_DATA.ItemTypeID_CACHEITEM = RENNONOR.DataLayer.ItemType.Get(False)
             If Not JobItemGrid_DATA.ItemTypeID_CACHEITEM.Success Then Throw New ScreenDataException(JobItemGrid_DATA.ItemTypeID_CACHEITEM, False)
-            .JobItemGrid.SetComboData(Fields.JobItemGrid_Columns.COLUMN_ITEMTYPEID.ColumnName, JobItemGrid_DATA.ItemTypeID_CACHEITEM?.Data)
+            .JobItemGrid.SetComboData(Fields.JobItemGrid_Columns.ItemTypeID, JobItemGrid_DATA.ItemTypeID_CACHEITEM?.Data)
         End With
     End Sub
 

@@ -24,13 +24,13 @@ Public Class View
         ' NameOf gives the key "Main", the same key CreateScreen uses when it adds the tab, so a
         ' rename of the field keeps both in step. The Main tab has to be in the dock already, so
         ' this expects CreateScreen to have run first.
-        _cfg.Fields.Tabs.SelectTab(NameOf(_cfg.Fields.Main))
+        _cfg.Fields.Tabs.SelectTab(TAB_MAIN)
     End Sub
 
     Public Sub DisplayJobCardReportPanel()
         ' The job card tab is not built with the other tabs. It is added only when this is called,
         ' and each call builds a new report panel.
-        _cfg.Fields.Tabs.AddTabToTabDock(NameOf(_cfg.Fields.JobCard), GetJobCardReportPanel())
+        _cfg.Fields.Tabs.AddTabToTabDock(TAB_JOBCARD, GetJobCardReportPanel())
     End Sub
 
     Public Function CreateScreen() As LayoutPanel
@@ -71,9 +71,9 @@ Public Class View
         ' The tab keys come from NameOf, giving "Main", "JobItem" and "JobOption". Initialise
         ' selects by the same NameOf key. The tabs are added to the dock before the dock is placed
         ' in the content row below.
-        _cfg.Fields.Tabs.AddTabToTabDock(NameOf(_cfg.Fields.Main), GetMainPanel())
-        _cfg.Fields.Tabs.AddTabToTabDock(NameOf(_cfg.Fields.JobItem), GetJobItemPanel())
-        _cfg.Fields.Tabs.AddTabToTabDock(NameOf(_cfg.Fields.JobOption), GetJobOptionPanel())
+        _cfg.Fields.Tabs.AddTabToTabDock(TAB_MAIN, GetMainPanel())
+        _cfg.Fields.Tabs.AddTabToTabDock(TAB_JOBITEM, GetJobItemPanel())
+        _cfg.Fields.Tabs.AddTabToTabDock(TAB_JOBOPTION, GetJobOptionPanel())
 
         ' The tab dock is the only cell in the only row of the content column.
         sections(1).ViewColumns(0).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {

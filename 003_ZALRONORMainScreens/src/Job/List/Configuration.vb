@@ -63,7 +63,7 @@ Namespace Job.List
         Public Overrides Sub Initialise(ByVal spawnParameters As ISpawnParameters)
             ' The cast runs before the Try, so a spawn parameter of any other type throws straight
             ' to the caller and never reaches SetAbortAndClose.
-            Me.SpawnParameters = CType(spawnParameters, Global.ZALRONOR.Main.Screens.SpawnParameters)
+            Me.SpawnParameters = CType(spawnParameters, SpawnParameters)
 
             ' Stays False until ShowScreen finishes, so the first Refresh always reloads the main
             ' filters.
@@ -107,7 +107,7 @@ Namespace Job.List
                 ' text.
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(Common.Enums.ErrorTypes.GeneralException, ex.Message, ex.StackTrace, Nothing)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' The abort flag was cleared on entry, so only a failure in this call raises the
                 ' critical error.
@@ -241,7 +241,7 @@ Namespace Job.List
             Catch ex As Common.Structures.ScreenDataException
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(Common.Enums.ErrorTypes.GeneralException, ex.Message, ex.StackTrace, Nothing)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If Me.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(Me)

@@ -16,6 +16,8 @@ Imports Telerik.WinControls.UI.Docking
 Imports Controls = RalnoRo.WinForms.Controls
 Imports Grids = RalnoRo.WinForms.Controls.Grids
 Imports Helpers = RalnoRo.WinForms.Helpers
+Imports WinControls = Telerik.WinControls
+Imports Silos = ZALRONOR.Common.DAL.Silos
 
 Namespace Job.List
 

@@ -477,7 +477,7 @@ Namespace JobProduct.Details
             ' stock list filter.
             If row(Fields.JobProduct_TotalGrid_Columns.RowNo) Is Nothing Then Exit Sub
             App.MainForm.OpenScreen(GetType(Screens.Stock_Total.List.Configuration),
-              New Screens.Stock_Total.List.SpawnParameters With {.ProductID = row(.JobProduct_TotalGrid_Columns.ProductID), .ProductTypeID = row(.JobProduct_TotalGrid_Columns.ProductTypeID)})
+              New Screens.Stock_Total.List.SpawnParameters With {.ProductID = row(Fields.JobProduct_TotalGrid_Columns.ProductID), .ProductTypeID = row(Fields.JobProduct_TotalGrid_Columns.ProductTypeID)})
 
           Case "JOBPRODUCT_TOTALGRID_EDITPRODUCTIONLISTBUTTON"
             If row(.JobProduct_TotalGrid_Columns.Child.ProductionListItemID) Is Nothing Then Exit Sub
@@ -485,11 +485,11 @@ Namespace JobProduct.Details
             ' production list screen, and the others open in the return-to-stock screen.
             If row(.JobProduct_TotalGrid_Columns.Child.IsPickToProduction) Then
               App.MainForm.OpenScreen(GetType(Screens.ProductionList.Details.Configuration),
-                                    New Screens.ProductionList.Details.SpawnParameters With {.ProductionListID = row(.JobProduct_TotalGrid_Columns.Child.ProductionListID)})
+                                    New Screens.ProductionList.Details.SpawnParameters With {.ProductionListID = row(Fields.JobProduct_TotalGrid_Columns.Child.ProductionListID)})
             End If
             If row(.JobProduct_TotalGrid_Columns.Child.IsNotPickToProduction) Then
               App.MainForm.OpenScreen(GetType(Screens.ReturnToStockList.Details.Configuration),
-                                    New Screens.ReturnToStockList.Details.SpawnParameters With {.ProductionListID = row(.JobProduct_TotalGrid_Columns.Child.ProductionListID)})
+                                    New Screens.ReturnToStockList.Details.SpawnParameters With {.ProductionListID = row(Fields.JobProduct_TotalGrid_Columns.Child.ProductionListID)})
             End If
 
         End Select
@@ -506,7 +506,7 @@ Namespace JobProduct.Details
           Case "STOCKALLOCATIONGRID_EDITPURCHASEORDERBUTTON"
             If row(Fields.StockAllocationGrid_Columns.StockAllocationID) Is Nothing Then Exit Sub
             App.MainForm.OpenScreen(GetType(Screens.PurchaseOrder.Details.Configuration),
-              New Screens.PurchaseOrder.Details.SpawnParameters With {.PurchaseOrderID = row(.StockAllocationGrid_Columns.PurchaseOrderID)})
+              New Screens.PurchaseOrder.Details.SpawnParameters With {.PurchaseOrderID = row(Fields.StockAllocationGrid_Columns.PurchaseOrderID)})
 
         End Select
       End With
@@ -984,7 +984,7 @@ Namespace JobProduct.Details
     ''' Switches the application into or out of modal editing depending on whether this screen holds
     ''' unsaved changes.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 
       Dim modalPermissionType As RalnoRo.WinForms.Security.PermissionType
       Dim neutralPermissionType As RalnoRo.WinForms.Security.PermissionType

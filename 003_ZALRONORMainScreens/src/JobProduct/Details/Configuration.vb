@@ -426,8 +426,6 @@ Namespace JobProduct.Details
         Public ReadOnly Property JobIDFilter_IsNotReadyToPurchase As Boolean
 
         Public Sub New(ByVal HasNoJobIDFilterOrHasNoGridDataCacheItem As Boolean, ByVal JobIDFilter_HasNoOpenProductionList As Boolean, ByVal JobIDFilter_HasOpenProductionList As Boolean, ByVal JobIDFilter_IsNotCurrent As Boolean, ByVal JobIDFilter_IsNotReadyToPurchase As Boolean)
-            ' Starting from a default State means any field not assigned below stays False.
-            Me = New State
             _HasNoJobIDFilterOrHasNoGridDataCacheItem = HasNoJobIDFilterOrHasNoGridDataCacheItem
             _JobIDFilter_HasNoOpenProductionList = JobIDFilter_HasNoOpenProductionList
             _JobIDFilter_HasOpenProductionList = JobIDFilter_HasOpenProductionList

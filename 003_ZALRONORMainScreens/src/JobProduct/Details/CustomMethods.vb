@@ -130,7 +130,7 @@ Namespace JobProduct.Details
 
 				' If the list type is Nothing, the nullable comparison gives Nothing, which If
 				' treats as False, so such a job opens the return-to-stock screen.
-				If (productionListTypeID = CInt(ProductionListTypes.ProductionList)) Then
+				If (productionListTypeID = CInt(ZALRONOR.Common.DAL.Constants.Enums.ProductionListType.PickToProduction)) Then
 
 					ZALRONOR.Main.MainForm.OpenScreen(GetType(Screens.ProductionList.Details.Configuration), _
 					New ProductionList.Details.SpawnParameters() With {.ProductionListID = currentOpenProdutionListID}, False)

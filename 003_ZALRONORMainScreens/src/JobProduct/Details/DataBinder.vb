@@ -586,7 +586,7 @@ Namespace JobProduct.Details
                 'Product Type
                 FILTER_PANEL_DATA.ProductTypeID_CACHEITEM = RENNONOR.DataLayer.ProductType.Get(False, False)
                 If Not FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Success Then Throw New ScreenDataException(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM)
-                .ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ProductType.Fields.PRODUCTTYPEID, ProductType.Fields.PRODUCTTYPENAME)
+                .ProductTypeIDFilterComboBox.Initialize(FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPEID, ZALRONOR.Common.DAL.Silos.ProductType.Fields.PRODUCTTYPENAME)
                 If Not _cfg.IsInitialised Then
                     If Not _cfg.SpawnParameters.HasSpawnCallValue Then
                         .IsNotConsumableFilterCheckBox.IsChecked = False
@@ -662,7 +662,7 @@ Namespace JobProduct.Details
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(Enums.RalnoRoExceptionType.Unknown, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
 
@@ -714,7 +714,7 @@ Namespace JobProduct.Details
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(Enums.RalnoRoExceptionType.Unknown, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
 

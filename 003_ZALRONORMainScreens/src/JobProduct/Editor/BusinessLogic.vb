@@ -138,7 +138,7 @@ Public Class BusinessLogic
                         Throw New ZALRONOR.Common.Structures.ScreenDataException(SCREENDATA.ProductOptionIDComboBox_CACHEITEM, False)
                     Else
                         RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
-                        .ProductOptionIDComboBox.Initialize(SCREENDATA.ProductOptionIDComboBox_CACHEITEM.Data, ProductOption.Fields.PRODUCTOPTIONID, ProductOption.Fields.PRODUCTOPTIONNAME)
+                        .ProductOptionIDComboBox.Initialize(SCREENDATA.ProductOptionIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.ProductOption.Fields.PRODUCTOPTIONID, ZALRONOR.Common.DAL.Silos.ProductOption.Fields.PRODUCTOPTIONNAME)
                         RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
                     End If
                 Else

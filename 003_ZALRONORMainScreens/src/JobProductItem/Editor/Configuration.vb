@@ -81,7 +81,7 @@ Namespace JobProductItem.Editor
             Catch ex As ZALRONOR.Common.Structures.ScreenDataException
                 MyBase.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                MyBase.SetAbortAndClose(ZALRONOR.Common.ErrorHelper.WbError.WbErrorCatchAll, ex.Message, ex.StackTrace)
+                MyBase.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 ' Any error caught above is reported to the main form once, from here.
                 If MyBase.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
@@ -103,8 +103,8 @@ Namespace JobProductItem.Editor
             ' Events are suppressed while the cached data is cleared so that no field handler
             ' reacts to it.
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
-            Me.SCREENDATA.CacheItem = Nothing
-            Me.SCREENDATA.ProductOptionIDComboBox_CACHEITEM = Nothing
+            SCREENDATA.CacheItem = Nothing
+            SCREENDATA.ProductOptionIDComboBox_CACHEITEM = Nothing
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
             Me.Refresh()
             ' Enter triggers Save and Escape triggers Cancel.
@@ -132,7 +132,7 @@ Namespace JobProductItem.Editor
             Catch ex As ZALRONOR.Common.Structures.ScreenDataException
                 MyBase.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                MyBase.SetAbortAndClose(ZALRONOR.Common.ErrorHelper.WbError.WbErrorCatchAll, ex.Message, ex.StackTrace)
+                MyBase.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If MyBase.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

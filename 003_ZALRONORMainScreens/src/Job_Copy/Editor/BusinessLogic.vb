@@ -82,7 +82,7 @@ Public Class BusinessLogic
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.ProgramFault, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             ' This runs after either catch has requested abort, and reports the handler by name.
             If _cfg.IsAbortAndClose() Then
@@ -103,7 +103,7 @@ Public Class BusinessLogic
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.ProgramFault, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose() Then
             
@@ -123,7 +123,7 @@ Public Class BusinessLogic
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.ProgramFault, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose() Then
             
@@ -137,7 +137,7 @@ Public Class BusinessLogic
     ''' ModelState is always True here, so only Main_IsValid decides whether Save is enabled. Cancel
     ''' is always enabled.
     ''' </summary>
-    Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType,  Optional ByVal gridName As String = Nothing) 
+    Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None,  Optional ByVal gridName As String = Nothing) 
         Dim Enabled As Boolean = True
         ' This Static value persists across calls, so the branch below runs only when ModelState
         ' changes.
@@ -209,7 +209,7 @@ Public Class BusinessLogic
         Catch ex As Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.ProgramFault, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose() Then
                 MainForm.ScreenCriticalError(_cfg, , , "RefreshState")

@@ -1,3 +1,6 @@
+Imports ZALRONOR.Common.Helpers
+Imports RalnoRo.WinForms.Settings
+
 Namespace Job_Copy.Editor
 
     ''' <summary>
@@ -80,7 +83,7 @@ Namespace Job_Copy.Editor
             Catch SDEx As Common.Structures.ScreenDataException
                 SetAbortAndClose(SDEx.ErrorType, SDEx.Message, SDEx.ParameterText, SDEx.UserErrorMessage)
             Catch CSEx As Exception
-                SetAbortAndClose(Constants.ErrorType.CodeException, CSEx.Message, CSEx.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, CSEx.Message, CSEx.StackTrace)
             Finally
                 ' Any construction failure leaves IsAbortAndClose set, and the main form is told
                 ' here whether or not an exception escaped.
@@ -141,7 +144,7 @@ Namespace Job_Copy.Editor
             Catch SDEx As Common.Structures.ScreenDataException
                 SetAbortAndClose(SDEx.ErrorType, SDEx.Message, SDEx.ParameterText, SDEx.UserErrorMessage)
             Catch CSEx As Exception
-                SetAbortAndClose(Constants.ErrorType.CodeException, CSEx.Message, CSEx.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, CSEx.Message, CSEx.StackTrace)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

@@ -2,6 +2,10 @@ Imports ZALRONOR.Common.Structures
 Imports ZALRONOR.Common.DAL
 Imports ZALRONOR.Common.DAL.Framework
 Imports ZALRONOR.Common.DAL.Silos
+Imports ZALRONOR.Common.Helpers
+Imports RalnoRo.WinForms.Settings
+Imports RalnoRo.WinForms.Helpers
+Imports Security = RalnoRo.WinForms.Security
 
 Namespace Job_Copy.Editor
 

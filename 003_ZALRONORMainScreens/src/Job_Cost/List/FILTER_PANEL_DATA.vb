@@ -1,4 +1,4 @@
-Imports RENNONOR = ZALRONOR.Common.Helpers.RENNONOR.DataLayer
+Imports RENNONOR = ZALRONOR.Common.Helpers.RENNONOR
 Imports DAL = ZALRONOR.Common.DAL
 
 Namespace Job_Cost.List
@@ -23,7 +23,7 @@ Namespace Job_Cost.List
                 ' Expiry at or before now counts as stale. The first stale list clears only its
                 ' own item and returns False; later lists go unchecked and keep their items.
                 If ClientID_CACHEITEM Is Nothing _
-                OrElse Not RENNONOR.Client_SimpleList.CacheExists(ClientID_CACHEITEM.CacheItemID) _
+                OrElse Not RENNONOR.DataLayer.Client_SimpleList.CacheExists(ClientID_CACHEITEM.CacheItemID) _
                 OrElse ClientID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 
                     ClientID_CACHEITEM = Nothing
@@ -35,7 +35,7 @@ Namespace Job_Cost.List
             If fields.JobIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.UsePermission Then
 
                 If JobID_CACHEITEM Is Nothing _
-                OrElse Not RENNONOR.Job_SimpleList.CacheExists(JobID_CACHEITEM.CacheItemID) _
+                OrElse Not RENNONOR.DataLayer.Job_SimpleList.CacheExists(JobID_CACHEITEM.CacheItemID) _
                 OrElse JobID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 
                     JobID_CACHEITEM = Nothing
@@ -47,7 +47,7 @@ Namespace Job_Cost.List
             If fields.CostTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.UsePermission Then
 
                 If CostTypeID_CACHEITEM Is Nothing _
-                OrElse Not RENNONOR.CostType.CacheExists(CostTypeID_CACHEITEM.CacheItemID) _
+                OrElse Not RENNONOR.DataLayer.CostType.CacheExists(CostTypeID_CACHEITEM.CacheItemID) _
                 OrElse CostTypeID_CACHEITEM.ExpiryDateTime <= DateTime.Now Then
 
                     CostTypeID_CACHEITEM = Nothing

@@ -1,4 +1,4 @@
-Imports RENNONOR = ZALRONOR.Common.Helpers.RENNONOR.DataLayer
+Imports RENNONOR = ZALRONOR.Common.Helpers.RENNONOR
 Imports DAL = ZALRONOR.Common.DAL
 
 Imports RalnoRo.WinForms.Interfaces
@@ -18,7 +18,7 @@ Namespace Job_Cost.List
             ' Valid only while an item is held, the job cost cache still has its ID, and its
             ' expiry is later than now; failing clears CacheItem.
             If CacheItem Is Nothing _
-                OrElse Not RENNONOR.Job_Cost.CacheExists(CacheItem.CacheItemID) _
+                OrElse Not RENNONOR.DataLayer.Job_Cost.CacheExists(CacheItem.CacheItemID) _
                 OrElse CacheItem.ExpiryDateTime <= DateTime.Now Then
 
                 CacheItem = Nothing

@@ -217,7 +217,7 @@ Namespace Job_CostSummary.List
 
 					' Any other error is recorded as unhandled with its stack trace and no user
 					' message.
-					_cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+					_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 				End Try
 			Finally
@@ -256,7 +256,7 @@ Namespace Job_CostSummary.List
 
 				Catch ex As Exception
 
-					_cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+					_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 				End Try
 			Finally
@@ -293,7 +293,7 @@ Namespace Job_CostSummary.List
 
 				Catch ex As Exception
 
-					_cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+					_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 				End Try
 			Finally
@@ -330,7 +330,7 @@ Namespace Job_CostSummary.List
 
 				Catch ex As Exception
 
-					_cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+					_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 				End Try
 			Finally
@@ -367,7 +367,7 @@ Namespace Job_CostSummary.List
 
 				Catch ex As Exception
 
-					_cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+					_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 				End Try
 			Finally
@@ -404,7 +404,7 @@ Namespace Job_CostSummary.List
 
 				Catch ex As Exception
 
-					_cfg.SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace, Nothing)
+					_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 				End Try
 			Finally

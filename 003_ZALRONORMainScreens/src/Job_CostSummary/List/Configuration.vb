@@ -101,7 +101,7 @@ Namespace Job_CostSummary.List
 
 			Catch ex As Exception
 
-				SetAbortAndClose(ErrorTypes.Unknown, ex.Message, ex.StackTrace)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 				' Any failure caught above sets the abort flag and is reported once here.
@@ -167,10 +167,10 @@ Namespace Job_CostSummary.List
 
 				' Only the selected tab is loaded, and only while content is showing.
 				Select Case Fields.Tabs.SelectedTab
-					Case Job_CostSummary.Constants.Tabs.Grid
+					Case Constants.TAB_GRID
 						If IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
 
-					Case Job_CostSummary.Constants.Tabs.Report
+					Case Constants.TAB_REPORT
 						If IsContentShowing Then
 							_dataBinder.ReportTab_BindReport()
 							_view.DisplayReportReportPanel()
@@ -195,7 +195,7 @@ Namespace Job_CostSummary.List
 			Catch ex As ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(ErrorTypes.Unknown, ex.Message, ex.StackTrace)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
 			End Try

@@ -230,7 +230,7 @@ Public Class BusinessLogic
 
             ' Catch any unhandled screen exceptions and then handle appropriately.
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenProcessErrorType.UnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Handle severe error if necessary (does nothing if no error has occured).
@@ -296,7 +296,7 @@ Public Class BusinessLogic
 
             ' Catch any unhandled screen exceptions and then handle appropriately.
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenProcessErrorType.UnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Handle severe error if necessary (does nothing if no error has occured).
@@ -339,7 +339,7 @@ Public Class BusinessLogic
 
             ' Catch any unhandled screen exceptions and then handle appropriately.
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenProcessErrorType.UnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Handle severe error if necessary (does nothing if no error has occured).
@@ -380,7 +380,7 @@ Public Class BusinessLogic
 
             ' Catch any unhandled screen exceptions and then handle appropriately.
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenProcessErrorType.UnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Handle severe error if necessary (does nothing if no error has occured).
@@ -421,7 +421,7 @@ Public Class BusinessLogic
 
             ' Catch any unhandled screen exceptions and then handle appropriately.
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenProcessErrorType.UnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Handle severe error if necessary (does nothing if no error has occured).
@@ -462,7 +462,7 @@ Public Class BusinessLogic
 
             ' Catch any unhandled screen exceptions and then handle appropriately.
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenProcessErrorType.UnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Handle severe error if necessary (does nothing if no error has occured).
@@ -503,7 +503,7 @@ Public Class BusinessLogic
 
             ' Catch any unhandled screen exceptions and then handle appropriately.
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenProcessErrorType.UnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Handle severe error if necessary (does nothing if no error has occured).
@@ -663,7 +663,7 @@ Public Class BusinessLogic
 
             ' Catch any unhandled screen exceptions and then handle appropriately.
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenProcessErrorType.UnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Handle severe error if necessary (does nothing if no error has occured).

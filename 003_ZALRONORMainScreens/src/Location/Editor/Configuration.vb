@@ -114,7 +114,7 @@ Public Class Configuration
             ' critical error once when aborting.
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypeEnum.General, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
@@ -210,7 +210,7 @@ Public Class Configuration
         Catch ex As ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypeEnum.General, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

@@ -137,14 +137,14 @@ Public Class DataBinder
             ' This runs only for a new location with a linked address. Each address field makes
             ' its own Address.Get call.
             If .LocationID Is Nothing AndAlso .AddressID IsNot Nothing Then
-                .Address1TextBox.value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Address.Fields.ADDRESS1)
+                .Address1TextBox.value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.ADDRESS1)
             End If
 
             If Not .LocationID Is Nothing Then
                 .Address2TextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.Location.Fields.ADDRESS2)
             End If
             If .LocationID Is Nothing AndAlso .AddressID IsNot Nothing Then
-                .Address2TextBox.value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Address.Fields.ADDRESS2)
+                .Address2TextBox.value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.ADDRESS2)
             End If
 
 
@@ -152,14 +152,14 @@ Public Class DataBinder
                 .Address3TextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.Location.Fields.ADDRESS3)
             End If
             If .LocationID Is Nothing AndAlso .AddressID IsNot Nothing Then
-                .Address3TextBox.value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Address.Fields.ADDRESS3)
+                .Address3TextBox.value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.ADDRESS3)
             End If
 
             If Not .LocationID Is Nothing Then
                 .CountyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.Location.Fields.COUNTY)
             End If
             If .LocationID Is Nothing AndAlso .AddressID IsNot Nothing Then
-                .CountyTextBox.value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Address.Fields.COUNTY)
+                .CountyTextBox.value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.COUNTY)
             End If
 
             If Not .LocationID Is Nothing Then
@@ -190,14 +190,14 @@ Public Class DataBinder
                 .PostcodeTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.Location.Fields.POSTCODE)
             End If
             If .LocationID Is Nothing AndAlso .AddressID IsNot Nothing Then
-                .PostcodeTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Address.Fields.POSTCODE)
+                .PostcodeTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.POSTCODE)
             End If
 
             If Not .LocationID Is Nothing Then
                 .TownTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.Location.Fields.TOWN)
             End If
             If .LocationID Is Nothing AndAlso .AddressID IsNot Nothing Then
-                .TownTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Address.Fields.TOWN)
+                .TownTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.TOWN)
             End If
 
             WFSV.IsSuppressEvents = False

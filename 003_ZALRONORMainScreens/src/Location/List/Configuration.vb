@@ -70,7 +70,7 @@ Namespace Location.List
 				' reported as EXCEPTION with its stack trace.
 				SetAbortAndClose(cacheEx.ErrorType, cacheEx.Message, cacheEx.ParameterText, cacheEx.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(Common.Structures.CacheItemResult.ErrorTypes.EXCEPTION, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				' Runs whenever the abort flag is set, including when the flag came from an
 				' earlier call.
@@ -117,7 +117,7 @@ Namespace Location.List
 			Catch cacheEx As Common.Structures.ScreenDataException
 				SetAbortAndClose(cacheEx.ErrorType, cacheEx.Message, cacheEx.ParameterText, cacheEx.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(Common.Structures.CacheItemResult.ErrorTypes.EXCEPTION, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(DirectCast(Me, Base.Configuration), Nothing)
 			End Try

@@ -69,7 +69,7 @@ Public Class BusinessLogic
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorNumber.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 			Finally
 				' This runs on every path, so an abort flag already set before this handler is
@@ -96,7 +96,7 @@ Public Class BusinessLogic
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorNumber.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 			Finally
 				If _cfg.IsAbortAndClose Then
@@ -121,7 +121,7 @@ Public Class BusinessLogic
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorNumber.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 			Finally
 				If _cfg.IsAbortAndClose Then
@@ -146,7 +146,7 @@ Public Class BusinessLogic
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorNumber.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 			Finally
 				If _cfg.IsAbortAndClose Then
@@ -164,7 +164,7 @@ Public Class BusinessLogic
 	''' From this, it will show different functionalities to different users in different security groups.
 	''' </summary>
 	''' <remarks></remarks>
-	Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType, Optional ByVal gridName As String = Nothing)
+	Public Sub Main_RefreshControlPermissions(Optional ByVal userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType = RalnoRo.WinForms.Constants.UserInteractionType.None, Optional ByVal gridName As String = Nothing)
 		Dim canContinue As Boolean = True			'<--- entry point:: if something else can prevent btnControls from being set, then use this flag.
 		Dim buttonModalPermission As Security.PermissionType
 		Dim textControlModalPermission As Security.PermissionType

@@ -94,7 +94,7 @@ Namespace Login_Full.Editor
         Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        Me.SetAbortAndClose(ErrorTypeEnum.ScreenConfiguration, ex.Message, ex.StackTrace)
+        Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, , , "Initialise")
       End Try
@@ -174,7 +174,7 @@ Namespace Login_Full.Editor
         Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        Me.SetAbortAndClose(ErrorTypeEnum.ScreenConfiguration, ex.Message, ex.StackTrace)
+        Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, , , "Refresh")
       End Try

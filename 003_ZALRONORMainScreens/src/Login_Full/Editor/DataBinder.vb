@@ -72,6 +72,18 @@ Namespace Login_Full.Editor
 
 #End Region
 
+#Region " SynchroniseControlsBoundToClass "
+
+    ''' <summary>
+    ''' A field was edited: the screen is dirty, and Save follows the fields' values.
+    ''' </summary>
+    Public Sub SynchroniseControlsBoundToClass()
+      Me.IsDirty = True
+      _cfg.BusinessLogic.Main_RefreshControlPermissions(UserInteractionType.FieldBoundSelfControlledValidation)
+    End Sub
+
+#End Region
+
 #Region " SetControlInitialValues "
 
     Public Sub SetControlInitialValues()

@@ -80,7 +80,7 @@ Namespace Login_Instance.Editor
             Catch aEx As Structures.ScreenDataException
                 _cfg.SetAbortAndClose(aEx.ErrorType, aEx.Message, aEx.ParameterText, aEx.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorTypeEnum.ScreenToScreenException, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -104,7 +104,7 @@ Namespace Login_Instance.Editor
             Catch aEx As Structures.ScreenDataException
                 _cfg.SetAbortAndClose(aEx.ErrorType, aEx.Message, aEx.ParameterText, aEx.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorTypeEnum.ScreenToScreenException, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -132,7 +132,7 @@ Namespace Login_Instance.Editor
             Catch aEx As Structures.ScreenDataException
                 _cfg.SetAbortAndClose(aEx.ErrorType, aEx.Message, aEx.ParameterText, aEx.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(Constants.ErrorTypeEnum.ScreenToScreenException, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)

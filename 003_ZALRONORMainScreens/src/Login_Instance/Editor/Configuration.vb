@@ -133,7 +133,7 @@ Namespace Login_Instance.Editor
             Catch aEx As Structures.ScreenDataException
                 SetAbortAndClose(aEx.ErrorType, aEx.Message, aEx.ParameterText, aEx.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(Constants.ErrorTypeEnum.ScreenToScreenException, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
 
                 If IsAbortAndClose Then
@@ -212,7 +212,7 @@ Namespace Login_Instance.Editor
             Catch aEx As Structures.ScreenDataException
                 SetAbortAndClose(aEx.ErrorType, aEx.Message, aEx.ParameterText, aEx.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(Constants.ErrorTypeEnum.ScreenToScreenException, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
 
                 If IsAbortAndClose Then

@@ -76,7 +76,7 @@ Public Class Configuration
         Catch ex As Common.Structures.ScreenDataException
             Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            Me.SetAbortAndClose(Common.Enums.CacheServicesErrorType.UnhandledException, ex.Message, ex.StackTrace)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If Me.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(Me)
@@ -137,7 +137,7 @@ Public Class Configuration
         Catch ex As Common.Structures.ScreenDataException
             Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            Me.SetAbortAndClose(Common.Enums.CacheServicesErrorType.UnhandledException, ex.Message, ex.StackTrace)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             ' Before closing on an error, the binder's dirty flag is cleared and permissions are
             ' recalculated, so the menu and window locks are released.

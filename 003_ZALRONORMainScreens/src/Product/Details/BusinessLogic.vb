@@ -275,7 +275,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CslExceptionType.BusinessLayerUnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 
@@ -303,7 +303,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CslExceptionType.BusinessLayerUnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 
@@ -341,7 +341,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CslExceptionType.BusinessLayerUnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 
@@ -367,7 +367,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CslExceptionType.BusinessLayerUnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 
@@ -393,7 +393,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CslExceptionType.BusinessLayerUnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 
@@ -419,7 +419,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CslExceptionType.BusinessLayerUnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 
@@ -445,7 +445,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CslExceptionType.BusinessLayerUnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 
@@ -796,7 +796,7 @@ Public Class BusinessLogic
 
         Catch ex As Exception
 
-            _cfg.SetAbortAndClose(CslExceptionType.BusinessLayerUnhandledException, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 

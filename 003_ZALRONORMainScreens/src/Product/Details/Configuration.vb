@@ -94,7 +94,7 @@ Namespace Product.Details
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                SetAbortAndClose(ZALRONOR.Common.Constants.ErrorType.Screen, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
 
@@ -211,7 +211,7 @@ Namespace Product.Details
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                SetAbortAndClose(ZALRONOR.Common.Constants.ErrorType.Screen, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
 

@@ -63,7 +63,7 @@ Namespace ProductOption.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ZalronorExceptionType.ZalronorUnhandledException, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 ' This runs in every case, so an abort flag already set on _cfg is reported here
                 ' too.
@@ -164,7 +164,7 @@ Namespace ProductOption.Editor
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ZalronorExceptionType.ZalronorUnhandledException, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try

@@ -280,7 +280,7 @@ Namespace ProductSelection.Details
                     ' error came from a nested handler.
                     _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Catch ex As System.Exception
-                    _cfg.SetAbortAndClose(ErrorType.UnHandledError, ex.Message, ex.StackTrace, Nothing)
+                    _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 End Try
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ProductSelection\ProductSelection.Details\BusinessLogic.vb", "ProductSelectionItem_ProductTypeIDFilterComboBox_SelectedValueChanged")
@@ -299,7 +299,7 @@ Namespace ProductSelection.Details
                 Catch ex As ScreenDataException
                     _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Catch ex As System.Exception
-                    _cfg.SetAbortAndClose(ErrorType.UnHandledError, ex.Message, ex.StackTrace, Nothing)
+                    _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 End Try
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ProductSelection\ProductSelection.Details\BusinessLogic.vb", "ClientIDComboBox_SelectedValueChanged")
@@ -316,7 +316,7 @@ Namespace ProductSelection.Details
                 Catch ex As ScreenDataException
                     _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Catch ex As System.Exception
-                    _cfg.SetAbortAndClose(ErrorType.UnHandledError, ex.Message, ex.StackTrace, Nothing)
+                    _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 End Try
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ProductSelection\ProductSelection.Details\BusinessLogic.vb", "EndClientIDComboBox_SelectedValueChanged")
@@ -333,7 +333,7 @@ Namespace ProductSelection.Details
                 Catch ex As ScreenDataException
                     _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Catch ex As System.Exception
-                    _cfg.SetAbortAndClose(ErrorType.UnHandledError, ex.Message, ex.StackTrace, Nothing)
+                    _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 End Try
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ProductSelection\ProductSelection.Details\BusinessLogic.vb", "IsActiveCheckBox_ToggleStateChanged")
@@ -350,7 +350,7 @@ Namespace ProductSelection.Details
                 Catch ex As ScreenDataException
                     _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Catch ex As System.Exception
-                    _cfg.SetAbortAndClose(ErrorType.UnHandledError, ex.Message, ex.StackTrace, Nothing)
+                    _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 End Try
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ProductSelection\ProductSelection.Details\BusinessLogic.vb", "NotesTextBox_TextChanged")
@@ -367,7 +367,7 @@ Namespace ProductSelection.Details
                 Catch ex As ScreenDataException
                     _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Catch ex As System.Exception
-                    _cfg.SetAbortAndClose(ErrorType.UnHandledError, ex.Message, ex.StackTrace, Nothing)
+                    _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 End Try
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ProductSelection\ProductSelection.Details\BusinessLogic.vb", "ProductNameTextBox_TextChanged")
@@ -598,7 +598,7 @@ Namespace ProductSelection.Details
                 Catch ex As ScreenDataException
                     _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Catch ex As System.Exception
-                    _cfg.SetAbortAndClose(ErrorType.UnHandledError, ex.Message, ex.StackTrace, Nothing)
+                    _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 End Try
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ProductSelection\ProductSelection.Details\BusinessLogic.vb", "RefreshState")

@@ -51,7 +51,7 @@ Public Class Configuration
             ' exception is reported as General with its stack trace and no user message.
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(Common.Enums.ErrorTypes.General, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Set by either Catch above. The main form is notified only when initialisation
             ' actually failed.
@@ -173,7 +173,7 @@ Public Class Configuration
         Catch ex As ZALRONOR.Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(Common.Enums.ErrorTypes.General, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' On abort the dirty flag is cleared and main permissions are reapplied before the
             ' screen is reported as critically failed.

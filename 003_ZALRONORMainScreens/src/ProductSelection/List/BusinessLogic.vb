@@ -178,7 +178,7 @@ Namespace ProductSelection.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorType.Application, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				' This reads the flag on _cfg, so it reports an abort set earlier as well as one
 				' set by the catches above.
@@ -210,7 +210,7 @@ Namespace ProductSelection.List
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorType.Application, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
 			End Try

@@ -162,7 +162,7 @@ Namespace ProductionList.Details
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenDataErrorType.ExceptionCaught, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -372,7 +372,7 @@ Namespace ProductionList.Details
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenDataErrorType.ExceptionCaught, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -398,7 +398,7 @@ Namespace ProductionList.Details
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenDataErrorType.ExceptionCaught, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -614,7 +614,7 @@ Namespace ProductionList.Details
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ScreenDataErrorType.ExceptionCaught, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try

@@ -124,7 +124,7 @@ Public Class Configuration
         Catch ex As ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypes.UnhandledError, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Runs after either catch, so any abort during setup closes the screen.
             If IsAbortAndClose Then
@@ -273,7 +273,7 @@ Public Class Configuration
         Catch ex As ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypes.UnhandledError, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Clearing IsDirty first means the permission refresh below sees a screen with no
             ' unsaved changes before it closes.

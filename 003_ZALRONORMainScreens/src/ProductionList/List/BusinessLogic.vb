@@ -223,7 +223,7 @@ Public Class BusinessLogic
 
         Catch Ex As Exception
 
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, Ex.Message, Ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Ex.Message, Ex.StackTrace)
 
         Finally
             ' The screen is reported as a critical error whenever the abort flag is set, whichever
@@ -286,7 +286,7 @@ Public Class BusinessLogic
 
         Catch Ex As Exception
 
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, Ex.Message, Ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Ex.Message, Ex.StackTrace)
 
         Finally
             If _cfg.IsAbortAndClose Then App.MainForm.ScreenCriticalError(_cfg)
@@ -325,7 +325,7 @@ Public Class BusinessLogic
 
         Catch Ex As Exception
 
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, Ex.Message, Ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Ex.Message, Ex.StackTrace)
 
         Finally
             If _cfg.IsAbortAndClose Then App.MainForm.ScreenCriticalError(_cfg)
@@ -364,7 +364,7 @@ Public Class BusinessLogic
 
         Catch Ex As Exception
 
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, Ex.Message, Ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Ex.Message, Ex.StackTrace)
 
         Finally
             If _cfg.IsAbortAndClose Then App.MainForm.ScreenCriticalError(_cfg)
@@ -403,7 +403,7 @@ Public Class BusinessLogic
 
         Catch Ex As Exception
 
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, Ex.Message, Ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Ex.Message, Ex.StackTrace)
 
         Finally
             If _cfg.IsAbortAndClose Then App.MainForm.ScreenCriticalError(_cfg)
@@ -442,7 +442,7 @@ Public Class BusinessLogic
 
         Catch Ex As Exception
 
-            _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, Ex.Message, Ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Ex.Message, Ex.StackTrace)
 
         Finally
             If _cfg.IsAbortAndClose Then App.MainForm.ScreenCriticalError(_cfg)

@@ -99,7 +99,7 @@ Public Class Configuration
             ' reports it to the main form.
             SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypes.OtherError, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If IsAbortAndClose Then
                 MainForm.ScreenCriticalError(Me)
@@ -181,7 +181,7 @@ Public Class Configuration
         Catch ex As Structures.ScreenDataException
             SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypes.OtherError, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If IsAbortAndClose Then
                 MainForm.ScreenCriticalError(Me)

@@ -345,7 +345,7 @@ Public Class BusinessLogic
             ' Finally block then reports the critical error.
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -377,7 +377,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -533,7 +533,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -553,7 +553,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -575,7 +575,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -594,7 +594,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -611,7 +611,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -628,7 +628,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -645,7 +645,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -1167,7 +1167,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorType.UserError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If _cfg.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(_cfg)

@@ -154,7 +154,7 @@ Namespace PurchaseOrder.Details
 
             Catch ex As Exception
 
-                SetAbortAndClose(Common.Constants.ZALRONOR_MessageType.Fatal, ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -422,7 +422,7 @@ Namespace PurchaseOrder.Details
 
             Catch ex As Exception
 
-                SetAbortAndClose(Common.Constants.ZALRONOR_MessageType.Fatal, ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 

@@ -730,7 +730,7 @@ Namespace PurchaseOrder.Details
             Catch sdex As ScreenDataException
                 _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ZALRONOR.Common.RALNORO_ERROR_TYPE.SystemCodeError, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 ' Runs on success as well. It raises the critical error whenever the abort flag is
                 ' set, including when the flag was set before this call.
@@ -758,7 +758,7 @@ Namespace PurchaseOrder.Details
             Catch sdex As ScreenDataException
                 _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ZALRONOR.Common.RALNORO_ERROR_TYPE.SystemCodeError, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try

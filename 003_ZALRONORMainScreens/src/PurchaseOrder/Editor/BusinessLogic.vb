@@ -61,7 +61,7 @@ Public Class BusinessLogic
             ' becomes a fatal screen error, and either way the screen aborts and closes.
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.AbortAndCloseErrorType.FatalScreenError, ex.Message, ex.StackTrace)     ' log exception details to db
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)     ' log exception details to db
         Finally
             ' Runs on every path, so a failure recorded by either catch always reaches the
             ' critical-error handler.
@@ -82,7 +82,7 @@ Public Class BusinessLogic
         Catch ex As ZALRONOR.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.AbortAndCloseErrorType.FatalScreenError, ex.Message, ex.StackTrace)     ' log exception details to db
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)     ' log exception details to db
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -103,7 +103,7 @@ Public Class BusinessLogic
         Catch ex As ZALRONOR.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.AbortAndCloseErrorType.FatalScreenError, ex.Message, ex.StackTrace)     ' log exception details to db
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)     ' log exception details to db
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -182,7 +182,7 @@ Public Class BusinessLogic
         Catch ex As ZALRONOR.Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            _cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.AbortAndCloseErrorType.FatalScreenError, ex.Message, ex.StackTrace)     ' log exception details to db
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)     ' log exception details to db
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try

@@ -76,7 +76,7 @@ Public Class Configuration
         Catch ex As ZALRONOR.Common.Structures.ScreenDataException
             Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            Me.SetAbortAndClose(ZALRONOR.Common.Enumerations.AbortAndCloseErrorType.FatalScreenError, ex.Message, ex.StackTrace)     ' log exception details to db
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)     ' log exception details to db
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
@@ -143,7 +143,7 @@ Public Class Configuration
         Catch ex As ZALRONOR.Common.Structures.ScreenDataException
             Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As System.Exception
-            Me.SetAbortAndClose(ZALRONOR.Common.Enumerations.AbortAndCloseErrorType.FatalScreenError, ex.Message, ex.StackTrace)     ' log exception details to db
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)     ' log exception details to db
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

@@ -330,7 +330,7 @@ Namespace PurchaseOrder.List
 
 			Catch ex As Exception
 
-				_cfg.SetAbortAndClose(ErrorType.ProgrammerError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 
@@ -372,7 +372,7 @@ Namespace PurchaseOrder.List
 
 			Catch ex As Exception
 
-				_cfg.SetAbortAndClose(ErrorType.ProgrammerError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 
@@ -414,7 +414,7 @@ Namespace PurchaseOrder.List
 
 			Catch ex As Exception
 
-				_cfg.SetAbortAndClose(ErrorType.ProgrammerError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 
@@ -456,7 +456,7 @@ Namespace PurchaseOrder.List
 
 			Catch ex As Exception
 
-				_cfg.SetAbortAndClose(ErrorType.ProgrammerError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 
@@ -498,7 +498,7 @@ Namespace PurchaseOrder.List
 
 			Catch ex As Exception
 
-				_cfg.SetAbortAndClose(ErrorType.ProgrammerError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 
@@ -540,7 +540,7 @@ Namespace PurchaseOrder.List
 
 			Catch ex As Exception
 
-				_cfg.SetAbortAndClose(ErrorType.ProgrammerError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 
@@ -582,7 +582,7 @@ Namespace PurchaseOrder.List
 
 			Catch ex As Exception
 
-				_cfg.SetAbortAndClose(ErrorType.ProgrammerError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 
@@ -624,7 +624,7 @@ Namespace PurchaseOrder.List
 
 			Catch ex As Exception
 
-				_cfg.SetAbortAndClose(ErrorType.ProgrammerError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 

@@ -89,7 +89,7 @@ Public Class Configuration
     Catch ex As Structures.ScreenDataException
       SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-            SetAbortAndClose(CInt(Structures.ScreenDataException.ErrorReasonType.Unknown), ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
     End Try
@@ -194,7 +194,7 @@ Public Class Configuration
     Catch ex As Structures.ScreenDataException
       SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-            SetAbortAndClose(CInt(Structures.ScreenDataException.ErrorReasonType.Unknown), ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
     End Try

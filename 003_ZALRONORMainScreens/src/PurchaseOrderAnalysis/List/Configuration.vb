@@ -70,7 +70,7 @@ Namespace PurchaseOrderAnalysis.List
 
                 ' Any other failure is recorded as an INITIALISE abort, with the stack trace as
                 ' the parameter text.
-                Me.SetAbortAndClose(ABORT_ERRORS.INITIALISE, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
 
@@ -234,7 +234,7 @@ Namespace PurchaseOrderAnalysis.List
             Catch ex As Exception
 
                 ' Refresh failures are also recorded as INITIALISE aborts.
-                Me.SetAbortAndClose(ABORT_ERRORS.INITIALISE, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
 

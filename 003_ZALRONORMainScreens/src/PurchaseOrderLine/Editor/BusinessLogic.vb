@@ -113,7 +113,7 @@ Public Class BusinessLogic
             ' critical screen error.
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -168,7 +168,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -194,7 +194,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -218,7 +218,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -272,7 +272,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -346,7 +346,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -370,7 +370,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -402,7 +402,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -433,7 +433,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)
@@ -629,7 +629,7 @@ Public Class BusinessLogic
         Catch dataEx As ScreenDataException
             _cfg.SetAbortAndClose(dataEx.ErrorType, dataEx.Message, dataEx.ParameterText, dataEx.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(ErrorTypes.ScreenException, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg)

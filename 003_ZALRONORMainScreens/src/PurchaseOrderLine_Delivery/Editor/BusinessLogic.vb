@@ -58,7 +58,7 @@ Namespace PurchaseOrderLine_Delivery.Editor
         ' with its stack trace.
         _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, rex.ParameterText, rex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorTypeENUM.UnTrappedException, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         ' Runs even when nothing failed, closing the screen if an abort has been flagged.
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
@@ -76,7 +76,7 @@ Namespace PurchaseOrderLine_Delivery.Editor
       Catch rex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, rex.ParameterText, rex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorTypeENUM.UnTrappedException, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -92,7 +92,7 @@ Namespace PurchaseOrderLine_Delivery.Editor
       Catch rex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, rex.ParameterText, rex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorTypeENUM.UnTrappedException, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -107,7 +107,7 @@ Namespace PurchaseOrderLine_Delivery.Editor
       Catch rex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, rex.ParameterText, rex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorTypeENUM.UnTrappedException, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -122,7 +122,7 @@ Namespace PurchaseOrderLine_Delivery.Editor
       Catch rex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, rex.ParameterText, rex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorTypeENUM.UnTrappedException, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -137,7 +137,7 @@ Namespace PurchaseOrderLine_Delivery.Editor
       Catch rex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, rex.ParameterText, rex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorTypeENUM.UnTrappedException, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try
@@ -235,7 +235,7 @@ Namespace PurchaseOrderLine_Delivery.Editor
       Catch rex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(rex.ErrorType, rex.Message, rex.ParameterText, rex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(ErrorTypeENUM.UnTrappedException, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
       End Try

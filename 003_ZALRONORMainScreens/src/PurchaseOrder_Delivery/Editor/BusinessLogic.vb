@@ -130,7 +130,7 @@ Namespace PurchaseOrder_Delivery.Editor
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch exception As Exception
-				_cfg.SetAbortAndClose(DBProcedure.ReturnValue.GeneralAfterProcedureError, exception.Message, exception.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, exception.Message, exception.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
 			End Try

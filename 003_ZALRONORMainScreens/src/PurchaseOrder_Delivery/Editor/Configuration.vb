@@ -90,7 +90,7 @@ Namespace PurchaseOrder_Delivery.Editor
 				' reports the error.
 				Me.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch exception As Exception
-				Me.SetAbortAndClose(CInt(DBProcedure.ReturnValue.GeneralAfterProcedureError), exception.Message, exception.StackTrace)
+				Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, exception.Message, exception.StackTrace)
 			Finally
 				If IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(Me)
 			End Try
@@ -138,7 +138,7 @@ Namespace PurchaseOrder_Delivery.Editor
 			Catch ex As ScreenDataException
 				Me.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch exception As Exception
-				Me.SetAbortAndClose(CInt(DBProcedure.ReturnValue.GeneralAfterProcedureError), exception.Message, exception.StackTrace)
+				Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, exception.Message, exception.StackTrace)
 			Finally
 				If IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(Me)
 			End Try

@@ -235,7 +235,7 @@ Namespace PurchaseOrder_Delivery.List
 
             Catch ex As Exception
                 ' Any other error is reported as unknown with its stack trace.
-                _cfg.SetAbortAndClose(ErrorCodes.Unknown_Error, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 ' This runs after either catch. A set abort flag turns into a critical error
@@ -275,7 +275,7 @@ Namespace PurchaseOrder_Delivery.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorCodes.Unknown_Error, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If _cfg.IsAbortAndClose Then
@@ -312,7 +312,7 @@ Namespace PurchaseOrder_Delivery.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorCodes.Unknown_Error, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If _cfg.IsAbortAndClose Then
@@ -349,7 +349,7 @@ Namespace PurchaseOrder_Delivery.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ErrorCodes.Unknown_Error, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
                 If _cfg.IsAbortAndClose Then

@@ -28,7 +28,7 @@ Namespace Quote.Selector
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorType.Message, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -49,7 +49,7 @@ Namespace Quote.Selector
 			Catch ex As ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ErrorType.Message, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If _cfg.IsAbortAndClose Then
 					MainForm.ScreenCriticalError(_cfg, Nothing)

@@ -64,7 +64,7 @@ Public Class BusinessLogic
 		Catch ex as ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)	
 		Catch ex as Exception
-    		_cfg.SetAbortAndClose( ErrorCategory.Unknown, ex.Message, ex.StackTrace )
+    		_cfg.SetAbortAndClose( ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace )
     	Finally
     		If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -84,7 +84,7 @@ Public Class BusinessLogic
 		Catch ex as ScreenDataException
 			_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)	
 		Catch ex as Exception
-    		_cfg.SetAbortAndClose( ErrorCategory.Unknown, ex.Message, ex.StackTrace )
+    		_cfg.SetAbortAndClose( ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace )
     	Finally
     		If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
         End Try
@@ -174,7 +174,7 @@ Public Sub RefreshState()
 	Catch ex as ScreenDataException
 		_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 	Catch ex as Exception
-		_cfg.SetAbortAndClose( ErrorCategory.Unknown, ex.Message, ex.StackTrace )
+		_cfg.SetAbortAndClose( ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace )
 	Finally
 		If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
 	End Try

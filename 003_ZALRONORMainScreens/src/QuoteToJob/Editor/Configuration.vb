@@ -86,7 +86,7 @@ Public Class Configuration
 		Catch ex as ScreenDataException
 			SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)	
 		Catch ex as Exception
-			SetAbortAndClose( ErrorCategory.Unknown, ex.Message, ex.StackTrace )
+			SetAbortAndClose( ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace )
 		Finally
 			If IsAbortAndClose Then MainForm.ScreenCriticalError(me)
         End Try
@@ -158,7 +158,7 @@ Public Class Configuration
         Catch ex as ScreenDataException
 			SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)	
 		Catch ex as Exception
-    		SetAbortAndClose( ErrorCategory.Unknown, ex.Message, ex.StackTrace )
+    		SetAbortAndClose( ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace )
     	Finally
 			If IsAbortAndClose Then MainForm.ScreenCriticalError(me)
         End Try

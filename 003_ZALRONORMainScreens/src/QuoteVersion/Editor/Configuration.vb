@@ -51,9 +51,9 @@ Namespace QuoteVersion.Editor
 				If _controller Is Nothing Then _controller = New Controller(Me)
 				If _view Is Nothing Then _view = New View(Me)
 			Catch ex As ScreenDataException
-				SetAbortAndClose(ScreenDataExceptionError.Other, ex)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex)
 			Catch ex As Exception
-				SetAbortAndClose(ScreenDataExceptionError.CodeError, ex)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex)
 			Finally
 				If IsAbortAndClose Then
 					MainForm.ScreenCriticalError(Me)
@@ -147,9 +147,9 @@ Namespace QuoteVersion.Editor
 
 				If RENNONOR.IsRefreshMenuCount Then MainForm.RefreshMenuItems()
 			Catch ex As ScreenDataException
-				SetAbortAndClose(ScreenDataExceptionError.Other, ex)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex)
 			Catch ex As Exception
-				SetAbortAndClose(ScreenDataExceptionError.CodeError, ex)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex)
 			Finally
 				If IsAbortAndClose Then
 					MainForm.ScreenCriticalError(Me)

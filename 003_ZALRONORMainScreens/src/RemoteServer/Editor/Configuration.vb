@@ -107,7 +107,7 @@ Public Class Configuration
 							 ex.ParameterText,
 							 ex.UserErrorMessage)
 		Catch ex As Exception
-			SetAbortAndClose(ErrorTypeEnum.InitialiseGeneral,
+			SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,
 							 ex.Message,
 							 ex.StackTrace)
 		Finally
@@ -203,7 +203,7 @@ Public Class Configuration
 							 ex.ParameterText,
 							 ex.UserErrorMessage)
 		Catch ex As Exception
-			SetAbortAndClose(ErrorTypeEnum.PaintGeneral,
+			SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,
 							 ex.Message,
 							 ex.StackTrace)
 		Finally

@@ -85,7 +85,7 @@ Namespace RemoteServer.List
             Catch ex_ScreenData As ZALRONOR.Common.Structures.ScreenDataException
                 SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(EFS.[Error], ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.List\Configuration.vb", "Initialise")
@@ -137,7 +137,7 @@ Namespace RemoteServer.List
                 ' type and user message into the abort.
                 SetAbortAndClose(ex_ScreenData.ErrorType, ex_ScreenData.Message, ex_ScreenData.ParameterText, ex_ScreenData.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(EFS.[Error], ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.List\Configuration.vb", "Refresh")

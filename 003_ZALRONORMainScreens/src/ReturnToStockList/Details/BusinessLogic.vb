@@ -182,7 +182,7 @@ Namespace ReturnToStockList.Details
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ErrorType.Application, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -349,7 +349,7 @@ Namespace ReturnToStockList.Details
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ErrorType.Application, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -391,7 +391,7 @@ Namespace ReturnToStockList.Details
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ErrorType.Application, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -688,7 +688,7 @@ Namespace ReturnToStockList.Details
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ErrorType.Application, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 

@@ -239,7 +239,7 @@ Namespace StockAllocation_Available.List
          Catch dx As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(dx.ErrorType, dx.Message, dx.ParameterText, dx.UserErrorMessage)
          Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.GeneralError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
          Finally
             ' This runs after either catch, and also when no exception occurred. The main form is
             ' only told when the screen is flagged to abort.
@@ -268,7 +268,7 @@ Namespace StockAllocation_Available.List
          Catch dx As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(dx.ErrorType, dx.Message, dx.ParameterText, dx.UserErrorMessage)
          Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.GeneralError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
          Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , , "ProductIDFilterComboBox_SelectedValueChanged")      ' default logic in the mainform
          End Try
@@ -316,7 +316,7 @@ Namespace StockAllocation_Available.List
          Catch dx As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(dx.ErrorType, dx.Message, dx.ParameterText, dx.UserErrorMessage)
          Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.GeneralError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
          Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , , "ClientIDFilterComboBox_SelectedValueChanged")      ' default logic in the mainform
          End Try
@@ -343,7 +343,7 @@ Namespace StockAllocation_Available.List
          Catch dx As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(dx.ErrorType, dx.Message, dx.ParameterText, dx.UserErrorMessage)
          Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.GeneralError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
          Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , , "JobIDFilterComboBox_SelectedValueChanged")      ' default logic in the mainform
          End Try
@@ -370,7 +370,7 @@ Namespace StockAllocation_Available.List
          Catch dx As Common.Structures.ScreenDataException
             _cfg.SetAbortAndClose(dx.ErrorType, dx.Message, dx.ParameterText, dx.UserErrorMessage)
          Catch ex As Exception
-            _cfg.SetAbortAndClose(ScreenError.GeneralError, ex.Message, ex.StackTrace)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
          Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , , "DBSearchTextFilterTextBox_TextChanged")      ' default logic in the mainform
          End Try

@@ -102,7 +102,7 @@ Namespace StockAllocation_Available.List
                 ' exception below is recorded as a code error with its stack trace.
                 Me.SetAbortAndClose(e.ErrorType, e.Message, e.ParameterText, e.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(ErrorTypes.Code, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 ' Runs whether the abort came from one of the catches above or from state set
                 ' inside the try.
@@ -205,7 +205,7 @@ Namespace StockAllocation_Available.List
             Catch e As ScreenDataException
                 Me.SetAbortAndClose(e.ErrorType, e.Message, e.ParameterText, e.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(ErrorTypes.Code, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

@@ -82,7 +82,7 @@ Namespace StockAllocation_Transfer.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.ErrorType.GeneralError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				' Any caught error has set the abort flag, so the critical-error handler runs once
 				' here.
@@ -114,7 +114,7 @@ Namespace StockAllocation_Transfer.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.ErrorType.GeneralError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose = True Then My.Forms.MainForm.ScreenCriticalError(_cfg)
 			End Try
@@ -133,7 +133,7 @@ Namespace StockAllocation_Transfer.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.ErrorType.GeneralError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose = True Then My.Forms.MainForm.ScreenCriticalError(_cfg)
 			End Try
@@ -151,7 +151,7 @@ Namespace StockAllocation_Transfer.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.ErrorType.GeneralError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose = True Then My.Forms.MainForm.ScreenCriticalError(_cfg)
 			End Try
@@ -220,7 +220,7 @@ Namespace StockAllocation_Transfer.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(ZALRONOR.Common.Enumerations.ErrorType.GeneralError, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If _cfg.IsAbortAndClose = True Then My.Forms.MainForm.ScreenCriticalError(_cfg)
 			End Try

@@ -75,7 +75,7 @@ Namespace StockAllocation_Transfer.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(ZALRONOR.Common.Enumerations.ErrorType.GeneralError, ex.Message, ex.StackTrace)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If IsAbortAndClose = True Then My.Forms.MainForm.ScreenCriticalError(Me)
 			End Try
@@ -142,7 +142,7 @@ Namespace StockAllocation_Transfer.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(ZALRONOR.Common.Enumerations.ErrorType.GeneralError, ex.Message, ex.StackTrace)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If IsAbortAndClose = True Then My.Forms.MainForm.ScreenCriticalError(Me)
 			End Try

@@ -74,7 +74,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(Enums.ErrorType.UnknownError, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             ' Both catch blocks set the abort flag, so any failure during setup closes the screen.
@@ -203,7 +203,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(Enums.ErrorType.UnknownError, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)

@@ -71,7 +71,7 @@ Public Class BusinessLogic
       ' ScreenCriticalError.
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-       _cfg.SetAbortAndClose(ApplicationException.MiscScreenEventError_A, ex.Message, ex.StackTrace)
+       _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -91,7 +91,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-       _cfg.SetAbortAndClose(ApplicationException.MiscScreenEventError_A, ex.Message, ex.StackTrace)
+       _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -196,7 +196,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-       _cfg.SetAbortAndClose(ApplicationException.MiscScreenEventError_A, ex.Message, ex.StackTrace)
+       _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)

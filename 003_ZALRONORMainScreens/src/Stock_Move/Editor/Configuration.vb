@@ -105,7 +105,7 @@ Inherits RalnoRo.WinForms.Base.Configuration
     Catch ex As ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(ApplicationException.MiscScreenEventError_A, ex.Message, ex.StackTrace)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If IsAbortAndClose Then
         MainForm.ScreenCriticalError(Me)
@@ -180,7 +180,7 @@ Inherits RalnoRo.WinForms.Base.Configuration
     Catch ex As ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(ApplicationException.MiscScreenEventError_A, ex.Message, ex.StackTrace)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If IsAbortAndClose Then
         MainForm.ScreenCriticalError(Me)

@@ -257,7 +257,7 @@ Namespace Stock_Movement.List
 
                 ' Any other exception is recorded as a code error and carries its stack trace in
                 ' place of parameter text.
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -331,7 +331,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -368,7 +368,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -405,7 +405,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -442,7 +442,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -479,7 +479,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -516,7 +516,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -553,7 +553,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -590,7 +590,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 
@@ -627,7 +627,7 @@ Namespace Stock_Movement.List
 
             Catch ex As Exception
 
-                _cfg.SetAbortAndClose(ScreenErrorType.Triggered_Code, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
             Finally
 

@@ -78,7 +78,7 @@ Namespace Stock_Total.List
                 SetAbortAndClose(CType(ex.ErrorType, Int32), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
                 If IsAbortAndClose Then
@@ -175,7 +175,7 @@ Namespace Stock_Total.List
                 SetAbortAndClose(CType(ex.ErrorType, Int32), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                SetAbortAndClose(ErrorTypes.Unhandled, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
                 If IsAbortAndClose Then

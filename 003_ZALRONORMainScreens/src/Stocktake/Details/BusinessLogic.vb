@@ -167,7 +167,7 @@ Public Class BusinessLogic
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Procedures.DoesNotExist, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -408,7 +408,7 @@ Public Class BusinessLogic
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Procedures.DoesNotExist, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -453,7 +453,7 @@ Public Class BusinessLogic
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Procedures.DoesNotExist, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -484,7 +484,7 @@ Public Class BusinessLogic
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Procedures.DoesNotExist, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -515,7 +515,7 @@ Public Class BusinessLogic
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Procedures.DoesNotExist, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -546,7 +546,7 @@ Public Class BusinessLogic
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Procedures.DoesNotExist, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -577,7 +577,7 @@ Public Class BusinessLogic
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Procedures.DoesNotExist, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)
@@ -784,7 +784,7 @@ Select row).Any
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(Procedures.DoesNotExist, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg)

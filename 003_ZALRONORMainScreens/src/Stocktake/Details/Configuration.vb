@@ -132,7 +132,7 @@ Namespace Stocktake.Details
 				' reported as a Screen error with its stack trace.
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(ZALRONOR.Common.Enums.Common.ApplicationErrorType.Screen, ex.Message, ex.StackTrace)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If IsAbortAndClose Then
 					ZALRONOR.Main.MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Stocktake\Stocktake.Details\Configuration.vb", NameOf(Initialise))
@@ -264,7 +264,7 @@ Namespace Stocktake.Details
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(ZALRONOR.Common.Enums.Common.ApplicationErrorType.Screen, ex.Message, ex.StackTrace)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If Me.IsAbortAndClose Then
 					' On abort, pending edits are marked clean and permissions refreshed before

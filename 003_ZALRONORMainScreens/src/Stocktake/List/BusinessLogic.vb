@@ -219,7 +219,7 @@ Namespace Stocktake.List
                 ' with its stack trace and no user message.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ZALRONOR.Common.Enums.ErrorType.ExceptionError, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' This reads the abort flag rather than the caught exception, so the screen closes
                 ' whenever the flag is set.
@@ -253,7 +253,7 @@ Namespace Stocktake.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ZALRONOR.Common.Enums.ErrorType.ExceptionError, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)
@@ -286,7 +286,7 @@ Namespace Stocktake.List
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ZALRONOR.Common.Enums.ErrorType.ExceptionError, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)

@@ -119,7 +119,7 @@ Namespace Stocktake.List
                 ' closes it.
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ZALRONOR.Common.Enums.ErrorType.ExceptionError, ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If IsAbortAndClose Then
                     MainForm.ScreenCriticalError(Me)
@@ -209,7 +209,7 @@ Namespace Stocktake.List
             Catch ex As ZALRONOR.Common.Structures.ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ZALRONOR.Common.Enums.ErrorType.ExceptionError, ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If IsAbortAndClose Then
                     MainForm.ScreenCriticalError(Me)

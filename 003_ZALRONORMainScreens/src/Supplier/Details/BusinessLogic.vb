@@ -462,7 +462,7 @@ Namespace Supplier.Details
             Catch ex1 As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -519,7 +519,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -541,7 +541,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -561,7 +561,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -581,7 +581,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -601,7 +601,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -621,7 +621,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -641,7 +641,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -661,7 +661,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -681,7 +681,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try
@@ -999,7 +999,7 @@ Namespace Supplier.Details
             Catch ex1 As ScreenDataException
                 _cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(ScreenErrorTypes.Unidentified, ex.Message, ex.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg)
             End Try

@@ -98,7 +98,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
         Catch ex As Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(Common.Enums.ErrorTypes.UNEXPECTED, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Any failure above leaves the abort flag set and reports a critical error for this
             ' screen.
@@ -189,7 +189,7 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
         Catch ex As Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(Common.Enums.ErrorTypes.UNEXPECTED, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(Me, Nothing)
         End Try

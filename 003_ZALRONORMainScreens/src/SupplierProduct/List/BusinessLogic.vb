@@ -379,7 +379,7 @@ Namespace SupplierProduct.List
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         ' Runs after either catch, or if an earlier step had already set the abort flag, and
         ' reports the failure as critical for this screen.
@@ -437,7 +437,7 @@ Namespace SupplierProduct.List
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then
           MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\SupplierProduct\SupplierProduct.List\BusinessLogic.vb", "ProductTypeIDFilterComboBox_SelectedValueChanged")
@@ -471,7 +471,7 @@ Namespace SupplierProduct.List
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then
           MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\SupplierProduct\SupplierProduct.List\BusinessLogic.vb", "ProductIDFilterComboBox_SelectedValueChanged")
@@ -505,7 +505,7 @@ Namespace SupplierProduct.List
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then
           MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\SupplierProduct\SupplierProduct.List\BusinessLogic.vb", "DBSearchTextFilterTextBox_TextChanged")
@@ -537,7 +537,7 @@ Namespace SupplierProduct.List
       Catch ex As Common.Structures.ScreenDataException
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(Common.Enums.ErrorType.Unknown, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If _cfg.IsAbortAndClose Then
           MainForm.ScreenCriticalError(_cfg, , "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\SupplierProduct\SupplierProduct.List\BusinessLogic.vb", "IsActiveFilterCheckBox_ToggleStateChanged")

@@ -107,7 +107,7 @@ Namespace SupplierProduct.List
                 ' exception is reported as a GUI error with its stack trace.
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(ZALRONOR.Common.Enums.ErrorType.GUIError, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If Me.IsAbortAndClose Then
                     ' Any abort during building hands the screen to the main form as a critical
@@ -245,7 +245,7 @@ Namespace SupplierProduct.List
             Catch ex As ZALRONOR.Common.Structures.ScreenDataException
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(ZALRONOR.Common.Enums.ErrorType.GUIError, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If Me.IsAbortAndClose Then
                     ' ensure the main filters are bound the next time

@@ -97,7 +97,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypes.ScreenUnknownError, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
         Finally
             If MyBase.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\SupplierType\SupplierType.List\Configuration.vb", "Initialise")
@@ -169,7 +169,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            SetAbortAndClose(ErrorTypes.ScreenUnknownError, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
         Finally
             If MyBase.IsAbortAndClose Then

@@ -86,7 +86,7 @@ Public Class Configuration
     Catch ex As ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(ScreenDataErrorType.Other, ex.Message, ex.StackTrace)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       ' Any abort recorded above is reported to the main form, including one from the view.
       If IsAbortAndClose Then
@@ -139,7 +139,7 @@ Public Class Configuration
     Catch ex As ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(ScreenDataErrorType.Other, ex.Message, ex.StackTrace)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If IsAbortAndClose Then
         ' The binder's dirty flag is cleared and permissions recomputed before the critical error

@@ -110,7 +110,7 @@ Namespace Timesheet.List
 
             Catch ex As Exception
 
-                MyBase.SetAbortAndClose(ScreenErrorTypes.Unrecoverable, ex.Message, ex.StackTrace)
+                MyBase.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
 
@@ -239,7 +239,7 @@ Namespace Timesheet.List
 
             Catch ex As Exception
 
-                MyBase.SetAbortAndClose(ScreenErrorTypes.Unrecoverable, ex.Message, ex.StackTrace)
+                MyBase.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
 

@@ -124,7 +124,7 @@ Namespace VATRate.List
                 ' Any other exception is reported as a plain Exception with its stack trace.
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(ErrorReportType.Exception, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 ' The abort flag is cleared at the start of Initialise, so this reports only a
                 ' failure raised during this call.
@@ -195,7 +195,7 @@ Namespace VATRate.List
             Catch ex As ScreenDataException
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(ErrorReportType.Exception, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 ' On abort, the screen is marked clean and permissions are reset to the initial
                 ' mode before the critical error is raised.

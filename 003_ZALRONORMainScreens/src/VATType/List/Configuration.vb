@@ -78,7 +78,7 @@ Public Class Configuration
             Catch ex As ZALRONOR.Common.Structures.ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ErrorTypes.UnCategorised, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             End Try
         Finally
             ' Either catch sets the abort state, and the critical error is raised once here after
@@ -130,7 +130,7 @@ Public Class Configuration
             Catch ex As ZALRONOR.Common.Structures.ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(ErrorTypes.UnCategorised, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             End Try
         Finally
             If IsAbortAndClose Then

@@ -20,6 +20,12 @@ Namespace Global.ZALRONOR.Main
 
         Private Shared _credentials As AppDBCredentials
 
+        Public Sub New()
+            MyBase.New()
+            InitializeComponent()
+            KeyPreview = True
+        End Sub
+
         Public Overrides Sub LogHandledWindowsException(ByVal eventName As String, ByVal userErrorMessage As String, Optional ByVal parameterText As String = Nothing, Optional ByVal ex As Exception = Nothing)
             If RENNONOR.DataLayer Is Nothing Then Exit Sub
             RENNONOR.DataLayer.ErrorLog.Save(Nothing, ex?.HResult, If(ex Is Nothing, userErrorMessage, userErrorMessage & vbNewLine & ex.ToString), ErrorType.WindowsException, eventName, Nothing, parameterText, Nothing)
@@ -67,6 +73,33 @@ Namespace Global.ZALRONOR.Main
         End Sub
 
         ''' <summary>
+        ''' Logs what made a screen abort, shows the user its message and closes the screen.
+        ''' </summary>
+        Public Overrides Sub ScreenCriticalError(ByVal configuration As RalnoRo.WinForms.Base.Configuration,
+                                        Optional ByVal screenName As String = Nothing,
+                                        <System.Runtime.CompilerServices.CallerFilePath()> Optional filePath As String = Nothing,
+                                        <System.Runtime.CompilerServices.CallerMemberName()> Optional methodName As String = Nothing)
+            With configuration
+                RENNONOR.DataLayer?.ErrorLog.Save(Nothing, Nothing, .AbortErrorMessage, .AbortErrorType, If(screenName, methodName), Nothing, String.Format("{0}{1}{2}", filePath, vbNewLine, .AbortParameterText), Nothing)
+                MessageBoxHelper.ShowOK(If(.UserAbortErrorMessage, String.Format("The screen could not continue and will close:{0}{0}{1}", vbNewLine, .AbortErrorMessage)), True)
+                If .DialogForm IsNot Nothing Then
+                    .DialogForm.DialogResult = DialogResult.Abort
+                Else
+                    CloseScreen(configuration)
+                End If
+            End With
+        End Sub
+
+        ''' <summary>
+        ''' Tells the user why, then closes the program.
+        ''' </summary>
+        Public Sub PerformLogOut(message As String)
+            IsAutoLogOutInProgress = True
+            MessageBoxHelper.ShowOK(message, True)
+            Close()
+        End Sub
+
+        ''' <summary>
         ''' Logs a failed call a screen made, with the screen's file and method, beside the row the
         ''' data layer logged for the call itself.
         ''' </summary>
@@ -93,8 +126,7 @@ Namespace Global.ZALRONOR.Main
                 If isFullLogin Then
                     Dim result = OpenDialog(GetType(Screens.Login_Full.Editor.Configuration), New Screens.Login_Full.Editor.SpawnParameters With {
                                             .ServerName = WFSV.PersistentSettings.LastDatabaseServer,
-                                            .DatabaseName = WFSV.PersistentSettings.LastDatabase,
-                                            .UserName = WFSV.PersistentSettings.LastUserName})
+                                            .DatabaseName = WFSV.PersistentSettings.LastDatabase})
                     If result.Result <> DialogResult.OK Then Return False
                     With CType(result.Fields, Screens.Login_Full.Editor.Fields)
                         credentials.Server = .ServerNameTextBox.Value
@@ -104,8 +136,7 @@ Namespace Global.ZALRONOR.Main
                     End With
                 Else
                     Dim result = OpenDialog(GetType(Screens.Login_Instance.Editor.Configuration), New Screens.Login_Instance.Editor.SpawnParameters With {
-                                            .AppInstance = WFSV.PersistentSettings.LastAppInstance,
-                                            .UserName = WFSV.PersistentSettings.LastUserName})
+                                            .AppInstance = WFSV.PersistentSettings.LastAppInstance})
                     Dim fields = CType(result.Fields, Screens.Login_Instance.Editor.Fields)
                     If result.Result <> DialogResult.OK Then
                         If fields.IsFullLogin Then
@@ -124,7 +155,6 @@ Namespace Global.ZALRONOR.Main
                 If Connect(credentials) Then
                     WFSV.PersistentSettings.LastDatabaseServer = credentials.Server
                     WFSV.PersistentSettings.LastDatabase = credentials.Database
-                    WFSV.PersistentSettings.LastUserName = credentials.UserName
                     Return True
                 End If
             Loop
@@ -136,6 +166,8 @@ Namespace Global.ZALRONOR.Main
         ''' failure shows its message and returns False, so the login is shown again.
         ''' </summary>
         Private Function Connect(credentials As AppDBCredentials) As Boolean
+            ' The SQL login is the application namespace, an underscore, then the user name.
+            credentials.UserName = RENNONOR.AppNamespace & "_" & credentials.UserName
             Dim dataLayer As New AppDBService(credentials)
             RENNONOR.DataLayer = dataLayer
             RENNONOR.LastDatabaseServer = credentials.Server
@@ -167,13 +199,13 @@ Namespace Global.ZALRONOR.Main
                                                 .TwoFactorTypeID = twoFactorTypeID})
                 If validateResult.Result <> DialogResult.OK Then Return False
                 With CType(validateResult.Fields, Screens.Login_TwoFactorValidate.Editor.Fields)
-                    Dim codeResult = dataLayer.DBUser_ValidateCode.Execute(dbUserID, .AccessCodeTextBox.Value)
+                    Dim codeResult = New Common.DAL.Silos.DBUser_ValidateCode.API(credentials).Execute(dbUserID, ValidationCode:= .AccessCodeTextBox.Value)
                     If Not MainFormHelpers.HandleProcResult(codeResult) Then Return False
-                    isTrustDevice = .IsTrustDeviceCheckBox.Value
+                    isTrustDevice = If(.IsTrustDeviceCheckBox.IsChecked, False)
                 End With
             End If
 
-            If Not MainFormHelpers.HandleProcResult(dataLayer.Login.Execute(dbUserID, Nothing, Environment.MachineName, isTrustDevice, twoFactorTypeID)) Then Return False
+            If Not MainFormHelpers.HandleProcResult(New Common.DAL.Silos.Login.API(credentials).Execute(dbUserID, Nothing, Environment.MachineName, isTrustDevice, twoFactorTypeID)) Then Return False
 
             Dim permissions = dataLayer.DBUserPermission.Get(credentials.UserName)
             If Not permissions.Success Then

@@ -25,7 +25,7 @@ Namespace Global.ZALRONOR.Main
             RENNONOR.HandleDALIsMaxRows = Sub(result) MessageBoxHelper.ShowOK(String.Format("Only the first {0} rows are shown. Narrow the filter to see the rest.", result.MaxRows), False)
             RENNONOR.GetCredentials = AddressOf MainForm.GetCredentials
 
-            Application.Run(My.Forms.MainForm)
+            Application.Run(Screens.My.Forms.MainForm)
         End Sub
 
     End Class
