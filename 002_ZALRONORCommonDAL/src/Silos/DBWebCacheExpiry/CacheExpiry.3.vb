@@ -1,8 +1,0 @@
-Namespace Silos.DBWebCacheExpiry
-
-    Partial Public Class CacheExpiry
-
-
-    End Class
-
-End Namespace

@@ -1,2 +1,0 @@
-Namespace Silos.HourOfDay
-End Namespace
