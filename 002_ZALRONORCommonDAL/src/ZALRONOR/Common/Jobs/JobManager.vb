@@ -175,6 +175,15 @@ Public Class JobManager
                                     Case 1876
                                         job = New LoginSession_Overnight(jobExecution)
 
+                                    Case 1879
+                                        job = New Overnight(jobExecution)
+
+                                    Case 1880
+                                        job = New DBUser_DeleteIsNotVerified(jobExecution)
+
+                                    Case 1881
+                                        job = New Movement_PopulateCurrentStock(jobExecution)
+
                                     Case Else
                                         jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
                                         jobExecution.JobExecutionResult.JobErrorMessage = $"The Exec Proc Job '{dataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
