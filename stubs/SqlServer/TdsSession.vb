@@ -323,7 +323,7 @@ Friend Class TdsSession
             Return
         End If
         Dim count As Long = -1
-        Dim ok As Boolean = StreamResults(New MySqlCommand(TSql.ToMariaDb(sql), _db), TdsWriter.TokenDone, count, "")
+        Dim ok As Boolean = StreamResults(TSql.Command(sql, _db), TdsWriter.TokenDone, count, "")
         WriteWarnings()
         _out.WriteDone(TdsWriter.TokenDone, If(ok, If(count >= 0, TdsWriter.DoneCount, 0), TdsWriter.DoneError), Math.Max(count, 0))
     End Sub

@@ -1,6 +1,6 @@
 ' Fixture for the tests of the SQL Server stand-in (stubs/SqlServer): makes a small throwaway
 ' MariaDB database (CabType with its get and save procedures; no delete procedure) and a login for
-' it through the mysql client as root, starts the built stand-in under Mono on its own port, and
+' it (with the right to make logins) through the mysql client as root, starts the built stand-in under Mono on its own port, and
 ' points the DAL at it while the collection runs on its own (RENNONOR.DataLayer is shared).
 Imports System.IO
 Imports System.Net.Sockets
@@ -30,6 +30,9 @@ CREATE DATABASE ZALRONOR_STANDIN_TEST;
 CREATE USER IF NOT EXISTS 'standin_test'@'localhost';
 ALTER USER 'standin_test'@'localhost' IDENTIFIED BY 'Stand-in-Test-1';
 GRANT ALL ON ZALRONOR_STANDIN_TEST.* TO 'standin_test'@'localhost';
+GRANT CREATE USER ON *.* TO 'standin_test'@'localhost';
+GRANT SELECT ON mysql.global_priv TO 'standin_test'@'localhost';
+DROP USER IF EXISTS 'standin_test_login'@'%';
 USE ZALRONOR_STANDIN_TEST;
 CREATE TABLE CabType (CabTypeID INT AUTO_INCREMENT PRIMARY KEY, CabTypeName VARCHAR(50) NOT NULL, IsActive BIT NOT NULL);
 DELIMITER //

@@ -70,6 +70,19 @@ Namespace SqlServer
             Assert.True(result.Success, result.ErrorMessage)
             Assert.Contains("Unknown table", result.Information.ToString())
         End Sub
+
+        <Fact>
+        Public Sub CreatedLoginIsListedBySqlLoginsUntilDropped()
+            Dim service As New AppDBService(_fixture.Credentials)
+            Const listed As String = "SELECT is_policy_checked FROM sys.sql_logins WHERE name COLLATE DATABASE_DEFAULT = N'STANDIN_TEST_LOGIN'"
+
+            Dim created As ProcResult = service.ExecuteSqlCommand("CREATE LOGIN [standin_test_login] WITH PASSWORD = N'Login-1', CHECK_POLICY = OFF")
+
+            Assert.True(created.Success, created.ErrorMessage)
+            Assert.Equal(0, Convert.ToInt32(service.ExecuteSqlSelect(listed).Data.Rows.Cast(Of DataRow)().Single()(0)))
+            Assert.True(service.ExecuteSqlCommand("DROP LOGIN [standin_test_login]").Success)
+            Assert.Empty(service.ExecuteSqlSelect(listed).Data.Rows)
+        End Sub
     End Class
 
 End Namespace
