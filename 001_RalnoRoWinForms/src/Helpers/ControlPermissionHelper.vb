@@ -32,7 +32,9 @@ Namespace Helpers
                 permTypeList.Add(RuntimePermissionType)
                 permTypeList.Add(DependencyPermissionType)
                 permTypeList.Add(StatePermissionType)
-                permTypeList.Add(DesignPermissionType)
+                ' The screens give filters, list grids and row buttons a hiding design permission
+                ' and show them, so the design source may lock a control but never hides it.
+                permTypeList.Add(If(DesignPermissionType = PermissionType.AccessDenied, PermissionType.FullAccess, DesignPermissionType))
                 permTypeList.Add(SecurityPermissionType)
                 permTypeList.Add(ModalPermissionType)
 

@@ -14,6 +14,18 @@ Namespace Menu
 
         Public Event MenuOptionSelected(optionName As String)
 
+        ''' <summary>
+        ''' A screen with unsaved changes locks the menu; a lock that would hide it disables it
+        ''' instead, so the main window keeps its layout.
+        ''' </summary>
+        Public Overrides Sub ApplyPermissionType()
+            MyBase.ApplyPermissionType()
+            If ControlPermissions.CurrentPermissionType = Security.PermissionType.AccessDenied Then
+                Me.Visible = True
+                Me.Enabled = False
+            End If
+        End Sub
+
         Public Sub New()
             MyBase.New()
 

@@ -295,6 +295,9 @@ Namespace Rendering
                 cell.Style.NumberFormat.Format = If(excelFormat, "dd mmm yyyy")
             ElseIf TypeOf value Is Decimal OrElse TypeOf value Is Double OrElse TypeOf value Is Single OrElse TypeOf value Is Integer OrElse TypeOf value Is Long OrElse TypeOf value Is Short OrElse TypeOf value Is Byte Then
                 cell.Value = Convert.ToDouble(value)
+                ' Excel prints the point of "0.##" even without decimals: a whole number takes the part before it.
+                Dim point = If(excelFormat Is Nothing, -1, excelFormat.IndexOf("."c))
+                If point >= 0 AndAlso excelFormat.Substring(point + 1).All(Function(ch) ch = "#"c) AndAlso Convert.ToDecimal(value) = Decimal.Truncate(Convert.ToDecimal(value)) Then excelFormat = excelFormat.Substring(0, point)
                 If excelFormat IsNot Nothing Then cell.Style.NumberFormat.Format = excelFormat
             Else
                 cell.Value = GridSection.FormatValue(value, column.Format, column.ColumnType)

@@ -14,6 +14,7 @@ Namespace Controls.Base
         Private ReadOnly _controlPermissions As ControlPermissionHelper
         Private _defaultTabStop As Boolean = True
         Private _isReadOnly As Boolean = False
+        Private _paddingHeight As Integer = 0
 
         Public Sub New()
             MyBase.New()
@@ -133,6 +134,16 @@ Namespace Controls.Base
             For Each c As Control In Me.Controls
                 c.TabStop = isTabStop
             Next
+        End Sub
+
+        ''' <summary>
+        ''' A view cell's padding is space around the inner control: the control grows by it, so
+        ''' the inner control keeps the height the screen gave (text that does not fit is not drawn).
+        ''' </summary>
+        Protected Overrides Sub OnPaddingChanged(e As EventArgs)
+            Me.Height += Me.Padding.Vertical - _paddingHeight
+            _paddingHeight = Me.Padding.Vertical
+            MyBase.OnPaddingChanged(e)
         End Sub
 
         Public Sub ResetState()

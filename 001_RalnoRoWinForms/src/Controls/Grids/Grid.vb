@@ -580,7 +580,9 @@ Namespace Controls.Grids
             Dim permissionType As PermissionType = column.ControlPermissions.CurrentPermissionType
             column.ControlPermissions.LastPermissionType = permissionType
 
+            ' A headerless column (the error button) still hides by its design permission.
             viewColumn.Visible = Not column.IsWorkingColumn AndAlso permissionType <> PermissionType.AccessDenied AndAlso
+                                 Not (column.HeaderText Is Nothing AndAlso column.ControlPermissions.DesignPermissionType = PermissionType.AccessDenied) AndAlso
                                  Not (column.IsAnyButton AndAlso (column.IsDataAction OrElse column.ColumnType = ColumnType.DeleteButton) AndAlso Not _isEditable)
             If column.IsAnyButton Then
                 viewColumn.ReadOnly = True

@@ -73,6 +73,14 @@ Namespace Controls.Labels
             Return _label.GetPreferredSize(proposedSize)
         End Function
 
+        ''' <summary>
+        ''' A larger font makes the label as tall as its text needs: text that does not fit is not drawn.
+        ''' </summary>
+        Protected Overrides Sub OnFontChanged(e As EventArgs)
+            MyBase.OnFontChanged(e)
+            Me.Height = Math.Max(Me.Height, TextRenderer.MeasureText("Ag", _label.Font).Height + Me.Padding.Vertical)
+        End Sub
+
         Private Sub Label_Paint(sender As Object, e As PaintEventArgs)
             If _textOrientation <> Orientation.Vertical Then Exit Sub
             ' The horizontal text is cleared and the caption drawn bottom to top.

@@ -24,15 +24,16 @@ Namespace DBUserRole.List
       Grid_DATA.CacheItem = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRole.Get(False, False, f.IsUserDefinedFilter)
       If Not Grid_DATA.CacheItem.Success Then Throw New Structures.ScreenDataException(Grid_DATA.CacheItem, False)
 
+      Dim table As DataTable = Grid_DATA.CacheItem.Data
       f.Grid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Optional
       ' The status columns are added after loading, so their defaults fill every loaded row. Error
       ' rows come from a clone of this layout and are copied back by ItemArray, so the column
       ' order must match.
-      Grid_DATA.CacheItem.Data.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
-      Grid_DATA.CacheItem.Data.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
-      Grid_DATA.CacheItem.Data.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
-      Grid_DATA.CacheItem.Data.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
-      Grid_DATA.CacheItem.Data.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
+      table.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
+      table.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+      table.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+      table.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
+      table.Columns.Add(New DataColumn(ZALRONOR.Main.Screens.DBUserRole.List.Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)) With {.DefaultValue = ""})
 
       If f.Grid.ErrorData IsNot Nothing Then
         Dim unmatchedKeys As New List(Of String)
@@ -41,18 +42,18 @@ Namespace DBUserRole.List
           ' A row with no UserRoleID was never saved, so there is nothing to match it to; it goes
           ' back at the top of the grid.
           If Not UserRoleID.HasValue Then
-            Dim newRow = Grid_DATA.CacheItem.Data.NewRow()
+            Dim newRow = table.NewRow()
             newRow.ItemArray = row.ItemArray
-            Grid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+            table.Rows.InsertAt(newRow, 0)
           Else
             ' An error row replaces the first loaded row with the same UserRoleID. This puts the
             ' failed edit and its error text back in place of the stored values.
-            Dim targetRows As IEnumerable(Of DataRow) = From n As DataRow In Grid_DATA.CacheItem.Data.Rows Where n.Field(Of Integer?)(Fields.Grid_Columns.UserRoleID.ColumnName) = UserRoleID Select n
+            Dim targetRows As IEnumerable(Of DataRow) = From n As DataRow In table.Rows Where n.Field(Of Integer?)(Fields.Grid_Columns.UserRoleID.ColumnName) = UserRoleID Select n
             If Not targetRows.Any Then
               unmatchedKeys.Add($"{Fields.Grid_Columns.UserRoleID.ColumnName}: {UserRoleID}" & vbCrLf & row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName))
             Else
               Dim targetRow = targetRows.ElementAtOrDefault(0)
-              Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(targetRow)).ItemArray = row.ItemArray
+              table.Rows(table.Rows.IndexOf(targetRow)).ItemArray = row.ItemArray
             End If
           End If
         Next
@@ -79,7 +80,7 @@ Namespace DBUserRole.List
       End If
       ' Cleared so a later refresh does not apply the same errors again; a save builds a new set.
       f.Grid.ErrorData = Nothing
-      f.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+      f.Grid.RefreshGrid(table, Nothing)
 
       f.Grid.ControlPermissions.ApplyPermissionType()
 

@@ -33,7 +33,8 @@ Public Class DataBinder
 
       ' Five extra columns are added to the fetched table. Their defaults mark fresh rows as
       ' valid, not deleted, unchanged and error free.
-      With Grid_DATA.CacheItem.Data
+      Dim table As DataTable = Grid_DATA.CacheItem.Data
+      With table
         ' Add in columns that will display row errors or flag to display errors
         .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
         .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -100,7 +101,7 @@ Public Class DataBinder
       End With
       ' ErrorData is cleared after the merge, so the errors are merged only once.
       .Grid.ErrorData = Nothing
-      .Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+      .Grid.RefreshGrid(table, Nothing)
       .Grid.ControlPermissions.ApplyPermissionType()
     End With
   End Sub

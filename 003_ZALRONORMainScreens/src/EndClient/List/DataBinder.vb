@@ -32,7 +32,7 @@ Public Class DataBinder
             ' Throws ScreenDataException, which Refresh turns into an abort and close.
             If Grid_DATA.CacheItem.Success = False Then Throw New ScreenDataException(Grid_DATA.CacheItem, False)
 
-            .Grid.ControlPermissions.RuntimePermissionType = PermissionType.NoAccess
+            .Grid.ControlPermissions.RuntimePermissionType = PermissionType.Normal
 
             Dim Table As DataTable = Grid_DATA.CacheItem.Data
 

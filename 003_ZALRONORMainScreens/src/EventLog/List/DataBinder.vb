@@ -34,7 +34,8 @@ Public Class DataBinder
 
       .Grid.ControlPermissions.RuntimePermissionType = Security.PermissionType.Enable
 
-      With Grid_DATA.CacheItem.Data
+      Dim table As DataTable = Grid_DATA.CacheItem.Data
+      With table
         'validation columns
         .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
         .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -60,7 +61,7 @@ Public Class DataBinder
           Dim eventLogID As Integer? = row.Field(Of Integer?)(Fields.Grid_Columns.EventLogID.ColumnName)
           If eventLogID.HasValue Then
             'find the corresponding row on the screen datatable
-            Dim matchingRows = (From row2 As DataRow In Grid_DATA.CacheItem.Data.Rows _
+            Dim matchingRows = (From row2 As DataRow In table.Rows _
                                   Where row2.Field(Of Integer?)(Fields.Grid_Columns.EventLogID.ColumnName) = eventLogID)
             'if we don't find a match
             If Not (matchingRows.Any) Then
@@ -69,7 +70,7 @@ Public Class DataBinder
               erroredItems_RowDeleted.Add(String.Format("{0}: {1}{2}", Fields.Grid_Columns.EventLogID.ColumnName, eventLogID, vbCrLf & row.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)))
             Else
               'overwrite the original row with the data from the error row
-              With Grid_DATA.CacheItem.Data
+              With table
                 ' ItemArray is copied by position, so the error table must have the same columns
                 ' in the same order as this table, including the five columns added above. Those
                 ' columns must therefore exist before this merge runs.
@@ -78,9 +79,9 @@ Public Class DataBinder
             End If
           Else
             'error row is a new one, so insert it at the top
-            Dim newRow As DataRow = Grid_DATA.CacheItem.Data.NewRow
+            Dim newRow As DataRow = table.NewRow
             newRow.ItemArray = row.ItemArray
-            Grid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+            table.Rows.InsertAt(newRow, 0)
           End If
         Next
 
@@ -104,7 +105,7 @@ Public Class DataBinder
       ' The error rows are consumed here, so a later refresh loads plain data and does not merge
       ' them again.
       .Grid.ErrorData = Nothing
-      .Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
+      .Grid.RefreshGrid(table)
 
       ' This runs after RefreshGrid so the enable permission set above applies to the rebound
       ' grid.

@@ -23,7 +23,8 @@ Namespace Location.List
 
 				.Grid.ControlPermissions.RuntimePermissionType = PermissionType.Enabled
 
-				With Grid_DATA.CacheItem.Data
+				Dim table As DataTable = Grid_DATA.CacheItem.Data
+				With table
 					' The defaults mark each loaded row as valid, unchanged and error-free. These
 					' columns must exist before error rows are copied in, because ItemArray is
 					' copied by position.
@@ -46,18 +47,18 @@ Namespace Location.List
 						' ID.
 						Dim found As Nullable(Of Integer) = errorRow.Field(Of Nullable(Of Integer))(Fields.Grid_Columns.LocationID.ColumnName)
 						If found.HasValue Then
-							Dim gridRows = From row As DataRow In Grid_DATA.CacheItem.Data.Rows Where row.Field(Of Nullable(Of Integer))(Fields.Grid_Columns.LocationID.ColumnName) = found Select row
+							Dim gridRows = From row As DataRow In table.Rows Where row.Field(Of Nullable(Of Integer))(Fields.Grid_Columns.LocationID.ColumnName) = found Select row
 							If Not gridRows.Any() Then
 								' Each missing row gives a line such as "LocationID: 42", with its
 								' error text on the next line.
 								rowsNotAdded.Add(String.Format("{0}: {1}{2}", Fields.Grid_Columns.LocationID.ColumnName, found, vbNewLine & errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)))
 							Else
-								Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(gridRows(0))).ItemArray = errorRow.ItemArray
+								table.Rows(table.Rows.IndexOf(gridRows(0))).ItemArray = errorRow.ItemArray
 							End If
 						Else
-							Dim newRow As DataRow = Grid_DATA.CacheItem.Data.NewRow()
+							Dim newRow As DataRow = table.NewRow()
 							newRow.ItemArray = errorRow.ItemArray
-							Grid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+							table.Rows.InsertAt(newRow, 0)
 						End If
 
 					Next
@@ -82,7 +83,7 @@ Namespace Location.List
 				' Error data is used once, so a later reload shows plain rows.
 				.Grid.ErrorData = Nothing
 
-				.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+				.Grid.RefreshGrid(table, Nothing)
 				.Grid.ControlPermissions.ApplyPermissionType()
 			End With
 		End Sub

@@ -20,10 +20,11 @@ Namespace Manufacturer.List
 
                 .Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Permit
 
-                With Grid_DATA.CacheItem.Data
+                Dim table As DataTable = Grid_DATA.CacheItem.Data
+                With table
                     'add these columns to the table
                     .Columns.Add(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)).DefaultValue = True
-                    .Columns.Add(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)).DefaultValue = False
+                    .Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
                     .Columns.Add(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)).DefaultValue = False
                     .Columns.Add(Fields.Grid_Columns.COLUMN_ERRORFLAG.ColumnName, GetType(Boolean)).DefaultValue = False
                     .Columns.Add(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, GetType(String)).DefaultValue = ""
@@ -117,7 +118,7 @@ Namespace Manufacturer.List
                     _cfg.Fields.Grid.ErrorData = Nothing
                     ' ErrorData is cleared before the reload so the same failures are merged only
                     ' once. The next refresh without a new save shows clean data.
-                    _cfg.Fields.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+                    _cfg.Fields.Grid.RefreshGrid(table, Nothing)
                 End With
 
                 ' This runs after the refresh so that it applies the error button permission set

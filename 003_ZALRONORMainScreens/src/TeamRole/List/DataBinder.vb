@@ -31,7 +31,8 @@ Partial Public Class DataBinder
             'pre-add the error columns to the data table
             'conversely, this grid cannot inherit the ScreensGridBaseData.tt in .tson
             .Grid.ControlPermissions.RuntimePermissionType = PermissionType.Edit
-            With Grid_DATA.CacheItem.Data
+            Dim table As DataTable = Grid_DATA.CacheItem.Data
+            With table
                 With .Columns
                     ' These columns must be added before failed rows are restored. The ItemArray
                     ' copies below work by position and rely on ErrorData having been cloned from
@@ -53,12 +54,12 @@ Partial Public Class DataBinder
                     Dim I = ErrorRow.Field(Of Integer?)(Fields.Grid_Columns.TeamRoleID.ColumnName)
                     If I.HasValue Then
                         'try to find the row and change it
-                        Dim ExistingRows = From row As DataRow In Grid_DATA.CacheItem.Data.Rows Where row.Field(Of Integer?)(Fields.Grid_Columns.TeamRoleID.ColumnName) = I Select row
+                        Dim ExistingRows = From row As DataRow In table.Rows Where row.Field(Of Integer?)(Fields.Grid_Columns.TeamRoleID.ColumnName) = I Select row
                         If ExistingRows.Any Then
                             ' The failed row overwrites the freshly loaded values, so the user
                             ' sees their unsaved edits and error text in place of the database
                             ' values.
-                            Grid_DATA.CacheItem.Data.Rows.Item(Grid_DATA.CacheItem.Data.Rows.IndexOf(ExistingRows(0))).ItemArray = ErrorRow.ItemArray
+                            table.Rows.Item(table.Rows.IndexOf(ExistingRows(0))).ItemArray = ErrorRow.ItemArray
                         Else
                             ' This produces an entry such as "TeamRoleID: 12", followed on a new
                             ' line by that row's error text.
@@ -66,10 +67,10 @@ Partial Public Class DataBinder
                         End If
                     Else
                         'the row didn't exist (it failed an insert)
-                        Dim NewRow As DataRow = Grid_DATA.CacheItem.Data.NewRow
+                        Dim NewRow As DataRow = table.NewRow
                         NewRow.ItemArray = ErrorRow.ItemArray
                         ' Restored inserts are put at the top of the grid so they stay visible.
-                        Grid_DATA.CacheItem.Data.Rows.InsertAt(NewRow, 0)
+                        table.Rows.InsertAt(NewRow, 0)
                     End If
                 Next
                 If failedToAddList.Count > 0 Then
@@ -100,7 +101,7 @@ Partial Public Class DataBinder
             .Grid.ErrorData = Nothing
 
             'databind to grid
-            .Grid.RefreshGrid(Grid_DATA.CacheItem.Data)
+            .Grid.RefreshGrid(table)
             .Grid.ControlPermissions.ApplyPermissionType()
         End With
     End Sub

@@ -39,7 +39,10 @@ Namespace Title.List
 				' error rows remain.
 				.Grid.ControlPermissions.RuntimePermissionType = PermissionType.Insert
 
-				With Grid_DATA.CacheItem.Data
+				' Data hands out a new copy on each read, so one copy is taken and used throughout.
+				Dim gridData As Data.DataTable = Grid_DATA.CacheItem.Data
+
+				With gridData
 
 					'Add new columns to the table before loading it into the grid.
 
@@ -70,26 +73,26 @@ Namespace Title.List
 
 						If errorDataRowID.HasValue Then
 
-							Dim gridRow As Data.DataRow = (From row As Data.DataRow In Grid_DATA.CacheItem.Data.Rows
+							Dim gridRow As Data.DataRow = (From row As Data.DataRow In gridData.Rows
 										 Where row.Field(Of Int32?)(Fields.Grid_Columns.TitleID.ColumnName) = errorDataRowID
 										 Select row).FirstOrDefault()
 
 							If gridRow Is Nothing Then
 								errorMessages.Add(String.Format("{0}: {1}{2}", Fields.Grid_Columns.TitleID.ColumnName, errorDataRowID, vbNewLine & errorDataRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)))
 							Else
-								Dim rowIndex As Integer = Grid_DATA.CacheItem.Data.Rows.IndexOf(gridRow)
+								Dim rowIndex As Integer = gridData.Rows.IndexOf(gridRow)
 								' Replaces the reloaded row with the failed row's values, so the
 								' user's unsaved edits and the error text are kept.
-								Grid_DATA.CacheItem.Data.Rows(rowIndex).ItemArray = errorDataRow.ItemArray
+								gridData.Rows(rowIndex).ItemArray = errorDataRow.ItemArray
 							End If
 
 						Else
 
-							Dim rowToAdd As Data.DataRow = Grid_DATA.CacheItem.Data.NewRow()
+							Dim rowToAdd As Data.DataRow = gridData.NewRow()
 							rowToAdd.ItemArray = errorDataRow.ItemArray
 							' Failed new rows have no match to merge into, so they are put back at
 							' the top of the grid.
-							Grid_DATA.CacheItem.Data.Rows.InsertAt(rowToAdd, 0)
+							gridData.Rows.InsertAt(rowToAdd, 0)
 
 						End If
 
@@ -135,7 +138,7 @@ Namespace Title.List
 				' next refresh.
 				.Grid.ErrorData = Nothing
 
-				.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+				.Grid.RefreshGrid(gridData, Nothing)
 
 				.Grid.ControlPermissions.ApplyPermissionType()
 
