@@ -1,5 +1,8 @@
 Imports RalnoRo.WinForms.Controls.Buttons
 Imports RalnoRo.WinForms.Controls.Grids
+Imports RalnoRo.WinForms.Controls.Labels
+Imports RalnoRo.WinForms.Helpers
+Imports RalnoRo.WinForms.Layout.Tabs
 Imports RalnoRo.WinForms.Controls.TextBoxes
 Imports RalnoRo.WinForms.Security
 Imports RalnoRo.WinForms.Settings
@@ -54,6 +57,50 @@ Namespace Controls
             Assert.False(full.IsReadOnly)
             Assert.True(full.Visible)
             Assert.Equal(PermissionType.AccessDenied, WFSV.CurrentUser.SecurityContext.GetPermissionType("Unknown group"))
+        End Sub
+
+        <Fact>
+        Public Sub DesignPermissionLocksButNeverHides()
+            Dim filter As New NonMaskedTextBox
+            filter.ControlPermissions.DesignPermissionType = PermissionType.Hidden
+            filter.ApplyPermissionType()
+            Dim locked As New NonMaskedTextBox
+            locked.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+            locked.ApplyPermissionType()
+            Dim lockedFilter As New NonMaskedTextBox With {.IsFilter = True}
+            lockedFilter.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
+            lockedFilter.ApplyPermissionType()
+
+            Assert.True(filter.Visible)
+            Assert.False(filter.IsReadOnly)
+            Assert.True(locked.IsReadOnly)
+            Assert.False(lockedFilter.IsReadOnly)
+            filter.ControlPermissions.RuntimePermissionType = PermissionType.Hidden
+            Assert.False(filter.Visible)
+        End Sub
+
+        <Fact>
+        Public Sub ReaderViewsTabsAndUsesOtherButtonsUntilTheScreenLocks()
+            Dim tab As New Tab With {.Name = "Main"}
+            tab.ControlPermissions.SecurityGroup = "Clients"
+            Dim close As New Button
+            close.ControlPermissions.SecurityGroup = "Clients"
+            close.ApplyPermissionType()
+
+            Assert.True(tab.IsSelectable)
+            Assert.True(close.ButtonControl.Enabled)
+            close.ControlPermissions.ModalPermissionType = PermissionType.ReadOnly
+            Assert.False(close.ButtonControl.Enabled)
+        End Sub
+
+        <Fact>
+        Public Sub CellPaddingAndLargeFontsLeaveRoomForTheText()
+            Dim save As New Button With {.Height = 29}
+            save.Padding = New Padding(0, 10, 10, 0)
+            Dim title As New Label With {.Font = StyleHelper.GetFont(14), .Caption = "Titles"}
+
+            Assert.Equal(39, save.Height)
+            Assert.True(title.Height > New Label().Height)
         End Sub
 
         <Fact>

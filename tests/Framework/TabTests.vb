@@ -23,8 +23,7 @@ Namespace Framework
             Assert.Equal("Main", tabs.SelectedTab)
             Assert.Equal(2, changes)
 
-            logTab.ControlPermissions.StatePermissionType = PermissionType.ReadOnly
-            logTab.ControlPermissions.ApplyPermissionType()
+            logTab.ControlPermissions.ModalPermissionType = PermissionType.ReadOnly
             tabs.TabDock.SelectedIndex = 1
             Assert.Equal("Main", tabs.SelectedTab)
             Assert.Equal(2, changes)

@@ -33,8 +33,9 @@ Namespace Reporting
             Dim data As New DataTable()
             data.Columns.Add("NAME", GetType(String))
             data.Columns.Add("COST", GetType(Decimal))
+            data.Columns.Add("QTY", GetType(Decimal))
             For i = 1 To rowCount
-                data.Rows.Add("Item " & i, i * 1.5D)
+                data.Rows.Add("Item " & i, i * 1.5D, i / 2D)
             Next
             Dim report As New RalnoRoReport(PageTypes.A4_Landscape, data)
             report.AddFilterListSection("Client", Nothing, Nothing, False)
@@ -43,6 +44,7 @@ Namespace Reporting
             Dim grid As New GridSection(report.PageType, data, AbstractBorderType.All, False, 8, False, Nothing, False, False, "Total")
             grid.AddColumn("COST", ColumnType.Number, ColumnSummaryType.Sum, AlignmentH.Right, "Cost", "", Nothing, 90, Nothing, Nothing, "{0:0.00}")
             grid.AddColumn("NAME", ColumnType.Text, ColumnSummaryType.None, AlignmentH.Left, headerText:="Name")
+            grid.AddColumn("QTY", ColumnType.Number, ColumnSummaryType.None, AlignmentH.Right, "Qty", "", Nothing, 50, Nothing, Nothing, "{0:###,0.##}")
             report.AddSection(grid, SpacerType.Spacer)
             Return report
         End Function
@@ -62,6 +64,9 @@ Namespace Reporting
                     Assert.Equal(4.5, sheet.Cell(6, 1).GetDouble())
                     Assert.Equal("Item 3", sheet.Cell(6, 2).GetString())
                     Assert.Equal(9.0, sheet.Cell(7, 1).GetDouble())
+                    ' Optional decimals: a whole number shows without the point, as it does in the PDF.
+                    Assert.Equal("1", sheet.Cell(5, 3).GetFormattedString())
+                    Assert.Equal("1.5", sheet.Cell(6, 3).GetFormattedString())
                 End Using
             Finally
                 File.Delete(path)

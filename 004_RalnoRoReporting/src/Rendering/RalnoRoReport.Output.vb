@@ -100,16 +100,23 @@ Namespace Rendering
             printDocument.DefaultPageSettings.Landscape = (PageType = PageTypes.A4_Landscape)
             Dim a4 = printDocument.PrinterSettings.PaperSizes.Cast(Of PaperSize)().FirstOrDefault(Function(s) s.Kind = PaperKind.A4)
             If a4 IsNot Nothing Then printDocument.DefaultPageSettings.PaperSize = a4
-            Dim pageIndex = 0
-            AddHandler printDocument.BeginPrint, Sub() pageIndex = 0
+            Dim pageIndex = 0, lastPage = 0
+            AddHandler printDocument.BeginPrint,
+                Sub()
+                    ' A page range chosen in the print dialog (PrintHelper offers one) prints only those pages.
+                    Dim settings = printDocument.PrinterSettings
+                    Dim somePages = settings.PrintRange = PrintRange.SomePages
+                    pageIndex = If(somePages, Math.Max(settings.FromPage, 1) - 1, 0)
+                    lastPage = If(somePages, Math.Min(settings.ToPage, pages.Pages.Count), pages.Pages.Count) - 1
+                End Sub
             AddHandler printDocument.PrintPage,
                 Sub(sender, e)
                     ' Drawn in points, from the page's corner rather than the printable area's.
                     e.Graphics.PageUnit = GraphicsUnit.Point
                     e.Graphics.TranslateTransform(-e.PageSettings.HardMarginX * 0.72F, -e.PageSettings.HardMarginY * 0.72F)
-                    DrawPage(e.Graphics, pages, pageIndex, 1.0F)
+                    If pageIndex <= lastPage Then DrawPage(e.Graphics, pages, pageIndex, 1.0F)
                     pageIndex += 1
-                    e.HasMorePages = pageIndex < pages.Pages.Count
+                    e.HasMorePages = pageIndex <= lastPage
                 End Sub
             Return printDocument
         End Function

@@ -55,6 +55,11 @@ Namespace Controls.Base
             End Set
         End Property
 
+        ''' <summary>
+        ''' A filter panel's control: the user's own query, which its design permission never locks.
+        ''' </summary>
+        Public Property IsFilter As Boolean = False
+
         Public Overridable Property Caption As String
             Get
                 Return MyBase.Text
@@ -85,6 +90,11 @@ Namespace Controls.Base
         ''' </summary>
         Public Overridable Sub ApplyPermissionType() Implements IPermissionable.ApplyPermissionType
             Dim permissionType As PermissionType = _controlPermissions.CurrentPermissionType
+            If IsFilter Then
+                With _controlPermissions
+                    permissionType = {.CascadePermissionType, .RuntimePermissionType, .DependencyPermissionType, .StatePermissionType, .SecurityPermissionType, .ModalPermissionType}.Max()
+                End With
+            End If
             _controlPermissions.LastPermissionType = permissionType
 
             Select Case permissionType

@@ -4,7 +4,8 @@ Imports RalnoRo.WinForms.Security
 Namespace Controls.Buttons
     ''' <summary>
     ''' A push button. Clicking it raises Click with the button as sender. A data action (Save,
-    ''' process buttons) is disabled where the user may only read; other buttons stay usable.
+    ''' process buttons) is disabled where the user may only read; other buttons stay usable
+    ''' unless the screen locks them (modal).
     ''' </summary>
     Public Class Button
         Inherits BaseControl
@@ -98,7 +99,8 @@ Namespace Controls.Buttons
         End Sub
 
         Protected Overrides Sub OnReadOnlyChanged(isReadOnly As Boolean)
-            _button.Enabled = Not (isReadOnly AndAlso IsDataAction)
+            ' A screen's lock (modal) disables any button.
+            _button.Enabled = Not (isReadOnly AndAlso (IsDataAction OrElse ControlPermissions.IsModal))
         End Sub
     End Class
 End Namespace

@@ -18,8 +18,6 @@ Namespace Controls.CheckBoxes
             AddHandler _checkBox.CheckedChanged, AddressOf CheckBox_CheckedChanged
         End Sub
 
-        Public Property IsFilter As Boolean = False
-
         Public Property IsChecked As Boolean?
             Get
                 Return _checkBox.Checked

@@ -25,7 +25,6 @@ Namespace Controls.ComboBoxes
             AddHandler _comboBox.Validated, AddressOf ComboBox_Validated
         End Sub
 
-        Public Property IsFilter As Boolean = False
         Public Property IsRequired As Boolean = False
         Public Property FormatString As String
 

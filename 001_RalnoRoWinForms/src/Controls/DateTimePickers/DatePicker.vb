@@ -26,7 +26,6 @@ Namespace Controls.DateTimePickers
             AddHandler _picker.KeyDown, AddressOf Picker_KeyDown
         End Sub
 
-        Public Property IsFilter As Boolean = False
         Public Property IsRequired As Boolean = False
         Public Property MinValue As Date = Date.MinValue
         Public Property MaxValue As Date = Date.MaxValue

@@ -24,7 +24,6 @@ Namespace Controls.TextBoxes
             AddHandler InnerTextBox.KeyDown, AddressOf InnerTextBox_KeyDown
         End Sub
 
-        Public Property IsFilter As Boolean = False
         Public Property IsRequired As Boolean = False
 
         Public Property MaxLength As Integer

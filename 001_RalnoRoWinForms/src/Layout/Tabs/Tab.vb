@@ -60,7 +60,9 @@ Namespace Layout.Tabs
         ''' </summary>
         Public ReadOnly Property IsSelectable As Boolean
             Get
-                Return _controlPermissions.CurrentPermissionType = PermissionType.FullAccess
+                ' A user who may only read still views the tab; a screen's lock (modal) keeps the user out.
+                Dim permissionType As PermissionType = _controlPermissions.CurrentPermissionType
+                Return permissionType = PermissionType.FullAccess OrElse (permissionType = PermissionType.ReadOnly AndAlso Not _controlPermissions.IsModal)
             End Get
         End Property
 

@@ -41,19 +41,19 @@ Namespace DBUserPassword.Editor
 
 			Confirm_New_PasswordTextBox = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox() With {.Name = "Confirm_New_PasswordTextBox", .IsRequired = True, .IsPassword = True, .Height = 23}
 			Confirm_New_PasswordTextBox.ControlPermissions.SecurityGroup = "Universal Full Access"
-			Confirm_New_PasswordTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Secured
+			Confirm_New_PasswordTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
 			Confirm_New_PasswordTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label() With {.Caption = "Confirm New Password: *"}
 			Confirm_New_PasswordTextBox_Label.ControlPermissions.SecurityGroup = "Universal Full Access"
 
 			Enter_Current_PasswordTextBox = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox() With {.Name = "Enter_Current_PasswordTextBox", .IsRequired = True, .IsPassword = True, .Height = 23}
 			Enter_Current_PasswordTextBox.ControlPermissions.SecurityGroup = "Universal Full Access"
-			Enter_Current_PasswordTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Secured
+			Enter_Current_PasswordTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
 			Enter_Current_PasswordTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label() With {.Caption = "Enter Current Password: *"}
 			Enter_Current_PasswordTextBox_Label.ControlPermissions.SecurityGroup = "Universal Full Access"
 
 			UserPasswordTextBox = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox() With {.Name = "UserPasswordTextBox", .IsRequired = True, .MaxLength = 50, .IsPassword = True, .Height = 23}
 			UserPasswordTextBox.ControlPermissions.SecurityGroup = "Universal Full Access"
-			UserPasswordTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Secured
+			UserPasswordTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
 			UserPasswordTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label() With {.Caption = "Enter New Password: *"}
 			UserPasswordTextBox_Label.ControlPermissions.SecurityGroup = "Universal Full Access"
 

@@ -35,7 +35,8 @@ Namespace Job_CostSummary.List
 				.Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Enable
 
 				'Create Extra Columns
-				With Grid_DATA.CacheItem.Data
+				Dim table As DataTable = Grid_DATA.CacheItem.Data
+				With table
 					' These columns must be added before the error rows are merged below, or the
 					' ItemArray assignments would not line up.
 					.Columns.Add(New DataColumn(COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
@@ -61,7 +62,7 @@ Namespace Job_CostSummary.List
 						If errorJobID IsNot Nothing Then
 
 							'ROW EXISTS
-							Dim matchingDataRows = Grid_DATA.CacheItem.Data.Rows.Cast(Of Object).Select(Function(row) DirectCast(row, DataRow)).Where(Function(row) row.Field(Of Integer?)(JobID.ColumnName) = errorJobID)
+							Dim matchingDataRows = table.Rows.Cast(Of Object).Select(Function(row) DirectCast(row, DataRow)).Where(Function(row) row.Field(Of Integer?)(JobID.ColumnName) = errorJobID)
 							Dim matchingRows = matchingDataRows.Select(Function(row) row)
 
 							'Row Doesn't Exist
@@ -73,17 +74,17 @@ Namespace Job_CostSummary.List
 								' The error row's whole ItemArray replaces the fetched row, so its
 								' columns must match the cache table in count and order, including
 								' the five extra columns added above.
-								Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(matchingRows(0))).ItemArray = errorRow.ItemArray
+								table.Rows(table.Rows.IndexOf(matchingRows(0))).ItemArray = errorRow.ItemArray
 							End If
 
 						Else
 
 							'ADD TO BEGINNING OF SOURCE DATA FOR SAVE
-							Dim newRow As DataRow = Grid_DATA.CacheItem.Data.NewRow
+							Dim newRow As DataRow = table.NewRow
 							newRow.ItemArray = errorRow.ItemArray
 							' Index 0 places unsaved rows at the top of the grid, ahead of the
 							' fetched rows.
-							Grid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+							table.Rows.InsertAt(newRow, 0)
 
 						End If
 					Next
@@ -118,7 +119,7 @@ Namespace Job_CostSummary.List
 				.Grid.ErrorData = Nothing
 				' ErrorData is cleared first so each set of failed rows is merged only once. If
 				' the fetch above throws, ErrorData is left in place for the next refresh.
-				.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+				.Grid.RefreshGrid(table, Nothing)
 				.Grid.ControlPermissions.ApplyPermissionType()
 
 			End With

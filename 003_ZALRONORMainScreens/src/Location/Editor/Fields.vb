@@ -102,7 +102,7 @@ Namespace Location.Editor
 			' Locked is used here and on name, notes, phone and default stock location. The
 			' address, county, postcode and town fields use Visible instead, so the two sets are
 			' configured differently.
-			IsActiveCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
+			IsActiveCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
 			IsActiveCheckBox_Label = New Labels.Label With {.Caption = "Active?:"}
 			' Each label carries the same security group as its field. Keep the pair in step when
 			' changing either.
@@ -117,7 +117,7 @@ Namespace Location.Editor
 			textboxLocationName.Height = 23
 			LocationNameTextBox = textboxLocationName
 			LocationNameTextBox.ControlPermissions.SecurityGroup = "Admin"
-			LocationNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
+			LocationNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
 			LocationNameTextBox_Label = New Labels.Label With {.Caption = "Depot Name: *"}
 			LocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 			' Notes is multi-line but gets the same height of 23 as the single-line fields.
@@ -125,14 +125,14 @@ Namespace Location.Editor
 			textboxNotes.Height = 23
 			NotesTextBox = textboxNotes
 			NotesTextBox.ControlPermissions.SecurityGroup = "Admin"
-			NotesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
+			NotesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
 			NotesTextBox_Label = New Labels.Label With {.Caption = "Notes:"}
 			NotesTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 			Dim textboxPhoneNo As New TextBoxes.NonMaskedTextBox With {.Name = "PhoneNoTextBox", .MaxLength = 50}
 			textboxPhoneNo.Height = 23
 			PhoneNoTextBox = textboxPhoneNo
 			PhoneNoTextBox.ControlPermissions.SecurityGroup = "Admin"
-			PhoneNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
+			PhoneNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
 			PhoneNoTextBox_Label = New Labels.Label With {.Caption = "Phone No:"}
 			PhoneNoTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
@@ -165,7 +165,7 @@ Namespace Location.Editor
 			textboxDefaultStockLocationComboxBox.Height = 23
 			DefaultStockLocationIDComboBox = textboxDefaultStockLocationComboxBox
 			DefaultStockLocationIDComboBox.ControlPermissions.SecurityGroup = "Admin"
-			DefaultStockLocationIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Locked
+			DefaultStockLocationIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
 			DefaultStockLocationIDComboBox_Label = New Labels.Label With {.Caption = "Default Stock Location:"}
 			DefaultStockLocationIDComboBox_Label.ControlPermissions.SecurityGroup = "Admin"
 

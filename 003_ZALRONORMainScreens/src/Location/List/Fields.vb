@@ -96,7 +96,7 @@ Namespace Location.List
             Grid = New Grid("Grid",
                             GetType(Grid_Columns),
                             DAL.Silos.Location_List.Fields.LOCATIONID,
-                            PermissionType.View,
+                            PermissionType.Enabled,
                             False, False, False, False, True, False,
                             "Admin",
                             False, Nothing, Nothing, Nothing, False, False)

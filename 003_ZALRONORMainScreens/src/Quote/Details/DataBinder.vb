@@ -402,7 +402,8 @@ Public Class DataBinder
              ' ApplyPermissionType below.
              .QuoteItemGrid.ControlPermissions.RuntimePermissionType = PermissionType.Selectable
 
-             With QuoteItemGrid_DATA.CacheItem.Data
+             Dim itemTable As DataTable = QuoteItemGrid_DATA.CacheItem.Data
+             With itemTable
                  ' These helper columns must be added before the error rows are restored.
                  ' ErrorData is a Clone of the grid data, so its rows carry these columns too, and
                  ' assigning ItemArray needs both tables to have the same columns in the same
@@ -473,7 +474,7 @@ Public Class DataBinder
                 ' ErrorData is cleared so the same errors are restored only once. A later failed
                 ' save builds a fresh copy.
                 _cfg.Fields.QuoteItemGrid.ErrorData = Nothing
-                _cfg.Fields.QuoteItemGrid.RefreshGrid(QuoteItemGrid_DATA.CacheItem.Data, Nothing)
+                _cfg.Fields.QuoteItemGrid.RefreshGrid(itemTable, Nothing)
             End With
 
              .QuoteItemGrid.ControlPermissions.DesignPermissionType = PermissionType.Selectable
@@ -500,7 +501,8 @@ Public Class DataBinder
 
              .QuoteOptionGrid.ControlPermissions.RuntimePermissionType = PermissionType.Selectable
 
-             With QuoteOptionGrid_DATA.CacheItem.Data
+             Dim optionTable As DataTable = QuoteOptionGrid_DATA.CacheItem.Data
+             With optionTable
                  .Columns.Add(New DataColumn(Fields.QuoteOptionGrid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
                  .Columns.Add(New DataColumn(Fields.QuoteOptionGrid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
                  .Columns.Add(New DataColumn(Fields.QuoteOptionGrid_Columns.COLUMN_HASCHANGED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -564,7 +566,7 @@ Public Class DataBinder
 
                 ' Clearing ErrorData means the errors are restored once per failed save.
                 _cfg.Fields.QuoteOptionGrid.ErrorData = Nothing
-                _cfg.Fields.QuoteOptionGrid.RefreshGrid(QuoteOptionGrid_DATA.CacheItem.Data, Nothing)
+                _cfg.Fields.QuoteOptionGrid.RefreshGrid(optionTable, Nothing)
             End With
 
              .QuoteOptionGrid.ControlPermissions.DesignPermissionType = PermissionType.Selectable

@@ -39,7 +39,7 @@ Public Class Fields
         With AdminNameTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         ' A trailing " *" in a caption marks a required input. It appears on exactly the five
@@ -56,7 +56,7 @@ Public Class Fields
         With DisplayNameTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         DisplayNameTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Display Name:"}
@@ -72,7 +72,7 @@ Public Class Fields
         With EmailSignatureTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         EmailSignatureTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Email Signature:"}
@@ -86,7 +86,7 @@ Public Class Fields
         With IsSecureCheckBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         IsSecureCheckBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Secure?:"}
@@ -102,7 +102,7 @@ Public Class Fields
         With LoginPasswordTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         LoginPasswordTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Password:"}
@@ -120,7 +120,7 @@ Public Class Fields
         With PortTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         PortTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Port: *"}
@@ -134,7 +134,7 @@ Public Class Fields
         With RootFolderTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         RootFolderTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Root Folder:"}
@@ -148,7 +148,7 @@ Public Class Fields
         With ServerNameTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         ServerNameTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Server: *"}
@@ -163,7 +163,7 @@ Public Class Fields
         With ServerTypeIDComboBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         ServerTypeIDComboBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Server Type: *"}
@@ -177,7 +177,7 @@ Public Class Fields
         With UNCFolderTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         UNCFolderTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "UNC Root Folder:"}
@@ -191,7 +191,7 @@ Public Class Fields
         With UserNameTextBox
             With .ControlPermissions
                 .SecurityGroup = "System"
-                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+                .DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Edit
             End With
         End With
         UserNameTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Username: *"}

@@ -104,16 +104,16 @@ Public Class Fields
     ' The ID column has no caption. The same TEAMROLEID field is also handed to the grid
     ' constructor below.
     Grid_Columns.TeamRoleID = New GridColumn(ZALRONOR.Common.DAL.Silos.TeamRole.Fields.TEAMROLEID, ColumnType.Numeric, Nothing, Nothing, PinnedColumnPosition.None, PermissionType.None, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-    Grid_Columns.TeamRoleName = New GridColumn(ZALRONOR.Common.DAL.Silos.TeamRole.Fields.TEAMROLENAME, ColumnType.Text, "Team Role", Nothing, PinnedColumnPosition.None, PermissionType.List, False, False, False, True, 25, Nothing, Nothing, "Team Role", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+    Grid_Columns.TeamRoleName = New GridColumn(ZALRONOR.Common.DAL.Silos.TeamRole.Fields.TEAMROLENAME, ColumnType.Text, "Team Role", Nothing, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, 25, Nothing, Nothing, "Team Role", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
     ' "c2" is the .NET currency format with two decimals in the current culture, so 12.5 shows as
     ' $12.50 under en-US.
-    Grid_Columns.HourlyRate = New GridColumn(ZALRONOR.Common.DAL.Silos.TeamRole.Fields.HOURLYRATE, ColumnType.Numeric, "Hourly Rate", 90, PinnedColumnPosition.None, PermissionType.List, False, False, False, True, Nothing, 0, 1000000000000L, "Team Role", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
-    Grid_Columns.IsActive = New GridColumn(ZALRONOR.Common.DAL.Silos.TeamRole.Fields.ISACTIVE, ColumnType.CheckBox, "Active?", 60, PinnedColumnPosition.None, PermissionType.List, False, False, False, False, Nothing, Nothing, Nothing, "Team Role", ColumnSummaryType.None, Nothing, False, True, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
-    Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X", 21, PinnedColumnPosition.Right, PermissionType.List, False, True, False, False, Nothing, Nothing, Nothing, "Team Role", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+    Grid_Columns.HourlyRate = New GridColumn(ZALRONOR.Common.DAL.Silos.TeamRole.Fields.HOURLYRATE, ColumnType.Numeric, "Hourly Rate", 90, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, Nothing, 0, 1000000000000L, "Team Role", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
+    Grid_Columns.IsActive = New GridColumn(ZALRONOR.Common.DAL.Silos.TeamRole.Fields.ISACTIVE, ColumnType.CheckBox, "Active?", 60, PinnedColumnPosition.None, PermissionType.Edit, False, False, False, False, Nothing, Nothing, Nothing, "Team Role", ColumnSummaryType.None, Nothing, False, True, ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+    Grid_Columns.DeleteButton = New GridColumn("GRID_DELETEBUTTON", ColumnType.Button, "X", 21, PinnedColumnPosition.Right, PermissionType.Edit, False, True, False, False, Nothing, Nothing, Nothing, "Team Role", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 
     ' Set every Grid_Columns property before this line. The grid receives only the type, so the
     ' columns it reads are those shared properties.
-    Grid = New RalnoRo.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), ZALRONOR.Common.DAL.Silos.TeamRole.Fields.TEAMROLEID, PermissionType.List, False, False, False, False, True, False, "Team Role", True, Nothing, Nothing, Nothing, False, False)
+    Grid = New RalnoRo.WinForms.Controls.Grids.Grid("Grid", GetType(Grid_Columns), ZALRONOR.Common.DAL.Silos.TeamRole.Fields.TEAMROLEID, PermissionType.Enabled, False, False, False, False, True, False, "Team Role", True, Nothing, Nothing, Nothing, False, False)
 
 #End Region
 
