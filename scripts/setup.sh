@@ -23,3 +23,6 @@ fi
 
 # Blob storage (azurite) and the SMTP sink (maildev) for the background jobs.
 source "$root/scripts/services.sh"
+
+# The cups-pdf virtual printer as the default printer: a printed report lands as a PDF in ~/PDF.
+source "$root/scripts/printer.sh"

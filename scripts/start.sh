@@ -5,6 +5,7 @@
 set -euo pipefail
 root=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 source "$root/scripts/setup.sh"
+export LANG=en_GB.UTF-8    # the program's money and dates are British
 cd "$root"
 dotnet build ZALRONOR.sln -nologo -v q -clp:ErrorsOnly
 if ! (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null; then

@@ -56,9 +56,10 @@ Namespace Controls.TextBoxes
 
         Public Overrides Property ForeColor As Color
             Get
-                Return InnerTextBox.ForeColor
+                Return MyBase.ForeColor
             End Get
             Set(value As Color)
+                MyBase.ForeColor = value
                 InnerTextBox.ForeColor = value
             End Set
         End Property
