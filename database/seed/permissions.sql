@@ -56,3 +56,11 @@ SET @sql = CONCAT(@grant, 'ZALRONOR_System'); PREPARE stmt FROM @sql; EXECUTE st
 SET @sql = CONCAT(@grant, '''ZALRONOR_admin''@''%'''); PREPARE stmt FROM @sql; EXECUTE stmt; DEALLOCATE PREPARE stmt;
 GRANT ZALRONOR_Admin TO 'ZALRONOR_admin'@'%';
 SET DEFAULT ROLE ZALRONOR_Admin FOR 'ZALRONOR_admin'@'%';
+
+-- The administrator also manages the SQL logins, users and roles (the security refresh job and the
+-- user screens), as SQL Server's securityadmin and db_owner.
+GRANT CREATE USER ON *.* TO 'ZALRONOR_admin'@'%';
+GRANT SELECT ON mysql.global_priv TO 'ZALRONOR_admin'@'%';
+GRANT SELECT ON mysql.db TO 'ZALRONOR_admin'@'%';
+SET @sql = CONCAT('GRANT ALL PRIVILEGES ON `', DATABASE(), '`.* TO ''ZALRONOR_admin''@''%'' WITH GRANT OPTION');
+PREPARE stmt FROM @sql; EXECUTE stmt; DEALLOCATE PREPARE stmt;

@@ -3,11 +3,11 @@
 -- JobManager runs, and the procedure settings the data layer loads at connection.
 
 INSERT INTO TrafficLight (TrafficLightID, TrafficLightName, AdminName, BackColorHex, ForeColorHex) VALUES
-  (1, 'Green', 'Green', '#C6EFCE', '#006100'), (2, 'Amber', 'Amber', '#FFEB9C', '#9C5700'), (3, 'Red', 'Red', '#FFC7CE', '#9C0006'),
-  (4, 'Blue', 'Blue', '#BDD7EE', '#1F4E78'), (5, 'Yellow', 'Yellow', '#FFFF99', '#000000'), (6, 'White', 'White', '#FFFFFF', '#000000'),
-  (7, 'Grey', 'Grey', '#D9D9D9', '#000000'), (8, 'Dark Grey', 'DarkGrey', '#808080', '#FFFFFF'), (9, 'Purple', 'Purple', '#7030A0', '#FFFFFF'),
-  (10, 'Brown', 'Brown', '#C65911', '#FFFFFF'), (11, 'Black', 'Black', '#000000', '#FFFFFF'), (12, 'Greyed Out', 'GreyedOut', '#F2F2F2', '#A6A6A6'),
-  (13, 'Cyan', 'Cyan', '#CCFFFF', '#000000'), (14, 'Light Purple', 'LightPurple', '#E4DFEC', '#000000'), (15, 'Dark Blue', 'DarkBlue', '#1F4E78', '#FFFFFF');
+  (1, 'Green', 'Green', 'C6EFCE', '006100'), (2, 'Amber', 'Amber', 'FFEB9C', '9C5700'), (3, 'Red', 'Red', 'FFC7CE', '9C0006'),
+  (4, 'Blue', 'Blue', 'BDD7EE', '1F4E78'), (5, 'Yellow', 'Yellow', 'FFFF99', '000000'), (6, 'White', 'White', 'FFFFFF', '000000'),
+  (7, 'Grey', 'Grey', 'D9D9D9', '000000'), (8, 'Dark Grey', 'DarkGrey', '808080', 'FFFFFF'), (9, 'Purple', 'Purple', '7030A0', 'FFFFFF'),
+  (10, 'Brown', 'Brown', 'C65911', 'FFFFFF'), (11, 'Black', 'Black', '000000', 'FFFFFF'), (12, 'Greyed Out', 'GreyedOut', 'F2F2F2', 'A6A6A6'),
+  (13, 'Cyan', 'Cyan', 'CCFFFF', '000000'), (14, 'Light Purple', 'LightPurple', 'E4DFEC', '000000'), (15, 'Dark Blue', 'DarkBlue', '1F4E78', 'FFFFFF');
 
 INSERT INTO RemoteServerType (ServerTypeID, ServerTypeName, AdminName, SeparatorChar) VALUES
   (1, 'FTP', 'FTP', '/'), (2, 'Blob', 'Blob', '/'), (3, 'Email', 'Email', NULL);

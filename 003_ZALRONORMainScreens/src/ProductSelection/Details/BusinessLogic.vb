@@ -48,7 +48,7 @@ Namespace ProductSelection.Details
                 With DirectCast(dr.Fields, Editor.Fields)
                     If dr.Result <> DialogResult.Cancel AndAlso .ProductID.HasValue Then
                         'Gen1.Main.PERMISSIONONLY Do parent screen MainForm 4.1
-                        My.Forms.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters() With {.ProductID = .ProductID}, False)
+                        My.Forms.MainForm.OpenScreen(GetType(Configuration), New SpawnParameters() With {.ProductID = DirectCast(dr.Fields, Editor.Fields).ProductID}, False)
                     End If
                 End With
 

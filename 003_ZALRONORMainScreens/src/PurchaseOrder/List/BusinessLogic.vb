@@ -70,7 +70,7 @@ Namespace PurchaseOrder.List
 
 						MainForm.OpenScreen(GetType(Main.Screens.PurchaseOrder.Details.Configuration),
 						                    New Main.Screens.PurchaseOrder.Details.SpawnParameters With
-						                    {.PurchaseOrderID = .PurchaseOrderID},
+						                    {.PurchaseOrderID = CType(screenResult.Fields, Editor.Fields).PurchaseOrderID},
 						                    False)
 
 					End If

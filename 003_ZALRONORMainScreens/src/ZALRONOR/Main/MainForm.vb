@@ -54,6 +54,13 @@ Namespace Global.ZALRONOR.Main
                     ExpireNextView()
                 Case "ChangePassword"
                     OpenDialog(GetType(Screens.DBUserPassword.Editor.Configuration), New Screens.DBUserPassword.Editor.SpawnParameters)
+                Case "Config_Editor"
+                    ' The settings editor edits the one Config row.
+                    Dim config = RENNONOR.DataLayer.Config.Get()
+                    OpenDialog(GetType(Screens.Config.Editor.Configuration), New Screens.Config.Editor.SpawnParameters With {
+                               .ConfigID = If(config.IsEmpty, Nothing, config.Data.Rows(0).Field(Of Integer?)(Common.DAL.Silos.Config.Fields.CONFIGID))})
+                Case "DBUser_Options_Editor"
+                    OpenDialog(GetType(Screens.DBUser_Options.Editor.Configuration), New Screens.DBUser_Options.Editor.SpawnParameters With {.DBUserID = WFSV.CurrentUser.UserID})
                 Case Else
                     ' An option is named <screen folder>_<kind>, e.g. Job_Cost_List is
                     ' Screens.Job_Cost.List. Editors open as dialogs, lists and details as tabs.
@@ -194,9 +201,20 @@ Namespace Global.ZALRONOR.Main
                 If typeResult.Result <> DialogResult.OK Then Return False
                 twoFactorTypeID = CType(typeResult.Fields, Screens.Login_TwoFactor.Editor.Fields).TwoFactorTypeIDComboBox.SelectedValue
 
+                ' The code is made (and mailed, or set up for the authenticator app) before it is asked for.
+                Dim requestResult = If(twoFactorTypeID = TwoFactorType.Authenticator_App,
+                                       New Common.DAL.Silos.DBUser_TwoFactorAuthenticatorRequest.API(credentials).Execute(dbUserID),
+                                       New Common.DAL.Silos.DBUser_TwoFactorAccessCodeRequest.API(credentials).Execute(dbUserID))
+                If Not MainFormHelpers.HandleProcResult(requestResult) Then Return False
+                Dim config = dataLayer.Config.Get()
+                Dim emailAddress = If(userRow.Field(Of String)(Common.DAL.Silos.DBUser_ByUserName.Fields.EMAILADDRESS), "")
+
                 Dim validateResult = OpenDialog(GetType(Screens.Login_TwoFactorValidate.Editor.Configuration), New Screens.Login_TwoFactorValidate.Editor.SpawnParameters With {
                                                 .CompositeUserName = userRow.Field(Of String)(Common.DAL.Silos.DBUser_ByUserName.Fields.COMPOSITEUSERNAME),
-                                                .TwoFactorTypeID = twoFactorTypeID})
+                                                .TwoFactorTypeID = twoFactorTypeID,
+                                                .IsAppSetupTextVisible = String.IsNullOrEmpty(userRow.Field(Of String)(Common.DAL.Silos.DBUser_ByUserName.Fields.TWOFACTORSECRETKEY)),
+                                                .MaskedEmailAddress = System.Text.RegularExpressions.Regex.Replace(emailAddress, "(?<=^.).*(?=@)", "***"),
+                                                .TwoFactorExpiryDays = If(config.IsEmpty, Nothing, config.Data.Rows(0).Field(Of Integer?)(Common.DAL.Silos.Config.Fields.TWOFACTOREXPIRYDAYS))})
                 If validateResult.Result <> DialogResult.OK Then Return False
                 With CType(validateResult.Fields, Screens.Login_TwoFactorValidate.Editor.Fields)
                     Dim codeResult = New Common.DAL.Silos.DBUser_ValidateCode.API(credentials).Execute(dbUserID, ValidationCode:= .AccessCodeTextBox.Value)
