@@ -20,6 +20,10 @@ Namespace Controls
             Public Shared Property DeleteButton As GridColumn
         End Structure
 
+        Private Structure Combo_Columns
+            Public Shared Property TypeID As GridColumn
+        End Structure
+
         Public Sub New()
             ' The database's permission rows: type 1 full access, 2 read-only, 3 denied.
             Dim permissions As New DataTable
@@ -166,6 +170,24 @@ Namespace Controls
             Assert.True(grid.Data.Rows(2).Field(Of Boolean)("COLUMN_HASCHANGED"))
             Assert.Equal(4, view.Rows.Count)
             form.Dispose()
+        End Sub
+
+        <Fact>
+        Public Sub ListColumnShowsTheNameOfItsValue()
+            Combo_Columns.TypeID = New GridColumn("TYPEID", ColumnType.ComboBox, "Type", DropDownValueMember:="ID", DropDownDisplayMember:="NAME")
+            Dim grid As New Grid("Grid", GetType(Combo_Columns), "TYPEID")
+            Dim types As New DataTable
+            types.Columns.Add("ID", GetType(Integer))
+            types.Columns.Add("NAME", GetType(String))
+            types.Rows.Add(2, "Zero")
+            grid.SetComboData(Combo_Columns.TypeID, types)
+            Dim data As New DataTable
+            data.Columns.Add("TYPEID", GetType(Integer))
+            data.Rows.Add(2)
+            grid.RefreshGrid(data)
+            Dim view As DataGridView = grid.Controls.OfType(Of DataGridView).Single()
+
+            Assert.Equal("Zero", view.Rows(0).Cells("TYPEID").FormattedValue)
         End Sub
 
         <Fact>

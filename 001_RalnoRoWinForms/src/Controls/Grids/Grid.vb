@@ -87,7 +87,6 @@ Namespace Controls.Grids
                 .MultiSelect = False
                 .EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2
                 .BackgroundColor = SystemColors.Window
-                .StandardTab = Not tabOnEnter
             End With
             Me.Controls.Add(_view)
             Me.Controls.Add(_summaryLabel)
@@ -228,7 +227,7 @@ Namespace Controls.Grids
                 Case ColumnType.Boolean
                     viewColumn = New DataGridViewCheckBoxColumn
                 Case ColumnType.ComboBox
-                    viewColumn = New DataGridViewComboBoxColumn With {.ValueMember = column.DropDownValueMember, .DisplayMember = column.DropDownDisplayMember, .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, .FlatStyle = FlatStyle.Flat}
+                    viewColumn = New DataGridViewComboBoxColumn With {.CellTemplate = New ComboBoxCell, .ValueMember = column.DropDownValueMember, .DisplayMember = column.DropDownDisplayMember, .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, .FlatStyle = FlatStyle.Flat}
                 Case Else
                     viewColumn = New DataGridViewTextBoxColumn
                     If column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0 Then CType(viewColumn, DataGridViewTextBoxColumn).MaxInputLength = column.MaxLength.Value
@@ -417,12 +416,7 @@ Namespace Controls.Grids
             cell.ValueMember = column.DropDownValueMember
             cell.DisplayMember = column.DropDownDisplayMember
             cell.DataSource = WithCurrentValues(column, data)
-            Dim editor As DataGridViewComboBoxEditingControl = TryCast(_view.EditingControl, DataGridViewComboBoxEditingControl)
-            If editor IsNot Nothing Then
-                editor.DataSource = cell.DataSource
-                editor.ValueMember = column.DropDownValueMember
-                editor.DisplayMember = column.DropDownDisplayMember
-            End If
+            CType(cell, ComboBoxCell).FillEditor()
         End Sub
 
         Private Sub BindCombo(column As GridColumn)
@@ -449,6 +443,56 @@ Namespace Controls.Grids
             list.Rows.InsertAt(empty, 0)
             Return list
         End Function
+
+        ''' <summary>
+        ''' A list cell that shows the display text of the list row holding its value and stores the
+        ''' value of the row picked (Mono's own list cell shows the bare value and stores the text).
+        ''' </summary>
+        Private Class ComboBoxCell
+            Inherits DataGridViewComboBoxCell
+
+            Private ReadOnly Property List As DataTable
+                Get
+                    Return TryCast(DataSource, DataTable)
+                End Get
+            End Property
+
+            Private Function FindRow(value As Object) As DataRow
+                If List Is Nothing OrElse value Is Nothing OrElse value Is DBNull.Value Then Return Nothing
+                Return List.Rows.Cast(Of DataRow)().FirstOrDefault(Function(r) Convert.ToString(r(ValueMember)) = Convert.ToString(value))
+            End Function
+
+            Protected Overrides Function GetFormattedValue(value As Object, rowIndex As Integer, ByRef cellStyle As DataGridViewCellStyle, valueTypeConverter As System.ComponentModel.TypeConverter, formattedValueTypeConverter As System.ComponentModel.TypeConverter, context As DataGridViewDataErrorContexts) As Object
+                Dim row As DataRow = FindRow(value)
+                Return MyBase.GetFormattedValue(If(row Is Nothing, value, row(DisplayMember)), rowIndex, cellStyle, valueTypeConverter, formattedValueTypeConverter, context)
+            End Function
+
+            Public Overrides Sub InitializeEditingControl(rowIndex As Integer, initialFormattedValue As Object, dataGridViewCellStyle As DataGridViewCellStyle)
+                MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+                FillEditor()
+            End Sub
+
+            ''' <summary>
+            ''' The editor lists the display texts of the list's rows, the cell's own selected.
+            ''' </summary>
+            Friend Sub FillEditor()
+                Dim editor As ComboBox = TryCast(DataGridView?.EditingControl, ComboBox)
+                If editor Is Nothing OrElse List Is Nothing Then Exit Sub
+                editor.DataSource = Nothing
+                editor.Items.Clear()
+                For Each row As DataRow In List.Rows
+                    editor.Items.Add(Convert.ToString(row(DisplayMember)))
+                Next
+                Dim current As DataRow = FindRow(Value)
+                editor.SelectedIndex = If(current Is Nothing, -1, List.Rows.IndexOf(current))
+            End Sub
+
+            Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+                Dim editor As ComboBox = TryCast(DataGridView?.EditingControl, ComboBox)
+                If List Is Nothing OrElse editor Is Nothing OrElse editor.SelectedIndex < 0 OrElse editor.SelectedIndex >= List.Rows.Count Then Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+                Return List.Rows(editor.SelectedIndex)(ValueMember)
+            End Function
+        End Class
 
 #End Region
 
