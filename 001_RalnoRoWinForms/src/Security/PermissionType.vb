@@ -125,7 +125,7 @@ Namespace Security
         Lookup = [ReadOnly]
         LookupList = [ReadOnly]
         Mask = [ReadOnly]
-        Modal = [ReadOnly]
+        Modal = FullAccess
         NoDelete = [ReadOnly]
         NotEditable = [ReadOnly]
         [Protected] = [ReadOnly]

@@ -23,6 +23,9 @@ Namespace Controls.DateTimePickers
             Me.FormatString = "dd/MM/yyyy"
             Me.Controls.Add(_picker)
             AddHandler _picker.ValueChanged, AddressOf Picker_ValueChanged
+            ' Mono raises no ValueChanged when the check box is ticked, so a click or key checks too.
+            AddHandler _picker.MouseUp, AddressOf Picker_ValueChanged
+            AddHandler _picker.KeyUp, AddressOf Picker_ValueChanged
             AddHandler _picker.KeyDown, AddressOf Picker_KeyDown
         End Sub
 

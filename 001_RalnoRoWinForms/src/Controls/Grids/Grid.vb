@@ -192,9 +192,12 @@ Namespace Controls.Grids
                 _view.Columns.Clear()
                 _columns.Clear()
 
-                For Each prop As PropertyInfo In _accessor.GetProperties(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
-                    If prop.PropertyType IsNot GetType(GridColumn) Then Continue For
-                    Dim column As GridColumn = CType(prop.GetValue(Nothing), GridColumn)
+                ' A Grid_Columns type holds its columns as Shared properties or as Public Shared fields.
+                Dim members As IEnumerable(Of Object) = _accessor.GetProperties(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).
+                    Where(Function(p) p.PropertyType Is GetType(GridColumn)).Select(Function(p) p.GetValue(Nothing)).
+                    Concat(_accessor.GetFields(BindingFlags.Public Or BindingFlags.Static).Where(Function(f) f.FieldType Is GetType(GridColumn)).Select(Function(f) f.GetValue(Nothing)))
+                For Each member As Object In members
+                    Dim column As GridColumn = CType(member, GridColumn)
                     If column Is Nothing Then Continue For
                     column.Grid = Me
                     _columns.Add(column)

@@ -37,6 +37,8 @@ Namespace Controls.TextBoxes
         Private Function FormatValue(value As T?) As String
             If Not value.HasValue Then Return ""
             If String.IsNullOrEmpty(FormatString) Then Return value.Value.ToString()
+            ' The screens give decimal boxes whole-number "d" formats, which only integers take.
+            If FormatString.StartsWith("d", StringComparison.OrdinalIgnoreCase) Then Return Convert.ToInt64(value.Value).ToString(FormatString, CultureInfo.CurrentCulture)
             Return CType(CObj(value.Value), IFormattable).ToString(FormatString, CultureInfo.CurrentCulture)
         End Function
 
