@@ -13,7 +13,7 @@ INSERT INTO StockAllocationType (StockAllocationTypeID, StockAllocationTypeName)
   (6, 'Production'), (7, 'Stock Transfer'), (8, 'BOM Correction'), (9, 'BOM Stock Correction');
 
 INSERT INTO VATType (VATTypeID, VATTypeName, IsActive, SortOrder) VALUES (1, 'Standard', 1, 1), (2, 'Zero', 1, 2);
-INSERT INTO VATRate (VATTypeID, VATRate, DateFrom, DateTo) VALUES (1, 20.0000, '2011-01-04', NULL), (2, 0.0000, '2000-01-01', NULL);
+INSERT INTO VATRate (VATTypeID, VATRate, DateFrom, DateTo) VALUES (1, 0.2000, '2011-01-04', NULL), (2, 0.0000, '2000-01-01', NULL);
 
 INSERT INTO Location (LocationID, LocationName, IsActive, PhoneNo) VALUES (1, 'ZALRONOR Depot', 1, NULL);
 INSERT INTO StockLocation (StockLocationID, LocationID, StockLocationName, IsActive) VALUES (1, 1, 'Main Stores', 1);

@@ -2,11 +2,11 @@ Imports RalnoRo.WinForms.Controls.Base
 
 Namespace Controls.DateTimePickers
     ''' <summary>
-    ''' A date chosen from a calendar or typed in FormatString. The tick box beside the date
+    ''' A date and time chosen from a calendar or typed in FormatString. The tick box beside the date
     ''' clears it, so Value is Nothing while it is unticked. ValueChanged is held back while
     ''' WFSV.IsSuppressEvents is set.
     ''' </summary>
-    Public Class DatePicker
+    Public Class DateTimePicker
         Inherits BaseControl
 
         Private ReadOnly _picker As New System.Windows.Forms.DateTimePicker With {.Dock = DockStyle.Fill, .ShowCheckBox = True, .Checked = False, .Format = DateTimePickerFormat.Custom}
@@ -20,7 +20,7 @@ Namespace Controls.DateTimePickers
         Public Sub New()
             MyBase.New()
             Me.Height = 20
-            Me.FormatString = "dd/MM/yyyy"
+            Me.FormatString = "dd/MM/yyyy HH:mm"
             Me.Controls.Add(_picker)
             AddHandler _picker.ValueChanged, AddressOf Picker_ValueChanged
             ' Mono raises no ValueChanged when the check box is ticked, so a click or key checks too.
@@ -111,14 +111,14 @@ Namespace Controls.DateTimePickers
     End Class
 
     ''' <summary>
-    ''' A date with its time of day.
+    ''' A date without its time of day; the screens treat it as a DateTimePicker too.
     ''' </summary>
-    Public Class DateTimePicker
-        Inherits DatePicker
+    Public Class DatePicker
+        Inherits DateTimePicker
 
         Public Sub New()
             MyBase.New()
-            Me.FormatString = "dd/MM/yyyy HH:mm"
+            Me.FormatString = "dd/MM/yyyy"
         End Sub
     End Class
 End Namespace

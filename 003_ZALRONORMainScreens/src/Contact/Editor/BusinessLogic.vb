@@ -430,7 +430,7 @@ Public Class BusinessLogic
             If newIsDirty AndAlso isChangeInStateRequired Then
                 ' Save is enabled only while the binder is dirty. A clean screen always has Save
                 ' disabled.
-                .MainSaveButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.ViewOnly
+                .MainSaveButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
             Else
                 .MainSaveButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
             End If
@@ -445,7 +445,7 @@ Public Class BusinessLogic
 
             ' Cancel stays available whether or not the screen is dirty, so the dialog can always
             ' be dismissed.
-            .MainCancelButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.ViewOnly
+            .MainCancelButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
 
             ' Delete is disabled while ContactID is empty, which is the case for a contact not yet
             ' stored.
