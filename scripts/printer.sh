@@ -1,17 +1,9 @@
 #!/usr/bin/env bash
 # Sets up the printer the program prints to here: Debian's cups with the cups-pdf virtual
 # printer "PDF" as the default, so a printed report lands as a PDF under ~/PDF (cups-pdf's "Out"
-# setting) of the user who printed. Run as root; sourced by scripts/setup.sh.
+# setting) of the user who printed. Run as root; sourced by scripts/setup.sh, which installs
+# cups and printer-driver-cups-pdf.
 set -euo pipefail
-
-need=()
-for p in cups cups-client printer-driver-cups-pdf; do
-  dpkg -s "$p" >/dev/null 2>&1 || need+=("$p")
-done
-if [ ${#need[@]} -gt 0 ]; then
-  apt-get update -qq
-  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq "${need[@]}" >/dev/null
-fi
 
 if ! lpstat -r 2>/dev/null | grep -qx "scheduler is running"; then
   service cups start >/dev/null 2>&1 || cupsd

@@ -1,13 +1,13 @@
 #!/usr/bin/env bash
 # Installs what the build, the tests and the program need on this machine (Debian, as root), and
-# starts the services: MariaDB with the program's database loaded, and the SQL Server stand-in.
+# starts the services: MariaDB with the program's database loaded, the job services and the printer.
 # Sourced by scripts/test.sh and scripts/start.sh.
 set -euo pipefail
 root=$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)
 export MONO_IOMAP=all
 
 need=()
-for p in mono-complete xvfb xauth mariadb-server; do
+for p in mono-complete xvfb xauth mariadb-server cups cups-client printer-driver-cups-pdf; do
   dpkg -s "$p" >/dev/null 2>&1 || need+=("$p")
 done
 if [ ${#need[@]} -gt 0 ]; then
