@@ -403,9 +403,10 @@ INSERT INTO DBProcData (ProcID, ProcName, QueryTimeout) VALUES
   (20105, 'usp_System_ProcessLoginSession_Overnight', 30),
   (20124, 'usp_System_GetEventLog_DeploymentList', 30);
 
--- The overnight procedure jobs that JobManager runs under their own JobIDs.
+-- The overnight procedure jobs and the custom job that JobManager runs under their own JobIDs.
 INSERT INTO DBScheduleJob (JobID, JobDefID, JobName, JobDisplayName, AdminName, OperationTypeID, OperationSubTypeID, ProcName,
   SchedulerID, ScheduleID, BackupFileFolder, BackupContainerName, BackupRetentionDays) VALUES
   (1879, 600, 'ExecProcOvernight', 'Overnight', 'ExecProcOvernightSERVER2023SQLEXPRESSBCW', 1, 54, 'usp_System_ProcessOvernight', 1, 1, NULL, NULL, NULL),
   (1880, 601, 'ExecProcDBUserDeleteIsNotVerified', 'Delete Not Verified Users', 'ExecProcDBUserDeleteIsNotVerifiedSERVER2023SQLEXPRESSBCW', 1, 54, 'usp_Permissions_ProcessDBUser_DeleteIsNotVerified', 1, 1, NULL, NULL, NULL),
-  (1881, 602, 'ExecProcMovementPopulateCurrentStock', 'Populate Current Stock', 'ExecProcMovementPopulateCurrentStockSERVER2023SQLEXPRESSBCW', 1, 54, 'usp_ProcessMovement_PopulateCurrentStock', 1, 1, NULL, NULL, NULL);
+  (1881, 602, 'ExecProcMovementPopulateCurrentStock', 'Populate Current Stock', 'ExecProcMovementPopulateCurrentStockSERVER2023SQLEXPRESSBCW', 1, 54, 'usp_ProcessMovement_PopulateCurrentStock', 1, 1, NULL, NULL, NULL),
+  (1882, 603, 'SQLTimeoutAlert', 'SQL Timeout Alert', 'SQLTimeoutAlertSERVER2023SQLEXPRESSBCW', 2, 27, NULL, 1, 2, NULL, NULL, NULL);

@@ -25,10 +25,12 @@ Namespace Jobs
         End Function
 
         ' RefreshIndexes, ErrorLog_Retry, DBUser_DeleteUnverified, ErrorLog_Overnight, EventLog_Overnight,
-        ' LoginSession_Overnight, Address_DeleteOrphans, StockAllocation_StockRequired (subtype 54).
+        ' LoginSession_Overnight, Address_DeleteOrphans, StockAllocation_StockRequired, Overnight,
+        ' DBUser_DeleteIsNotVerified, Movement_PopulateCurrentStock (subtype 54).
         <Theory>
         <InlineData(282)> <InlineData(279)> <InlineData(277)> <InlineData(281)>
         <InlineData(280)> <InlineData(278)> <InlineData(286)> <InlineData(582)>
+        <InlineData(600)> <InlineData(601)> <InlineData(602)>
         Public Sub ExecProcJobCompletesAndLogsItsOutcome(jobDefID As Integer)
             Dim result = Schedule(jobDefID)
 
@@ -119,29 +121,16 @@ Namespace Jobs
             Assert.Equal({"29.gz"}, blobs.GetBlobList(container).blobs)
         End Sub
 
-        ' These jobs have no Case in JobManager.Execute: they are run here as it runs a job.
         <Fact>
         Public Sub SQLTimeoutAlertMailsTheRecipientsOnceTheThresholdIsReached()
             Dim eventName As String = "usp_Timeout" & _f.Run
             _f.Sql(String.Concat(Enumerable.Repeat($"INSERT INTO ErrorLog (ErrorTypeID, EventName, ErrorDateTime) VALUES (15, '{eventName}', NOW() - INTERVAL 1 MINUTE);", 5)))
 
-            Dim result = New SQLTimeoutAlert(New JobExecution(EventType.Schedule, 1, ScheduleRow())).Execute()
+            Dim result = Schedule(603)
 
             Assert.True(result.Result = EventStatus.Completed, result.ResultText())
             Assert.Contains($"{eventName}: 5", _f.Mail())
         End Sub
-
-        <Theory>
-        <InlineData(GetType(Overnight))> <InlineData(GetType(DBUser_DeleteIsNotVerified))> <InlineData(GetType(Movement_PopulateCurrentStock))>
-        Public Sub JobWithoutACaseCompletesWhenRun(job As Type)
-            Dim result = DirectCast(Activator.CreateInstance(job, New JobExecution(EventType.Schedule, 1, ScheduleRow())), BaseJob).Execute()
-
-            Assert.True(result.Result = EventStatus.Completed, result.ResultText())
-        End Sub
-
-        Private Shared Function ScheduleRow() As DataRow
-            Return RENNONOR.DataLayer.DBScheduleJob.Get(False, 282, Nothing, Nothing).Data.Rows(0)
-        End Function
 
     End Class
 

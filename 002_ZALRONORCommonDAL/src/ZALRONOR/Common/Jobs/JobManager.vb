@@ -189,13 +189,19 @@ Public Class JobManager
                                         jobExecution.JobExecutionResult.JobErrorMessage = $"The Exec Proc Job '{dataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
                                 End Select
 
-                            ' Every subtype 27 row aborts. No job object is created, so job stays
-                            ' Nothing.
+                            ' A subtype 27 row runs its custom job by JOBID; an unlisted one aborts
+                            ' and no job object is created, so job stays Nothing.
                             Case 27
                                 Dim customJobID = dataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBID)
 
-                                jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
-                                jobExecution.JobExecutionResult.JobErrorMessage = $"The Custom Job '{dataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
+                                Select Case customJobID
+                                    Case 1882
+                                        job = New SQLTimeoutAlert(jobExecution)
+
+                                    Case Else
+                                        jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
+                                        jobExecution.JobExecutionResult.JobErrorMessage = $"The Custom Job '{dataRow.Field(Of String)(Silos.DBScheduleJob.Fields.JOBNAME)}' was not recognised by the Job Manager"
+                                End Select
 
                             Case Else
                                 jobExecution.JobExecutionResult.Result = EventStatus.AbortedWithCriticalError
