@@ -26,6 +26,47 @@ RETURN SHA2(CONCAT(DBUserID, ':', UserPassword), 256)//
 CREATE FUNCTION fn_RandomCode(Length INT) RETURNS VARCHAR(20) NOT DETERMINISTIC
 RETURN LPAD(FLOOR(RAND() * POW(10, Length)), Length, '0')//
 
+CREATE FUNCTION fn_RandomBase32(Length INT) RETURNS VARCHAR(100) NOT DETERMINISTIC
+BEGIN
+  DECLARE vKey VARCHAR(100) DEFAULT '';
+  WHILE CHAR_LENGTH(vKey) < Length DO
+    SET vKey = CONCAT(vKey, SUBSTRING('ABCDEFGHIJKLMNOPQRSTUVWXYZ234567', FLOOR(RAND() * 32) + 1, 1));
+  END WHILE;
+  RETURN vKey;
+END//
+
+-- The 6-digit time-based code (RFC 6238: HMAC-SHA1, 30-second steps) of a base32 secret at a step.
+CREATE FUNCTION fn_TotpCode(SecretKey VARCHAR(100), Step BIGINT) RETURNS CHAR(6) DETERMINISTIC
+BEGIN
+  DECLARE vBits VARCHAR(800) DEFAULT '';
+  DECLARE vKey, vInner, vOuter, vHash VARBINARY(64) DEFAULT '';
+  DECLARE i, vOffset INT DEFAULT 1;
+  WHILE i <= CHAR_LENGTH(SecretKey) DO
+    SET vBits = CONCAT(vBits, LPAD(BIN(LOCATE(SUBSTRING(SecretKey, i, 1), 'ABCDEFGHIJKLMNOPQRSTUVWXYZ234567') - 1), 5, '0'));
+    SET i = i + 1;
+  END WHILE;
+  SET i = 1;
+  WHILE i + 7 <= CHAR_LENGTH(vBits) DO
+    SET vKey = CONCAT(vKey, UNHEX(LPAD(CONV(SUBSTRING(vBits, i, 8), 2, 16), 2, '0')));
+    SET i = i + 8;
+  END WHILE;
+  SET vKey = RPAD(vKey, 64, UNHEX('00')), i = 1;
+  WHILE i <= 64 DO
+    SET vInner = CONCAT(vInner, UNHEX(LPAD(HEX(ASCII(SUBSTRING(vKey, i, 1)) ^ 54), 2, '0'))),
+        vOuter = CONCAT(vOuter, UNHEX(LPAD(HEX(ASCII(SUBSTRING(vKey, i, 1)) ^ 92), 2, '0')));
+    SET i = i + 1;
+  END WHILE;
+  SET vHash = UNHEX(SHA1(CONCAT(vOuter, UNHEX(SHA1(CONCAT(vInner, UNHEX(LPAD(HEX(Step), 16, '0'))))))));
+  SET vOffset = (ASCII(SUBSTRING(vHash, 20, 1)) & 15) + 1;
+  RETURN LPAD((CONV(HEX(SUBSTRING(vHash, vOffset, 4)), 16, 10) & 2147483647) % 1000000, 6, '0');
+END//
+
+-- 1 when the code is the secret's code of this 30-second step or of the one either side.
+CREATE FUNCTION fn_TotpMatches(SecretKey VARCHAR(100), Code VARCHAR(20)) RETURNS TINYINT(1) NOT DETERMINISTIC
+RETURN SecretKey IS NOT NULL AND Code IS NOT NULL
+   AND Code IN (fn_TotpCode(SecretKey, FLOOR(UNIX_TIMESTAMP() / 30) - 1), fn_TotpCode(SecretKey, FLOOR(UNIX_TIMESTAMP() / 30)),
+                fn_TotpCode(SecretKey, FLOOR(UNIX_TIMESTAMP() / 30) + 1))//
+
 -- Creates the missing role-security rows for every role and group and keeps the groups that are
 -- not user-defined in line (Universal Full Access: full, Universal Read Only: read only,
 -- System: full for the admin and system roles only).
@@ -278,7 +319,10 @@ BEGIN
          r.UserRoleName, u.IsSystem, u.IsVerified, u.IsWebUser, u.IsWindowsUser,
          CONCAT(u.UserName, ' (', r.UserRoleName, ')') AS SessionText, u.IsPasswordResetRequired,
          fn_Bit(u.IsActive = 1 AND u.IsLocked = 0 AND u.UserRoleID IS NOT NULL) AS IsValid, fn_Bit(0) AS HasChangeLog,
-         u.IsAdminSignUp, u.TwoFactorLoginDateTime, u.TwoFactorSecretKey, u.HasTwoFactor, u.TwoFactorMachineName
+         u.IsAdminSignUp, u.TwoFactorLoginDateTime, u.TwoFactorSecretKey, u.HasTwoFactor,
+         -- the trusted device, while its trust lasts (Config.TwoFactorExpiryDays)
+         IF(u.TwoFactorLoginDateTime >= NOW() - INTERVAL COALESCE((SELECT c.TwoFactorExpiryDays FROM Config c ORDER BY c.ConfigID LIMIT 1), 36500) DAY,
+            u.TwoFactorMachineName, NULL) AS TwoFactorMachineName
   FROM DBUser u LEFT JOIN DBUserRole r ON r.UserRoleID = u.UserRoleID
   WHERE u.UserName = vName OR CONCAT(fn_AppNamespace(), '_', u.UserName) = vName OR u.EmailAddress = vName
   ORDER BY (u.UserName = vName OR CONCAT(fn_AppNamespace(), '_', u.UserName) = vName) DESC
@@ -308,10 +352,11 @@ BEGIN
   IF COALESCE(DBUserID, 0) = 0 THEN
     INSERT INTO DBUser (UserName, DisplayName, EmailAddress, IsActive, OfficePhone, TeamRoleID, UserInitials, UserRoleID,
                         UserSignature, IsTestSystemUser, HasTwoFactor, IsPasswordResetRequired, TemporaryPassword,
-                        IsTemporaryPassword, VerifyCode)
+                        IsTemporaryPassword, IsVerified)
+    -- a user added here is a program (not web) user: no emailed verification, so verified at once
     VALUES (TRIM(UserName), DisplayName, EmailAddress, COALESCE(IsActive, 0), OfficePhone, TeamRoleID, UserInitials, UserRoleID,
             UserSignature, COALESCE(IsTestSystemUser, 0), COALESCE(HasTwoFactor, 0), 1,
-            CONCAT('Tmp', fn_RandomCode(6), '!'), 1, fn_RandomCode(6));
+            CONCAT('Tmp', fn_RandomCode(6), '!'), 1, 1);
     SET DBUserID = LAST_INSERT_ID();
   ELSE
     IF NOT EXISTS (SELECT 1 FROM DBUser u WHERE u.DBUserID = DBUserID) THEN
@@ -322,8 +367,8 @@ BEGIN
            u.IsActive = COALESCE(IsActive, 0), u.OfficePhone = OfficePhone, u.TeamRoleID = TeamRoleID,
            u.UserInitials = UserInitials, u.UserRoleID = UserRoleID, u.UserSignature = UserSignature,
            u.IsTestSystemUser = COALESCE(IsTestSystemUser, 0), u.HasTwoFactor = COALESCE(HasTwoFactor, 0),
-           u.IsEmailAddressChange = IF(NOT (vOldEmail <=> EmailAddress), 1, u.IsEmailAddressChange),
-           u.IsVerified = IF(NOT (vOldEmail <=> EmailAddress), 0, u.IsVerified),
+           u.IsEmailAddressChange = IF(NOT (vOldEmail <=> EmailAddress) AND u.IsWebUser = 1, 1, u.IsEmailAddressChange),
+           u.IsVerified = IF(NOT (vOldEmail <=> EmailAddress) AND u.IsWebUser = 1, 0, u.IsVerified),
            u.UpdatedDateTime = NOW()
     WHERE u.DBUserID = DBUserID;
   END IF;
@@ -368,8 +413,9 @@ BEGIN
   WHERE u.DBUserID = DBUserID;
 END//
 
--- Sets a user's password: the stored hash and the MariaDB login <AppNamespace>_<UserName>,
--- created when missing with the role's grants.
+-- Sets a user's password (the signed-in user's when no id is given): the stored hash, and the
+-- MariaDB login <AppNamespace>_<UserName> when it is missing (an existing login's password is
+-- changed by the screen's ALTER LOGIN ... OLD_PASSWORD after this save).
 CREATE PROCEDURE usp_Permissions_SaveDBUserPassword(INOUT DBUserID INT, IN UserPassword VARCHAR(200), IN WebUID INT)
 BEGIN
   DECLARE vLogin VARCHAR(200);
@@ -381,6 +427,7 @@ BEGIN
   IF CHAR_LENGTH(UserPassword) > COALESCE(vMax, 128) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The password is too long';
   END IF;
+  SET DBUserID = COALESCE(DBUserID, fn_CurrentDBUserID());
   SELECT CONCAT(fn_AppNamespace(), '_', u.UserName) INTO vLogin FROM DBUser u WHERE u.DBUserID = DBUserID;
   IF vLogin IS NULL THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The User was not found';
@@ -390,8 +437,6 @@ BEGIN
          u.IsLocked = 0, u.UpdatedDateTime = NOW()
   WHERE u.DBUserID = DBUserID;
   SET @sql = CONCAT('CREATE USER IF NOT EXISTS ', QUOTE(vLogin), '@''%'' IDENTIFIED BY ', QUOTE(UserPassword));
-  PREPARE stmt FROM @sql; EXECUTE stmt; DEALLOCATE PREPARE stmt;
-  SET @sql = CONCAT('ALTER USER ', QUOTE(vLogin), '@''%'' IDENTIFIED BY ', QUOTE(UserPassword));
   PREPARE stmt FROM @sql; EXECUTE stmt; DEALLOCATE PREPARE stmt;
   CALL usp_Permissions_ProcessSQLRoleMember_AddAll();
 END//
@@ -537,16 +582,25 @@ BEGIN
   SET DBUserID = vID;
 END//
 
+-- The code of the login's second step (IsVerify / IsPasswordReset: the emailed verify code; else
+-- the emailed access code, less than 15 minutes old, or the authenticator app's current code).
+-- ReturnValue is the user's id; a wrong or expired code is refused.
 CREATE PROCEDURE usp_Permissions_ProcessDBUser_ValidateCode(INOUT DBUserID INT, IN IsPasswordReset TINYINT(1), IN IsVerify TINYINT(1), IN ValidationCode VARCHAR(20), IN WebUID INT)
 BEGIN
   DECLARE vID INT;
-  SELECT u.DBUserID INTO vID FROM DBUser u WHERE u.DBUserID = DBUserID AND u.VerifyCode = ValidationCode;
-  IF vID IS NOT NULL THEN
-    UPDATE DBUser u SET u.VerifyCode = NULL,
-           u.IsVerified = IF(COALESCE(IsVerify, 0) = 1, 1, u.IsVerified),
-           u.IsPasswordResetRequired = IF(COALESCE(IsPasswordReset, 0) = 1, 1, u.IsPasswordResetRequired)
-    WHERE u.DBUserID = vID;
+  SELECT u.DBUserID INTO vID FROM DBUser u
+  WHERE u.DBUserID = DBUserID AND IF(COALESCE(IsVerify, 0) = 1 OR COALESCE(IsPasswordReset, 0) = 1,
+          u.VerifyCode = ValidationCode,
+          (u.TwoFactorAccessCode = ValidationCode AND u.TwoFactorAccessCodeDateTime >= NOW() - INTERVAL 15 MINUTE)
+          OR fn_TotpMatches(u.TwoFactorSecretKey, ValidationCode) = 1);
+  IF vID IS NULL THEN
+    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The code is not valid or has expired';
   END IF;
+  UPDATE DBUser u SET u.VerifyCode = IF(COALESCE(IsVerify, 0) = 1 OR COALESCE(IsPasswordReset, 0) = 1, NULL, u.VerifyCode),
+         u.TwoFactorAccessCode = IF(COALESCE(IsVerify, 0) = 1 OR COALESCE(IsPasswordReset, 0) = 1, u.TwoFactorAccessCode, NULL),
+         u.IsVerified = IF(COALESCE(IsVerify, 0) = 1, 1, u.IsVerified),
+         u.IsPasswordResetRequired = IF(COALESCE(IsPasswordReset, 0) = 1, 1, u.IsPasswordResetRequired)
+  WHERE u.DBUserID = vID;
   SET DBUserID = vID;
 END//
 
@@ -604,11 +658,12 @@ BEGIN
   WHERE u.TwoFactorAccessCode IS NOT NULL AND u.TwoFactorSentDateTime IS NULL AND u.IsActive = 1;
 END//
 
+-- The user's authenticator secret (base32, as the apps take it) is made once, at the first request.
 CREATE PROCEDURE usp_Permissions_ProcessDBUser_TwoFactorAuthenticatorRequest(IN DBUserID INT)
 BEGIN
-  UPDATE DBUser u SET u.TwoFactorSecretKey = UPPER(LEFT(SHA2(CONCAT(u.DBUserID, RAND(), NOW(6)), 256), 32)),
+  UPDATE DBUser u SET u.TwoFactorSecretKey = fn_RandomBase32(16),
          u.TwoFactorAuthenticatorRequestDateTime = NOW(), u.TwoFactorAuthenticatorEmailSentDateTime = NULL
-  WHERE u.DBUserID = DBUserID;
+  WHERE u.DBUserID = DBUserID AND u.TwoFactorSecretKey IS NULL;
 END//
 
 CREATE PROCEDURE usp_Permissions_ProcessDBUser_TwoFactorAuthenticatorEmailSent(IN DBUserID INT)
@@ -710,11 +765,12 @@ END//
 
 -- MariaDB logins and roles behind the users ---------------------------------------------------
 
--- Logins of this application (<AppNamespace>_...) whose user is gone or inactive.
+-- Logins of this application (<AppNamespace>_...) with grants on this database whose user is gone or inactive.
 CREATE PROCEDURE usp_Permissions_GetSQLUser_Inactive()
 BEGIN
   SELECT DISTINCT m.User AS UserName FROM mysql.user m
   WHERE m.is_role = 'N' AND m.User LIKE CONCAT(fn_AppNamespace(), '\_%') AND m.User <> CONCAT(fn_AppNamespace(), '_Agent')
+    AND EXISTS (SELECT 1 FROM mysql.db d WHERE d.User = m.User AND d.Db = DATABASE())
     AND NOT EXISTS (SELECT 1 FROM DBUser u WHERE CONCAT(fn_AppNamespace(), '_', u.UserName) = m.User AND u.IsActive = 1)
   ORDER BY m.User;
 END//

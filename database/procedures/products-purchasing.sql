@@ -542,7 +542,7 @@ BEGIN
          po.ScheduledDeliveryDateTime, po.SentDateTime, po.LastDeliveryDateTime,
          po.GoodsExcVAT, po.DeliveryExcVAT, po.CreditExcVAT, po.TotalExcVAT,
          po.PrivateNotes, po.PublicNotes, po.IsAutoPopulate,
-         ufn_ToBit(po.OrderStatusID = 1) AS IsDraft,
+         ufn_ToBit(po.OrderStatusID IN (1, 11)) AS IsDraft,
          ufn_ToBit(po.OrderStatusID NOT IN (1, 8, 11)) AS IsConfirmed,
          ufn_ToBit(po.OrderStatusID = 8) AS IsCancelled,
          ufn_ToBit(po.OrderStatusID = 11) AS IsPending,
@@ -730,7 +730,8 @@ BEGIN
   IF NOT EXISTS (SELECT 1 FROM PurchaseOrderLine l WHERE l.PurchaseOrderID = PurchaseOrderID) THEN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*A Purchase Order must have lines before it is confirmed';
   END IF;
-  UPDATE PurchaseOrder po SET po.OrderStatusID = 4, po.ConfirmedDateTime = NOW(), po.OrderDateTime = NOW()
+  -- A quotation request sent while pending is not the order's sending.
+  UPDATE PurchaseOrder po SET po.OrderStatusID = 4, po.ConfirmedDateTime = NOW(), po.OrderDateTime = NOW(), po.SentDateTime = NULL
   WHERE po.PurchaseOrderID = PurchaseOrderID;
 END$$
 
@@ -738,8 +739,9 @@ CREATE PROCEDURE usp_ProcessPurchaseOrder_Sent(IN PurchaseOrderID INT)
 BEGIN
   DECLARE v_StatusID INT;
   SELECT po.OrderStatusID INTO v_StatusID FROM PurchaseOrder po WHERE po.PurchaseOrderID = PurchaseOrderID;
-  IF v_StatusID IS NULL OR v_StatusID IN (1, 8, 11) THEN
-    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Only a confirmed Purchase Order can be sent';
+  -- A pending order goes out as a request for quotation; its status stays pending.
+  IF v_StatusID IS NULL OR v_StatusID IN (1, 8) THEN
+    SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*Only a pending or confirmed Purchase Order can be sent';
   END IF;
   UPDATE PurchaseOrder po SET po.SentDateTime = NOW(),
     po.OrderStatusID = CASE WHEN po.OrderStatusID = 4 THEN 12 ELSE po.OrderStatusID END
@@ -860,8 +862,9 @@ BEGIN
   SELECT l.PurchaseOrderLineID, l.PurchaseOrderID,
          CONCAT(ufn_PurchaseOrderNoText(po.PurchaseOrderNo), '/', l.PurchaseOrderLineNo) AS PurchaseOrderLineNoText,
          sp.ProductCode, p.ProductName, opt.ProductOptionName, pt.ProductTypeName, LEFT(p.Notes, 100) AS ShortProductNotes,
-         l.BatchPrice, l.BatchQty, l.BatchSize, l.ItemQty, l.ItemPrice AS DeliveryItemPrice, l.LinePrice,
-         l.LinePrice AS TotalLinePrice,
+         l.BatchPrice, l.BatchQty, l.BatchSize, l.ItemQty,
+         CAST((l.LinePrice + COALESCE(po.DeliveryExcVAT * l.LinePrice / NULLIF(po.GoodsExcVAT, 0), 0)) / NULLIF(l.ItemQty, 0) AS DECIMAL(19,4)) AS DeliveryItemPrice,
+         l.LinePrice, CAST(l.LinePrice + COALESCE(po.DeliveryExcVAT * l.LinePrice / NULLIF(po.GoodsExcVAT, 0), 0) AS DECIMAL(19,4)) AS TotalLinePrice,
          CASE l.DeliveryStatusID WHEN 1 THEN 3 WHEN 2 THEN 1 WHEN 3 THEN 6 WHEN 4 THEN 2 WHEN 5 THEN 9 END AS TrafficLightID
   FROM PurchaseOrderLine l
   JOIN PurchaseOrder po ON po.PurchaseOrderID = l.PurchaseOrderID
@@ -928,8 +931,9 @@ BEGIN
          CONCAT(ufn_PurchaseOrderNoText(po.PurchaseOrderNo), '/', l.PurchaseOrderLineNo) AS PurchaseOrderLineNoText,
          po.SupplierID, s.SupplierName, po.OrderStatusID, os.OrderStatusName, po.OrderDateTime, po.ScheduledDeliveryDateTime,
          l.ProductID, p.ProductName, opt.ProductOptionName, p.ProductTypeID, pt.ProductTypeName, p.IsConsumable,
-         l.BatchPrice, l.BatchQty, l.BatchSize, l.ItemQty, l.ItemPrice, l.ItemPrice AS DeliveryItemPrice,
-         l.LinePrice, l.LinePrice AS TotalLinePrice,
+         l.BatchPrice, l.BatchQty, l.BatchSize, l.ItemQty, l.ItemPrice,
+         CAST((l.LinePrice + COALESCE(po.DeliveryExcVAT * l.LinePrice / NULLIF(po.GoodsExcVAT, 0), 0)) / NULLIF(l.ItemQty, 0) AS DECIMAL(19,4)) AS DeliveryItemPrice,
+         l.LinePrice, CAST(l.LinePrice + COALESCE(po.DeliveryExcVAT * l.LinePrice / NULLIF(po.GoodsExcVAT, 0), 0) AS DECIMAL(19,4)) AS TotalLinePrice,
          CASE po.OrderStatusID WHEN 1 THEN 6 WHEN 11 THEN 5 WHEN 4 THEN 4 WHEN 12 THEN 2 WHEN 5 THEN 2
               WHEN 6 THEN 1 WHEN 7 THEN 9 WHEN 10 THEN 1 WHEN 8 THEN 7 ELSE 6 END AS TrafficLightID
   FROM PurchaseOrderLine l

@@ -123,10 +123,12 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The VAT Type Name is required';
   END IF;
   IF COALESCE(VATTypeID, 0) = 0 THEN
-    INSERT INTO VATType (VATTypeName, IsActive, SortOrder) VALUES (TRIM(VATTypeName), COALESCE(IsActive, 0), COALESCE(SortOrder, 0));
+    -- A new row without a sort order goes last.
+    SET SortOrder = COALESCE(SortOrder, (SELECT COALESCE(MAX(x.SortOrder), 0) + 1 FROM VATType x));
+    INSERT INTO VATType (VATTypeName, IsActive, SortOrder) VALUES (TRIM(VATTypeName), COALESCE(IsActive, 0), SortOrder);
     SET VATTypeID = LAST_INSERT_ID();
   ELSE
-    UPDATE VATType t SET t.VATTypeName = TRIM(VATTypeName), t.IsActive = COALESCE(IsActive, 0), t.SortOrder = COALESCE(SortOrder, 0)
+    UPDATE VATType t SET t.VATTypeName = TRIM(VATTypeName), t.IsActive = COALESCE(IsActive, 0), t.SortOrder = COALESCE(SortOrder, t.SortOrder)
     WHERE t.VATTypeID = VATTypeID;
   END IF;
 END//
@@ -262,10 +264,12 @@ BEGIN
     SIGNAL SQLSTATE '45000' SET MYSQL_ERRNO = 50000, MESSAGE_TEXT = '*The Item Type Name is required';
   END IF;
   IF COALESCE(ItemTypeID, 0) = 0 THEN
-    INSERT INTO ItemType (ItemTypeName, IsActive, SortOrder) VALUES (TRIM(ItemTypeName), COALESCE(IsActive, 0), COALESCE(SortOrder, 0));
+    -- A new row without a sort order goes last.
+    SET SortOrder = COALESCE(SortOrder, (SELECT COALESCE(MAX(x.SortOrder), 0) + 1 FROM ItemType x));
+    INSERT INTO ItemType (ItemTypeName, IsActive, SortOrder) VALUES (TRIM(ItemTypeName), COALESCE(IsActive, 0), SortOrder);
     SET ItemTypeID = LAST_INSERT_ID();
   ELSE
-    UPDATE ItemType t SET t.ItemTypeName = TRIM(ItemTypeName), t.IsActive = COALESCE(IsActive, 0), t.SortOrder = COALESCE(SortOrder, 0)
+    UPDATE ItemType t SET t.ItemTypeName = TRIM(ItemTypeName), t.IsActive = COALESCE(IsActive, 0), t.SortOrder = COALESCE(SortOrder, t.SortOrder)
     WHERE t.ItemTypeID = ItemTypeID;
   END IF;
 END//

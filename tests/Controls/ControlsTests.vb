@@ -22,6 +22,7 @@ Namespace Controls
 
         Private Structure Combo_Columns
             Public Shared Property TypeID As GridColumn
+            Public Shared Property IsActive As GridColumn
         End Structure
 
         Public Sub New()
@@ -81,6 +82,18 @@ Namespace Controls
             Assert.False(lockedFilter.IsReadOnly)
             filter.ControlPermissions.RuntimePermissionType = PermissionType.Hidden
             Assert.False(filter.Visible)
+        End Sub
+
+        <Fact>
+        Public Sub NoneLeavesADesignUsableButDisablesWhenTheScreenSetsIt()
+            Dim box As New NonMaskedTextBox
+            box.ControlPermissions.DesignPermissionType = PermissionType.None
+            box.ApplyPermissionType()
+            Dim save As New Button
+            save.ControlPermissions.ModalPermissionType = PermissionType.None
+
+            Assert.False(box.IsReadOnly)
+            Assert.False(save.ButtonControl.Enabled)
         End Sub
 
         <Fact>
@@ -188,6 +201,33 @@ Namespace Controls
             Dim view As DataGridView = grid.Controls.OfType(Of DataGridView).Single()
 
             Assert.Equal("Zero", view.Rows(0).Cells("TYPEID").FormattedValue)
+        End Sub
+
+        <Fact>
+        Public Sub EveryCellEditStartRaisesCellEditorInitialised()
+            Combo_Columns.TypeID = New GridColumn("TYPEID", ColumnType.ComboBox, "Type", DropDownValueMember:="ID", DropDownDisplayMember:="NAME")
+            Combo_Columns.IsActive = New GridColumn("ISACTIVE", ColumnType.Boolean, "Active?")
+            Dim grid As New Grid("Grid", GetType(Combo_Columns), "TYPEID")
+            Dim form As New Form
+            form.Controls.Add(grid)
+            form.CreateControl()
+            Dim data As New DataTable
+            data.Columns.Add("TYPEID", GetType(Integer))
+            data.Columns.Add("ISACTIVE", GetType(Boolean))
+            data.Rows.Add(2, False)
+            grid.RefreshGrid(data)
+            Dim started As New List(Of String)
+            AddHandler grid.CellEditorInitialised, Sub(s, column, row) started.Add(column.ColumnName)
+            Dim view As DataGridView = grid.Controls.OfType(Of DataGridView).Single()
+
+            For Each name As String In {"TYPEID", "ISACTIVE", "TYPEID"}
+                view.CurrentCell = view.Rows(0).Cells(name)
+                view.BeginEdit(False)
+                view.EndEdit()
+            Next
+
+            Assert.Equal({"TYPEID", "ISACTIVE", "TYPEID"}, started)
+            form.Dispose()
         End Sub
 
         <Fact>

@@ -58,7 +58,7 @@ Namespace Helpers
                 ' Only the Modal, Dependency, Runtime and Cascade setters reapply immediately.
                 ' After setting Design, Security or State, the caller must call
                 ' ApplyPermissionType.
-                _modalPermissionType = value
+                _modalPermissionType = Resolve(value)
                 control.ApplyPermissionType()
             End Set
         End Property
@@ -68,7 +68,7 @@ Namespace Helpers
                 Return _designPermissionType
             End Get
             Set(value As PermissionType)
-                _designPermissionType = value
+                _designPermissionType = If(value = PermissionType.None, PermissionType.FullAccess, value)
             End Set
         End Property
 
@@ -79,6 +79,7 @@ Namespace Helpers
             Set(value As PermissionType)
                 ' This source only ratchets upward, and a lower value is ignored. ResetState is
                 ' the only way back to FullAccess.
+                value = Resolve(value)
                 If value > _statePermissionType Then _statePermissionType = value
             End Set
         End Property
@@ -88,7 +89,7 @@ Namespace Helpers
                 Return _dependencyPermissionType
             End Get
             Set(value As PermissionType)
-                _dependencyPermissionType = value
+                _dependencyPermissionType = Resolve(value)
                 control.ApplyPermissionType()
             End Set
         End Property
@@ -98,7 +99,7 @@ Namespace Helpers
                 Return _runtimePermissionType
             End Get
             Set(value As PermissionType)
-                _runtimePermissionType = value
+                _runtimePermissionType = Resolve(value)
                 control.ApplyPermissionType()
             End Set
         End Property
@@ -117,7 +118,7 @@ Namespace Helpers
                 Return _cascadePermissionType
             End Get
             Set(value As PermissionType)
-                _cascadePermissionType = value
+                _cascadePermissionType = Resolve(value)
                 control.ApplyPermissionType()
             End Set
         End Property
@@ -150,6 +151,13 @@ Namespace Helpers
         Public Sub New(control As IPermissionable)
             Me.control = control
         End Sub
+
+        ''' <summary>
+        ''' None set at run time disables the control.
+        ''' </summary>
+        Private Shared Function Resolve(value As PermissionType) As PermissionType
+            Return If(value = PermissionType.None, PermissionType.DisabledNoWhitewash, value)
+        End Function
 
         Public Sub ResetState()
             ' This writes the field directly because the setter would refuse a lower value. It

@@ -24,7 +24,6 @@ Namespace Security
         Breadcrumb = FullAccess
         BuiltIn = FullAccess
         CacheExists = FullAccess
-        Cancel = FullAccess
         Clickable = FullAccess
         Configure = FullAccess
         Data = FullAccess
@@ -57,8 +56,6 @@ Namespace Security
         Granted = FullAccess
         HasReadAndWrite = FullAccess
         Ignore = FullAccess
-        Ignored = FullAccess
-        Inherit = FullAccess
         Initialise = FullAccess
         Insert = FullAccess
         Interactive = FullAccess
@@ -66,16 +63,12 @@ Namespace Security
         Manipulate = FullAccess
         Modify = FullAccess
         Mutable = FullAccess
-        None = FullAccess
         Normal = FullAccess
         NotApplicable = FullAccess
         NotSet = FullAccess
-        [Nothing] = FullAccess
         Off = FullAccess
         OnlyAllow = FullAccess
-        Open = FullAccess
         [Optional] = FullAccess
-        Override = FullAccess
         Permit = FullAccess
         ReadOrWrite = FullAccess
         ReadWride = FullAccess
@@ -85,14 +78,11 @@ Namespace Security
         RowButtonVisible = FullAccess
         RunOnly = FullAccess
         Safe = FullAccess
-        Save = FullAccess
         SaveOK = FullAccess
         Search = FullAccess
         SecurityGroup = FullAccess
-        [Select] = FullAccess
         Selectable = FullAccess
         Setup = FullAccess
-        Shortcut = FullAccess
         Show = FullAccess
         ShowDefaultItem = FullAccess
         Standard = FullAccess
@@ -112,12 +102,17 @@ Namespace Security
         Write = FullAccess
         Writeable = FullAccess
         Yes = FullAccess
+        ' As a design permission None leaves the control usable; set by a screen from any other
+        ' source (modal, state, dependency...) it disables it. ControlPermissionHelper resolves it.
+        None = 5
         ' Other names for read-only.
         Caption = [ReadOnly]
         DataView = [ReadOnly]
         Detail = [ReadOnly]
         DisableUpdate = [ReadOnly]
         Display = [ReadOnly]
+        Inherit = [ReadOnly]
+        No = [ReadOnly]
         Inquiry = [ReadOnly]
         IsReadOnly = [ReadOnly]
         List = [ReadOnly]
@@ -137,6 +132,7 @@ Namespace Security
         Readable = [ReadOnly]
         Restricted = [ReadOnly]
         Secured = [ReadOnly]
+        [Select] = [ReadOnly]
         StaticText = [ReadOnly]
         Unchangeable = [ReadOnly]
         ValueList = [ReadOnly]
@@ -147,6 +143,13 @@ Namespace Security
         Viewable = [ReadOnly]
         Write_View = [ReadOnly]
         ' Other names for disabled.
+        Cancel = DisabledNoWhitewash
+        Ignored = DisabledNoWhitewash
+        [Nothing] = DisabledNoWhitewash
+        Open = DisabledNoWhitewash
+        Override = DisabledNoWhitewash
+        Save = DisabledNoWhitewash
+        Shortcut = DisabledNoWhitewash
         Blocked = DisabledNoWhitewash
         Disable = DisabledNoWhitewash
         DisabledFromBecomingModal = DisabledNoWhitewash
@@ -173,7 +176,6 @@ Namespace Security
         Hide = AccessDenied
         Inaccessible = AccessDenied
         Invisible = AccessDenied
-        No = AccessDenied
         NoAccess = AccessDenied
         NoClearance = AccessDenied
         NoSearchScreenAccess = AccessDenied

@@ -232,7 +232,7 @@ Namespace Controls.Grids
                 Case ColumnType.ComboBox
                     viewColumn = New DataGridViewComboBoxColumn With {.CellTemplate = New ComboBoxCell, .ValueMember = column.DropDownValueMember, .DisplayMember = column.DropDownDisplayMember, .DisplayStyle = DataGridViewComboBoxDisplayStyle.Nothing, .FlatStyle = FlatStyle.Flat}
                 Case Else
-                    viewColumn = New DataGridViewTextBoxColumn
+                    viewColumn = New DataGridViewTextBoxColumn With {.CellTemplate = New TextCell}
                     If column.MaxLength.HasValue AndAlso column.MaxLength.Value > 0 Then CType(viewColumn, DataGridViewTextBoxColumn).MaxInputLength = column.MaxLength.Value
             End Select
 
@@ -497,6 +497,21 @@ Namespace Controls.Grids
             End Function
         End Class
 
+        ''' <summary>
+        ''' A text cell that reads a typed date by the format its column shows (dd/MM/yyyy),
+        ''' whatever the culture; Mono raises no CellParsing.
+        ''' </summary>
+        Private Class TextCell
+            Inherits DataGridViewTextBoxCell
+
+            Public Overrides Function ParseFormattedValue(formattedValue As Object, cellStyle As DataGridViewCellStyle, formattedValueTypeConverter As System.ComponentModel.TypeConverter, valueTypeConverter As System.ComponentModel.TypeConverter) As Object
+                Dim value As Date
+                If OwningColumn?.ValueType Is GetType(Date) AndAlso Not String.IsNullOrEmpty(cellStyle.Format) AndAlso
+                   Date.TryParseExact(CStr(formattedValue), cellStyle.Format, Globalization.CultureInfo.CurrentCulture, Globalization.DateTimeStyles.None, value) Then Return value
+                Return MyBase.ParseFormattedValue(formattedValue, cellStyle, formattedValueTypeConverter, valueTypeConverter)
+            End Function
+        End Class
+
 #End Region
 
 #Region " Row actions "
@@ -628,9 +643,18 @@ Namespace Controls.Grids
             column.ControlPermissions.LastPermissionType = permissionType
 
             ' A headerless column (the error button) still hides by its design permission.
-            viewColumn.Visible = Not column.IsWorkingColumn AndAlso permissionType <> PermissionType.AccessDenied AndAlso
+            Dim isVisible As Boolean = Not column.IsWorkingColumn AndAlso permissionType <> PermissionType.AccessDenied AndAlso
                                  Not (column.HeaderText Is Nothing AndAlso column.ControlPermissions.DesignPermissionType = PermissionType.AccessDenied) AndAlso
                                  Not (column.IsAnyButton AndAlso (column.IsDataAction OrElse column.ColumnType = ColumnType.DeleteButton) AndAlso Not _isEditable)
+            If viewColumn.Visible <> isVisible Then
+                viewColumn.Visible = isVisible
+                ' Mono does not share the width out again among the fill columns by itself.
+                For Each fillColumn As DataGridViewColumn In _view.Columns
+                    If fillColumn.AutoSizeMode <> DataGridViewAutoSizeColumnMode.Fill Then Continue For
+                    fillColumn.AutoSizeMode = DataGridViewAutoSizeColumnMode.None
+                    fillColumn.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
+                Next
+            End If
             If column.IsAnyButton Then
                 viewColumn.ReadOnly = True
             Else
@@ -703,6 +727,20 @@ Namespace Controls.Grids
             If _pendingNewRow IsNot Nothing AndAlso (_view.CurrentRow Is Nothing OrElse _view.CurrentRow.Tag IsNot _pendingNewRow) Then _pendingNewRow = Nothing
         End Sub
 
+        ''' <summary>
+        ''' A value a screen puts on the empty last line (a default, the parent's key) waits there:
+        ''' the row is added, with it, once the user changes a cell of the line.
+        ''' </summary>
+        Friend Sub SetNewLineValue(cell As DataGridViewCell, value As Object)
+            Dim wasLoading As Boolean = _isLoading
+            _isLoading = True
+            Try
+                cell.Value = value
+            Finally
+                _isLoading = wasLoading
+            End Try
+        End Sub
+
         Friend Function IsPendingNewRow(row As DataRow) As Boolean
             Return row IsNot Nothing AndAlso row Is _pendingNewRow
         End Function
@@ -758,6 +796,13 @@ Namespace Controls.Grids
         Private Sub View_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles _view.CellDoubleClick
             If e.RowIndex < 0 OrElse _view.Rows(e.RowIndex).Tag Is Nothing Then Exit Sub
             RaiseEvent RowDoubleClick(Me, New GridRow(Me, _view.Rows(e.RowIndex)))
+        End Sub
+
+        Private Sub View_CellBeginEdit(sender As Object, e As DataGridViewCellCancelEventArgs) Handles _view.CellBeginEdit
+            ' A tick box is edited without an editor control, so EditingControlShowing does not
+            ' come for it; its edit start is raised here.
+            Dim cell As DataGridViewCell = _view.Rows(e.RowIndex).Cells(e.ColumnIndex)
+            If cell.EditType Is Nothing Then RaiseEvent CellEditorInitialised(Me, FindColumn(cell.OwningColumn.Name), New GridRow(Me, cell.OwningRow))
         End Sub
 
         Private Sub View_EditingControlShowing(sender As Object, e As DataGridViewEditingControlShowingEventArgs) Handles _view.EditingControlShowing

@@ -52,7 +52,7 @@ Namespace Controls.Grids
                 Dim row As DataRow = DataRow
                 Dim name As String = NameOf_(column)
                 If row Is Nothing Then
-                    If _viewRow.DataGridView IsNot Nothing AndAlso _viewRow.DataGridView.Columns.Contains(name) Then _viewRow.Cells(name).Value = value
+                    If _viewRow.DataGridView IsNot Nothing AndAlso _viewRow.DataGridView.Columns.Contains(name) Then _grid.SetNewLineValue(_viewRow.Cells(name), value)
                 ElseIf row.Table.Columns.Contains(name) Then
                     row(name) = If(value, DBNull.Value)
                 End If

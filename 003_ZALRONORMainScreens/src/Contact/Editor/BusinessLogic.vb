@@ -72,11 +72,11 @@ Public Class BusinessLogic
                 _cfg.Fields.MainSaveButton.Highlight()
 
             ElseIf e.Alt And e.KeyCode = Keys.S Then
-                ' Saves only when the button's current permission is ViewOnly, the same test
+                ' Saves only when the button's current permission is Enabled, the same test
                 ' MainSaveButton_Click makes. Selecting the button first moves focus off the
                 ' control being edited, so WinForms validation on that control runs before the
                 ' save.
-                If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.ViewOnly Then
+                If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled Then
                     .Fields.MainSaveButton.Select()
                     .BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
                 End If
@@ -89,7 +89,7 @@ Public Class BusinessLogic
             ElseIf e.Alt And e.KeyCode = Keys.C Then
                 ' Same guard as Alt+S. Selecting the button first moves focus off the edited
                 ' control before the dialog closes.
-                If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.ViewOnly Then
+                If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled Then
                     .Fields.MainCancelButton.Select()
                     .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                 End If
@@ -450,7 +450,7 @@ Public Class BusinessLogic
             ' Delete is disabled while ContactID is empty, which is the case for a contact not yet
             ' stored.
             If .ContactID.HasValue Then
-                .MainDeleteButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.ViewOnly
+                .MainDeleteButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
             Else
                 .MainDeleteButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
             End If
@@ -510,9 +510,9 @@ Public Class BusinessLogic
         Dim saveSuccessful As Boolean = False
 
         With _cfg.Fields
-            ' Main_RefreshControlPermissions sets Save's modal permission to ViewOnly only for a
+            ' Main_RefreshControlPermissions sets Save's modal permission to Enabled only for a
             ' dirty screen. Alt+S calls this with Nothing for sender and e.
-            If .MainSaveButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.ViewOnly Then
+            If .MainSaveButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled Then
 
                 ' Call the non-click command business logic, if possible.
                 ' It will update the businessobject BEFORE the save.

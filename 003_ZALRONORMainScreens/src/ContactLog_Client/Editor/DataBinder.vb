@@ -302,7 +302,7 @@ Namespace ContactLog_Client.Editor
 
 					If .ClientID.HasValue() Then
 
-						.ContactIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+						.ContactIDComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
 						SCREENDATA.ContactIDComboBox_CACHEITEM = RENNONOR.DataLayer.Contact_SimpleList.Get(.ClientID, Nothing, Not .ContactLogID.HasValue())
 
 						If Not SCREENDATA.ContactIDComboBox_CACHEITEM.Success Then

@@ -66,7 +66,7 @@ Namespace ContactLog_Client.Editor
             ' should keep all three so they are handled the same way as the rest.
             ActionByUIDComboBox = New ComboBox With {.Name = "ActionByUIDComboBox", .Height = 23}
             ActionByUIDComboBox.ControlPermissions.SecurityGroup = "Clients"
-            ActionByUIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            ActionByUIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             ActionByUIDComboBox_Label = New Label With {.Caption = "Action By:"}
             ActionByUIDComboBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
@@ -75,19 +75,19 @@ Namespace ContactLog_Client.Editor
             ' parse differently, or fail, depending on the machine.
             ActionDateDatePicker = New DatePicker With {.Name = "ActionDateDatePicker", .MinValue = CDate("01/01/2000"), .MaxValue = CDate("01/01/2050"), .FormatString = "dd/MM/yyyy", .Height = 23}
             ActionDateDatePicker.ControlPermissions.SecurityGroup = "Clients"
-            ActionDateDatePicker.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            ActionDateDatePicker.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             ActionDateDatePicker_Label = New Label With {.Caption = "Action Date:"}
             ActionDateDatePicker_Label.ControlPermissions.SecurityGroup = "Clients"
 
             ActionPriorityIDComboBox = New ComboBox With {.Name = "ActionPriorityIDComboBox", .Height = 23}
             ActionPriorityIDComboBox.ControlPermissions.SecurityGroup = "Clients"
-            ActionPriorityIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            ActionPriorityIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             ActionPriorityIDComboBox_Label = New Label With {.Caption = "Priority:"}
             ActionPriorityIDComboBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
             AddedByUIDComboBox = New ComboBox With {.Name = "AddedByUIDComboBox", .IsRequired = True, .Height = 23}
             AddedByUIDComboBox.ControlPermissions.SecurityGroup = "Clients"
-            AddedByUIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            AddedByUIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             AddedByUIDComboBox_Label = New Label With {.Caption = "Logged By: *"}
             AddedByUIDComboBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
@@ -96,19 +96,19 @@ Namespace ContactLog_Client.Editor
             ' carry the asterisk.
             AddedDateTimeDateTimePicker = New DateTimePicker With {.Name = "AddedDateTimeDateTimePicker", .IsRequired = True, .MinValue = CDate("01/01/2000 00:00"), .MaxValue = CDate("01/01/2050 00:00"), .FormatString = "dd/MM/yyyy HH:mm", .Height = 23}
             AddedDateTimeDateTimePicker.ControlPermissions.SecurityGroup = "Clients"
-            AddedDateTimeDateTimePicker.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            AddedDateTimeDateTimePicker.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             AddedDateTimeDateTimePicker_Label = New Label With {.Caption = "Log Date: *"}
             AddedDateTimeDateTimePicker_Label.ControlPermissions.SecurityGroup = "Clients"
 
             CompletedByUIDComboBox = New ComboBox With {.Name = "CompletedByUIDComboBox", .Height = 23}
             CompletedByUIDComboBox.ControlPermissions.SecurityGroup = "Clients"
-            CompletedByUIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            CompletedByUIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             CompletedByUIDComboBox_Label = New Label With {.Caption = "Completed By:"}
             CompletedByUIDComboBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
             CompletedDateTimeDateTimePicker = New DateTimePicker With {.Name = "CompletedDateTimeDateTimePicker", .MinValue = CDate("01/01/2000 00:00"), .MaxValue = CDate("01/01/2050 00:00"), .FormatString = "dd/MM/yyyy HH:mm", .Height = 23}
             CompletedDateTimeDateTimePicker.ControlPermissions.SecurityGroup = "Clients"
-            CompletedDateTimeDateTimePicker.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            CompletedDateTimeDateTimePicker.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             CompletedDateTimeDateTimePicker_Label = New Label With {.Caption = "Completed Date:"}
             CompletedDateTimeDateTimePicker_Label.ControlPermissions.SecurityGroup = "Clients"
 
@@ -116,7 +116,7 @@ Namespace ContactLog_Client.Editor
             ' so any taller size has to come from layout elsewhere.
             NotesTextBox = New NonMaskedTextBox With {.Name = "NotesTextBox", .IsRequired = True, .IsMultiLine = True, .Height = 23}
             NotesTextBox.ControlPermissions.SecurityGroup = "Clients"
-            NotesTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            NotesTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             NotesTextBox_Label = New Label With {.Caption = "Notes: *"}
             NotesTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
@@ -124,21 +124,20 @@ Namespace ContactLog_Client.Editor
             ' here.
             SubjectTextBox = New NonMaskedTextBox With {.Name = "SubjectTextBox", .IsRequired = True, .MaxLength = 50, .Height = 23}
             SubjectTextBox.ControlPermissions.SecurityGroup = "Clients"
-            SubjectTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            SubjectTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             SubjectTextBox_Label = New Label With {.Caption = "Subject: *"}
             SubjectTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
             ClientNameTextBox = New NonMaskedTextBox With {.Name = "ClientNameTextBox", .Height = 23}
             ClientNameTextBox.ControlPermissions.SecurityGroup = "Clients"
-            ' Unlike the other inputs, which use ReadOnly, the client name uses Hidden as its
-            ' design permission type.
-            ClientNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
+            ' Unlike the other inputs, which use Editable, the client name is shown read only.
+            ClientNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
             ClientNameTextBox_Label = New Label With {.Caption = "Client:"}
             ClientNameTextBox_Label.ControlPermissions.SecurityGroup = "Clients"
 
             ContactIDComboBox = New ComboBox With {.Name = "ContactIDComboBox", .Height = 23}
             ContactIDComboBox.ControlPermissions.SecurityGroup = "Clients"
-            ContactIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            ContactIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             ContactIDComboBox_Label = New Label With {.Caption = "Contact:"}
             ContactIDComboBox_Label.ControlPermissions.SecurityGroup = "Clients"
         End Sub

@@ -1332,7 +1332,7 @@ Namespace Job.Details
             .AdditionalNotesTextBox.ControlPermissions.ModalPermissionType = activePermission
           ElseIf userInteractionType = WinForms.Constants.UserInteractionType.ValueChanged Then
             .JobItemGrid.ControlPermissions.ModalPermissionType = activePermission
-          ElseIf userInteractionType = WinForms.Constants.UserInteractionType.CancelClick Then
+          ElseIf userInteractionType = WinForms.Constants.UserInteractionType.CancelClick OrElse Not isModal Then
             .JobItemGrid.ControlPermissions.ModalPermissionType = activePermission
             .AdditionalNotesTextBox.ControlPermissions.ModalPermissionType = activePermission
           End If

@@ -236,7 +236,7 @@ Public Class Fields
         AddedByUserDisplayNameTextBox.ControlPermissions.SecurityGroup = "Jobs"
         ' View is set on AddedBy, AddedDateTime, CompletionDate, FileLocation, JobNo,
         ' JobStatusName, QuoteNoText, QuotePrice and TotalOptionPriceExcVAT. Every other field
-        ' here is given Read.
+        ' here is given Edit.
         AddedByUserDisplayNameTextBox.ControlPermissions.DesignPermissionType = PermissionType.View
 
         AddedByUserDisplayNameTextBox_Label = New Controls.Labels.Label With {.Caption = "Added By:"}
@@ -255,14 +255,14 @@ Public Class Fields
 
         BuildTypeIDComboBox = New ComboBoxes.ComboBox With {.Name = "BuildTypeIDComboBox", .Height = 23}
         BuildTypeIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        BuildTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        BuildTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
 
         BuildTypeIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Build Type:"}
         BuildTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         CabTypeIDComboBox = New ComboBoxes.ComboBox With {.Name = "CabTypeIDComboBox", .Height = 23}
         CabTypeIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        CabTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        CabTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
 
         CabTypeIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Cab Type:"}
         CabTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
@@ -271,14 +271,14 @@ Public Class Fields
         ' ChassisColour.
         ChassisColourTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ChassisColourTextBox", .MaxLength = 25, .Height = 23}
         ChassisColourTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        ChassisColourTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        ChassisColourTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         ChassisColourTextBox_Label = New Controls.Labels.Label With {.Caption = "Cab Colour:"}
         ChassisColourTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         ' Input stops at 50 characters, the same limit as PORefTextBox.
         ChassisNoTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "ChassisNoTextBox", .MaxLength = 50, .Height = 23}
         ChassisNoTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        ChassisNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        ChassisNoTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         ChassisNoTextBox_Label = New Controls.Labels.Label With {.Caption = "Chassis No:"}
         ChassisNoTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -286,7 +286,7 @@ Public Class Fields
         ' changing either; JobByUIDComboBox below follows the same pairing.
         ClientIDComboBox = New ComboBoxes.ComboBox With {.Name = "ClientIDComboBox", .IsRequired = True, .Height = 23}
         ClientIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        ClientIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        ClientIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         ClientIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Client: *"}
         ClientIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -298,7 +298,7 @@ Public Class Fields
 
         EndClientIDComboBox = New ComboBoxes.ComboBox With {.Name = "EndClientIDComboBox", .Height = 23}
         EndClientIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        EndClientIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        EndClientIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         EndClientIDComboBox_Label = New Controls.Labels.Label With {.Caption = "End User:"}
         EndClientIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -314,13 +314,13 @@ Public Class Fields
         ' the value switches to exponent form, so 1234 shows as 1.23E+03.
         GVWTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GVWTextBox", .MinValue = 0, .MaxValue = 100000000000D, .FormatString = "g3", .Height = 23}
         GVWTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        GVWTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        GVWTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         GVWTextBox_Label = New Controls.Labels.Label With {.Caption = "GVW (tonnes):"}
         GVWTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         HeightDimensionTypeIDComboBox = New ComboBoxes.ComboBox With {.Name = "HeightDimensionTypeIDComboBox", .Height = 23}
         HeightDimensionTypeIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        HeightDimensionTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        HeightDimensionTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         HeightDimensionTypeIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Type:"}
         HeightDimensionTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -328,25 +328,25 @@ Public Class Fields
         ' The check box and its label both use "Job Next", so they are shown or hidden together.
         ' Every other main field pairs with "Jobs" instead.
         IsNextJobBatchCheckBox.ControlPermissions.SecurityGroup = "Job Next"
-        IsNextJobBatchCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        IsNextJobBatchCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         IsNextJobBatchCheckBox_Label = New Controls.Labels.Label With {.Caption = "Next Job Batch:"}
         IsNextJobBatchCheckBox_Label.ControlPermissions.SecurityGroup = "Job Next"
 
         IsReadyToPurchaseCheckBox = New Controls.CheckBoxes.CheckBox With {.Name = "IsReadyToPurchaseCheckBox", .Height = 23}
         IsReadyToPurchaseCheckBox.ControlPermissions.SecurityGroup = "Jobs"
-        IsReadyToPurchaseCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        IsReadyToPurchaseCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         IsReadyToPurchaseCheckBox_Label = New Controls.Labels.Label With {.Caption = "Ready To Purchase:"}
         IsReadyToPurchaseCheckBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         IsVehicleOnSiteCheckBox = New Controls.CheckBoxes.CheckBox With {.Name = "IsVehicleOnSiteCheckBox", .Height = 23}
         IsVehicleOnSiteCheckBox.ControlPermissions.SecurityGroup = "Jobs"
-        IsVehicleOnSiteCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        IsVehicleOnSiteCheckBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         IsVehicleOnSiteCheckBox_Label = New Controls.Labels.Label With {.Caption = "Vehicle On Site?:"}
         IsVehicleOnSiteCheckBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         JobByUIDComboBox = New ComboBoxes.ComboBox With {.Name = "JobByUIDComboBox", .IsRequired = True, .Height = 23}
         JobByUIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        JobByUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        JobByUIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         JobByUIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Job By: *"}
         JobByUIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -362,7 +362,7 @@ Public Class Fields
         ' 1000000000000 matches the one on the PriceExcVAT column of the job option grid.
         JobPriceTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "JobPriceTextBox", .MinValue = 0, .MaxValue = 1000000000000D, .FormatString = "c2", .Height = 23}
         JobPriceTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        JobPriceTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        JobPriceTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         JobPriceTextBox_Label = New Controls.Labels.Label With {.Caption = "Current Price:"}
         JobPriceTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -374,13 +374,13 @@ Public Class Fields
 
         LengthDimensionTypeIDComboBox = New ComboBoxes.ComboBox With {.Name = "LengthDimensionTypeIDComboBox", .Height = 23}
         LengthDimensionTypeIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        LengthDimensionTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        LengthDimensionTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         LengthDimensionTypeIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Type:"}
         LengthDimensionTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         ManufacturerIDComboBox = New ComboBoxes.ComboBox With {.Name = "ManufacturerIDComboBox", .Height = 23}
         ManufacturerIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        ManufacturerIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        ManufacturerIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         ManufacturerIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Manufacturer:"}
         ManufacturerIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -388,19 +388,19 @@ Public Class Fields
         ' fits the Integer type. The same ceiling is used for the production year.
         NoOfAxlesTextBox = New TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "NoOfAxlesTextBox", .MinValue = 0, .MaxValue = 2000000000, .FormatString = "n0", .Height = 23}
         NoOfAxlesTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        NoOfAxlesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        NoOfAxlesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         NoOfAxlesTextBox_Label = New Controls.Labels.Label With {.Caption = "No Of Axles:"}
         NoOfAxlesTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         NotesTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "NotesTextBox", .IsMultiLine = True, .Height = 23}
         NotesTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        NotesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        NotesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         NotesTextBox_Label = New Controls.Labels.Label With {.Caption = "Notes:"}
         NotesTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         PORefTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "PORefTextBox", .MaxLength = 50, .Height = 23}
         PORefTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        PORefTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        PORefTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         PORefTextBox_Label = New Controls.Labels.Label With {.Caption = "PO Ref:"}
         PORefTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -408,7 +408,7 @@ Public Class Fields
         ' "2,015" in cultures that group thousands.
         ProductionYearTextBox = New TextBoxes.MaskedNumericTextBox(Of Integer) With {.Name = "ProductionYearTextBox", .MinValue = 0, .MaxValue = 2000000000, .FormatString = "d0", .Height = 23}
         ProductionYearTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        ProductionYearTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        ProductionYearTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         ProductionYearTextBox_Label = New Controls.Labels.Label With {.Caption = "Production Year:"}
         ProductionYearTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -429,7 +429,7 @@ Public Class Fields
         ' read differently or rejected under a month-first culture.
         StartDateDatePicker = New Controls.DateTimePickers.DatePicker With {.Name = "StartDateDatePicker", .MinValue = CDate("01/01/2000"), .MaxValue = CDate("01/01/2050"), .FormatString = "dd/MM/yyyy", .Height = 23}
         StartDateDatePicker.ControlPermissions.SecurityGroup = "Jobs"
-        StartDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Read
+        StartDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Edit
         StartDateDatePicker_Label = New Controls.Labels.Label With {.Caption = "Start Date:"}
         StartDateDatePicker_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -437,7 +437,7 @@ Public Class Fields
         ' date picker. Keep the two in step if either range changes.
         TargetCompletionDateDatePicker = New Controls.DateTimePickers.DatePicker With {.Name = "TargetCompletionDateDatePicker", .MinValue = CDate("01/01/2000"), .MaxValue = CDate("01/01/2050"), .FormatString = "dd/MM/yyyy", .Height = 23}
         TargetCompletionDateDatePicker.ControlPermissions.SecurityGroup = "Jobs"
-        TargetCompletionDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Read
+        TargetCompletionDateDatePicker.ControlPermissions.DesignPermissionType = PermissionType.Edit
         TargetCompletionDateDatePicker_Label = New Controls.Labels.Label With {.Caption = "Completion Date Target:"}
         TargetCompletionDateDatePicker_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -454,43 +454,43 @@ Public Class Fields
         ' width below use the same format.
         VehicleHeightTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "VehicleHeightTextBox", .MinValue = 0, .MaxValue = 100000000000D, .FormatString = "n0", .Height = 23}
         VehicleHeightTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        VehicleHeightTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        VehicleHeightTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         VehicleHeightTextBox_Label = New Controls.Labels.Label With {.Caption = "Height (mm):"}
         VehicleHeightTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         VehicleLengthTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "VehicleLengthTextBox", .MinValue = 0, .MaxValue = 100000000000D, .FormatString = "n0", .Height = 23}
         VehicleLengthTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        VehicleLengthTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        VehicleLengthTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         VehicleLengthTextBox_Label = New Controls.Labels.Label With {.Caption = "Length (mm):"}
         VehicleLengthTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         VehicleWidthTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "VehicleWidthTextBox", .MinValue = 0, .MaxValue = 100000000000D, .FormatString = "n0", .Height = 23}
         VehicleWidthTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        VehicleWidthTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        VehicleWidthTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         VehicleWidthTextBox_Label = New Controls.Labels.Label With {.Caption = "Width (mm):"}
         VehicleWidthTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         WidthDimensionTypeIDComboBox = New ComboBoxes.ComboBox With {.Name = "WidthDimensionTypeIDComboBox", .Height = 23}
         WidthDimensionTypeIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        WidthDimensionTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        WidthDimensionTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         WidthDimensionTypeIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Type:"}
         WidthDimensionTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         ClientContactIDComboBox = New ComboBoxes.ComboBox With {.Name = "ClientContactIDComboBox", .Height = 23}
         ClientContactIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        ClientContactIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        ClientContactIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         ClientContactIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Contact:"}
         ClientContactIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         VehicleModelIDComboBox = New ComboBoxes.ComboBox With {.Name = "VehicleModelIDComboBox", .Height = 23}
         VehicleModelIDComboBox.ControlPermissions.SecurityGroup = "Jobs"
-        VehicleModelIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        VehicleModelIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         VehicleModelIDComboBox_Label = New Controls.Labels.Label With {.Caption = "Model:"}
         VehicleModelIDComboBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
         AdditionalNotesTextBox = New TextBoxes.NonMaskedTextBox With {.Name = "AdditionalNotesTextBox", .IsMultiLine = True, .Height = 23}
         AdditionalNotesTextBox.ControlPermissions.SecurityGroup = "Jobs"
-        AdditionalNotesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Read
+        AdditionalNotesTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         AdditionalNotesTextBox_Label = New Controls.Labels.Label With {.Caption = "Miscellaneous:"}
         AdditionalNotesTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
@@ -510,18 +510,18 @@ Public Class Fields
         JobItemGrid_Columns.JobItemID = New GridColumn(JobItem.Fields.JOBITEMID, ColumnType.Numeric, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The combo column takes its values from ItemType's ID field and its displayed text from
         ' ItemType's name field.
-        JobItemGrid_Columns.ItemTypeID = New GridColumn(JobItem.Fields.ITEMTYPEID, ColumnType.ComboBox, "Item Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Read, False, False, False, True, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, ZALRONOR.Common.DAL.Silos.ItemType.Fields.ITEMTYPEID, ZALRONOR.Common.DAL.Silos.ItemType.Fields.ITEMTYPENAME, Nothing, Nothing, Nothing, Nothing)
-        JobItemGrid_Columns.Notes = New GridColumn(JobItem.Fields.NOTES, ColumnType.Text, "Notes", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 250, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        JobItemGrid_Columns.ItemTypeID = New GridColumn(JobItem.Fields.ITEMTYPEID, ColumnType.ComboBox, "Item Type", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, ZALRONOR.Common.DAL.Silos.ItemType.Fields.ITEMTYPEID, ZALRONOR.Common.DAL.Silos.ItemType.Fields.ITEMTYPENAME, Nothing, Nothing, Nothing, Nothing)
+        JobItemGrid_Columns.Notes = New GridColumn(JobItem.Fields.NOTES, ColumnType.Text, "Notes", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Edit, False, False, False, False, 250, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The delete column is a fixed-width button column headed "X" and pinned to the right, so
         ' it stays visible while the grid scrolls sideways. Its name is a plain string rather than
         ' a JobItem field. It differs from JOBOPTIONGRID_DELETEBUTTON, so each grid's button
         ' column keeps its own name.
-        JobItemGrid_Columns.DeleteButton = New GridColumn("JOBITEMGRID_DELETEBUTTON", ColumnType.Button, "X", 21, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Read, False, True, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        JobItemGrid_Columns.DeleteButton = New GridColumn("JOBITEMGRID_DELETEBUTTON", ColumnType.Button, "X", 21, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Edit, False, True, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The grid is given GetType(JobItemGrid_Columns), not the column objects. Any Shared
         ' column it reads while being built must already be set, so this line has to stay after
         ' every assignment above. The JOBITEMID field passed here is also defined above as a
         ' hidden column.
-        JobItemGrid = New Grid("JobItemGrid", GetType(JobItemGrid_Columns), JobItem.Fields.JOBITEMID, PermissionType.Read, False, False, False, False, False, False, "Jobs", True, Nothing, Nothing, Nothing, False, False)
+        JobItemGrid = New Grid("JobItemGrid", GetType(JobItemGrid_Columns), JobItem.Fields.JOBITEMID, PermissionType.Edit, False, False, False, False, False, False, "Jobs", True, Nothing, Nothing, Nothing, False, False)
 
         ' This follows the same pattern as the job item grid. The Shared column properties here
         ' must be filled before JobOptionGrid is created below.
@@ -534,17 +534,17 @@ Public Class Fields
         JobOptionGrid_Columns.JobID = New GridColumn(JobOption.Fields.JOBID, ColumnType.Numeric, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         JobOptionGrid_Columns.JobOptionID = New GridColumn(JobOption.Fields.JOBOPTIONID, ColumnType.Numeric, Nothing, Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Hidden, False, False, False, False, Nothing, Nothing, Nothing, Nothing, ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' Option No is View with a fixed width of 60 and is right-aligned. Description and price
-        ' beside it are Read.
+        ' beside it are Edit.
         JobOptionGrid_Columns.OptionNo = New GridColumn(JobOption.Fields.OPTIONNO, ColumnType.Numeric, "Option No", 60, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.View, False, False, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "n0", "n0", Nothing)
-        JobOptionGrid_Columns.Notes = New GridColumn(JobOption.Fields.NOTES, ColumnType.Text, "Description", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Read, False, False, False, False, 200, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        JobOptionGrid_Columns.Notes = New GridColumn(JobOption.Fields.NOTES, ColumnType.Text, "Description", Nothing, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Edit, False, False, False, False, 200, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' The Sum summary totals this column in c2 format. For example, options priced 1500 and
         ' 250.50 show a total of 1,750.50. The vbCrLf splits the header over two lines. The 0 to
         ' 1000000000000 range matches JobPriceTextBox.
-        JobOptionGrid_Columns.PriceExcVAT = New GridColumn(JobOption.Fields.PRICEEXCVAT, ColumnType.Numeric, "Price" & vbCrLf & "Exc VAT", 90, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Read, False, False, False, True, Nothing, 0, 1000000000000L, "Jobs", ColumnSummaryType.Sum, "c2", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
-        JobOptionGrid_Columns.DeleteButton = New GridColumn("JOBOPTIONGRID_DELETEBUTTON", ColumnType.Button, "X", 21, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Read, False, True, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
+        JobOptionGrid_Columns.PriceExcVAT = New GridColumn(JobOption.Fields.PRICEEXCVAT, ColumnType.Numeric, "Price" & vbCrLf & "Exc VAT", 90, Telerik.WinControls.UI.PinnedColumnPosition.None, PermissionType.Edit, False, False, False, True, Nothing, 0, 1000000000000L, "Jobs", ColumnSummaryType.Sum, "c2", False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
+        JobOptionGrid_Columns.DeleteButton = New GridColumn("JOBOPTIONGRID_DELETEBUTTON", ColumnType.Button, "X", 21, Telerik.WinControls.UI.PinnedColumnPosition.Right, PermissionType.Edit, False, True, False, False, Nothing, Nothing, Nothing, "Jobs", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' Must stay after every JobOptionGrid_Columns assignment above. The JOBOPTIONID field
         ' passed here is also defined above as a hidden column.
-        JobOptionGrid = New Grid("JobOptionGrid", GetType(JobOptionGrid_Columns), JobOption.Fields.JOBOPTIONID, PermissionType.Read, False, False, False, False, False, False, "Jobs", True, Nothing, Nothing, Nothing, False, False)
+        JobOptionGrid = New Grid("JobOptionGrid", GetType(JobOptionGrid_Columns), JobOption.Fields.JOBOPTIONID, PermissionType.Edit, False, False, False, False, False, False, "Jobs", True, Nothing, Nothing, Nothing, False, False)
 
         ' The second argument equals MainTab's Name, "Main". Renaming the tab's Name without
         ' changing this string, or the reverse, breaks the match. All four tabs must already exist

@@ -1057,13 +1057,13 @@ Namespace Quote.Details
 
                     ' The grid and the notes box lock each other. A grid edit gives the notes box
                     ' the tab type, which is ReadOnly while modal. A notes edit does the same to
-                    ' the grid. All sets both, so only one of the two can be edited before saving
+                    ' the grid. All, and a clean screen, set both, so only one of the two can be edited before saving
                     ' or cancelling.
                     If userInteractionType = UserInteractionType.Grid Then
                         .AdditionalNotesTextBox.ControlPermissions.ModalPermissionType = thisScreenTabHotButtonPermissionType
                     ElseIf userInteractionType = UserInteractionType.SingleControl Then
                         .QuoteItemGrid.ControlPermissions.ModalPermissionType = thisScreenTabHotButtonPermissionType
-                    ElseIf userInteractionType = UserInteractionType.All Then
+                    ElseIf userInteractionType = UserInteractionType.All OrElse Not isModal Then
                         .QuoteItemGrid.ControlPermissions.ModalPermissionType = thisScreenTabHotButtonPermissionType
                         .AdditionalNotesTextBox.ControlPermissions.ModalPermissionType = thisScreenTabHotButtonPermissionType
                     End If

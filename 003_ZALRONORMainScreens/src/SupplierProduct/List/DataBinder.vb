@@ -50,8 +50,10 @@ Namespace SupplierProduct.List
 
 				.Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
 
+				' CacheItem.Data gives a new copy on each read, so the grid's table is taken once.
+				Dim data As DataTable = Grid_DATA.CacheItem.Data
 				' Add 'hidden' cols to grid datatable
-				With Grid_DATA.CacheItem.Data
+				With data
 					' Standard hidden cols: 
 					.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName, GetType(Boolean)) With {.DefaultValue = True})
 					.Columns.Add(New DataColumn(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName, GetType(Boolean)) With {.DefaultValue = False})
@@ -69,7 +71,7 @@ Namespace SupplierProduct.List
 						Dim guid = row.Field(Of Integer?)(Fields.Grid_Columns.SupplierProductID.ColumnName)
 						Select Case True
 							Case guid.HasValue
-								Dim newRows = From gridRow As DataRow In Grid_DATA.CacheItem.Data.Rows
+								Dim newRows = From gridRow As DataRow In data.Rows
 											  Where gridRow.Field(Of Integer?)(Fields.Grid_Columns.SupplierProductID.ColumnName) = guid
 											  Select gridRow
 								If newRows.Any Then
@@ -77,7 +79,7 @@ Namespace SupplierProduct.List
 									' values, so the user sees their rejected edits with the error
 									' text. This relies on the hidden columns above being added
 									' first, so both rows have the same number of columns.
-									Grid_DATA.CacheItem.Data.Rows(Grid_DATA.CacheItem.Data.Rows.IndexOf(newRows(0))).ItemArray = row.ItemArray
+									data.Rows(data.Rows.IndexOf(newRows(0))).ItemArray = row.ItemArray
 								Else
 									' Errors for rows that are gone after the reload are collected
 									' for the message below instead of being lost.
@@ -85,10 +87,10 @@ Namespace SupplierProduct.List
 								End If
 
 							Case Else
-								Dim newRow As DataRow = Grid_DATA.CacheItem.Data.NewRow
+								Dim newRow As DataRow = data.NewRow
 								newRow.ItemArray = row.ItemArray
 								' Unsaved rows that failed are placed at the top of the grid.
-								Grid_DATA.CacheItem.Data.Rows.InsertAt(newRow, 0)
+								data.Rows.InsertAt(newRow, 0)
 						End Select
 					Next
 					If key.Count > 0 Then MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbNewLine & vbNewLine, vbNewLine & vbNewLine, String.Join(vbNewLine, key.ToArray)))
@@ -114,7 +116,7 @@ Namespace SupplierProduct.List
 				' failure.
 				.Grid.ErrorData = Nothing
 
-				.Grid.RefreshGrid(Grid_DATA.CacheItem.Data, Nothing)
+				.Grid.RefreshGrid(data, Nothing)
 				.Grid.ControlPermissions.ApplyPermissionType()
 
 			End With

@@ -234,7 +234,7 @@ Namespace Global.ZALRONOR.Main
             _credentials = credentials
             WFSV.CurrentUser = New User With {
                 .UserID = dbUserID,
-                .UserName = credentials.UserName,
+                .UserName = userRow.Field(Of String)(Common.DAL.Silos.DBUser_ByUserName.Fields.USERNAME),
                 .DisplayName = userRow.Field(Of String)(Common.DAL.Silos.DBUser_ByUserName.Fields.DISPLAYNAME),
                 .UserRole = userRow.Field(Of String)(Common.DAL.Silos.DBUser_ByUserName.Fields.USERROLENAME),
                 .IsTemporaryPassword = If(userRow.Field(Of Boolean?)(Common.DAL.Silos.DBUser_ByUserName.Fields.ISTEMPORARYPASSWORD), False),
