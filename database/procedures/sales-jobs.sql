@@ -1117,11 +1117,22 @@ BEGIN
   ELSE
     UPDATE JobOption jo SET jo.Notes = Notes, jo.PriceExcVAT = PriceExcVAT WHERE jo.JobOptionID = JobOptionID;
   END IF;
+  CALL usp_SetJobOptionTotal(JobID);
 END$$
 
 CREATE PROCEDURE usp_DeleteJobOption(IN JobOptionID INT)
 BEGIN
+  DECLARE v_JobID INT;
+  SELECT jo.JobID INTO v_JobID FROM JobOption jo WHERE jo.JobOptionID = JobOptionID;
   DELETE FROM JobOption WHERE JobOption.JobOptionID = JobOptionID;
+  CALL usp_SetJobOptionTotal(v_JobID);
+END$$
+
+-- The options tab saves without the job, so each option change keeps the job's option total in step.
+CREATE PROCEDURE usp_SetJobOptionTotal(IN JobID INT)
+BEGIN
+  UPDATE Job j SET j.TotalOptionPriceExcVAT = (SELECT COALESCE(SUM(o.PriceExcVAT), 0) FROM JobOption o WHERE o.JobID = j.JobID)
+  WHERE j.JobID = JobID;
 END$$
 
 DELIMITER ;

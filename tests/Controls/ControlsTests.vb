@@ -20,6 +20,14 @@ Namespace Controls
             Public Shared Property DeleteButton As GridColumn
         End Structure
 
+        Private Structure Tree_Columns
+            Public Shared Property ID As GridColumn
+            Public Structure Child
+                Public Shared Property PARENTID As GridColumn
+                Public Shared Property LINE As GridColumn
+            End Structure
+        End Structure
+
         Private Structure Combo_Columns
             Public Shared Property TypeID As GridColumn
             Public Shared Property IsActive As GridColumn
@@ -182,6 +190,52 @@ Namespace Controls
             Assert.Equal(DataRowState.Added, grid.Data.Rows(2).RowState)
             Assert.True(grid.Data.Rows(2).Field(Of Boolean)("COLUMN_HASCHANGED"))
             Assert.Equal(4, view.Rows.Count)
+            form.Dispose()
+        End Sub
+
+        <Fact>
+        Public Sub ValueSetOnTheEmptyLineWaitsForTheUsersEdit()
+            Dim form As Form = Nothing
+            Dim grid As Grid = NewGrid(PermissionType.FullAccess, form)
+            grid.IsInsertable = True
+            Dim view As DataGridView = grid.Controls.OfType(Of DataGridView).Single()
+            view.CurrentCell = view.Rows(2).Cells("NAME")
+
+            grid.CurrentRow.Value(Grid_Columns.ID) = 9
+            Assert.Equal(2, grid.Data.Rows.Count)
+            Assert.False(grid.IsDirty)
+            view.Rows(2).Cells("NAME").Value = "Dr"
+
+            Assert.Equal(9, grid.Data.Rows(2)("ID"))
+            form.Dispose()
+        End Sub
+
+        <Fact>
+        Public Sub ChildRowsOfTheCurrentRowShowUnderTheGrid()
+            Tree_Columns.ID = New GridColumn("ID", ColumnType.Text, "Id")
+            Tree_Columns.Child.PARENTID = New GridColumn("PARENTID", ColumnType.Text)
+            Tree_Columns.Child.LINE = New GridColumn("LINE", ColumnType.Text, "Line")
+            Dim grid As New Grid("Grid", GetType(Tree_Columns), "ID", initialFilter:="LINE", initialSort:="ID", widget:="PARENTID")
+            Dim form As New Form
+            form.Controls.Add(grid)
+            form.CreateControl()
+            Dim data As New DataTable
+            data.Columns.Add("ID")
+            data.Rows.Add("1")
+            data.Rows.Add("2")
+            Dim lines As New DataTable
+            lines.Columns.Add("PARENTID")
+            lines.Columns.Add("LINE")
+            lines.Rows.Add("1", "a")
+            lines.Rows.Add("2", "b")
+            lines.Rows.Add("2", "c")
+            grid.RefreshGrid(data, lines)
+            Dim view As DataGridView = grid.Controls.OfType(Of DataGridView).First(Function(v) v.Columns.Contains("ID"))
+            Dim childView As DataGridView = grid.Controls.OfType(Of DataGridView).Single(Function(v) v.Columns.Contains("LINE"))
+
+            view.CurrentCell = view.Rows(1).Cells("ID")
+
+            Assert.Equal({"b", "c"}, childView.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells("LINE").Value)).ToArray())
             form.Dispose()
         End Sub
 

@@ -57,6 +57,8 @@ Namespace Database
             Assert.Equal(300D, CDec(row("GOODSEXCVAT")))
             Assert.Equal(325D, CDec(row("TOTALEXCVAT")))
             Assert.Equal(30D, CDec(New Silos.PurchaseOrderLine.API(_db.Credentials).Get(lineID).Data.Rows(0)("ITEMQTY")))
+            ' The line carries its share of the delivery.
+            Assert.Equal(325D, CDec(New Silos.PurchaseOrderLine_GridList.API(_db.Credentials).Get(orderID).Data.Rows(0)("TOTALLINEPRICE")))
 
             Saved(New Silos.PurchaseOrderCreditLine.API(_db.Credentials).Save(10D, 2D, Nothing, 6, Nothing, Nothing, Nothing, Nothing, orderID, lineID))
             Assert.Equal(305D, CDec(Order(orderID)("TOTALEXCVAT")))
@@ -79,6 +81,22 @@ Namespace Database
             Assert.Equal(1, CInt(Order(orderID)("ORDERSTATUSID")))
             Assert.True(New Silos.PurchaseOrder_Cancel.API(_db.Credentials).Execute(orderID).Success)
             Assert.True(CBool(Order(orderID)("ISCANCELLED")))
+        End Sub
+
+        <Fact>
+        Public Sub APendingOrderIsSentAsAQuoteAndItsConfirmationIsSentAfresh()
+            Dim lineID As Integer
+            Dim orderID = NewOrder(lineID)
+            Assert.True(New Silos.PurchaseOrder_Pending.API(_db.Credentials).Execute(orderID).Success)
+
+            Assert.True(New Silos.PurchaseOrder_Sent.API(_db.Credentials).Execute(orderID).Success)
+            Dim row = Order(orderID)
+            Assert.Equal(11, CInt(row("ORDERSTATUSID")))
+            Assert.True(CBool(row("ISDRAFT")))
+            Assert.False(IsDBNull(row("SENTDATETIME")))
+
+            Assert.True(New Silos.PurchaseOrder_Confirm.API(_db.Credentials).Execute(orderID).Success)
+            Assert.True(IsDBNull(Order(orderID)("SENTDATETIME")))
         End Sub
 
         <Fact>

@@ -86,5 +86,24 @@ Namespace Reporting
             End Using
         End Sub
 
+        <Fact>
+        Public Sub EmailAttachment_RendersReportAsPdfFile()
+            Dim attachment As New ZALRONOR.Common.Helpers.EmailReportAttachment(New PDF.SampleReport(), ZALRONOR.Common.Helpers.EmailReportAttachment.FileTypeOption.PDF)
+            Assert.Equal("Sample.pdf", attachment.FileName)
+            Assert.Equal("%PDF", Text.Encoding.ASCII.GetString(attachment.ByteData, 0, 4))
+        End Sub
+
+        <Fact>
+        Public Sub PrintHelper_PrintsReportPages()
+            Dim path = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".ps")
+            Dim settings As New Printing.PrinterSettings With {.PrintToFile = True, .PrintFileName = path}
+            Try
+                RalnoRo.WinForms.PrintHelper.PrintReportList(New List(Of IReport) From {New Excel.SampleReport()}, settings)
+                Assert.True(New FileInfo(path).Length > 0)
+            Finally
+                File.Delete(path)
+            End Try
+        End Sub
+
     End Class
 End Namespace

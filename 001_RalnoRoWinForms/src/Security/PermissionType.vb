@@ -27,7 +27,7 @@ Namespace Security
         Clickable = FullAccess
         Configure = FullAccess
         Data = FullAccess
-        DataEntry = FullAccess
+        DataView = FullAccess
         DataOK = FullAccess
         DefaultState = FullAccess
         DependencyIsVisible = FullAccess
@@ -107,7 +107,7 @@ Namespace Security
         None = 5
         ' Other names for read-only.
         Caption = [ReadOnly]
-        DataView = [ReadOnly]
+        DataEntry = [ReadOnly]
         Detail = [ReadOnly]
         DisableUpdate = [ReadOnly]
         Display = [ReadOnly]

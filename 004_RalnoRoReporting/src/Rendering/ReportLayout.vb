@@ -273,9 +273,9 @@ Namespace Rendering
             If columns.Count = 0 Then Return
             Dim widths = ColumnWidths(columns)
             Dim gridWidth = widths.Sum()
-            ' Text of a grid scaled down to the page shrinks with it, to three quarters at most.
+            ' Text of a grid scaled down to the page shrinks with it, to three fifths at most.
             Dim requested = columns.Sum(Function(c) If(c.Width.HasValue AndAlso c.Width.Value > 0, CDbl(c.Width.Value), 40.0))
-            Dim size = grid.FontSize * Math.Max(0.75, Math.Min(1.0, gridWidth / requested))
+            Dim size = grid.FontSize * Math.Max(0.6, Math.Min(1.0, gridWidth / requested))
             Dim lineColor = If(grid.BorderType = AbstractBorderType.ThinDarkBlue, Color.DarkBlue, If(grid.BorderType = AbstractBorderType.Black, Color.Black, Color.Gray))
             Dim boxes = False, rowLines = True, outer = False, headerLine = True
             Select Case grid.BorderType

@@ -37,6 +37,12 @@ Namespace Controls.Grids
         Private ReadOnly _rowMap As New Dictionary(Of DataRow, DataGridViewRow)
         Private _newRow As DataGridViewRow = Nothing
         Private _pendingNewRow As DataRow = Nothing
+        ' Child rows (a hierarchy grid): the lines of the current row, shown under the grid.
+        Private WithEvents _childView As DataGridView
+        Private ReadOnly _childColumns As New List(Of GridColumn)
+        Private _childData As DataTable
+        Private ReadOnly _parentRelationField As String
+        Private ReadOnly _childRelationField As String
 
         Public Event ButtonClick(sender As Object, buttonName As String, row As GridRow)
         Public Event GridChanged(sender As Object, row As GridRow)
@@ -72,6 +78,10 @@ Namespace Controls.Grids
             Me.Name = configName
             Me.KeyField = primaryKeyField
             _accessor = accessor
+            ' A hierarchy grid names, after the group, the child key and the fields pairing a row
+            ' with its child rows (parent's field, child's field).
+            _parentRelationField = TryCast(initialSort, String)
+            _childRelationField = TryCast(widget, String)
             Me.IsStretchy = True
             Me.Dock = DockStyle.Fill
 
@@ -147,9 +157,12 @@ Namespace Controls.Grids
             End Get
         End Property
 
+        ''' <summary>
+        ''' At least one row of the last save went through (the screens run their post-save work on it).
+        ''' </summary>
         Public ReadOnly Property IsPartialSuccess As Boolean
             Get
-                Return ErrorCount > 0 AndAlso SuccessCount > 0
+                Return SuccessCount > 0
             End Get
         End Property
 
@@ -192,11 +205,7 @@ Namespace Controls.Grids
                 _view.Columns.Clear()
                 _columns.Clear()
 
-                ' A Grid_Columns type holds its columns as Shared properties or as Public Shared fields.
-                Dim members As IEnumerable(Of Object) = _accessor.GetProperties(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).
-                    Where(Function(p) p.PropertyType Is GetType(GridColumn)).Select(Function(p) p.GetValue(Nothing)).
-                    Concat(_accessor.GetFields(BindingFlags.Public Or BindingFlags.Static).Where(Function(f) f.FieldType Is GetType(GridColumn)).Select(Function(f) f.GetValue(Nothing)))
-                For Each member As Object In members
+                For Each member As Object In ColumnsOf(_accessor)
                     Dim column As GridColumn = CType(member, GridColumn)
                     If column Is Nothing Then Continue For
                     column.Grid = Me
@@ -221,6 +230,15 @@ Namespace Controls.Grids
 
             ApplyPermissionType()
         End Sub
+
+        ''' <summary>
+        ''' A Grid_Columns type holds its columns as Shared properties or as Public Shared fields.
+        ''' </summary>
+        Private Shared Function ColumnsOf(accessor As Type) As IEnumerable(Of Object)
+            Return accessor.GetProperties(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static).
+                Where(Function(p) p.PropertyType Is GetType(GridColumn)).Select(Function(p) p.GetValue(Nothing)).
+                Concat(accessor.GetFields(BindingFlags.Public Or BindingFlags.Static).Where(Function(f) f.FieldType Is GetType(GridColumn)).Select(Function(f) f.GetValue(Nothing)))
+        End Function
 
         Private Function CreateViewColumn(column As GridColumn, Optional isText As Boolean = False) As DataGridViewColumn
             Dim viewColumn As DataGridViewColumn
@@ -292,6 +310,8 @@ Namespace Controls.Grids
             Finally
                 _isLoading = False
             End Try
+            _childData = childData
+            ShowChildRows()
             UpdateSummary()
             ApplyPermissionType()
         End Sub
@@ -637,6 +657,11 @@ Namespace Controls.Grids
         End Sub
 
         Friend Sub ApplyColumnPermission(column As GridColumn)
+            If _childColumns.Contains(column) Then
+                ' A child column (read-only rows) only shows or hides.
+                If _childView IsNot Nothing Then _childView.Columns(column.ColumnName).Visible = Not column.IsWorkingColumn AndAlso column.ControlPermissions.CurrentPermissionType <> Security.PermissionType.AccessDenied
+                Exit Sub
+            End If
             If Not _view.Columns.Contains(column.ColumnName) Then Exit Sub
             Dim viewColumn As DataGridViewColumn = _view.Columns(column.ColumnName)
             Dim permissionType As PermissionType = column.ControlPermissions.CurrentPermissionType
@@ -725,6 +750,62 @@ Namespace Controls.Grids
         Private Sub View_CurrentCellChanged(sender As Object, e As EventArgs) Handles _view.CurrentCellChanged
             ' A row added from the empty line stays new until the user moves to another row.
             If _pendingNewRow IsNot Nothing AndAlso (_view.CurrentRow Is Nothing OrElse _view.CurrentRow.Tag IsNot _pendingNewRow) Then _pendingNewRow = Nothing
+            ShowChildRows()
+        End Sub
+
+        ''' <summary>
+        ''' Shows the child rows of the current row (those whose relation field holds its value)
+        ''' in the child columns (the accessor's nested Child type) under the grid.
+        ''' </summary>
+        Private Sub ShowChildRows()
+            If _childData Is Nothing OrElse _parentRelationField Is Nothing OrElse _childRelationField Is Nothing Then
+                If _childView IsNot Nothing Then _childView.Visible = False
+                Exit Sub
+            End If
+            If _childView Is Nothing Then
+                _childView = New DataGridView With {.Dock = DockStyle.Bottom, .Height = 160, .AutoGenerateColumns = False, .ReadOnly = True, .AllowUserToAddRows = False,
+                    .AllowUserToDeleteRows = False, .RowHeadersWidth = 24, .SelectionMode = DataGridViewSelectionMode.FullRowSelect, .MultiSelect = False, .BackgroundColor = SystemColors.Window}
+                Dim childType As Type = _accessor.GetNestedType("Child", BindingFlags.Public Or BindingFlags.NonPublic)
+                If childType IsNot Nothing Then
+                    For Each column As GridColumn In ColumnsOf(childType).Where(Function(c) c IsNot Nothing)
+                        column.Grid = Me
+                        _childColumns.Add(column)
+                        _childView.Columns.Add(CreateViewColumn(column))
+                    Next
+                End If
+                Me.Controls.Add(_childView)
+                _childView.BringToFront()
+                _view.BringToFront()
+            End If
+            _childView.Visible = _childColumns.Count > 0
+            If _childColumns.Count = 0 Then Exit Sub
+            _childView.Rows.Clear()
+            For Each column As GridColumn In _childColumns
+                ApplyColumnPermission(column)
+            Next
+            Dim parent As DataRow = If(_view.CurrentRow Is Nothing, Nothing, TryCast(_view.CurrentRow.Tag, DataRow))
+            If parent Is Nothing OrElse parent.RowState = DataRowState.Deleted OrElse Not parent.Table.Columns.Contains(_parentRelationField) OrElse Not _childData.Columns.Contains(_childRelationField) Then Exit Sub
+            Dim key As String = Convert.ToString(parent(_parentRelationField))
+            For Each row As DataRow In _childData.Rows
+                If row.RowState = DataRowState.Deleted OrElse Convert.ToString(row(_childRelationField)) <> key Then Continue For
+                Dim viewRow As DataGridViewRow = _childView.Rows(_childView.Rows.Add())
+                viewRow.Tag = row
+                For Each column As GridColumn In _childColumns.Where(Function(c) Not c.IsAnyButton AndAlso _childData.Columns.Contains(c.ColumnName))
+                    viewRow.Cells(column.ColumnName).Value = If(row(column.ColumnName) Is DBNull.Value, Nothing, row(column.ColumnName))
+                Next
+            Next
+        End Sub
+
+        Private Sub ChildView_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles _childView.CellContentClick
+            If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Exit Sub
+            Dim column As GridColumn = _childColumns.FirstOrDefault(Function(c) c.ColumnName = _childView.Columns(e.ColumnIndex).Name)
+            If column Is Nothing OrElse Not column.IsAnyButton OrElse Not IsButtonUsable(column) Then Exit Sub
+            RaiseEvent ButtonClick(Me, column.ColumnName, New GridRow(Me, _childView.Rows(e.RowIndex)))
+        End Sub
+
+        Private Sub ChildView_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles _childView.CellDoubleClick
+            If e.RowIndex < 0 Then Exit Sub
+            RaiseEvent ChildRowDoubleClick(Me, New GridRow(Me, _childView.Rows(e.RowIndex)))
         End Sub
 
         ''' <summary>
@@ -845,7 +926,7 @@ Namespace Controls.Grids
             End If
         End Sub
 
-        Private Sub View_DataError(sender As Object, e As DataGridViewDataErrorEventArgs) Handles _view.DataError
+        Private Sub View_DataError(sender As Object, e As DataGridViewDataErrorEventArgs) Handles _view.DataError, _childView.DataError
             ' A value the column cannot take (e.g. letters in a number) is refused and the user
             ' stays in the cell.
             e.ThrowException = False

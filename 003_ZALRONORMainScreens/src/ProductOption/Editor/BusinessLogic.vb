@@ -187,8 +187,8 @@ Namespace ProductOption.Editor
                 If Not _cfg.DataBinder.Main_PreSave() Then Exit Sub
 
                 ' Save the main view, capturing the abort condition
-                blnAbort = _cfg.DataBinder.Main_Save()
-                ' Main_Save returns True when the save was aborted.
+                blnAbort = Not _cfg.DataBinder.Main_Save()
+                ' Main_Save returns True when the save succeeded.
                 If blnAbort Then
                     blnControlClicked = True
                 End If

@@ -178,7 +178,7 @@ Namespace PurchaseOrderLine_Delivery.Editor
         If permissionState AndAlso canSave Then
           .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Enabled
         Else
-          .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Visible
+          .MainSaveButton.ControlPermissions.ModalPermissionType = Security.PermissionType.DisabledNoWhitewash
         End If
 
         If Not permissionState Then

@@ -357,11 +357,11 @@ Namespace SupplierProduct.List
       Try
         With _cfg.Fields
           ' The Filter button is fully permitted only when the filters are valid. Otherwise it
-          ' drops to Enabled, the level Save gets when it may not run.
+          ' drops to disabled, the level Save gets when it may not run.
           If _cfg.DataBinder.Filters_IsValid Then
             .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Yes
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
           End If
 
 
@@ -399,7 +399,7 @@ Namespace SupplierProduct.List
           If _cfg.DataBinder.Filters_IsValid Then
             .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Yes
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
           End If
 
 
@@ -455,7 +455,7 @@ Namespace SupplierProduct.List
           If _cfg.DataBinder.Filters_IsValid Then
             .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Yes
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
           End If
 
 
@@ -489,7 +489,7 @@ Namespace SupplierProduct.List
           If _cfg.DataBinder.Filters_IsValid Then
             .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Yes
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
           End If
 
 
@@ -521,7 +521,7 @@ Namespace SupplierProduct.List
           If _cfg.DataBinder.Filters_IsValid Then
             .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Yes
           Else
-            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+            .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
           End If
 
 
@@ -572,7 +572,7 @@ Namespace SupplierProduct.List
 
           If screenIsDirty Then
             screenTabPermission = PermissionType.No
-            standardPermission = PermissionType.Enabled
+            standardPermission = PermissionType.DisabledNoWhitewash
           Else
             screenTabPermission = PermissionType.Yes
             standardPermission = PermissionType.Yes
@@ -600,7 +600,7 @@ Namespace SupplierProduct.List
 
         'Save button
         If screenIsDirty = False OrElse Not gridIsValid Then
-          .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+          .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
         Else
           .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Yes
         End If
@@ -609,7 +609,7 @@ Namespace SupplierProduct.List
         If screenIsDirty Then
           .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Yes
         Else
-          .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+          .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
         End If
         .Grid.ApplyPermissionType()
 

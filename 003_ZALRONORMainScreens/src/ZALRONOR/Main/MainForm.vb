@@ -201,7 +201,7 @@ Namespace Global.ZALRONOR.Main
                 If typeResult.Result <> DialogResult.OK Then Return False
                 twoFactorTypeID = CType(typeResult.Fields, Screens.Login_TwoFactor.Editor.Fields).TwoFactorTypeIDComboBox.SelectedValue
 
-                ' The code is made (and mailed, or set up for the authenticator app) before it is asked for.
+                ' The code is requested (queued for mailing, or set up for the authenticator app) before it is asked for.
                 Dim requestResult = If(twoFactorTypeID = TwoFactorType.Authenticator_App,
                                        New Common.DAL.Silos.DBUser_TwoFactorAuthenticatorRequest.API(credentials).Execute(dbUserID),
                                        New Common.DAL.Silos.DBUser_TwoFactorAccessCodeRequest.API(credentials).Execute(dbUserID))
