@@ -772,6 +772,22 @@ END//
 CREATE PROCEDURE usp_GetMovement_CurrentStockReq(IN ClientID INT, IN IsConsumable TINYINT(1), IN IsPurchaseReq TINYINT(1), IN JobID INT,
   IN ProductID INT, IN ProductTypeID INT, IN SupplierID INT)
 BEGIN
+  -- The jobs' needs go to a temporary table first: MariaDB re-executes a procedure's derived table
+  -- with outer references wrongly on the next call in the same connection.
+  DROP TEMPORARY TABLE IF EXISTS tmpStockReq;
+  CREATE TEMPORARY TABLE tmpStockReq AS
+    SELECT i.ProductID, i.ProductOptionID, MIN(j.ClientID) AS ClientID, IF(COUNT(DISTINCT j.JobID) = 1, MIN(j.JobID), NULL) AS JobID,
+           SUM(fn_StockJobBOMQty(j.JobID, i.ProductID, i.ProductOptionID)) AS BOMQty,
+           SUM(LEAST(fn_StockJobUsedQty(j.JobID, i.ProductID, i.ProductOptionID), fn_StockJobBOMQty(j.JobID, i.ProductID, i.ProductOptionID))) AS UsedQty
+    FROM (SELECT DISTINCT jp.JobID, ji.ProductID, ji.ProductOptionID FROM JobProductItem ji JOIN JobProduct jp ON jp.JobProductID = ji.JobProductID) i
+    JOIN Job j ON j.JobID = i.JobID
+    WHERE j.JobStatusID NOT IN (3, 4) AND (ClientID IS NULL OR j.ClientID = ClientID) AND (JobID IS NULL OR j.JobID = JobID)
+    GROUP BY i.ProductID, i.ProductOptionID
+    UNION ALL
+    SELECT p2.ProductID, NULL, NULL, NULL, 0, 0 FROM Product p2
+    WHERE p2.IsActive = 1 AND COALESCE(p2.TargetQty, 0) > 0 AND ClientID IS NULL AND JobID IS NULL
+      AND NOT EXISTS (SELECT 1 FROM JobProductItem ji2 JOIN JobProduct jp2 ON jp2.JobProductID = ji2.JobProductID JOIN Job j2 ON j2.JobID = jp2.JobID
+                      WHERE ji2.ProductID = p2.ProductID AND ji2.ProductOptionID IS NULL AND j2.JobStatusID NOT IN (3, 4));
   SELECT fn_Int(ROW_NUMBER() OVER (ORDER BY y.ProductName, y.ProductOptionName)) AS RowNo, y.*,
          fn_Bit(y.PurchaseQty > 0) AS IsPurchaseReq,
          CAST(CEILING(y.PurchaseQty / GREATEST(COALESCE(y.BatchSize, 1), 1)) AS DECIMAL(18,4)) AS ReqBatchQty,
@@ -792,20 +808,7 @@ BEGIN
                    FROM PurchaseOrderLine l JOIN PurchaseOrder o ON o.PurchaseOrderID = l.PurchaseOrderID
                    WHERE l.ProductID = k.ProductID AND l.ProductOptionID <=> k.ProductOptionID AND o.OrderStatusID IN (1, 4, 5, 11, 12)) AS DECIMAL(18,4)) AS PendingQty,
              sp.SupplierID, sup.SupplierName, sp.BatchPrice, sp.BatchSize, k.ClientID, k.JobID
-      FROM (
-        SELECT i.ProductID, i.ProductOptionID, MIN(j.ClientID) AS ClientID, IF(COUNT(DISTINCT j.JobID) = 1, MIN(j.JobID), NULL) AS JobID,
-               SUM(fn_StockJobBOMQty(j.JobID, i.ProductID, i.ProductOptionID)) AS BOMQty,
-               SUM(LEAST(fn_StockJobUsedQty(j.JobID, i.ProductID, i.ProductOptionID), fn_StockJobBOMQty(j.JobID, i.ProductID, i.ProductOptionID))) AS UsedQty
-        FROM (SELECT DISTINCT jp.JobID, ji.ProductID, ji.ProductOptionID FROM JobProductItem ji JOIN JobProduct jp ON jp.JobProductID = ji.JobProductID) i
-        JOIN Job j ON j.JobID = i.JobID
-        WHERE j.JobStatusID NOT IN (3, 4) AND (ClientID IS NULL OR j.ClientID = ClientID) AND (JobID IS NULL OR j.JobID = JobID)
-        GROUP BY i.ProductID, i.ProductOptionID
-        UNION ALL
-        SELECT p2.ProductID, NULL, NULL, NULL, 0, 0 FROM Product p2
-        WHERE p2.IsActive = 1 AND COALESCE(p2.TargetQty, 0) > 0 AND ClientID IS NULL AND JobID IS NULL
-          AND NOT EXISTS (SELECT 1 FROM JobProductItem ji2 JOIN JobProduct jp2 ON jp2.JobProductID = ji2.JobProductID JOIN Job j2 ON j2.JobID = jp2.JobID
-                          WHERE ji2.ProductID = p2.ProductID AND ji2.ProductOptionID IS NULL AND j2.JobStatusID NOT IN (3, 4))
-      ) k
+      FROM tmpStockReq k
       JOIN Product p ON p.ProductID = k.ProductID
       LEFT JOIN ProductType pt ON pt.ProductTypeID = p.ProductTypeID
       LEFT JOIN ProductOption po ON po.ProductOptionID = k.ProductOptionID

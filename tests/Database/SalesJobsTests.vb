@@ -67,6 +67,19 @@ Namespace Database
         End Sub
 
         <Fact>
+        Public Sub SavingOrDeletingAJobOptionKeepsTheJobsOptionTotal()
+            Dim jobID = NewJob()
+            Dim options As New Silos.JobOption.API(_db.Credentials)
+            Saved(options.Save(jobID, Nothing, "Tail lift", 1500D))
+            Dim paintID = Saved(options.Save(jobID, Nothing, "Paint", 500D))
+            Assert.Equal(2000D, CDec(New Silos.Job.API(_db.Credentials).Get(jobID).Data.Rows(0)("TOTALOPTIONPRICEEXCVAT")))
+
+            Assert.True(options.Delete(paintID).Success)
+
+            Assert.Equal(1500D, CDec(New Silos.Job.API(_db.Credentials).Get(jobID).Data.Rows(0)("TOTALOPTIONPRICEEXCVAT")))
+        End Sub
+
+        <Fact>
         Public Sub CopyMakesANewVersionOrANewQuoteNumber()
             Dim quoteID = NewQuote()
             Dim copy As New Silos.Quote_Copy.API(_db.Credentials)

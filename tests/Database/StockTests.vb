@@ -26,7 +26,7 @@ Namespace Database
 
             Dim result = New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, "test", 1, Nothing, 1, 7D)
 
-            Assert.True(result.Success, result.ErrorMessage)
+            Assert.True(result.Success, result.UserErrorMessage)
             Dim row = New Silos.Movement_CurrentStock.API(_db.Credentials).Get(Nothing, result.ReturnValue, Nothing, Nothing, Nothing).Data.Rows(0)
             Assert.Equal(1, CInt(row("STOCKLOCATIONID")))
             Assert.Equal(before + 7D, CDec(row("STOCKQTY")))
@@ -47,7 +47,7 @@ Namespace Database
 
             Dim result = New Silos.Movement_StockMove.API(_db.Credentials).Execute(Nothing, Nothing, 1, Nothing, 3D, 2)
 
-            Assert.True(result.Success, result.ErrorMessage)
+            Assert.True(result.Success, result.UserErrorMessage)
             Assert.Equal(from - 3D, StockAt(1))
             Assert.Equal([to] + 3D, StockAt(2))
             Assert.Equal(2, CInt(New Silos.Movement_CurrentStock.API(_db.Credentials).Get(Nothing, result.ReturnValue, Nothing, Nothing, Nothing).Data.Rows(0)("STOCKLOCATIONID")))
@@ -90,6 +90,32 @@ Namespace Database
             Return New Silos.StockAllocation_Available_List.API(_db.Credentials).Get(Nothing, Nothing, jobID, 2, Nothing).Data.Rows.Cast(Of DataRow)().
                 Sum(Function(r) CDec(r("ALLOCATEDQTY")))
         End Function
+
+        <Fact>
+        Public Sub NewVatTypeWithoutSortOrderGoesLastAndAnEditKeepsItsOrder()
+            Dim saved = New Silos.VATType.API(_db.Credentials).Save(True, Nothing, Nothing, "Sort test " & Date.Now.Ticks)
+            Assert.True(saved.Success, saved.ErrorMessage)
+            Dim rows = New Silos.VATType.API(_db.Credentials).Get().Data.Rows.Cast(Of DataRow)()
+            Dim order As Integer = CInt(rows.Single(Function(r) CInt(r("VATTYPEID")) = CInt(saved.ReturnValue))("SORTORDER"))
+            Assert.True(order > rows.Where(Function(r) CInt(r("VATTYPEID")) <> CInt(saved.ReturnValue)).Max(Function(r) CInt(r("SORTORDER"))))
+
+            Assert.True(New Silos.VATType.API(_db.Credentials).Save(False, Nothing, saved.ReturnValue, "Sort test edited " & Date.Now.Ticks).Success)
+            Dim edited = New Silos.VATType.API(_db.Credentials).Get().Data.Rows.Cast(Of DataRow)().Single(Function(r) CInt(r("VATTYPEID")) = CInt(saved.ReturnValue))
+            Assert.Equal(order, CInt(edited("SORTORDER")))
+        End Sub
+
+        <Fact>
+        Public Sub StockRequirementIsWhatTheJobsNeedBeyondTheStockAndCanBeAskedAgain()
+            Dim api As New Silos.Movement_CurrentStockReq.API(_db.Credentials)
+            Dim first = api.Get(Nothing, False, True, Nothing, 2, Nothing, Nothing)
+            Dim result = api.Get(Nothing, False, False, Nothing, 2, Nothing, Nothing)
+
+            Assert.True(first.Success, first.UserErrorMessage)
+            Assert.True(result.Success, result.UserErrorMessage)
+            Dim row = result.Data.Rows(0)
+            Assert.Equal(7D, CDec(row("BOMQTY")))
+            Assert.Equal(Math.Max(0D, 7D + CDec(row("TARGETQTY")) - CDec(row("STOCKQTY")) - CDec(row("PENDINGQTY"))), CDec(row("PURCHASEQTY")))
+        End Sub
 
         <Fact>
         Public Sub OverlappingVatRateIsRefused()

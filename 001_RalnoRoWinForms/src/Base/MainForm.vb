@@ -736,6 +736,16 @@ Namespace Base
             Return result
         End Function
 
+        ''' <summary>
+        ''' A screen the user brings to the front again (its tab, or the one left when another
+        ''' closes) is refreshed, so it shows what other screens changed; its Refresh keeps a cache
+        ''' that is still valid. Dock changes MainForm makes itself are ignored.
+        ''' </summary>
+        Private Sub OnActiveWindowChanged(ByVal sender As Object, ByVal e As DockWindowEventArgs) Handles ScreenDock.ActiveWindowChanged
+            If _ScreenDock.IgnoreChangedEvent OrElse CurrentDialog IsNot Nothing OrElse NextScreenNavigation IsNot Nothing Then Exit Sub
+            If TypeOf e.DockWindow Is ScreenWindow AndAlso _reuseableScreenList.ContainsKey(e.DockWindow.Name) Then RefreshScreen()
+        End Sub
+
         Protected Sub OnDockWindowClosing(ByVal sender As Object, ByVal e As DockWindowCancelEventArgs) Handles ScreenDock.DockWindowClosing
             If IsModal Then
                 MessageBoxHelper.ShowOK("There are unsaved changes on the current screen." & vbNewLine & "Please Save or Cancel changes before closing the application.", False)

@@ -70,6 +70,7 @@ Namespace Security
         OnlyAllow = FullAccess
         [Optional] = FullAccess
         Permit = FullAccess
+        ReadOnlyAllowed = FullAccess
         ReadOrWrite = FullAccess
         ReadWride = FullAccess
         ReadWrite = FullAccess
@@ -126,7 +127,6 @@ Namespace Security
         [Protected] = [ReadOnly]
         READ_ONLY = [ReadOnly]
         Read = [ReadOnly]
-        ReadOnlyAllowed = [ReadOnly]
         ReadOnlyExceptModal = [ReadOnly]
         Read_Only_Access = [ReadOnly]
         Readable = [ReadOnly]

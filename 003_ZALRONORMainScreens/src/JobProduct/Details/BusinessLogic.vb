@@ -251,6 +251,9 @@ Namespace JobProduct.Details
       ' it has.
       If Not (_cfg.IsInitialised AndAlso Not _cfg.Fields.Grid.IsDirty AndAlso Grid_DATA.IsValid) Then
         _cfg.DataBinder.Refresh_Grid()
+        ' The first load has no cached data when the state is set above, so it is set again
+        ' once the data is there.
+        _cfg.BusinessLogic.RefreshState_Grid()
       End If
 
     End Sub

@@ -309,6 +309,9 @@ Namespace JobProduct.Details
                 MyBase.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
 
                 'Refresh state.
+                ' The state reads the bill of materials grid's data, which Filter clears, so another
+                ' tab loads it too; without it the Main tab stays disabled.
+                If MyBase.IsContentShowing AndAlso Fields.Tabs.SelectedTab <> "Main" Then _businessLogic.RefreshGrids_MainTab(Nothing, Nothing)
                 _businessLogic.RefreshState()
 
                 'Set focus if applicable.

@@ -101,7 +101,7 @@ Namespace JobProductItem.Editor
             ItemQtyTextBox.ControlPermissions.SecurityGroup = "Bill of Materials"
             ' The same design permission type is set on the option combo. Change both together so
             ' the two inputs behave alike.
-            ItemQtyTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            ItemQtyTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             ' The asterisk matches IsRequired on the quantity box. The option label has none
             ' because the combo is not marked required.
             ItemQtyTextBox_Label = New Label() With {
@@ -113,7 +113,7 @@ Namespace JobProductItem.Editor
                 .Height = 23
             }
             ProductOptionIDComboBox.ControlPermissions.SecurityGroup = "Bill of Materials"
-            ProductOptionIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+            ProductOptionIDComboBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
             ProductOptionIDComboBox_Label = New Label() With {
             .Caption = "Product Option:"
             }

@@ -163,10 +163,9 @@ Public Class DataBinder
             End If
 
             If Not .LocationID Is Nothing Then
-                ' An existing location gets its stock-location list loaded and the combo marked
-                ' Hidden as its dependency permission. A new location leaves it ReadOnly with no
-                ' list.
-                .DefaultStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Hidden
+                ' An existing location gets its stock-location list loaded and the combo enabled
+                ' (as LocationID_TextChanged does). A new location leaves it ReadOnly with no list.
+                .DefaultStockLocationIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Enabled
                 SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM = RENNONOR.DataLayer.StockLocation.Get(.LocationID Is Nothing, .LocationID)
                 If Not SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM.Success Then
                     Throw New ScreenDataException(SCREENDATA.DefaultStockLocationIDComboBox_CACHEITEM, False)

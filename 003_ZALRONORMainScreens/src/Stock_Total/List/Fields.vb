@@ -276,7 +276,7 @@ Namespace Stock_Total.List
 
 			' The third menu item carries "Stock Allocation" where the first two carry "Stock".
 			' The button itself carries "Universal Full Access".
-			Grid_Columns.GridDropdownButton = New GridColumn("GridDropdownButton", ColumnType.button, "View Related >>", 100, PinnedColumnPosition.Right, PermissionType.NoDelete,
+			Grid_Columns.GridDropdownButton = New GridColumn("GridDropdownButton", ColumnType.DropDownButton, "View Related >>", 100, PinnedColumnPosition.Right, PermissionType.NoDelete,
 					False, False, False, False, Nothing, Nothing, Nothing, "Universal Full Access", ColumnSummaryType.None, Nothing, False, Nothing,
 					Drawing.ContentAlignment.MiddleLeft, Nothing, Nothing,
 					New Collections.Generic.List(Of DropDownButtonMenuItem) From {
