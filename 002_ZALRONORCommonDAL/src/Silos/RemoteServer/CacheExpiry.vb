@@ -13,6 +13,7 @@ Public Class CacheExpiry
     Public Shared Sub ExpireSaveRelatedCache()
         ' If required, this call may be made and added to manually by a developer to expire 
         ' RelatedCache siloes once related data may have been updated in this silo.
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.RemoteServer.CacheItemList.Clear()
     End Sub
 
     ''' <summary>
@@ -22,6 +23,7 @@ Public Class CacheExpiry
     Public Shared Sub ExpireDeleteRelatedCache()
         ' If required, this call may be made and added to manually by a developer to expire 
         ' RelatedCache siloes once related data may have been deleted from this silo.
+        ZALRONOR.Common.Helpers.RENNONOR.DataLayer.RemoteServer.CacheItemList.Clear()
     End Sub
 
 End Class
