@@ -869,6 +869,12 @@ Namespace Controls.Grids
             menu.Show(_view, New Point(bounds.Left, bounds.Bottom))
         End Sub
 
+        Private Sub View_MouseDown(sender As Object, e As MouseEventArgs) Handles _view.MouseDown
+            ' A click on a cell of a grid without the focus leaves, under Mono, the keyboard focus
+            ' where it was (typing then goes nowhere); the grid takes it.
+            If Not _view.ContainsFocus Then _view.Focus()
+        End Sub
+
         Private Sub View_CellClick(sender As Object, e As DataGridViewCellEventArgs) Handles _view.CellClick
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Exit Sub
             RaiseEvent RowClick(Me, FindColumn(_view.Columns(e.ColumnIndex).Name), New GridRow(Me, _view.Rows(e.RowIndex)))
