@@ -36,27 +36,27 @@ Public Class Fields
     'Controls
     LocationNameTextBox = New NonMaskedTextBox With {.Name = "LocationNameTextBox", .Height = 23}
     LocationNameTextBox.ControlPermissions.SecurityGroup = "Stock"
-    ' The four name boxes use ReadOnly as their design permission. The quantity box and the target
+    ' The four name boxes use Enabled as their design permission. The quantity box and the target
     ' combo use Visible.
-    LocationNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+    LocationNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
     LocationNameTextBox_Label = New Label With {.Caption = "Location:"}
     LocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock"
 
     ProductNameTextBox = New NonMaskedTextBox With {.Name = "ProductNameTextBox", .Height = 23}
     ProductNameTextBox.ControlPermissions.SecurityGroup = "Stock"
-    ProductNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+    ProductNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
     ProductNameTextBox_Label = New Label With {.Caption = "Product:"}
     ProductNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock"
 
     ProductOptionNameTextBox = New NonMaskedTextBox With {.Name = "ProductOptionNameTextBox", .Height = 23}
     ProductOptionNameTextBox.ControlPermissions.SecurityGroup = "Stock"
-    ProductOptionNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+    ProductOptionNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
     ProductOptionNameTextBox_Label = New Label With {.Caption = "Product Option:"}
     ProductOptionNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock"
 
     StockLocationNameTextBox = New NonMaskedTextBox With {.Name = "StockLocationNameTextBox", .Height = 23}
     StockLocationNameTextBox.ControlPermissions.SecurityGroup = "Stock"
-    StockLocationNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
+    StockLocationNameTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
     StockLocationNameTextBox_Label = New Label With {.Caption = "Stock Location From:"}
     StockLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock"
 
