@@ -627,7 +627,7 @@ Namespace Controls.Grids
             Dim permissionType As PermissionType = ControlPermissions.CurrentPermissionType
             _isEditable = permissionType = PermissionType.FullAccess
             ApplyEditable()
-            For Each column As GridColumn In _columns
+            For Each column As GridColumn In _columns.Concat(_childColumns)
                 ApplyColumnPermission(column)
             Next
         End Sub
@@ -780,9 +780,6 @@ Namespace Controls.Grids
             _childView.Visible = _childColumns.Count > 0
             If _childColumns.Count = 0 Then Exit Sub
             _childView.Rows.Clear()
-            For Each column As GridColumn In _childColumns
-                ApplyColumnPermission(column)
-            Next
             Dim parent As DataRow = If(_view.CurrentRow Is Nothing, Nothing, TryCast(_view.CurrentRow.Tag, DataRow))
             If parent Is Nothing OrElse parent.RowState = DataRowState.Deleted OrElse Not parent.Table.Columns.Contains(_parentRelationField) OrElse Not _childData.Columns.Contains(_childRelationField) Then Exit Sub
             Dim key As String = Convert.ToString(parent(_parentRelationField))
