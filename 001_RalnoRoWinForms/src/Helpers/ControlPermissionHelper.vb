@@ -24,23 +24,31 @@ Namespace Helpers
 
         Public ReadOnly Property CurrentPermissionType As PermissionType
             Get
-                ' The order here does not matter. Only the maximum is kept, so the source with the
-                ' highest underlying enum value decides.
-                Dim permTypeList As New List(Of Integer)
-
-                permTypeList.Add(CascadePermissionType)
-                permTypeList.Add(RuntimePermissionType)
-                permTypeList.Add(DependencyPermissionType)
-                permTypeList.Add(StatePermissionType)
-                ' The screens give filters, list grids and row buttons a hiding design permission
-                ' and show them, so the design source may lock a control but never hides it.
-                permTypeList.Add(If(DesignPermissionType = PermissionType.AccessDenied, PermissionType.FullAccess, DesignPermissionType))
-                permTypeList.Add(SecurityPermissionType)
-                permTypeList.Add(ModalPermissionType)
-
-                Return CType(permTypeList.Max, PermissionType)
+                Return GetPermissionType(True)
             End Get
         End Property
+
+        ''' <summary>
+        ''' The most restrictive of the sources; without the design source for a filter panel's
+        ''' control, which its design permission never locks.
+        ''' </summary>
+        Friend Function GetPermissionType(withDesign As Boolean) As PermissionType
+            ' The order here does not matter. Only the maximum is kept, so the source with the
+            ' highest underlying enum value decides.
+            Dim permTypeList As New List(Of Integer)
+
+            permTypeList.Add(CascadePermissionType)
+            permTypeList.Add(RuntimePermissionType)
+            permTypeList.Add(DependencyPermissionType)
+            permTypeList.Add(StatePermissionType)
+            ' The screens give filters, list grids and row buttons a hiding design permission
+            ' and show them, so the design source may lock a control but never hides it.
+            If withDesign Then permTypeList.Add(If(DesignPermissionType = PermissionType.AccessDenied, PermissionType.FullAccess, DesignPermissionType))
+            permTypeList.Add(SecurityPermissionType)
+            permTypeList.Add(ModalPermissionType)
+
+            Return CType(permTypeList.Max, PermissionType)
+        End Function
 
         Public ReadOnly Property IsModal As Boolean
             Get

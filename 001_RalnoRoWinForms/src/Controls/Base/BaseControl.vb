@@ -89,12 +89,7 @@ Namespace Controls.Base
         ''' Shows, hides, enables, disables or locks the control as its effective permission says.
         ''' </summary>
         Public Overridable Sub ApplyPermissionType() Implements IPermissionable.ApplyPermissionType
-            Dim permissionType As PermissionType = _controlPermissions.CurrentPermissionType
-            If IsFilter Then
-                With _controlPermissions
-                    permissionType = {.CascadePermissionType, .RuntimePermissionType, .DependencyPermissionType, .StatePermissionType, .SecurityPermissionType, .ModalPermissionType}.Max()
-                End With
-            End If
+            Dim permissionType As PermissionType = _controlPermissions.GetPermissionType(withDesign:=Not IsFilter)
             _controlPermissions.LastPermissionType = permissionType
 
             Select Case permissionType
