@@ -250,7 +250,10 @@ Namespace Rendering
         End Sub
 
         ''' <summary>Column widths: given widths as they are, the rest share what is left; all scaled down when wider than the page.</summary>
-        Private Function ColumnWidths(columns As IList(Of GridColumn)) As Double()
+        ''' <summary>
+        ''' Widths that fit the page; scale gives the share of its asked width each column keeps.
+        ''' </summary>
+        Private Function ColumnWidths(columns As IList(Of GridColumn), Optional ByRef scale As Double = 1.0) As Double()
             Dim widths(columns.Count - 1) As Double
             If columns.Count = 0 Then Return widths
             Dim fixedTotal = columns.Where(Function(c) c.Width.HasValue AndAlso c.Width.Value > 0).Sum(Function(c) CDbl(c.Width.Value))
@@ -261,8 +264,9 @@ Namespace Rendering
             Next
             Dim total = widths.Sum()
             If total > ContentWidth Then
+                scale = ContentWidth / total
                 For i = 0 To widths.Length - 1
-                    widths(i) *= ContentWidth / total
+                    widths(i) *= scale
                 Next
             End If
             Return widths
@@ -271,11 +275,11 @@ Namespace Rendering
         Private Sub LayoutGrid(grid As GridSection)
             Dim columns = grid.Columns
             If columns.Count = 0 Then Return
-            Dim widths = ColumnWidths(columns)
+            Dim scale As Double = 1.0
+            Dim widths = ColumnWidths(columns, scale)
             Dim gridWidth = widths.Sum()
             ' Text of a grid scaled down to the page shrinks with it, to three fifths at most.
-            Dim requested = columns.Sum(Function(c) If(c.Width.HasValue AndAlso c.Width.Value > 0, CDbl(c.Width.Value), 40.0))
-            Dim size = grid.FontSize * Math.Max(0.6, Math.Min(1.0, gridWidth / requested))
+            Dim size = grid.FontSize * Math.Max(0.6, scale)
             Dim lineColor = If(grid.BorderType = AbstractBorderType.ThinDarkBlue, Color.DarkBlue, If(grid.BorderType = AbstractBorderType.Black, Color.Black, Color.Gray))
             Dim boxes = False, rowLines = True, outer = False, headerLine = True
             Select Case grid.BorderType
