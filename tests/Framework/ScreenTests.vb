@@ -58,6 +58,22 @@ Namespace Framework
         End Sub
 
         <Fact>
+        Public Sub ExpiredScreenIsBuiltAnewWhenOpenedAgainFromTheMenu()
+            Using form As New TestMainForm
+                form.OpenScreen(GetType(CountingScreen), Nothing, True)
+                Dim expired = CType(form.ScreenDock.ActiveWindow, ScreenWindow).Configuration
+
+                form.ExpireNextView()
+                form.OpenScreen(GetType(CountingScreen), Nothing, True)
+
+                Dim config = CType(CType(form.ScreenDock.ActiveWindow, ScreenWindow).Configuration, CountingScreen)
+                Assert.NotSame(expired, config)
+                Assert.Equal(1, config.ViewCount)
+                Assert.Single(form.ScreenDock.DockWindows)
+            End Using
+        End Sub
+
+        <Fact>
         Public Sub OpenDialogReturnsTheDialogsResultAndFields()
             Using form As New TestMainForm
                 Dim result As ScreenResult = form.OpenDialog(GetType(CountingScreen), Nothing)

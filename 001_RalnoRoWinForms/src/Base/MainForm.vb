@@ -824,8 +824,12 @@ Namespace Base
         Public Sub ExpireNextView()
 
             If _ScreenDock.ActiveWindow Is Nothing Then Exit Sub
-            ' Removes the entry without closing or disposing the configuration.
-            Me._reuseableScreenList.Remove(_ScreenDock.ActiveWindow.Name)
+            ' The active screen is closed and dropped with its view, as RemoveReuseableScreen drops
+            ' one, so no open tab is left without its entry and its next opening builds it anew.
+            Dim screenName As String = _ScreenDock.ActiveWindow.Name
+            CloseScreen(_reuseableScreenList(screenName))
+            _reuseableScreenList(screenName).Dispose()
+            Me._reuseableScreenList.Remove(screenName)
 
         End Sub
 
