@@ -1,4 +1,5 @@
 Imports RalnoRo.WinForms.Controls.Buttons
+Imports RalnoRo.WinForms.Controls.ComboBoxes
 Imports RalnoRo.WinForms.Controls.Grids
 Imports RalnoRo.WinForms.Controls.Labels
 Imports RalnoRo.WinForms.Helpers
@@ -138,6 +139,38 @@ Namespace Controls
             WFSV.IsSuppressEvents = False
             box.Value = "typed"
             Assert.Equal(1, raised)
+        End Sub
+
+        <Fact>
+        Public Sub ListShowsNoRowUnlessGivenAValue()
+            Dim clients As New DataTable
+            clients.Columns.Add("ID", GetType(Integer))
+            clients.Columns.Add("NAME", GetType(String))
+            clients.Rows.Add(1, "City Buses Ltd")
+            clients.Rows.Add(2, "County Transport")
+            clients.Rows.Add(3, "Downtown Shuttle")
+            Dim list As New ComboBox
+            list.Initialize(clients, "ID", "NAME")
+            Using form As New Form
+                form.Controls.Add(list)
+                form.Show()
+                Assert.Null(list.SelectedValue)
+
+                ' Cleared, or set to a value the list lacks, after another row was chosen.
+                list.SelectedValue = 2
+                list.SelectedValue = Nothing
+                Assert.Null(list.SelectedValue)
+                Assert.Null(list.SelectedText)
+                list.SelectedValue = 3
+                list.SelectedValue = 9
+                Assert.Null(list.SelectedValue)
+                list.SelectedValue = 2
+                list.Initialize(clients, "ID", "NAME")
+                Assert.Equal(2, list.SelectedValue)
+                list.SelectedValue = Nothing
+                list.Initialize(clients, "ID", "NAME")
+                Assert.Null(list.SelectedValue)
+            End Using
         End Sub
 
         Private Function NewGrid(permissionType As PermissionType, ByRef form As Form) As Grid

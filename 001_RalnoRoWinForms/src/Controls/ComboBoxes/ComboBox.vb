@@ -9,9 +9,19 @@ Namespace Controls.ComboBoxes
     Public Class ComboBox
         Inherits BaseControl
 
-        Private ReadOnly _comboBox As New System.Windows.Forms.ComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDown, .AutoCompleteMode = AutoCompleteMode.SuggestAppend, .AutoCompleteSource = AutoCompleteSource.ListItems}
+        Private ReadOnly _comboBox As New ListComboBox With {.Dock = DockStyle.Fill, .DropDownStyle = ComboBoxStyle.DropDown, .AutoCompleteMode = AutoCompleteMode.SuggestAppend, .AutoCompleteSource = AutoCompleteSource.ListItems}
         Private _isLoading As Boolean = False
         Private _lastValue As Object = Nothing
+
+        ''' <summary>
+        ''' The inner list, whose row is the one this control selects, never its CurrencyManager's
+        ''' position: the position cannot stand at -1, so under Mono a cleared selection moves it to
+        ''' row 0 and, when it stood on another row, selects row 0 from it.
+        ''' </summary>
+        Private Class ListComboBox
+            Inherits System.Windows.Forms.ComboBox
+            Protected Overrides ReadOnly Property AllowSelection As Boolean = False
+        End Class
 
         Public Event SelectedValueChanged(sender As Object, e As EventArgs)
         Public Event EnterKeyPressed(sender As Object, e As EventArgs)
