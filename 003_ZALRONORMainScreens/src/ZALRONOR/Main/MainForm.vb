@@ -40,6 +40,15 @@ Namespace Global.ZALRONOR.Main
                 Exit Sub
             End If
 
+            ' A temporary password is changed before the main window opens. Cancel logs out, as
+            ' the editor itself does when the new password cannot be set or used.
+            If WFSV.CurrentUser.IsTemporaryPassword Then
+                If OpenDialog(GetType(Screens.DBUserPassword.Editor.Configuration), New Screens.DBUserPassword.Editor.SpawnParameters).Result <> DialogResult.OK Then
+                    PerformLogOut("Your temporary password must be changed before you can continue. The application will now close.")
+                End If
+                If IsAutoLogOutInProgress Then Exit Sub
+            End If
+
             Text = String.Format("{0} - {1}", RENNONOR.AppDisplayName, WFSV.CurrentUser.DisplayName)
             SetupScreen()
             MenuManager.CreateMenus(LeftMenu, TopMenu)
