@@ -3,6 +3,7 @@ Imports RalnoRo.WinForms.Controls.Grids
 Imports RalnoRo.WinForms.Controls.Labels
 Imports RalnoRo.WinForms.Helpers
 Imports RalnoRo.WinForms.Layout.Tabs
+Imports RalnoRo.WinForms.Layout.Views
 Imports RalnoRo.WinForms.Controls.TextBoxes
 Imports RalnoRo.WinForms.Security
 Imports RalnoRo.WinForms.Settings
@@ -126,6 +127,20 @@ Namespace Controls
 
             Assert.Equal(39, save.Height)
             Assert.True(title.Height > New Label().Height)
+        End Sub
+
+        <Fact>
+        Public Sub MultiLineBoxTakesTheHeightOfItsRow()
+            Dim notes As New NonMaskedTextBox With {.IsMultiLine = True, .Height = 23}
+            Dim row As New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 145}
+            row.ViewCells.Add(New ViewCell With {.Control = notes, .Padding = New Padding(0, 0, 0, 6)})
+            Dim section As New ViewSection
+            section.AddViewColumn(New ViewColumn)
+            section.ViewColumns(0).AddViewRow(row)
+
+            Using panel As New RalnoRo.WinForms.Layout.Panels.LayoutPanel(New List(Of ViewSection) From {section})
+                Assert.Equal(145, notes.Height)
+            End Using
         End Sub
 
         <Fact>

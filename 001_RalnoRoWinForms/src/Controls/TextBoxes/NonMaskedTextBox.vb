@@ -27,6 +27,8 @@ Namespace Controls.TextBoxes
                 InnerTextBox.Multiline = value
                 InnerTextBox.ScrollBars = If(value, ScrollBars.Vertical, ScrollBars.None)
                 InnerTextBox.AcceptsReturn = value
+                ' A multi-line box takes the height of its absolute layout row.
+                IsStretchy = value
             End Set
         End Property
 
