@@ -78,7 +78,7 @@ INSERT INTO JobProductItem (JobProductID, ProductID, ItemQty) VALUES (1, 2, 4), 
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            If Not _standIn.HasExited Then _standIn.Kill()
+            If Not _standIn.HasExited Then _standIn.Kill() : _standIn.WaitForExit()
             _standIn.Dispose()
         End Sub
     End Class

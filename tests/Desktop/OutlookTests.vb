@@ -1,7 +1,8 @@
-' Email Quote's draft (EmailHelper.OpenOutlookMessage) against the Outlook stand-in, found as the
-' start command finds it: stubs/Outlook/bin on PATH. A stand-in that the code starts here is ended
-' after each test. The collection runs on its own: the code reads the name of every process, which
-' fails for one that ends meanwhile.
+' Email Quote's draft (EmailHelper.OpenOutlookMessage) against the Outlook stand-in, with
+' stubs/Outlook/bin on PATH as the start command has it. Outlook is opened before the code looks for
+' it, as Mono names a process it has just started after itself until the new program runs; one
+' opened here is ended after each test. The collection runs on its own: the code reads the name of
+' every process, which fails for one that ends meanwhile.
 Imports System.IO
 Imports Xunit
 Imports ZALRONOR.Common.Helpers
@@ -16,11 +17,17 @@ Namespace Desktop
     Public Class OutlookTests
         Implements IDisposable
 
-        Private ReadOnly _running As Process = Outlook()
+        Private ReadOnly _opened As Process
 
         Public Sub New()
             Dim bin As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "stubs", "Outlook", "bin"))
             Environment.SetEnvironmentVariable("PATH", bin & Path.PathSeparator & Environment.GetEnvironmentVariable("PATH"))
+            If Outlook() IsNot Nothing Then Return
+            _opened = Process.Start(Path.Combine(bin, "outlook.exe"))
+            Dim until As Date = Date.Now.AddSeconds(20)
+            Do Until Outlook() IsNot Nothing OrElse Date.Now > until
+                Threading.Thread.Sleep(100)
+            Loop
         End Sub
 
         ''' <summary>The process the code takes for Outlook: the first one named OUTLOOK in this session.</summary>
@@ -63,9 +70,8 @@ Namespace Desktop
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            Dim standIn As Process = If(_running Is Nothing, Outlook(), Nothing)
-            standIn?.Kill()
-            standIn?.WaitForExit()
+            _opened?.Kill()
+            _opened?.WaitForExit()
         End Sub
 
     End Class

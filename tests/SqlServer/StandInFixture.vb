@@ -100,7 +100,7 @@ DELIMITER ;
 
         Public Sub Dispose() Implements IDisposable.Dispose
             RENNONOR.DataLayer = _dataLayer
-            If Not _standIn.HasExited Then _standIn.Kill()
+            If Not _standIn.HasExited Then _standIn.Kill() : _standIn.WaitForExit()
             _standIn.Dispose()
         End Sub
     End Class

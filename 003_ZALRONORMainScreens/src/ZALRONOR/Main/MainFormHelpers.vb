@@ -234,11 +234,12 @@ Namespace Global.ZALRONOR.Main
                         Exit Sub
                     End If
 
-                    'Let the Windows default handler open the URL.
+                    'Let the Windows default handler open the URL. Mono hands a URL to no handler, so
+                    'on Linux the desktop's open command is started with it.
                     shellProcess = New Process With {
-                        .StartInfo = New ProcessStartInfo(url) With {
+                        .StartInfo = If(Environment.OSVersion.Platform = PlatformID.Unix, New ProcessStartInfo("xdg-open", Convert.ToChar(34) & url & Convert.ToChar(34)), New ProcessStartInfo(url) With {
                             .UseShellExecute = True
-                        }
+                        })
                     }
                     shellProcess.Start()
 
