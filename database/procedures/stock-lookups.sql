@@ -788,7 +788,7 @@ BEGIN
     WHERE p2.IsActive = 1 AND COALESCE(p2.TargetQty, 0) > 0 AND ClientID IS NULL AND JobID IS NULL
       AND NOT EXISTS (SELECT 1 FROM JobProductItem ji2 JOIN JobProduct jp2 ON jp2.JobProductID = ji2.JobProductID JOIN Job j2 ON j2.JobID = jp2.JobID
                       WHERE ji2.ProductID = p2.ProductID AND ji2.ProductOptionID IS NULL AND j2.JobStatusID NOT IN (3, 4));
-  SELECT fn_Int(ROW_NUMBER() OVER (ORDER BY y.ProductName, y.ProductOptionName)) AS RowNo, y.*,
+  SELECT y.*,
          fn_Bit(y.PurchaseQty > 0) AS IsPurchaseReq,
          CAST(CEILING(y.PurchaseQty / GREATEST(COALESCE(y.BatchSize, 1), 1)) AS DECIMAL(18,4)) AS ReqBatchQty,
          CAST(CEILING(y.PurchaseQty / GREATEST(COALESCE(y.BatchSize, 1), 1)) * GREATEST(COALESCE(y.BatchSize, 1), 1) AS DECIMAL(18,4)) AS ReqItemQty,
@@ -799,7 +799,9 @@ BEGIN
            CAST(GREATEST(0, x.BOMQty - x.UsedQty + x.TargetQty - x.StockQty - x.PendingQty) AS DECIMAL(18,4)) AS PurchaseQty,
            CAST(GREATEST(0, x.StockQty - x.AllocatedQty) AS DECIMAL(18,4)) AS UnAllocatedAvailableQty
     FROM (
-      SELECT k.ProductID, k.ProductOptionID, fn_StockProductCode(k.ProductID) AS ProductCode, p.ProductName, po.ProductOptionName,
+      -- Rows are numbered before the purchase filter, as the per-job list numbers them.
+      SELECT fn_Int(ROW_NUMBER() OVER (ORDER BY p.ProductName, po.ProductOptionName)) AS RowNo,
+             k.ProductID, k.ProductOptionID, fn_StockProductCode(k.ProductID) AS ProductCode, p.ProductName, po.ProductOptionName,
              p.ProductTypeID, pt.ProductTypeName, p.IsConsumable, CAST(COALESCE(p.TargetQty, 0) AS DECIMAL(18,4)) AS TargetQty,
              CAST(k.BOMQty AS DECIMAL(18,4)) AS BOMQty, CAST(k.UsedQty AS DECIMAL(18,4)) AS UsedQty,
              CAST(fn_StockTotalQty(k.ProductID, k.ProductOptionID) AS DECIMAL(18,4)) AS StockQty,
@@ -1003,10 +1005,13 @@ BEGIN
   ORDER BY j.JobNo, p.ProductName;
 END//
 
+-- A row without a purchase order line gives its RowID, negated, as its PurchaseOrderLineID: the
+-- key by which the transfer finds the row.
 CREATE PROCEDURE usp_GetStockAllocation_Available(IN RowID INT)
 BEGIN
   SELECT fn_Int(MIN(a.StockAllocationID)) AS RowID, a.JobID, CONCAT_WS(' - ', j.JobNo, c.ClientName) AS JobFullName, a.ProductID,
-         a.ProductOptionID, CONCAT_WS(' - ', p.ProductName, po.ProductOptionName) AS ProductOptionFullName, a.PurchaseOrderLineID,
+         a.ProductOptionID, CONCAT_WS(' - ', p.ProductName, po.ProductOptionName) AS ProductOptionFullName,
+         fn_Int(COALESCE(a.PurchaseOrderLineID, -MIN(a.StockAllocationID))) AS PurchaseOrderLineID,
          MAX(CONCAT(ufn_PurchaseOrderNoText(o.PurchaseOrderNo), '/', l.PurchaseOrderLineNo)) AS PurchaseOrderLineNoText,
          CAST(SUM(a.ItemQty) AS DECIMAL(18,4)) AS ItemQty, fn_Int(NULL) AS ToJobID
   FROM StockAllocation a
@@ -1021,7 +1026,8 @@ BEGIN
   GROUP BY a.JobID, a.ProductID, a.ProductOptionID, a.PurchaseOrderLineID;
 END//
 
--- Moves allocated stock from one job to another. The InputOutput value comes back as the RowID of
+-- Moves allocated stock from one job to another: the job's allocation of the purchase order line,
+-- or of the row whose negated RowID is given. The InputOutput value comes back as the RowID of
 -- the receiving job's allocation.
 CREATE PROCEDURE usp_ProcessStockAllocation_Transfer(IN ItemQty DECIMAL(18,4), IN JobID INT, INOUT PurchaseOrderLineID INT, IN ToJobID INT)
 BEGIN
@@ -1037,7 +1043,9 @@ BEGIN
   END IF;
   SELECT a.ProductID, a.ProductOptionID, a.PurchaseOrderLineID, SUM(a.ItemQty) INTO vProduct, vOption, vLine, vHeld
   FROM StockAllocation a
-  WHERE a.JobID = JobID AND (a.PurchaseOrderLineID <=> PurchaseOrderLineID OR a.StockAllocationID = PurchaseOrderLineID)
+  WHERE a.JobID = JobID AND (a.PurchaseOrderLineID <=> PurchaseOrderLineID
+    OR EXISTS (SELECT 1 FROM StockAllocation r WHERE r.StockAllocationID = -PurchaseOrderLineID AND r.JobID = a.JobID
+               AND r.ProductID = a.ProductID AND r.ProductOptionID <=> a.ProductOptionID AND r.PurchaseOrderLineID <=> a.PurchaseOrderLineID))
   GROUP BY a.ProductID, a.ProductOptionID, a.PurchaseOrderLineID
   HAVING SUM(a.ItemQty) > 0
   ORDER BY (a.PurchaseOrderLineID <=> PurchaseOrderLineID) DESC

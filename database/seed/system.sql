@@ -403,6 +403,9 @@ INSERT INTO DBProcData (ProcID, ProcName, QueryTimeout) VALUES
   (20105, 'usp_System_ProcessLoginSession_Overnight', 30),
   (20124, 'usp_System_GetEventLog_DeploymentList', 30);
 
+-- The server's date and time are read afresh each time (no cache).
+UPDATE DBProcData SET CacheExpiryMins = 0 WHERE ProcID IN (10018, 10021, 18988);
+
 -- The overnight procedure jobs and the custom job that JobManager runs under their own JobIDs.
 INSERT INTO DBScheduleJob (JobID, JobDefID, JobName, JobDisplayName, AdminName, OperationTypeID, OperationSubTypeID, ProcName,
   SchedulerID, ScheduleID, BackupFileFolder, BackupContainerName, BackupRetentionDays) VALUES

@@ -86,10 +86,27 @@ Namespace Database
             Assert.Equal(3D, Allocated(2))
         End Sub
 
-        Private Function Allocated(jobID As Integer) As Decimal
-            Return New Silos.StockAllocation_Available_List.API(_db.Credentials).Get(Nothing, Nothing, jobID, 2, Nothing).Data.Rows.Cast(Of DataRow)().
+        Private Function Allocated(jobID As Integer, Optional productID As Integer = 2) As Decimal
+            Return New Silos.StockAllocation_Available_List.API(_db.Credentials).Get(Nothing, Nothing, jobID, productID, Nothing).Data.Rows.Cast(Of DataRow)().
                 Sum(Function(r) CDec(r("ALLOCATEDQTY")))
         End Function
+
+        <Fact>
+        Public Sub ReallocatingMovesTheProductChosenWhenTheJobHoldsOthersWithoutAPurchaseOrderLine()
+            For Each productID In {3, 4}
+                Dim added = New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, Nothing, productID, Nothing, 1, 2D)
+                Assert.True(New Silos.StockAllocation_Correction.API(_db.Credentials).Execute(added.ReturnValue).Success)
+            Next
+            Dim plate As Decimal = Allocated(3, 3), box As Decimal = Allocated(3, 4)
+            Dim rowID = New Silos.StockAllocation_Available_List.API(_db.Credentials).Get(Nothing, Nothing, 3, 4, Nothing).Data.Rows(0)("ROWID")
+            Dim chosen = New Silos.StockAllocation_Available.API(_db.Credentials).Get(rowID)
+
+            Dim result = New Silos.StockAllocation_Transfer.API(_db.Credentials).Execute(1D, 3, chosen.GetSingleValue(Of Integer?)("PURCHASEORDERLINEID"), 2)
+
+            Assert.True(result.Success, result.ErrorMessage)
+            Assert.Equal(box - 1D, Allocated(3, 4))
+            Assert.Equal(plate, Allocated(3, 3))
+        End Sub
 
         <Fact>
         Public Sub NewVatTypeWithoutSortOrderGoesLastAndAnEditKeepsItsOrder()
@@ -115,6 +132,17 @@ Namespace Database
             Dim row = result.Data.Rows(0)
             Assert.Equal(7D, CDec(row("BOMQTY")))
             Assert.Equal(Math.Max(0D, 7D + CDec(row("TARGETQTY")) - CDec(row("STOCKQTY")) - CDec(row("PENDINGQTY"))), CDec(row("PURCHASEQTY")))
+        End Sub
+
+        <Fact>
+        Public Sub EachProductNeedingAPurchaseLinksToItsOwnJobs()
+            Assert.True(New Silos.Movement_StockAdd.API(_db.Credentials).Execute(Nothing, Nothing, 4, Nothing, 1, 5D).Success)
+
+            Dim product = New Silos.Movement_CurrentStockReq.API(_db.Credentials).Get(Nothing, False, True, 3, Nothing, Nothing, Nothing).Data.Rows(0)
+            Dim jobs = New Silos.JobProduct_StockRequiredList.API(_db.Credentials).Get(Nothing, False, 3, Nothing, Nothing, Nothing).Data.Rows.Cast(Of DataRow)()
+
+            Assert.Equal(3, CInt(product("PRODUCTID")))
+            Assert.Equal(3, CInt(jobs.Single(Function(r) CInt(r("ROWNO")) = CInt(product("ROWNO")))("PRODUCTID")))
         End Sub
 
         <Fact>

@@ -1,6 +1,6 @@
 ' Fixture for the database tests (permissions, system, stock): loads database/ with its load.sh
-' into a throwaway database, adds products to hold stock and two jobs needing one, starts the built SQL Server stand-in on
-' its own port and signs the DAL in as the seeded administrator.
+' into a throwaway database, adds products to hold stock, two jobs needing one and a third needing two others, starts the
+' built SQL Server stand-in on its own port and signs the DAL in as the seeded administrator.
 Imports System.IO
 Imports System.Net.Sockets
 Imports Xunit
@@ -23,12 +23,12 @@ Namespace Database
 
         Private Const TestData As String =
 "INSERT INTO ProductType (ProductTypeID, ProductTypeName) VALUES (1, 'Panels');
-INSERT INTO Product (ProductID, ProductNo, ProductName, ProductTypeID) VALUES (1, 1, 'Side Panel', 1), (2, 2, 'Door', 1);
+INSERT INTO Product (ProductID, ProductNo, ProductName, ProductTypeID) VALUES (1, 1, 'Side Panel', 1), (2, 2, 'Door', 1), (3, 3, 'Steel Plate', 1), (4, 4, 'Box Section', 1);
 INSERT INTO StockLocation (StockLocationID, LocationID, StockLocationName) VALUES (2, 1, 'Bay 2');
 INSERT INTO Client (ClientID, ClientName) VALUES (1, 'Bus Co');
-INSERT INTO Job (JobID, JobNo, ClientID, JobStatusID) VALUES (1, 100, 1, 1), (2, 101, 1, 1);
-INSERT INTO JobProduct (JobProductID, JobID, ProductID, ItemQty) VALUES (1, 1, 2, 1), (2, 2, 2, 1);
-INSERT INTO JobProductItem (JobProductID, ProductID, ItemQty) VALUES (1, 2, 4), (2, 2, 3);"
+INSERT INTO Job (JobID, JobNo, ClientID, JobStatusID) VALUES (1, 100, 1, 1), (2, 101, 1, 1), (3, 102, 1, 1);
+INSERT INTO JobProduct (JobProductID, JobID, ProductID, ItemQty) VALUES (1, 1, 2, 1), (2, 2, 2, 1), (3, 3, 3, 1), (4, 3, 4, 1);
+INSERT INTO JobProductItem (JobProductID, ProductID, ItemQty) VALUES (1, 2, 4), (2, 2, 3), (3, 3, 10), (4, 4, 2);"
 
         Private ReadOnly _standIn As Process
 

@@ -2,6 +2,7 @@
 Imports Xunit
 Imports ZALRONOR.Common.DAL
 Imports ZALRONOR.Common.DAL.Framework
+Imports ZALRONOR.Common.Helpers
 
 Namespace Database
 
@@ -21,6 +22,23 @@ Namespace Database
             Assert.True(service.OpenConn(_db.Credentials.Server, SystemDatabaseFixture.Database, _db.Credentials.UserName, _db.Credentials.Password), service.DBConnection.ConnectionError)
             Assert.Equal(0, service.PerformanceLogThreshold)
             service.CloseConn()
+        End Sub
+
+        <Fact>
+        Public Sub ServerTimeIsReadAfreshEachTime()
+            Dim saved = RENNONOR.DataLayer
+            Try
+                Dim service As New AppDBService(_db.Credentials)
+                Assert.True(service.OpenConn(_db.Credentials.Server, SystemDatabaseFixture.Database, _db.Credentials.UserName, _db.Credentials.Password), service.DBConnection.ConnectionError)
+                RENNONOR.DataLayer = service
+
+                Dim first = service.SysDateTime.Get()
+                Assert.True(first.Success, first.ExtendedErrorMessage)
+                Assert.NotSame(first, service.SysDateTime.Get())
+                Assert.NotSame(service.LocalDateTime.Get(), service.LocalDateTime.Get())
+            Finally
+                RENNONOR.DataLayer = saved
+            End Try
         End Sub
 
         <Fact>
