@@ -513,9 +513,10 @@ BEGIN
   UPDATE DBUser u SET u.PasswordResetEmailSentDateTime = NOW(), u.IsPasswordResetRequired = 0 WHERE u.DBUserID = DBUserID;
 END//
 
+-- CompositeUserName is the user name the login dialog takes (SecurityHelper.ProcessUser's).
 CREATE PROCEDURE usp_Permissions_GetDBUser_IsPasswordResetRequired()
 BEGIN
-  SELECT u.DBUserID, u.DisplayName, CONCAT(fn_AppNamespace(), '_', u.UserName) AS CompositeUserName, u.EmailAddress,
+  SELECT u.DBUserID, u.DisplayName, u.UserName AS CompositeUserName, u.EmailAddress,
          u.IsWindowsUser, u.IsWebUser, u.TemporaryPassword, u.VerifyCode, u.UserName
   FROM DBUser u
   WHERE u.IsPasswordResetRequired = 1 AND u.IsActive = 1

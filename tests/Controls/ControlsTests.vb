@@ -135,12 +135,19 @@ Namespace Controls
             Dim notes As New NonMaskedTextBox With {.IsMultiLine = True, .Height = 23}
             Dim row As New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 145}
             row.ViewCells.Add(New ViewCell With {.Control = notes, .Padding = New Padding(0, 0, 0, 6)})
+            ' A percent row's box fills what the absolute row leaves.
+            Dim rest As New NonMaskedTextBox With {.IsMultiLine = True, .Height = 23}
+            Dim percentRow As New ViewRow
+            percentRow.ViewCells.Add(New ViewCell With {.Control = rest, .Padding = New Padding(0, 0, 0, 6)})
             Dim section As New ViewSection
             section.AddViewColumn(New ViewColumn)
             section.ViewColumns(0).AddViewRow(row)
+            section.ViewColumns(0).AddViewRow(percentRow)
 
-            Using panel As New RalnoRo.WinForms.Layout.Panels.LayoutPanel(New List(Of ViewSection) From {section})
+            Using panel As New RalnoRo.WinForms.Layout.Panels.LayoutPanel(New List(Of ViewSection) From {section}) With {.Size = New Size(400, 500)}
+                panel.PerformLayout()
                 Assert.Equal(145, notes.Height)
+                Assert.True(rest.Height > 250, rest.Height.ToString())
             End Using
         End Sub
 

@@ -132,6 +132,25 @@ Namespace Jobs
             Assert.Contains($"{eventName}: 5", _f.Mail())
         End Sub
 
+        <Fact>
+        Public Sub SecurityRefreshMailsANewUserTheNameAndTemporaryPasswordItLogsInWith()
+            Dim name As String = "new" & _f.Run
+            Dim users As New Silos.DBUser.API(_f.Credentials)
+            Dim saved = users.Save(Nothing, "New Person", name & "@example.com", True, Nothing, Nothing, "NP", name, 1, Nothing, False, False)
+            Assert.True(saved.Success, saved.ErrorMessage)
+            Dim password As String = users.Get(saved.ReturnValue).Data.Rows(0)("TEMPORARYPASSWORD")
+
+            Dim result = Schedule(596)
+
+            Assert.True(result.Result = EventStatus.Completed, result.ResultText())
+            Assert.Contains($"Username: {name}</li><li>Password: {password}</li>", _f.Mail())
+            ' The login dialog's way in (MainForm.Connect): the namespace prefixed to the mailed name.
+            Dim login As New AppDBService()
+            Assert.True(login.OpenConn(_f.Credentials.Server, JobsFixture.Database, "ZALRONOR_" & name, password), login.DBConnection.ConnectionError)
+            login.CloseConn()
+            _f.Sql($"DROP USER 'ZALRONOR_{name}'@'%';")
+        End Sub
+
     End Class
 
 End Namespace

@@ -31,7 +31,7 @@ Namespace Jobs
         Private ReadOnly _dataLayer As AppDBService = RENNONOR.DataLayer
 
         Public ReadOnly Property Credentials As New AppDBCredentials With {
-            .Server = "127.0.0.1," & Port, .Database = Database, .UserName = "ZALRONOR_admin", .Password = "Zalronor-Admin-2026"}
+            .APPNAMESPACE = RENNONOR.AppNamespace, .Server = "127.0.0.1," & Port, .Database = Database, .UserName = "ZALRONOR_admin", .Password = "Zalronor-Admin-2026"}
 
         Public Sub New()
             Dim root As String = FindRoot()

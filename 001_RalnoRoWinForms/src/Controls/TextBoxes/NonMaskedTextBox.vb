@@ -27,7 +27,7 @@ Namespace Controls.TextBoxes
                 InnerTextBox.Multiline = value
                 InnerTextBox.ScrollBars = If(value, ScrollBars.Vertical, ScrollBars.None)
                 InnerTextBox.AcceptsReturn = value
-                ' A multi-line box takes the height of its absolute layout row.
+                ' A multi-line box takes the height of its absolute layout row, or fills a percent one.
                 IsStretchy = value
             End Set
         End Property

@@ -106,10 +106,12 @@ Namespace Layout.Panels
                                         End If
 
                                         ' An absolute row height is copied onto the stretchy
-                                        ' control. Percent or AutoSize rows leave its height
-                                        ' alone.
+                                        ' control; in a percent row it fills the row, as a grid
+                                        ' does. AutoSize rows leave its height alone.
                                         If viewRow.HeightSizeType = SizeType.Absolute Then
                                             viewCell.Control.Height = viewRow.Height
+                                        ElseIf viewRow.HeightSizeType = SizeType.Percent Then
+                                            viewCell.Control.Dock = DockStyle.Fill
                                         End If
                                     End If
                                 End If
