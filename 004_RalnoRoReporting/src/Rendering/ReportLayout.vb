@@ -250,9 +250,7 @@ Namespace Rendering
         End Sub
 
         ''' <summary>Column widths: given widths as they are, the rest share what is left; all scaled down when wider than the page.</summary>
-        ''' <summary>
-        ''' Widths that fit the page; scale gives the share of its asked width each column keeps.
-        ''' </summary>
+        ''' <param name="scale">The share of its asked width each column keeps.</param>
         Private Function ColumnWidths(columns As IList(Of GridColumn), Optional ByRef scale As Double = 1.0) As Double()
             Dim widths(columns.Count - 1) As Double
             If columns.Count = 0 Then Return widths
