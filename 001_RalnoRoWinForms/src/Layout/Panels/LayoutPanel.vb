@@ -64,7 +64,7 @@ Namespace Layout.Panels
         Public Sub New(viewSections As List(Of ViewSection), Optional padding As Padding? = Nothing)
             Me.New()
             Me.ColumnCount = 1
-            Me.RowCount = viewSections.Count - 1
+            Me.RowCount = viewSections.Count
             If padding IsNot Nothing Then
                 Me.Padding = padding
             End If
@@ -94,7 +94,7 @@ Namespace Layout.Panels
                                     viewCell.Control.Padding = viewCell.Padding
                                 End If
 
-                                viewRowPanel.Controls.Add(viewCell.Control, vcell, 1)
+                                viewRowPanel.Controls.Add(viewCell.Control, vcell, 0)
 
                                 If TypeOf viewCell.Control Is BaseControl Then
                                     If CType(viewCell.Control, BaseControl).IsStretchy Then
@@ -118,7 +118,7 @@ Namespace Layout.Panels
                             ElseIf Not viewCell.Report Is Nothing Then
                                 Dim cellReportHelper As ReportHelper = New ReportHelper(viewCell.Report)
                                 Dim cellReportViewer As New ReportViewer(cellReportHelper)
-                                viewRowPanel.Controls.Add(cellReportViewer.Control, vcell, 1)
+                                viewRowPanel.Controls.Add(cellReportViewer.Control, vcell, 0)
                             End If
                         Next
                     Next
