@@ -86,8 +86,8 @@ Namespace Framework
 
       ConnectionError = ""
 
-      ' A connection that is no longer open is discarded before the new one is created.
-      If _connection IsNot Nothing AndAlso _connection.State <> ConnectionState.Open Then
+      ' Any existing connection is closed and discarded before the new one is created.
+      If _connection IsNot Nothing Then
         CloseConn()
       End If
 
