@@ -31,8 +31,10 @@ Namespace Silos.ActionFilter
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' Remove any expired entries from the cache
-                For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                Dim expiryCutoff As DateTime = DateTime.Now
+                Dim taken As CacheItem = Nothing
+                For index As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > expiryCutoff Then CacheItemList.Add(taken)
                 Next
 
                 ' Get the entry with the latest expiry (if one exists)
