@@ -27,9 +27,13 @@ Namespace Silos.Address
         'precheck - are there any expired records we can remove ?
         Dim ExpiredItems = From itm In Me.CacheItemList Where DateTime.Compare(itm.ExpiryDateTime, Now) <= 0
         ' An ExpiryDateTime equal to Now already counts as expired.
-        For Each deleteitm In ExpiredItems
-          CacheItemList.TryTake(deleteitm)
-        Next
+        If ExpiredItems.Any() Then
+          For i = 1 To CacheItemList.Count
+            Dim takenItm As CacheItem = Nothing
+            If Not CacheItemList.TryTake(takenItm) Then Exit For
+            If DateTime.Compare(takenItm.ExpiryDateTime, Now) > 0 Then CacheItemList.Add(takenItm)
+          Next
+        End If
 
         'find latest version in cache
         Dim FindVersion = From itm In Me.CacheItemList Order By itm.ExpiryDateTime Descending
