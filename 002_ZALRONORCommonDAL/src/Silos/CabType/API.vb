@@ -30,8 +30,10 @@ Namespace Silos.CabType
 
       Try
 
-        For Each expiredItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          Me.CacheItemList.TryTake(expiredItem)
+        For takeCount = 1 To Me.CacheItemList.Count
+          Dim takenItem As CacheItem = Nothing
+          If Not Me.CacheItemList.TryTake(takenItem) Then Exit For
+          If takenItem.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(takenItem)
         Next
 
         ' Entries that expire latest are tried first. An all-types entry can serve either filter
