@@ -42,8 +42,10 @@ Namespace Silos.Client_List
                 Dim LExpiredItems As CacheItem
 
                 ' Expired items are removed before matching so stale data is never served.
-                For Each LExpiredItems In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(LExpiredItems)
+                For LIndex As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(LExpiredItems) AndAlso LExpiredItems.ExpiryDateTime > Date.Now Then
+                        CacheItemList.Add(LExpiredItems)
+                    End If
                 Next
 
                 Dim LMaxRowsCheckItem As CacheItem
