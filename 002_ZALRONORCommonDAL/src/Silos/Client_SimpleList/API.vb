@@ -38,8 +38,12 @@ Namespace Silos.Client_SimpleList
             Try
 
                 ' Expired items are removed first so stale data is never matched.
-                For Each LExpiredItems As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(LExpiredItems)
+                Dim LCacheCount As Integer = CacheItemList.Count
+                Dim LExpiredItems As CacheItem = Nothing
+                For LIndex As Integer = 1 To LCacheCount
+                    If CacheItemList.TryTake(LExpiredItems) AndAlso LExpiredItems.ExpiryDateTime > Date.Now Then
+                        CacheItemList.Add(LExpiredItems)
+                    End If
                 Next
 
                 ' Latest expiry first; a truncated item serves only the same IsActive, since its
