@@ -39,8 +39,9 @@ Public Class API
         Try
 
             '### Clear down those Silo'd items that have expired ###
-            For Each expiredCacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredCacheItem)
+            Dim takenItem As CacheItem = Nothing
+            For i As Integer = 1 To CacheItemList.Count
+                If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
             Next
 
             '### Check if existing cacheItem overlaps ###
