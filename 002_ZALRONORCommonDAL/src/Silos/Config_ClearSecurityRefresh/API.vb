@@ -62,6 +62,9 @@ Namespace Silos.Config_ClearSecurityRefresh
                 Dim cm As New SqlClient.SqlCommand
                 Dim startTicks = DateTime.Now.Ticks
                 Try
+                    ' A new builder for each call, so messages from an earlier call are not
+                    ' carried over.
+                    _infoMessage = New StringBuilder
                     cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cm.Connection = cn.Conn
                     cm.CommandType = CommandType.StoredProcedure
@@ -69,9 +72,6 @@ Namespace Silos.Config_ClearSecurityRefresh
                     cm.CommandText = result.ProcName
                     cm.Parameters.AddRange(lParameters.ToArray)
 
-                    ' A new builder for each call, so messages from an earlier call are not
-                    ' carried over.
-                    _infoMessage = New StringBuilder
                     ' Attached before execution so server messages raised while the procedure runs
                     ' are captured. It is removed in the Finally block.
                     AddHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -96,6 +96,7 @@ Namespace Silos.Config_ClearSecurityRefresh
                     CacheExpiry.ExpireProcessRelatedCache()
                     cn?.CloseConn()
                     cn.Dispose()
+                    cm.Dispose()
                 End Try
                 Return result
 
