@@ -75,8 +75,12 @@ Namespace Silos.Config_Deployment
             Dim lastSQLStatement As String = Nothing
             Try
                 ' Expired items are dropped first so the pick below never returns stale data.
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                Dim itemCount = CacheItemList.Count
+                For n = 1 To itemCount
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then
+                        CacheItemList.Add(item)
+                    End If
                 Next
                 ' Takes the item with the latest expiry. If the list is empty, cacheResult stays a
                 ' new item with no MasterData.
