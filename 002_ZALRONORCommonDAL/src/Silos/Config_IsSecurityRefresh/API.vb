@@ -49,6 +49,10 @@ Namespace Silos.Config_IsSecurityRefresh
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
+          ' A new builder on each run, so server messages from an earlier call do not carry into
+          ' this result.
+          _infoMessage = New System.Text.StringBuilder
+
           ' A failed open is turned into an exception so that the general catch below records it
           ' in the result.
           If Not localCon.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(localCon.ConnectionError)
@@ -60,10 +64,6 @@ Namespace Silos.Config_IsSecurityRefresh
             .CommandText = res.ProcName
             .Parameters.AddRange(SQLParameters.ToArray)
           End With
-
-          ' A new builder on each run, so server messages from an earlier call do not carry into
-          ' this result.
-          _infoMessage = New System.Text.StringBuilder
 
           ' The handler is attached just before execution and removed in Finally, so repeated
           ' calls do not stack handlers.
@@ -84,6 +84,7 @@ Namespace Silos.Config_IsSecurityRefresh
 
           If Not localCon Is Nothing Then localCon.CloseConn()
           localCon.Dispose()
+          localCmd.Dispose()
 
         End Try
 
