@@ -50,6 +50,9 @@ Namespace Silos.Config_IsWebsiteActionNotification
         Dim conn As New Connection
         Dim cmd As New SqlCommand
 
+        ' Get InfoMessage
+        _infoMessage = New StringBuilder()
+
         ' Taken before the connection opens, so the recorded time includes connecting. The value
         ' is in ticks, at 10,000,000 per second.
         Dim dtStart As Long = DateTime.Now.Ticks
@@ -63,8 +66,6 @@ Namespace Silos.Config_IsWebsiteActionNotification
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(prm.ToArray)
 
-          ' Get InfoMessage
-          _infoMessage = New StringBuilder()
           ' Attached before execution so server PRINT and low-severity messages are collected as
           ' they arrive.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
