@@ -53,6 +53,8 @@ Namespace Silos.Config_ReSetIsDeploymentInProgress
         ' well. Ticks are 100 nanoseconds each.
         Dim dtStart As Long = DateTime.Now.Ticks
         Try
+          ' Get InfoMessage
+          _infoMessage = New StringBuilder()
           ' Inside the Try, so an open failure is recorded by Finalise and is not thrown.
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           cmd.Connection = conn.Conn
@@ -61,8 +63,6 @@ Namespace Silos.Config_ReSetIsDeploymentInProgress
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(prm.ToArray)
 
-          ' Get InfoMessage
-          _infoMessage = New StringBuilder()
           ' Hooked before ExecuteNonQuery, or messages raised during execution would be missed.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -95,6 +95,7 @@ Namespace Silos.Config_ReSetIsDeploymentInProgress
             conn.CloseConn()
           End If
           conn.Dispose()
+          cmd.Dispose()
         End Try
         ' Failures are reported through the result and are not thrown.
         Return result
