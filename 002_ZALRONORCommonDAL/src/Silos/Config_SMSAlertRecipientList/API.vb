@@ -40,9 +40,9 @@ Namespace Silos.Config_SMSAlertRecipientList
       Try
 
         'Clear outdated cache
-        For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-          Dim target As CacheItem
-          CacheItemList.TryTake(target)
+        Dim target As CacheItem = Nothing
+        For i As Integer = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(target) AndAlso target.ExpiryDateTime > Date.Now Then CacheItemList.Add(target)
         Next
 
         'Get the latest version of the cache
