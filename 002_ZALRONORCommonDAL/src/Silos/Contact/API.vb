@@ -40,8 +40,10 @@ Namespace Silos.Contact
             Try
                 ' Perform allowed cache cleanup whenever the data is accessed.
                 ' This will remove expired cache items.
-                For Each cacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(cacheItem)
+                For pass = 1 To CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If Not CacheItemList.TryTake(takenItem) Then Exit For
+                    If takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 ' Items with the latest expiry are checked first, so when several items match, the
