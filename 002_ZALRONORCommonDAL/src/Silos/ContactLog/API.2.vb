@@ -34,9 +34,9 @@ Namespace Silos.ContactLog
       Dim debugStr As String = Nothing
 
       Try
-        For Each k In From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now
-          Dim oldItem As CacheItem
-          CacheItemList.TryTake(oldItem)
+        For n = 1 To CacheItemList.Count
+          Dim oldItem As CacheItem = Nothing
+          If CacheItemList.TryTake(oldItem) AndAlso oldItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(oldItem)
         Next
         ' Takes the item with the latest expiry. With an empty cache, dbCacheItem keeps MasterData
         ' as Nothing, which forces the database load below.
@@ -126,7 +126,9 @@ Namespace Silos.ContactLog
           RENNONOR.HandleDALIsMaxRows?.Invoke(dbCacheItem)
         End If
 
-        Return dbCacheItem
+        Dim filteredItem As CacheItem = dbCacheItem.ApplyLinq(ClientID, ContactID, ContactLogID, SupplierID)
+        filteredItem.IsMaxRows = dbCacheItem.IsMaxRows
+        Return filteredItem
 
       Finally
         ' Runs on every exit, including cache hits where the hourglass was never shown.
