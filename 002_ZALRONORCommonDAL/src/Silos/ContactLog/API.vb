@@ -42,8 +42,11 @@ Public Class API
     RENNONOR.LastActivityDateTime = DateTime.Now
     Try
       ' pre expire cache items
-      For Each itm In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(itm)
+      For i = 1 To CacheItemList.Count
+        Dim itm As CacheItem = Nothing
+        If CacheItemList.TryTake(itm) AndAlso itm.ExpiryDateTime > DateTime.Now Then
+          CacheItemList.Add(itm)
+        End If
       Next
       ' attempt match a cache item
       For Each itm In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
