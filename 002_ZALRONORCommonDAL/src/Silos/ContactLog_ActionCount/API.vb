@@ -37,8 +37,9 @@ Namespace Silos.ContactLog_ActionCount
 
       Try
 
-        For Each oldItem As CacheItem In From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now
-          CacheItemList.TryTake(oldItem)
+        For n = 1 To CacheItemList.Count
+          Dim oldItem As CacheItem = Nothing
+          If CacheItemList.TryTake(oldItem) AndAlso oldItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(oldItem)
         Next
         ' Picks the latest expiry. An empty cache leaves MasterData as Nothing and triggers the
         ' load.
