@@ -43,8 +43,11 @@ Public Class API
         Try
 
             'Spin through the list removing any items that have expired
-            For Each itemToRemove As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(itemToRemove)
+            Dim itemCount As Integer = CacheItemList.Count
+            For i As Integer = 1 To itemCount
+                Dim itemToCheck As CacheItem = Nothing
+                If Not CacheItemList.TryTake(itemToCheck) Then Exit For
+                If itemToCheck.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(itemToCheck)
             Next
 
             For Each item As CacheItem In CacheItemList.OrderByDescending(Function(x) x.ExpiryDateTime)
