@@ -39,8 +39,10 @@ Public Class API
       Try
 
          'Remove all the expired cache items
-         For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-            CacheItemList.TryTake(item)
+         For n As Integer = 1 To CacheItemList.Count
+            Dim taken As CacheItem = Nothing
+            If Not CacheItemList.TryTake(taken) Then Exit For
+            If taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
          Next
 
          'try to retrieve the latest (they should all be the same!)
