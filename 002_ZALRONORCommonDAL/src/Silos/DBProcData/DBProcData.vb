@@ -38,8 +38,9 @@ Namespace Silos.DBProcData
             Dim instanceName As String = Nothing
             Try
                 'remove all out of date cache items
-                For Each expiredItem As CacheItem In (From genericItem As CacheItem In CacheItemList Where genericItem.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For takeIndex As Integer = 1 To CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 'get the latest in date cache item
