@@ -62,9 +62,9 @@ Public Class API
 		Try
 
 			'clean up any expired cache
-			For Each item As CacheItem In Me.CacheItemList.Where(Function(item1) item1.ExpiryDateTime <= DateTime.Now)
+			For n = 1 To Me.CacheItemList.Count
 				Dim retval As CacheItem = Nothing
-				Me.CacheItemList.TryTake(retval)
+				If Me.CacheItemList.TryTake(retval) AndAlso retval.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(retval)
 			Next
 
 			' Latest expiry first, so the most recently loaded item that fits is reused.
