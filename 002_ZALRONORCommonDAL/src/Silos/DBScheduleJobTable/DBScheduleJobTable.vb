@@ -40,8 +40,9 @@ Namespace Silos.DBScheduleJobTable
             RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'remove all out of date cache items
-                For Each expiredItem As CacheItem In (From genericItem As CacheItem In CacheItemList Where genericItem.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For takeIndex As Integer = 1 To CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
                 Next
 
                 'get the latest in date cache item
