@@ -76,6 +76,7 @@ Public Class API
 			startTicks = DateTime.Now.Ticks
 			Try
 
+				_infoMessage = New StringBuilder
 				conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
 				cmd.Connection = conn.Conn
@@ -84,8 +85,6 @@ Public Class API
 				cmd.CommandText = ProcResult.ProcName
 
 				cmd.Parameters.AddRange(paramList.ToArray)
-
-				_infoMessage = New StringBuilder
 				' Attached before executing so that PRINT and low-severity messages from the
 				' procedure are captured.
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -114,6 +113,7 @@ Public Class API
 
 				If conn IsNot Nothing Then conn.CloseConn()
 				conn.Dispose()
+				cmd.Dispose()
 
 			End Try
 
