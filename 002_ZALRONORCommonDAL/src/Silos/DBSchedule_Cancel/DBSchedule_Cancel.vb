@@ -67,6 +67,9 @@ Namespace Silos.DBSchedule_Cancel
                 Dim conn As ZALRONOR.Common.DAL.Framework.Connection = New ZALRONOR.Common.DAL.Framework.Connection
                 Dim sqlCommand As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
                 Dim startTicks As Long = System.DateTime.Now.Ticks
+                ' A new buffer is made before the handler is attached. Proc_InfoMessage
+                ' appends to it.
+                _infoMessage = New System.Text.StringBuilder
 
                 Try
 
@@ -77,9 +80,6 @@ Namespace Silos.DBSchedule_Cancel
                     sqlCommand.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15547)
                     sqlCommand.CommandText = result.ProcName
                     sqlCommand.Parameters.AddRange(sqlParameters.ToArray)
-                    ' A new buffer is made before the handler is attached. Proc_InfoMessage
-                    ' appends to it.
-                    _infoMessage = New System.Text.StringBuilder
                     AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     ' Failures are not rethrown here. Both Catch blocks hand the exception to
@@ -103,6 +103,7 @@ Namespace Silos.DBSchedule_Cancel
                     CacheExpiry.ExpireProcessRelatedCache()
                     If Not conn Is Nothing Then conn.CloseConn()
                     conn.Dispose()
+                    sqlCommand.Dispose()
 
                 End Try
 
