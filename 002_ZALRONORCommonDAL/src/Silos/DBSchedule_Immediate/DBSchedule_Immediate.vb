@@ -66,6 +66,7 @@ Namespace Silos.DBSchedule_Immediate
                 Dim conn As ZALRONOR.Common.DAL.Framework.Connection = New ZALRONOR.Common.DAL.Framework.Connection
                 Dim sqlCommand As System.Data.SqlClient.SqlCommand = New System.Data.SqlClient.SqlCommand
                 Dim startTicks As Long = System.DateTime.Now.Ticks
+                _infoMessage = New System.Text.StringBuilder
 
                 Try
 
@@ -76,7 +77,6 @@ Namespace Silos.DBSchedule_Immediate
                     sqlCommand.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10855)
                     sqlCommand.CommandText = result.ProcName
                     sqlCommand.Parameters.AddRange(sqlParameters.ToArray)
-                    _infoMessage = New System.Text.StringBuilder
                     AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     ' Errors do not propagate from here. They are recorded through Finalise and
@@ -99,6 +99,7 @@ Namespace Silos.DBSchedule_Immediate
                     CacheExpiry.ExpireProcessRelatedCache()
                     If Not conn Is Nothing Then conn.CloseConn()
                     conn.Dispose()
+                    sqlCommand.Dispose()
 
                 End Try
 
