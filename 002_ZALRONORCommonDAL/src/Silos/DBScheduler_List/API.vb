@@ -56,9 +56,15 @@ Public Class API
 
         Try
 
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
+            Dim purgeCount As Int32 = CacheItemList.Count
 
-                CacheItemList.TryTake(expiredItem)
+            For purgeIndex = 1 To purgeCount
+
+                Dim takenItem As CacheItem = Nothing
+
+                If Not CacheItemList.TryTake(takenItem) Then Exit For
+
+                If takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
 
             Next
 
