@@ -41,9 +41,10 @@ Namespace Silos.DBSecurityGroup
 
             Try
 
-                ' One TryTake is made per item whose ExpiryDateTime is now or already past.
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= System.DateTime.Now)
-                    CacheItemList.TryTake(item)
+                ' Each item is taken once; it is added back unless its ExpiryDateTime is now or past.
+                For n = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(item)
                 Next
 
                 ' Items are tried newest expiry first. A truncated item is reused only for the
