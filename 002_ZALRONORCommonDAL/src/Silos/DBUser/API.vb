@@ -61,9 +61,9 @@ Public Class API
 			'------------------------------------------------------------
 			' Evict any expired CacheItems from the Cache.
 			'------------------------------------------------------------
-			For Each itm In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now)
-				Dim thrownAwayItem As CacheItem
-				CacheItemList.TryTake(thrownAwayItem)
+			For n = 1 To CacheItemList.Count
+				Dim thrownAwayItem As CacheItem = Nothing
+				If CacheItemList.TryTake(thrownAwayItem) AndAlso thrownAwayItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(thrownAwayItem)
 			Next
 
 			'------------------------------------------------------------
