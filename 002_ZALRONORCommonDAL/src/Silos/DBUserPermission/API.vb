@@ -41,11 +41,12 @@ Namespace Silos.DBUserPermission
                 Dim enumerator As Generic.IEnumerator(Of CacheItem)
 
                 ' i. expire any outdated cached items
-                enumerator = CacheItemList.Where(Function(cacheItem) cacheItem.ExpiryDateTime <= DateTime.Now).GetEnumerator
+                enumerator = CacheItemList.ToList.GetEnumerator
                 Try
                     Do While enumerator.MoveNext
-                        iCacheItem = enumerator.Current
-                        CacheItemList.TryTake(iCacheItem)
+                        If CacheItemList.TryTake(iCacheItem) AndAlso iCacheItem.ExpiryDateTime > DateTime.Now Then
+                            CacheItemList.Add(iCacheItem)
+                        End If
                     Loop
                 Finally
                     enumerator.Dispose()
