@@ -29,8 +29,9 @@ Public Class API
 
         Try
             'Expire all time lapsed cache entries
-            For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For pass As Int32 = 1 To CacheItemList.Count
+                Dim taken As CacheItem = Nothing
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
             Next
             'Now try and find a match in what's left
             For Each item In CacheItemList.OrderByDescending(Function(ci) ci.ExpiryDateTime)
