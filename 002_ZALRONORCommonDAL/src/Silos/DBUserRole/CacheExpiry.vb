@@ -55,6 +55,7 @@ Public Class CacheExpiry
 		' The role's own cache is cleared too, so role lists cached before the save are dropped.
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRole.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear()
+		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Permissions.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Permissions_Web.CacheItemList.Clear()
@@ -77,8 +78,7 @@ Public Class CacheExpiry
 	''' </summary>
 	Public Shared Sub ExpireDeleteRelatedCache()
 
-		' This is the same set of caches as ExpireSaveRelatedCache, with one addition further
-		' down.
+		' This is the same set of caches as ExpireSaveRelatedCache.
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.CommType_ByPurchaseOrder.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ContactLog.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ContactLog_ActionCount.CacheItemList.Clear()
@@ -112,7 +112,7 @@ Public Class CacheExpiry
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserPermission.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRole.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear()
-		' Only the delete path clears this cache. ExpireSaveRelatedCache leaves it in place.
+		' ExpireSaveRelatedCache clears this cache as well.
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity_IsFullAccess.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear()
 		ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Permissions.CacheItemList.Clear()
