@@ -37,9 +37,9 @@ Namespace Silos.DBUserRoleSecurity
             ZALRONOR.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
             Try
                 ' First remove all expired items
-                For Each itm In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    Dim ci As CacheItem
-                    CacheItemList.TryTake(ci)
+                For n = 1 To CacheItemList.Count
+                    Dim ci As CacheItem = Nothing
+                    If CacheItemList.TryTake(ci) AndAlso ci.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(ci)
                 Next
 
                 ' Then get the most recent cacheItem - should only be one at most
