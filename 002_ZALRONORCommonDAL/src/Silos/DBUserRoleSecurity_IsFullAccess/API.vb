@@ -41,8 +41,9 @@ Public Class API
         LastActivityDateTime = Date.Now
         Try
 
-            For Each gridItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(gridItem)
+            For n = 1 To CacheItemList.Count
+                Dim gridItem As CacheItem = Nothing
+                If CacheItemList.TryTake(gridItem) AndAlso gridItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(gridItem)
             Next
 
             ' Newest expiry first, so the latest entry for the same keys wins. Both branches need
