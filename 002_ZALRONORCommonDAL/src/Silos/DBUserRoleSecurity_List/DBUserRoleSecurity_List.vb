@@ -41,10 +41,9 @@ Namespace Silos.DBUserRoleSecurity_List
             Try
 
                 ' Remove any expired items from cache
-                Dim expiredItem As CacheItem
-                For Each expiredItem In (From item In CacheItemList
-                                         Where item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                Dim expiredItem As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItem)
                 Next
 
                 ' Process the items in reverse order to get the latest first when there may be overlapping ranges of different cache sets.
