@@ -44,8 +44,9 @@ Public Class API
 
 		RENNONOR.LastActivityDateTime = Date.Now
 		Try
-			For Each result In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(result)
+			For remaining As Integer = CacheItemList.Count To 1 Step -1
+				Dim taken As CacheItem = Nothing
+				If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then CacheItemList.Add(taken)
 			Next
 
 			For Each item In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
