@@ -61,6 +61,8 @@ Namespace Silos.DBUser_DeleteIsNotVerified
                 Dim comm As New SqlClient.SqlCommand
                 Dim timeStamp As Long = Date.Now.Ticks
                 Try
+                    ' A fresh builder is made for each call.
+                    _infoMessage = New StringBuilder
                     ' A failed open is raised as an exception so the general Catch records it
                     ' through Finalise instead of running the command.
                     If Not conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(conn.ConnectionError)
@@ -71,10 +73,8 @@ Namespace Silos.DBUser_DeleteIsNotVerified
                         .CommandText = processRes.ProcName
                         .Parameters.AddRange(prmList.ToArray)
 
-                        ' A fresh builder is made for each call, and the handler is attached
-                        ' before ExecuteNonQuery so server messages raised during execution are
-                        ' collected.
-                        _infoMessage = New StringBuilder
+                        ' The handler is attached before ExecuteNonQuery so server messages
+                        ' raised during execution are collected.
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                         .ExecuteNonQuery()
@@ -100,6 +100,7 @@ Namespace Silos.DBUser_DeleteIsNotVerified
                     CacheExpiry.ExpireProcessRelatedCache()
                     If Not conn Is Nothing Then conn.CloseConn()
                     conn.Dispose()
+                    comm.Dispose()
                 End Try
 
                 Return processRes
