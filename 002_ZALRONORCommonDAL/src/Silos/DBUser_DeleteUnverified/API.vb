@@ -79,6 +79,9 @@ Public Class API
 
       Try
 
+        ' A new builder on each call, so messages from an earlier run are not carried into this
+        ' result.
+        _infoMessage = New StringBuilder()
         conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
         cmd.Connection = conn.Conn
         cmd.CommandType = CommandType.StoredProcedure
@@ -86,9 +89,6 @@ Public Class API
         cmd.CommandText = result.ProcName
         cmd.Parameters.AddRange(parameters.ToArray())
 
-        ' A new builder on each call, so messages from an earlier run are not carried into this
-        ' result.
-        _infoMessage = New StringBuilder()
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
         cmd.ExecuteNonQuery()
@@ -116,6 +116,7 @@ Public Class API
 
         If conn IsNot Nothing Then conn.CloseConn()
         conn.Dispose()
+        cmd.Dispose()
 
       End Try
 
