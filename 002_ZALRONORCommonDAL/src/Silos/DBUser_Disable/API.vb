@@ -63,6 +63,7 @@ Namespace Silos.DBUser_Disable
                 ' Captured before the connection opens, so the timing passed to Finalise includes
                 ' connection time as well as procedure time.
                 Dim startTicks = Date.Now.Ticks
+                _infoMessage = New System.Text.StringBuilder
                 Try
                     newcon.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     searchCommand.Connection = newcon.Conn
@@ -71,7 +72,6 @@ Namespace Silos.DBUser_Disable
                     searchCommand.CommandText = result.ProcName ' for SPROC and TABLE direct
                     searchCommand.Parameters.AddRange(theseParams.ToArray)
 
-                    _infoMessage = New System.Text.StringBuilder
                     ' Attached before ExecuteNonQuery so PRINT and other info messages raised
                     ' during the procedure are captured.
                     AddHandler searchCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -98,6 +98,7 @@ Namespace Silos.DBUser_Disable
                     ' ### CACHE EXPIRY - END
                     If newcon IsNot Nothing Then newcon.CloseConn() ' here to ensure the connection closes, if there is no Dispose
                     newcon.Dispose()
+                    searchCommand.Dispose()
                 End Try
 
                 Return result
