@@ -47,8 +47,9 @@ Namespace Silos.DBUser_ForcedLogOut
                 Dim transactionInfo As String = Nothing
 
                 '*** Remove all of the expired items
-                For Each item In From ci In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now
-                    CacheItemList.TryTake(item)
+                For i As Integer = CacheItemList.Count To 1 Step -1
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
                 Next
 
                 '** Get the cached item
