@@ -65,6 +65,7 @@ Public Class API
             Dim com As New Data.SqlClient.SqlCommand
             Dim StartTicks = Date.Now.Ticks
             Try
+                _infoMessage = New System.Text.StringBuilder
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
                 com.Connection = conn.Conn
@@ -73,7 +74,6 @@ Public Class API
                 com.CommandText = pr.ProcName
                 com.Parameters.AddRange(ss.ToArray)
 
-                _infoMessage = New System.Text.StringBuilder
                 ' Attached before ExecuteNonQuery so messages the procedure prints are gathered
                 ' into _infoMessage, which is created fresh for each call.
                 AddHandler com.Connection.InfoMessage, AddressOf Proc_InfoMessage
