@@ -54,10 +54,10 @@ Namespace Silos.DBUser_IsAllPasswordResetEmailPending
             Try
 
                 'This would give us the latest CacheItem which is not Expired (if any not expired at all). The MasterData could be filled in or it could be Nothing (if Process or Insert proc was called before)
-                For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+                For n = 1 To CacheItemList.Count
                     'Remove Expired Cache regardless
-                    Dim cacheExpiredItem As CacheItem
-                    CacheItemList.TryTake(cacheExpiredItem)
+                    Dim cacheExpiredItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(cacheExpiredItem) AndAlso cacheExpiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(cacheExpiredItem)
                 Next
 
                 ' Only the item with the latest expiry is used, and the loop exits after the first
