@@ -54,8 +54,10 @@ Public Class API
 
         Try
             '' first purge the interim cache
-            For Each item As CacheItem In CacheItemList.Where(Function(x) x.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If Not CacheItemList.TryTake(item) Then Exit For
+                If item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
             Next
 
             ' now check the cache for existing records
