@@ -66,6 +66,8 @@ Public Class API
 
             Try
 
+                ''capture InfoMessages
+                _infoMessage = New Text.StringBuilder()
                 cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 Cmd.Connection = cn.Conn
                 Cmd.CommandType = CommandType.StoredProcedure
@@ -73,8 +75,6 @@ Public Class API
                 Cmd.CommandText = Result.ProcName
                 Cmd.Parameters.AddRange(SQLParameters.ToArray)
 
-                ''capture InfoMessages
-                _infoMessage = New Text.StringBuilder()
                 ' The handler is attached before execution so messages raised during the call are
                 ' collected.
                 AddHandler Cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -101,6 +101,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()
                 cn?.CloseConn()
                 cn.Dispose()
+                Cmd.Dispose()
 
             End Try
 
