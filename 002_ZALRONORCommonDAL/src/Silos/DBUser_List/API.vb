@@ -53,8 +53,8 @@ Namespace Silos.DBUser_List
             Try
                 'Expire old cache items
                 Dim oldCacheItem As CacheItem
-                For Each oldCacheItem In From item As CacheItem In CacheItemList Where item.ExpiryDateTime <= Date.Now
-                    CacheItemList.TryTake(oldCacheItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(oldCacheItem) AndAlso oldCacheItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(oldCacheItem)
                 Next
 
                 'Look for a 'max rows' cache that will meet the needs of the caller
