@@ -77,6 +77,7 @@ Namespace Silos.DBUser_Options
             RENNONOR.DataLayer.DBUser_IsNotVerified.CacheItemList.Clear()
             RENNONOR.DataLayer.DBUser_IsPasswordResetRequired.CacheItemList.Clear()
             RENNONOR.DataLayer.DBUser_List.CacheItemList.Clear()
+            RENNONOR.DataLayer.DBUser_Options.CacheItemList.Clear()
             RENNONOR.DataLayer.DBUserPermission.CacheItemList.Clear()
             RENNONOR.DataLayer.DBUserRoleSecurity.CacheItemList.Clear()
             RENNONOR.DataLayer.DBUserRoleSecurity_List.CacheItemList.Clear()
