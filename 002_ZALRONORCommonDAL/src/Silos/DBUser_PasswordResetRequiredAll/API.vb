@@ -38,6 +38,7 @@ Namespace Silos.DBUser_PasswordResetRequiredAll
                 Dim cmd As New SqlCommand
                 Dim tickStarted As Int64 = Date.Now.Ticks
                 Try
+                    _infoMessage = New System.Text.StringBuilder
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = Data.CommandType.StoredProcedure
@@ -47,7 +48,6 @@ Namespace Silos.DBUser_PasswordResetRequiredAll
                     ' A fresh builder per run keeps messages from an earlier call out of this
                     ' result. The handler is attached before execution so every message from the
                     ' run is captured.
-                    _infoMessage = New System.Text.StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     cmd.ExecuteNonQuery()
                     result.Finalise(info, tickStarted)
@@ -68,6 +68,7 @@ Namespace Silos.DBUser_PasswordResetRequiredAll
                         conn.CloseConn()
                     End If
                     conn.Dispose()
+                    cmd.Dispose()
                 End Try
                 Return result
             Finally
