@@ -79,6 +79,9 @@ Public Class API
 
 			Try
 
+				' Each call gets a new builder so earlier messages do not leak into this result.
+				_infoMessage = New Text.StringBuilder
+
 				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.[Database], _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					' Raising here sends a failed open through the catch blocks, so Finalise
 					' reports it like any other failure.
@@ -91,9 +94,6 @@ Public Class API
 				cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(timeoutSeconds)
 				cmd.CommandText = procResult.ProcName
 				cmd.Parameters.AddRange(parameters.ToArray)
-
-				' Each call gets a new builder so earlier messages do not leak into this result.
-				_infoMessage = New Text.StringBuilder
 
 				' The handler is added just before execution and removed in Finally, so it never
 				' stays attached after the call.
@@ -115,6 +115,7 @@ Public Class API
 				CacheExpiry.ExpireProcessRelatedCache()
 				If Not dbConnection Is Nothing Then dbConnection.CloseConn()
 				dbConnection.Dispose()
+				cmd.Dispose()
 			End Try
 
 			Return procResult
