@@ -70,6 +70,9 @@ Namespace Silos.DBUser_Verified
                 Dim SqlStartTicks As Long = DateTime.Now.Ticks
 
                 Try
+                    ' Created before the handler is attached, so only this call's server messages
+                    ' are collected.
+                    _infoMessage = New StringBuilder
                     ' Throwing here lands in the general Catch below, so a failed open is reported
                     ' through ProcResult instead of reaching the caller.
                     If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(Conn.ConnectionError)
@@ -81,9 +84,6 @@ Namespace Silos.DBUser_Verified
                     Comm.CommandText = ProcResult.ProcName
                     Comm.Parameters.AddRange(ParameterList.ToArray)
 
-                    ' Created before the handler is attached, so only this call's server messages
-                    ' are collected.
-                    _infoMessage = New StringBuilder
                     AddHandler Comm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     Comm.ExecuteNonQuery()
@@ -119,6 +119,7 @@ Namespace Silos.DBUser_Verified
                     ' procedure failed, and CloseConn is called even when the open failed.
                     If Not Conn Is Nothing Then Conn.CloseConn()
                     Conn.Dispose()
+                    Comm.Dispose()
                 End Try
 
                 ' Failures are not thrown to the caller. They are carried in ProcResult.
