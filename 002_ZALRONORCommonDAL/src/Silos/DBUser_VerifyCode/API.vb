@@ -66,6 +66,9 @@ Namespace Silos.DBUser_VerifyCode
                 Dim stopwatchStart = Date.Now.Ticks
 
                 Try
+                    ' A new buffer for each call, so Information holds only the messages raised by
+                    ' this execution.
+                    _infoMessage = New Text.StringBuilder
                     cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
                     cmd.Connection = cn.Conn
@@ -74,10 +77,6 @@ Namespace Silos.DBUser_VerifyCode
 
                     cmd.CommandText = iResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
-
-                    ' A new buffer for each call, so Information holds only the messages raised by
-                    ' this execution.
-                    _infoMessage = New Text.StringBuilder
 
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -113,6 +112,7 @@ Namespace Silos.DBUser_VerifyCode
                     CacheExpiry.ExpireProcessRelatedCache()
                     cn?.CloseConn()
                     cn.Dispose()
+                    cmd.Dispose()
                 End Try
 
                 Return iResult
