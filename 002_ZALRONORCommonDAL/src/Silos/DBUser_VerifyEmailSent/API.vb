@@ -60,6 +60,9 @@ Namespace Silos.DBUser_VerifyEmailSent
                 Dim SqlStartTicks As Long = DateTime.Now.Ticks
 
                 Try
+                    ' A fresh builder per call keeps earlier calls' messages out.
+                    _infoMessage = New StringBuilder
+
                     ' Sends a failed open to the general Catch, so it is reported in ProcResult.
                     If Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) = False Then Throw New Exception(Conn.ConnectionError)
 
@@ -70,8 +73,6 @@ Namespace Silos.DBUser_VerifyEmailSent
                     Comm.CommandText = ProcResult.ProcName
                     Comm.Parameters.AddRange(ParameterList.ToArray)
 
-                    ' A fresh builder per call keeps earlier calls' messages out.
-                    _infoMessage = New StringBuilder
                     AddHandler Comm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     Comm.ExecuteNonQuery()
@@ -91,6 +92,7 @@ Namespace Silos.DBUser_VerifyEmailSent
 
                     If Not Conn Is Nothing Then Conn.CloseConn()
                     Conn.Dispose()
+                    Comm.Dispose()
                 End Try
 
                 ' Errors arrive here inside ProcResult rather than as exceptions.
