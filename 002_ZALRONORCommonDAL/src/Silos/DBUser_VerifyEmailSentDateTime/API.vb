@@ -64,6 +64,8 @@ Namespace Silos.DBUser_VerifyEmailSentDateTime
                 Dim stopwatchStart = Date.Now.Ticks
 
                 Try
+                    ' Reset for each call so Information carries only this execution's messages.
+                    _infoMessage = New Text.StringBuilder
                     cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
                     cmd.Connection = cn.Conn
@@ -72,9 +74,6 @@ Namespace Silos.DBUser_VerifyEmailSentDateTime
 
                     cmd.CommandText = iResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
-
-                    ' Reset for each call so Information carries only this execution's messages.
-                    _infoMessage = New Text.StringBuilder
 
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -96,6 +95,7 @@ Namespace Silos.DBUser_VerifyEmailSentDateTime
                     CacheExpiry.ExpireProcessRelatedCache()
                     cn?.CloseConn()
                     cn.Dispose()
+                    cmd.Dispose()
                 End Try
 
                 Return iResult
