@@ -83,8 +83,8 @@ Public Class API
             '*********************************************
 
             'Remove all items from the list that have expired
-            For Each itemToRemove In CacheItemList.Where(Function(item As CacheItem) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(itemToRemove)
+            For itemCount As Integer = 1 To CacheItemList.Count
+                If CacheItemList.TryTake(itemToRemove) AndAlso itemToRemove.ExpiryDateTime > Date.Now Then CacheItemList.Add(itemToRemove)
             Next
 
             'find the first match in the list
