@@ -84,6 +84,7 @@ Public Class API
 
 
             Try
+                _infoMessage = New System.Text.StringBuilder
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                     _appDbCredentials.UserName, _appDbCredentials.Password)
                 comm.Connection = conn.Conn
@@ -93,7 +94,6 @@ Public Class API
                 comm.Parameters.AddRange(procParams.ToArray)
 
                 ' register the handler
-                _infoMessage = New System.Text.StringBuilder
                 ' The handler is attached before ExecuteNonQuery so that informational messages,
                 ' such as PRINT output raised during the run, are captured.
                 AddHandler comm.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -131,6 +131,7 @@ Public Class API
                 ' Runs after the related cache has been expired. That expiry also happens when the
                 ' procedure failed.
                 conn.Dispose()
+                comm.Dispose()
             End Try
 
             ' return
