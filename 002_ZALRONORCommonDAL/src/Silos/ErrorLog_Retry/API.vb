@@ -84,6 +84,7 @@ Public Class API
 
 
             Try
+                _infoMessage = New System.Text.StringBuilder
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database,
                     _appDbCredentials.UserName, _appDbCredentials.Password)
                 comm.Connection = conn.Conn
@@ -93,7 +94,6 @@ Public Class API
                 comm.Parameters.AddRange(procParams.ToArray)
 
                 ' register the handler
-                _infoMessage = New System.Text.StringBuilder
                 ' Attached before execution so every message the procedure raises is collected
                 ' into _infoMessage.
                 AddHandler comm.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -130,6 +130,7 @@ Public Class API
                 ' Disposed after CloseConn. The ErrorLog cache has already been expired at this
                 ' point, even on failure.
                 conn.Dispose()
+                comm.Dispose()
             End Try
 
             ' return
