@@ -94,11 +94,16 @@ Namespace Silos.ErrorLog_SQLTimeoutList
 
                 'Remove expired cache
                 ' ---------------------------------------------------
-                For Each item In Me.CacheItemList.Where(Function(x As CacheItem) x.ExpiryDateTime <= DateTime.Now)
+                Dim expiryCheckCount As Integer = Me.CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                While expiryCheckCount > 0 AndAlso Me.CacheItemList.TryTake(takenItem)
+                    expiryCheckCount -= 1
                     ' Expired entries are removed before the lookup so an expired result is never
-                    ' handed back.
-                    Me.CacheItemList.TryTake(item)
-                Next
+                    ' handed back. Entries still valid are put back.
+                    If takenItem.ExpiryDateTime > DateTime.Now Then
+                        Me.CacheItemList.Add(takenItem)
+                    End If
+                End While
 
                 'Get cache if it exists
                 ' ---------------------------------------------------
