@@ -81,6 +81,10 @@ Public Class API
 
             Try
 
+                ' A new buffer on every call stops server messages from an earlier run carrying
+                ' over.
+                _infoMessage = New System.Text.StringBuilder
+
                 conn.OpenConn(_appDbCredentials.Server,
                           _appDbCredentials.Database,
                               _appDbCredentials.UserName,
@@ -92,9 +96,6 @@ Public Class API
                 cmd.CommandText = processResult.ProcName
                 cmd.Parameters.AddRange(params.ToArray())
 
-                ' A new buffer on every call stops server messages from an earlier run carrying
-                ' over.
-                _infoMessage = New System.Text.StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
@@ -120,6 +121,7 @@ Public Class API
 
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
+                cmd.Dispose()
 
             End Try
 
