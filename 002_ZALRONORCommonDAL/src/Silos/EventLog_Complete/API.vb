@@ -92,6 +92,9 @@ Public Class API
             Dim noTicks As Int64 = DateTime.Now.Ticks
 
             Try
+                ' A new buffer on every call stops server messages from an earlier run carrying
+                ' over.
+                _infoMessage = New System.Text.StringBuilder
 
                 conn.OpenConn(_appDbCredentials.Server,
                           _appDbCredentials.Database,
@@ -104,9 +107,6 @@ Public Class API
                 cmd.CommandText = processResult.ProcName
                 cmd.Parameters.AddRange(params.ToArray())
 
-                ' A new buffer on every call stops server messages from an earlier run carrying
-                ' over.
-                _infoMessage = New System.Text.StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
@@ -132,6 +132,7 @@ Public Class API
 
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
+                cmd.Dispose()
 
             End Try
 
