@@ -59,8 +59,9 @@ Public Class API
 
         Try
             ' Entries at or past their ExpiryDateTime are taken out before matching.
-            For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
             Next
 
             ' The newest expiry comes first, so the most recently cached match wins. Truncated or
