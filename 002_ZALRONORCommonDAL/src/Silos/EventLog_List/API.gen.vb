@@ -48,9 +48,12 @@ Public Class API
         Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
         Try
 
-            For Each outItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-
-                CacheItemList.TryTake(outItem)
+            Dim cachedCount As Integer = CacheItemList.Count
+            For i As Integer = 1 To cachedCount
+                Dim outItem As CacheItem = Nothing
+                If CacheItemList.TryTake(outItem) AndAlso outItem.ExpiryDateTime > DateTime.Now Then
+                    CacheItemList.Add(outItem)
+                End If
             Next
 
             ' Do we have an entry for this request in our cache, and if so, retrieve it?
