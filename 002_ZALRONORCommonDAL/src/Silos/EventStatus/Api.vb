@@ -37,9 +37,10 @@ Namespace Silos.EventStatus
       Try
 
         Dim itemToTake As CacheItem
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          itemToTake = expiredItem
-          CacheItemList.TryTake(itemToTake)
+        For i As Integer = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(itemToTake) AndAlso itemToTake.ExpiryDateTime > Date.Now Then
+            CacheItemList.Add(itemToTake)
+          End If
         Next
 
         For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
