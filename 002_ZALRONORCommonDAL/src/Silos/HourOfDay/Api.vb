@@ -35,9 +35,12 @@ Namespace Silos.HourOfDay
 
         Dim itemToTake As CacheItem
         ' Drop items whose ExpiryDateTime has passed before looking for one to reuse.
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          itemToTake = expiredItem
-          CacheItemList.TryTake(itemToTake)
+        For i As Integer = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(itemToTake) Then
+            If itemToTake.ExpiryDateTime > Date.Now Then
+              CacheItemList.Add(itemToTake)
+            End If
+          End If
         Next
 
         ' Picks the item with the latest expiry.
