@@ -50,8 +50,9 @@ Namespace Silos.Job
 
             Try
 
-                For Each item As CacheItem In (From c In CacheItemList Where c.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                For i As Integer = CacheItemList.Count To 1 Step -1
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Entries that expire last are tried first. Truncated and complete entries are
