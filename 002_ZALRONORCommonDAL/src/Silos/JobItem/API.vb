@@ -34,9 +34,9 @@ Namespace Silos.JobItem
       Try
 
         'find and remove any expired items from the bc
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime.CompareTo(DateTime.Now) <= 0)
+        For n = 1 To CacheItemList.Count
           Dim removedItem As CacheItem = Nothing
-          CacheItemList.TryTake(removedItem)
+          If CacheItemList.TryTake(removedItem) AndAlso removedItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(removedItem)
         Next
 
         'find best match in the cache
