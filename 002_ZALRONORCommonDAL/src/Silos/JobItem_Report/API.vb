@@ -47,8 +47,9 @@ Public Class API
 
             ' Expired items are removed before the lookup so a stale table is never returned. An
             ' item whose expiry equals now counts as expired.
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim expiredItem As CacheItem = Nothing
+                If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItem)
             Next
 
             ' Latest expiry first, so when several items share a JobID the most recently loaded
