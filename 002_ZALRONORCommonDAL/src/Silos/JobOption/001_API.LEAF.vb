@@ -49,9 +49,10 @@ Namespace Silos.JobOption
             Try
 
                 'remove items from cache that have expired
-                For Each item In From i In CacheItemList Where i.ExpiryDateTime <= Now()
+                Dim expired = (From i In CacheItemList Where i.ExpiryDateTime <= Now()).ToList()
+                For n = 1 To CacheItemList.Count
                     Dim item2 As CacheItem = Nothing
-                    CacheItemList.TryTake(item2)
+                    If CacheItemList.TryTake(item2) AndAlso Not expired.Contains(item2) Then CacheItemList.Add(item2)
                 Next
 
                 'iterate through cache items, order by oldest first
