@@ -47,8 +47,11 @@ Public Class API
 
             ' Expired items are dropped before the lookup so a stale table is never returned. An
             ' expiry equal to now counts as expired.
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            Dim sweepCount As Integer = CacheItemList.Count
+            Dim takenItem As CacheItem = Nothing
+            For sweepIndex As Integer = 1 To sweepCount
+                If Not CacheItemList.TryTake(takenItem) Then Exit For
+                If takenItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(takenItem)
             Next
 
             ' Latest expiry first, so when several items share a JobID the newest one is reused.
