@@ -57,10 +57,11 @@ Namespace Silos.JobProduct
 
             Try
                 ' 1. remove any expired cacheItems
-                Dim expiredItem As CacheItem
-                For Each item In Me.CacheItemList.Where(Function(f) f.ExpiryDateTime <= DateTime.Now)
-                    expiredItem = item
-                    Me.CacheItemList.TryTake(expiredItem)
+                Dim expiredItem As CacheItem = Nothing
+                For i As Integer = 1 To Me.CacheItemList.Count
+                    If Me.CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > DateTime.Now Then
+                        Me.CacheItemList.Add(expiredItem)
+                    End If
                 Next
                 ' 2. check if we have a match on all search params
                 ' DBSearchText must be an exact match
