@@ -133,7 +133,7 @@ Namespace Silos.JobProduct
                     ' match.
                     filteredRows = From row In Me.MasterData
                                    Where (Not returnObject.ClientID.HasValue OrElse (returnObject.ClientID.HasValue AndAlso row.Field(Of Integer?)(Fields.CLIENTID) = returnObject.ClientID)) _
-                                   AndAlso (Not returnObject.IsNotConsumable OrElse (returnObject.IsNotConsumable AndAlso row.Field(Of Boolean)(Fields.ISNOTCONSUMABLE))) _
+                                   AndAlso (Not returnObject.IsNotConsumable OrElse (returnObject.IsNotConsumable AndAlso row.Field(Of Boolean?)(Fields.ISNOTCONSUMABLE).GetValueOrDefault())) _
                                    AndAlso (Not returnObject.JobID.HasValue OrElse (returnObject.JobID.HasValue AndAlso row.Field(Of Integer?)(Fields.JOBID) = returnObject.JobID)) _
                                    AndAlso (Not returnObject.JobProductID.HasValue OrElse (returnObject.JobProductID.HasValue AndAlso row.Field(Of Integer?)(Fields.JOBPRODUCTID) = returnObject.JobProductID))
                                    Select row
