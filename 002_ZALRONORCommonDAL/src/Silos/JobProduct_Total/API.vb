@@ -38,9 +38,11 @@ Namespace Silos.JobProduct_Total
                 Dim itemToRemove As CacheItem
                 ' An item counts as expired when its ExpiryDateTime is at or before now, and
                 ' expired items are removed before the search.
-                For Each itemToRemove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(itemToRemove)
-                Next
+                If CacheItemList.Any(Function(item) item.ExpiryDateTime <= Date.Now) Then
+                    For purgeIndex = 1 To CacheItemList.Count
+                        If CacheItemList.TryTake(itemToRemove) AndAlso itemToRemove.ExpiryDateTime > Date.Now Then CacheItemList.Add(itemToRemove)
+                    Next
+                End If
 
                 'look for a cache match in desc order of expiry date
                 For Each item In CacheItemList.OrderByDescending(Function(cacheItem) cacheItem.ExpiryDateTime)
