@@ -44,8 +44,10 @@ Namespace Silos.JobStatus
 
             Try
 
-                For Each item As CacheItem In (From c In CacheItemList Where c.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If Not CacheItemList.TryTake(taken) Then Exit For
+                    If taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' The procedure takes no parameters, so any live entry can serve the request. The
