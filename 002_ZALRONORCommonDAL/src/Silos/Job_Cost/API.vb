@@ -47,8 +47,11 @@ Namespace Silos.Job_Cost
       Try
 
         ' Expired items are removed before matching, so an expired entry is never handed out.
-        For Each ci As CacheItem In CacheItemList.Where(Function(cached) cached.ExpiryDateTime <= DateTime.Now) ' This is included to keep the cacheitemlist small, otherwise it could become very large.
-          CacheItemList.TryTake(ci)
+        For i As Integer = 1 To CacheItemList.Count ' This is included to keep the cacheitemlist small, otherwise it could become very large.
+          Dim taken As CacheItem = Nothing
+          If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then
+            CacheItemList.Add(taken)
+          End If
         Next
 
         'look for a cache item IF the cache is turned on for this stored proc.
