@@ -46,8 +46,8 @@ Namespace Silos.Job_CostSummary
                 Dim expiredItem As CacheItem
 
                 ' An item counts as expired when its ExpiryDateTime is at or before now.
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItem)
                 Next
 
                 ' ******************************************************************************************
