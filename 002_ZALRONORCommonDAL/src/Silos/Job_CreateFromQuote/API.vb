@@ -66,6 +66,9 @@ Namespace Silos.Job_CreateFromQuote
                 Dim cmd As New System.Data.SqlClient.SqlCommand
                 Dim CurrentActionStartTicks = Date.Now.Ticks
                 Try
+                    ' A fresh builder per call keeps earlier runs' server messages out of this
+                    ' result. It must exist before the handler can fire.
+                    _infoMessage = New System.Text.StringBuilder
                     conn.OpenConn(_appDbCredentials.Server,
                               _appDbCredentials.Database,
                               _appDbCredentials.UserName,
@@ -78,9 +81,6 @@ Namespace Silos.Job_CreateFromQuote
 
                     cmd.Parameters.AddRange(parameters.ToArray)
 
-                    ' A fresh builder per call keeps earlier runs' server messages out of this
-                    ' result. It must exist before the handler can fire.
-                    _infoMessage = New System.Text.StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Me.Proc_InfoMessage
                     cmd.ExecuteNonQuery()
 
@@ -108,6 +108,7 @@ Namespace Silos.Job_CreateFromQuote
                     CacheExpiry.ExpireProcessRelatedCache()
                     If conn IsNot Nothing Then conn.CloseConn()
                     conn.Dispose()
+                    cmd.Dispose()
                 End Try
                 Return result
 
