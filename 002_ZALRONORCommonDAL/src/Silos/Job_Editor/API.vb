@@ -39,8 +39,11 @@ Namespace Silos.Job_Editor
             Try
 
                 'Evict Expired Items
-                For Each cacheItemToRemove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(cacheItemToRemove)
+                Dim evictCount = CacheItemList.Count
+                For evictIndex = 1 To evictCount
+                    Dim cacheItemTaken As CacheItem = Nothing
+                    If Not CacheItemList.TryTake(cacheItemTaken) Then Exit For
+                    If cacheItemTaken.ExpiryDateTime > Date.Now Then CacheItemList.Add(cacheItemTaken)
                 Next
 
                 'Explicitly look for non 'IsMaxRows' cache item first...
