@@ -64,15 +64,18 @@ Public Class API
 
         Try
 
-            ' With caching off, no lookup happens, but a successful query is still added to the
+            ' With caching off, no lookup happens and a successful query is not added to the
             ' list below.
             If Common.Helpers.RENNONOR.UseCache Then
 
                 ' Remove expired items
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
+                For pass As Integer = 1 To CacheItemList.Count
                     ' Expired entries are dropped before the search, so an expired list is never
                     ' reused.
-                    CacheItemList.TryTake(expiredItem)
+                    Dim takenItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then
+                        CacheItemList.Add(takenItem)
+                    End If
                 Next
 
                 ' Search for list
@@ -259,7 +262,7 @@ Public Class API
 
                         ' Added only after MasterData is set. A failing query jumps to Catch
                         ' first, so it is never cached.
-                        CacheItemList.Add(criteriaMatchItem)
+                        If Common.Helpers.RENNONOR.UseCache Then CacheItemList.Add(criteriaMatchItem)
 
                         ' timeStart was taken before connecting, so the timing covers connect,
                         ' fill and truncation.
