@@ -40,9 +40,9 @@ Namespace Silos.Job_SimpleList
             ZALRONOR.Common.Helpers.RENNONOR.LastActivityDateTime = Date.Now
             Try
                 'lazy cleanup
-                Dim expiredItems = CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                For Each expiredItem In expiredItems
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim expiredItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItem)
                 Next
 
                 ' Latest expiry first, so the most recently loaded matching entry is preferred.
