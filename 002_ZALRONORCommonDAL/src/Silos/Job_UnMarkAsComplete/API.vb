@@ -77,6 +77,7 @@ Public Class API
             Dim cmd As New SqlClient.SqlCommand
             Dim OperationStartTime As Long = Date.Now.Ticks
             Try
+                _infoMessage = New StringBuilder
                 ' connect.
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -87,7 +88,6 @@ Public Class API
                 cmd.Parameters.AddRange(SQLParameters.ToArray)
 
                 ' setup connection events.
-                _infoMessage = New StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
@@ -132,6 +132,7 @@ Public Class API
                     conn.CloseConn()
                 End If
                 conn.Dispose()
+                cmd.Dispose()
             End Try
             Return result
         Finally
