@@ -36,8 +36,9 @@ Namespace Silos.Location_List
       Try
 
         'remove any expired cache items
-        For Each cacheRemove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(cacheRemove)
+        For n = 1 To CacheItemList.Count
+          Dim cacheRemove As CacheItem = Nothing
+          If CacheItemList.TryTake(cacheRemove) AndAlso cacheRemove.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(cacheRemove)
         Next
 
         'return a valid cache item if available top down
