@@ -36,8 +36,11 @@ Namespace Silos.Location_SimpleList
       Try
 
         'remove any expired cache items
-        For Each cacheRemove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(cacheRemove)
+        Dim takenItem As CacheItem = Nothing
+        For takeIndex As Integer = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then
+            CacheItemList.Add(takenItem)
+          End If
         Next
 
         'return a valid cache item if available top down
