@@ -69,6 +69,7 @@ Namespace Silos.Login
                 Dim procAccessID As Long = Date.Now.Ticks
 
                 Try
+                    _infoMessage = New StringBuilder
                     'open conn
                     If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(dbConnection.ConnectionError)
@@ -82,7 +83,6 @@ Namespace Silos.Login
                     command.Parameters.AddRange(sqlParameters.ToArray)
 
                     'execute stored procedure
-                    _infoMessage = New StringBuilder
                     ' The handler is attached only for this execution and removed in Finally, so
                     ' handlers do not pile up on the connection.
                     AddHandler command.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -118,6 +118,7 @@ Namespace Silos.Login
                     End If
 
                     dbConnection.Dispose()
+                    command.Dispose()
                 End Try
 
                 Return result
