@@ -56,8 +56,9 @@ Namespace Silos.LoginSession
 
             Try
                 'Remove items with expired cache
-                For Each i In CacheItemList.Where(Function(item) item.ExpiryDateTime <= System.DateTime.Now)
-                    CacheItemList.TryTake(i)
+                For n = 1 To CacheItemList.Count
+                    Dim i As CacheItem = Nothing
+                    If CacheItemList.TryTake(i) AndAlso i.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(i)
                 Next
 
                 'Find cached object
