@@ -56,6 +56,9 @@ Namespace Silos.LoginSession_Overnight
                 Dim serverStartTick As Long = DateTime.Now.Ticks
 
                 Try
+                    ' A fresh builder for each call; server print and info messages reach it
+                    ' through Proc_InfoMessage.
+                    _infoMessage = New System.Text.StringBuilder
 
                     connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -65,9 +68,6 @@ Namespace Silos.LoginSession_Overnight
                     sqlCommand.CommandText = procResult.ProcName
                     sqlCommand.Parameters.AddRange(sqlParameterList.ToArray)
 
-                    ' A fresh builder for each call; server print and info messages reach it
-                    ' through Proc_InfoMessage.
-                    _infoMessage = New System.Text.StringBuilder
                     AddHandler sqlCommand.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
                     sqlCommand.ExecuteNonQuery()
@@ -97,6 +97,7 @@ Namespace Silos.LoginSession_Overnight
                     If connection IsNot Nothing Then connection.CloseConn()
 
                     connection.Dispose()
+                    sqlCommand.Dispose()
 
                 End Try
 
