@@ -42,8 +42,9 @@ Namespace Silos.Manufacturer
 
             Try
 
-                For Each expiredItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    Me.CacheItemList.TryTake(expiredItem)
+                For index As Integer = 1 To Me.CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If Me.CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(takenItem)
                 Next
 
                 ' Items with the latest expiry are tried first. A capped item holds only its first
