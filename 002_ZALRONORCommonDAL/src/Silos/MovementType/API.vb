@@ -45,9 +45,11 @@ Public Class API
 
         Try
             'for each expired cacheitem in my list, remove it
-            For Each i As CacheItem In (From item As CacheItem In CacheItemList
-                             Where item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(i)
+            Dim taken As CacheItem = Nothing
+            For n As Integer = 1 To CacheItemList.Count
+                If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then
+                    CacheItemList.Add(taken)
+                End If
             Next
 
             'now check for my item not existing or being expired based on the second order of the timestamp (ie get most recent of whatever remains in the list)
