@@ -75,8 +75,8 @@ Namespace Silos.Movement_CurrentStock
       Try
         Dim element As CacheItem = Nothing
 
-        For Each item In From item1 In Me.CacheItemList Where item1.ExpiryDateTime <= DateTime.Now
-          Me.CacheItemList.TryTake(element)
+        For i As Integer = 1 To Me.CacheItemList.Count
+          If Me.CacheItemList.TryTake(element) AndAlso element.ExpiryDateTime > DateTime.Now Then Me.CacheItemList.Add(element)
         Next
 
         ' Loop through the cache in reverse order so that the most recent set of relevant rows is returned (just in case there is more than one set returned for the same query, although this occurrence should be minimal, if it occurs at all).
