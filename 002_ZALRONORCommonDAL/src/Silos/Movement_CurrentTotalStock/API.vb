@@ -47,8 +47,8 @@ Public Class API
 		Try
 			Dim itemToRemove As CacheItem
 			' Expired items are taken out before the search below.
-			For Each itemToRemove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-				CacheItemList.TryTake(itemToRemove)
+			For pass As Integer = 1 To CacheItemList.Count
+				If CacheItemList.TryTake(itemToRemove) AndAlso itemToRemove.ExpiryDateTime > Date.Now Then CacheItemList.Add(itemToRemove)
 			Next
 			
 			'--------------------------------------------------------------------------------
