@@ -65,15 +65,15 @@ Public Class API
 			Dim commenced = DateTime.Now.Ticks
 
 			Try
+				' Created before the handler is attached, so messages raised during the proc have
+				' somewhere to go.
+				_infoMessage = New StringBuilder
 				conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 				sqlCommand.Connection = conn.Conn
 				sqlCommand.CommandType = CommandType.StoredProcedure
 				sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.ProcId.usp_ProcessMovement_PopulateCurrentStock)
 				sqlCommand.CommandText = result.ProcName
 				sqlCommand.Parameters.AddRange(sqlParams.ToArray)
-				' Created before the handler is attached, so messages raised during the proc have
-				' somewhere to go.
-				_infoMessage = New StringBuilder
 				AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				sqlCommand.ExecuteNonQuery()
 				result.Finalise(cacheKey, commenced)
@@ -95,6 +95,7 @@ Public Class API
 				
 				If conn IsNot Nothing Then conn.CloseConn()
 				conn.Dispose()
+				sqlCommand.Dispose()
 			End Try
 			Return result
 		Finally
