@@ -70,15 +70,15 @@ Namespace Silos.Movement_PurchaseStockDelivery
                 ' includes connection setup.
                 Dim myStartTicks As Long = Date.Now().Ticks
                 Try
+                    ' The builder must exist before the handler is attached, because messages
+                    ' raised during ExecuteNonQuery are appended to it.
+                    _infoMessage = New StringBuilder
                     myDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     myCMD.Connection = myDB.Conn
                     myCMD.CommandType = CommandType.StoredProcedure
                     myCMD.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12558)
                     myCMD.CommandText = myResult.ProcName
                     myCMD.Parameters.AddRange(myParams.ToArray)
-                    ' The builder must exist before the handler is attached, because messages
-                    ' raised during ExecuteNonQuery are appended to it.
-                    _infoMessage = New StringBuilder
                     AddHandler myCMD.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     myCMD.ExecuteNonQuery()
                     'Retrieve value for PurchaseOrderID parameter
@@ -109,6 +109,7 @@ Namespace Silos.Movement_PurchaseStockDelivery
                     CacheExpiry.ExpireProcessRelatedCache()
                     If myDB IsNot Nothing Then myDB.CloseConn()
                     myDB.Dispose()
+                    myCMD.Dispose()
                 End Try
                 Return myResult
             Finally
