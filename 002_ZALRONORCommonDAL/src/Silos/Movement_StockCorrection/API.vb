@@ -60,14 +60,14 @@ Namespace Silos.Movement_StockCorrection
                 ' Timing starts before the connection opens, so connection setup is included.
                 Dim myStartTicks As Long = Date.Now().Ticks
                 Try
+                    ' Must be created before the handler below is attached.
+                    _infoMessage = New StringBuilder
                     myDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     myCMD.Connection = myDB.Conn
                     myCMD.CommandType = CommandType.StoredProcedure
                     myCMD.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12453)
                     myCMD.CommandText = myResult.ProcName
                     myCMD.Parameters.AddRange(myParams.ToArray)
-                    ' Must be created before the handler below is attached.
-                    _infoMessage = New StringBuilder
                     AddHandler myCMD.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     myCMD.ExecuteNonQuery()
                     'Retrieve value for MovementID parameter
@@ -93,6 +93,7 @@ Namespace Silos.Movement_StockCorrection
                     CacheExpiry.ExpireProcessRelatedCache()
                     If myDB IsNot Nothing Then myDB.CloseConn()
                     myDB.Dispose()
+                    myCMD.Dispose()
                 End Try
                 Return myResult
             Finally
