@@ -31,9 +31,9 @@ Namespace Silos.OrderStatus
 
             Try
                 ' Get all cacheItems with expired cache and remove them from the Cache Collection.
-                For Each item In (From cacheEntry In CacheItemList
-                                  Where cacheEntry.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                Dim taken As CacheItem = Nothing
+                For i As Integer = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' Now try and locate the first cacheItem in the Cache.
