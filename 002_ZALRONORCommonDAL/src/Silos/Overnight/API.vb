@@ -56,6 +56,8 @@ Namespace Silos.Overnight
                 Dim cmd As New SqlClient.SqlCommand
                 Dim tick As Long = Date.Now.Ticks
                 Try
+                    'Capture the database PRINT statements for information
+                    _infoMessage = New StringBuilder
                     If Not con.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                         Throw New Exception(con.ConnectionError)
                     End If
@@ -68,8 +70,6 @@ Namespace Silos.Overnight
                     'Add in the parameters
                     cmd.Parameters.AddRange(paramList.ToArray)
 
-                    'Capture the database PRINT statements for information
-                    _infoMessage = New StringBuilder
                     ' Attached before ExecuteNonQuery, since PRINT messages arrive through this
                     ' event during the run.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -99,6 +99,7 @@ Namespace Silos.Overnight
                         con.CloseConn()
                     End If
                     con.Dispose()
+                    cmd.Dispose()
                 End Try
 
             Finally
