@@ -43,9 +43,14 @@ Namespace Silos.PermissionType
                 Dim expiredItem As CacheItem
                 ' Expired items are removed before the search so that a stale table is never
                 ' returned.
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
-                Next
+                If CacheItemList.Any(Function(item) item.ExpiryDateTime <= Date.Now) Then
+                    Dim pendingCount As Integer = CacheItemList.Count
+                    For index As Integer = 1 To pendingCount
+                        If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then
+                            CacheItemList.Add(expiredItem)
+                        End If
+                    Next
+                End If
                 Dim cachedItem As CacheItem
                 ' Newest expiry first, so the most recently loaded matching item wins.
                 For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
