@@ -44,9 +44,11 @@ Public Class API
         Dim errString As String = Nothing
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
-            For Each item In CacheItemList.Where(Function(ci As CacheItem) ci.ExpiryDateTime <= DateTime.Now)
-                Dim cacheItemx As CacheItem
-                CacheItemList.TryTake(cacheItemx)
+            For i = 1 To CacheItemList.Count
+                Dim cacheItemx As CacheItem = Nothing
+                If CacheItemList.TryTake(cacheItemx) AndAlso cacheItemx.ExpiryDateTime > DateTime.Now Then
+                    CacheItemList.Add(cacheItemx)
+                End If
             Next
             ' Entries with the latest expiry are checked first, so the most recently loaded match
             ' wins.
