@@ -30,8 +30,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Now
         Try
             '---- remove any cacheItems that have passed their expiry date ------
-            For Each cacheItem As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Now)
-                CacheItemList.TryTake(cacheItem)
+            For n = 1 To CacheItemList.Count
+                Dim cacheItem As CacheItem = Nothing
+                If CacheItemList.TryTake(cacheItem) AndAlso cacheItem.ExpiryDateTime > Now Then CacheItemList.Add(cacheItem)
             Next
 
             '----- Find the best match -------
