@@ -34,9 +34,11 @@ Namespace Silos.ProductOption
             RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                For Each item In CacheItemList.Where(Function(e) e.ExpiryDateTime <= DateTime.Now)
+                Dim burnCount As Integer = CacheItemList.Count
+                For i As Integer = 1 To burnCount
                     Dim burnItem As CacheItem = Nothing
-                    CacheItemList.TryTake(burnItem)
+                    If Not CacheItemList.TryTake(burnItem) Then Exit For
+                    If burnItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(burnItem)
                 Next
                 For Each item In CacheItemList.OrderByDescending(Function(e) e.ExpiryDateTime)
                     If item.IsMaxRows Then
