@@ -63,9 +63,9 @@ Namespace Silos.ProductType
             ' hits that never showed it.
             Try
                 'Perform cache maintenance before proceeding
-                For Each item In (From ci In CacheItemList
-                                  Where ci.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For i = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
                 Next
 
                 'Look to see if the results are already available in the cache
