@@ -50,9 +50,12 @@ Public Class API
             'expire cache
             Dim toExpire = From item In CacheItemList
                            Where Date.Compare(item.ExpiryDateTime, Date.Now) <= 0
-            For Each item In toExpire
-                CacheItemList.TryTake(item)
-            Next
+            If toExpire.Any() Then
+                For i = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso Date.Compare(taken.ExpiryDateTime, Date.Now) > 0 Then CacheItemList.Add(taken)
+                Next
+            End If
 
             ' Newest expiry first, so the most recently loaded matching entry is used.
             For Each item In (From cached In CacheItemList
