@@ -98,8 +98,8 @@ Namespace Silos.Product_List
 						  (Not _copy.IsConsumable OrElse (_copy.IsConsumable AndAlso row.Field(Of Boolean)(Fields.ISCONSUMABLE)))  AndAlso  
                       (Not _copy.IsNotProductSelection OrElse (_copy.IsNotProductSelection AndAlso row.Field(Of Boolean)(Fields.ISNOTPRODUCTSELECTION)))  AndAlso  
 						  (Not _copy.IsProductSelection OrElse (_copy.IsProductSelection AndAlso row.Field(Of Boolean)(Fields.ISPRODUCTSELECTION)))  AndAlso  
-                      (If(Not _copy.ProductTypeID Is Nothing, If(Not _copy.ProductTypeID Is Nothing, row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = _copy.ProductTypeID,Nothing), True))  AndAlso  
-                      (If(Not _copy.SupplierID Is Nothing, If(Not _copy.SupplierID Is Nothing, row.Field(Of Integer?)(Fields.SUPPLIERID) = _copy.SupplierID,Nothing), True))
+                      (If(Not _copy.ProductTypeID Is Nothing, If(Not _copy.ProductTypeID Is Nothing, Nullable.Equals(row.Field(Of Integer?)(Fields.PRODUCTTYPEID), _copy.ProductTypeID),Nothing), True))  AndAlso  
+                      (If(Not _copy.SupplierID Is Nothing, If(Not _copy.SupplierID Is Nothing, Nullable.Equals(row.Field(Of Integer?)(Fields.SUPPLIERID), _copy.SupplierID),Nothing), True))
                      )
                Select row
 				Catch ex As Exception
