@@ -50,9 +50,12 @@ Namespace Silos.Product_SimpleList
 				' delete all expired caches first
 				Dim _item As CacheItem
 				' An item is expired once its ExpiryDateTime is at or before now.
-				For Each _item In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(_item)
-				Next _item
+				' Each item present at the start is taken once; unexpired ones are put back.
+				Dim _pending As Integer = CacheItemList.Count
+				Do While _pending > 0 AndAlso CacheItemList.TryTake(_item)
+					_pending -= 1
+					If _item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(_item)
+				Loop
 
 				' see if there's already a full cache for this data
 				For Each _item In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
