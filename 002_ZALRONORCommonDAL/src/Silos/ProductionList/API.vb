@@ -55,9 +55,12 @@ Namespace Silos.ProductionList
             Try
 
                 'Expire cache
-                For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
+                Dim pending As Integer = CacheItemList.Count
+                For i As Integer = 1 To pending
                     ' Expired items leave the cache here, so the lookup below never returns one.
-                    CacheItemList.TryTake(item)
+                    Dim taken As CacheItem = Nothing
+                    If Not CacheItemList.TryTake(taken) Then Exit For
+                    If taken.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(taken)
                 Next
 
                 ' The latest expiry comes first, so when several items match the same ID the most
