@@ -45,9 +45,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = DateTime.Now
         Try
             '' Remove expired cache items
-            For Each cacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                Dim result As CacheItem
-                CacheItemList.TryTake(result)
+            For n = 1 To CacheItemList.Count
+                Dim result As CacheItem = Nothing
+                If CacheItemList.TryTake(result) AndAlso result.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(result)
             Next
 
             '' Look for possible cache match
