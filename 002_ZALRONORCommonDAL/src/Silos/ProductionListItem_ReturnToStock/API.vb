@@ -44,8 +44,9 @@ Namespace Silos.ProductionListItem_ReturnToStock
 
    Try
 
-    For Each cI As CacheItem In CacheItemList.Where(Function(item As CacheItem) (item.ExpiryDateTime <= DateTime.Now))
-     CacheItemList.TryTake(cI)
+    For n = 1 To CacheItemList.Count
+     Dim cI As CacheItem = Nothing
+     If CacheItemList.TryTake(cI) AndAlso cI.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(cI)
     Next
 
     ' Newest expiry first, so when several entries match, the most recent fetch is reused.
