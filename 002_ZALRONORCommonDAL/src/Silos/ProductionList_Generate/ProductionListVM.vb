@@ -152,9 +152,10 @@ Namespace Silos.ProductionList_List
             Dim extraInfo As String = Nothing
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                Dim expired As CacheItem
-                For Each expired In CacheItemList.Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-                    CacheItemList.TryTake(expired)
+                Dim expired As CacheItem = Nothing
+                For pending As Integer = CacheItemList.Count To 1 Step -1
+                    If Not CacheItemList.TryTake(expired) Then Exit For
+                    If DateTime.Compare(expired.ExpiryDateTime, DateTime.Now) > 0 Then CacheItemList.Add(expired)
                 Next
 
                 Dim existing As CacheItem
