@@ -63,6 +63,7 @@ Namespace Silos.ProductionList_GenerateReturnToStock
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
+          _infoMessage = New StringBuilder()
           cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
           cm.Connection = cn.Conn
@@ -70,7 +71,6 @@ Namespace Silos.ProductionList_GenerateReturnToStock
           cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12630)
           cm.CommandText = result.ProcName
           cm.Parameters.AddRange(sqlParameters.ToArray())
-          _infoMessage = New StringBuilder()
           AddHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cm.ExecuteNonQuery()
 
@@ -106,6 +106,7 @@ Namespace Silos.ProductionList_GenerateReturnToStock
 
           If cn IsNot Nothing Then cn.CloseConn()
           cn.Dispose()
+          cm.Dispose()
         End Try
 
         Return result
