@@ -44,7 +44,11 @@ Namespace Silos.PurchaseOrder
 
             Try
                 ' Purge expired items from cache
-                For Each i In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now) : CacheItemList.TryTake(i) : Next
+                Dim purgeCount As Integer = CacheItemList.Count
+                For n As Integer = 1 To purgeCount
+                    Dim i As CacheItem = Nothing
+                    If CacheItemList.TryTake(i) AndAlso i.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(i)
+                Next
 
                 ' Best match description:
                 ' Step through our sorted list with the highest expiry date first filtering on items with exact matches on the desired filters.
