@@ -42,9 +42,11 @@ Namespace Silos.PurchaseOrderLine
 			RENNONOR.LastActivityDateTime = Date.Now
 			Try
 				' Mark inactive cache items for removal
-				For Each x In (From item In CacheItemList
-					Where item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(x)
+				Dim n As Integer = CacheItemList.Count
+				For i As Integer = 1 To n
+					If CacheItemList.TryTake(x) AndAlso x.ExpiryDateTime > Date.Now Then
+						CacheItemList.Add(x)
+					End If
 				Next
 
 				' Order by most recent expiry date
