@@ -59,14 +59,14 @@ Public Class API
             ' Taken before the connection opens, so the recorded duration includes connect time.
             Dim Start As Long = DateTime.Now.Ticks
             Try
+                ' Reset on every call so messages from an earlier run are not carried over.
+                _infoMessage = New StringBuilder
                 DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 Cmd.Connection = DBConn.Conn
                 Cmd.CommandType = CommandType.StoredProcedure
                 Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(TimeoutQueryType.PurchaseOrder_Queue)
                 Cmd.CommandText = Result.ProcName
                 Cmd.Parameters.AddRange(Params.ToArray)
-                ' Reset on every call so messages from an earlier run are not carried over.
-                _infoMessage = New StringBuilder
                 ' Attached before ExecuteNonQuery so messages raised while the procedure runs are
                 ' captured. It is detached in Finally.
                 AddHandler Cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -85,6 +85,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()
                 If DBConn IsNot Nothing Then DBConn.CloseConn()
                 DBConn.Dispose()
+                Cmd.Dispose()
             End Try
             Return Result
         Finally
