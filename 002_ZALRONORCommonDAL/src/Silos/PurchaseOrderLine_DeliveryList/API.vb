@@ -51,8 +51,12 @@ Public Class API
         Try
 
             'Remove all expired items (this is a type of garbage collection)
-            For Each toRemove As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(toRemove)
+            'Each item present is taken once from the head and put back at the tail only if still live
+            Dim itemCount As Integer = CacheItemList.Count
+            For i As Integer = 1 To itemCount
+                Dim toCheck As CacheItem = Nothing
+                If Not CacheItemList.TryTake(toCheck) Then Exit For
+                If toCheck.ExpiryDateTime > Date.Now Then CacheItemList.Add(toCheck)
             Next
 
             'Thread safe LINQ query to find eligible data - Order by descending is essentially finding the latest item added, if more than one exists
