@@ -43,8 +43,9 @@ Namespace Silos.PurchaseOrderLine_List
       Try
 
         'Remove any expired CacheItems in the list
-        For Each toRemove As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(toRemove)
+        For n = 1 To CacheItemList.Count
+          Dim toRemove As CacheItem = Nothing
+          If CacheItemList.TryTake(toRemove) AndAlso toRemove.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(toRemove)
         Next
 
         'Check if a cache item list exists
