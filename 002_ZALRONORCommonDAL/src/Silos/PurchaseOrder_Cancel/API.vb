@@ -54,6 +54,9 @@ Namespace Silos.PurchaseOrder_Cancel
 				' DateTime ticks are 100-nanosecond units, so a two-second call spans 20,000,000
 				' ticks.
 				Dim started As Long = DateTime.Now.Ticks
+				' A new builder for each call, so messages from an earlier Execute are not
+				' carried into this result.
+				_infoMessage = New StringBuilder()
 				Try
 					con.OpenConn(_appDbCredentials.Server,
 						_appDbCredentials.Database,
@@ -67,9 +70,6 @@ Namespace Silos.PurchaseOrder_Cancel
 
 					cmd.Parameters.AddRange(procParams.ToArray())
 
-					' A new builder for each call, so messages from an earlier Execute are not
-					' carried into this result.
-					_infoMessage = New StringBuilder()
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 					cmd.ExecuteNonQuery()
 
@@ -108,6 +108,7 @@ Namespace Silos.PurchaseOrder_Cancel
 						con.CloseConn()
 					End If
 					con.Dispose()
+					cmd.Dispose()
 				End Try
 				Return result
 			Finally
