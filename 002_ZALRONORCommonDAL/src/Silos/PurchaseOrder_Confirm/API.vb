@@ -52,6 +52,8 @@ Namespace Silos.PurchaseOrder_Confirm
 				Dim cmd As New Data.SqlClient.SqlCommand
 
 				Dim started As Long = DateTime.Now.Ticks
+				' Recreated per call so earlier messages are not reused.
+				_infoMessage = New StringBuilder()
 				Try
 					con.OpenConn(_appDbCredentials.Server,
 						_appDbCredentials.Database,
@@ -65,8 +67,6 @@ Namespace Silos.PurchaseOrder_Confirm
 
 					cmd.Parameters.AddRange(procParams.ToArray())
 
-					' Recreated per call so earlier messages are not reused.
-					_infoMessage = New StringBuilder()
 					AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 					cmd.ExecuteNonQuery()
 
@@ -103,6 +103,7 @@ Namespace Silos.PurchaseOrder_Confirm
 						con.CloseConn()
 					End If
 					con.Dispose()
+					cmd.Dispose()
 				End Try
 				Return result
 			Finally
