@@ -52,6 +52,8 @@ Namespace Silos.PurchaseOrder_Sent
         Dim cmd As New SqlClient.SqlCommand
         Dim startedTicks = Now().Ticks
         Try
+          ' A new builder on each call keeps messages from an earlier run out of this result.
+          _infoMessage = New StringBuilder()
           cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           cmd.Connection = cnn.Conn
           cmd.CommandType = CommandType.StoredProcedure
@@ -59,8 +61,6 @@ Namespace Silos.PurchaseOrder_Sent
 
           cmd.CommandText = p.ProcName
           cmd.Parameters.AddRange(params.ToArray())
-          ' A new builder on each call keeps messages from an earlier run out of this result.
-          _infoMessage = New StringBuilder()
 
           ' Server PRINT output and low-severity messages come through the connection's
           ' InfoMessage event, not as exceptions.
@@ -88,6 +88,7 @@ Namespace Silos.PurchaseOrder_Sent
 
           If cnn IsNot Nothing Then cnn.CloseConn()
           cnn.Dispose()
+          cmd.Dispose()
         End Try
 
         Return p
