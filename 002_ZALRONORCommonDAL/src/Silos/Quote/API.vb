@@ -61,10 +61,11 @@ Public Class API
 		Try
 
 			'Remove Old Items Now
-			For Each item In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= Date.Now)
+			For n = 1 To CacheItemList.Count
 				' An entry counts as expired once ExpiryDateTime is at or before now, boundary
 				' included.
-				CacheItemList.TryTake(item)
+				Dim item As CacheItem = Nothing
+				If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
 			Next
 
 			' Latest expiry first, so if several entries share a QuoteID, the most recently
