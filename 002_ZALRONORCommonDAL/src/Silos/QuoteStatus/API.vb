@@ -44,8 +44,10 @@ Namespace Silos.QuoteStatus
             Try
                 'Always remove any expired records from cache
                 Dim expiredRecords = From item In CacheItemList Where item.ExpiryDateTime <= Date.Now
-                For Each item In expiredRecords
-                    CacheItemList.TryTake(item)
+                Dim expiredList = expiredRecords.ToList()
+                For i = 1 To CacheItemList.Count
+                    Dim taken As CacheItem = Nothing
+                    If CacheItemList.TryTake(taken) AndAlso Not expiredList.Contains(taken) Then CacheItemList.Add(taken)
                 Next
                 'Look for the item in cache. 
                 'These item.PropertyName variables are declared automatically when linq expressions are created in the IDE. This is a beautiful and horrid feature.
