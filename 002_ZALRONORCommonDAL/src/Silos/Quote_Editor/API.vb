@@ -39,8 +39,10 @@ Public Class API
         Dim rootTrace As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
-            For Each outVal As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(outVal)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim outVal As CacheItem = Nothing
+                If Not CacheItemList.TryTake(outVal) Then Exit For
+                If outVal.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(outVal)
             Next
             ' Entries with the latest expiry are checked first, so the most recently loaded match
             ' wins.
