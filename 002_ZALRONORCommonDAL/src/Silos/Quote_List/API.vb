@@ -39,8 +39,9 @@ Public Class API
         Dim rootTrace As String = Nothing
         LastActivityDateTime = DateTime.Now
         Try
-            For Each outVal As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(outVal)
+            For n = 1 To CacheItemList.Count
+                Dim outVal As CacheItem = Nothing
+                If CacheItemList.TryTake(outVal) AndAlso outVal.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(outVal)
             Next
             ' Entries with the latest expiry are checked first, so the most recently loaded match
             ' wins.
