@@ -40,8 +40,11 @@ Namespace Silos.Quote_Report
 
             Try
                 ' An item whose ExpiryDateTime is at or before now counts as expired.
-                For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For i As Integer = 1 To CacheItemList.Count
+                    Dim takenItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(takenItem) AndAlso Not takenItem.ExpiryDateTime <= DateTime.Now Then
+                        CacheItemList.Add(takenItem)
+                    End If
                 Next
 
                 ' Latest expiry first, so when several items match, the most recently cached one
