@@ -37,9 +37,14 @@ Public Class API
         ' before now counts as expired and is never reused.
         Try
             'Remove Expired items from cache
-            For Each itemRemoved In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now())
-                CacheItemList.TryTake(itemRemoved)
-            Next
+            If CacheItemList.Any(Function(item) item.ExpiryDateTime <= Date.Now()) Then
+                For pass As Integer = 1 To CacheItemList.Count
+                    Dim itemTaken As CacheItem = Nothing
+                    If CacheItemList.TryTake(itemTaken) AndAlso itemTaken.ExpiryDateTime > Date.Now() Then
+                        CacheItemList.Add(itemTaken)
+                    End If
+                Next
+            End If
 
             'Check if requested item is already available within the cache list
             For Each cachedItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
