@@ -42,8 +42,10 @@ Public Class API
 
         Try
             'Tidy up expired cache items.
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredItem)
+            For i As Integer = 1 To CacheItemList.Count
+                Dim takenItem As CacheItem = Nothing
+                If Not CacheItemList.TryTake(takenItem) Then Exit For
+                If takenItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(takenItem)
             Next
 
             'Check to see whether cacheitem already exists. (Should only return 1 item)
