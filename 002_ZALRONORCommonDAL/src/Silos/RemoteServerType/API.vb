@@ -24,8 +24,9 @@ Public Class API
     Try
 
       'first expire any outdated items in the cache
-      For Each infoItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(infoItem)
+      For n = 1 To CacheItemList.Count
+        Dim infoItem As CacheItem = Nothing
+        If CacheItemList.TryTake(infoItem) AndAlso infoItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(infoItem)
       Next
 
       ' Only the item with the latest expiry is taken. An empty list leaves result as a new
