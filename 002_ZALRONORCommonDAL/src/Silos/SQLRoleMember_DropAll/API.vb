@@ -37,15 +37,15 @@ Public Class API
 			Dim SQLCmd As New SqlCommand
 			Dim startTime As Long = DateTime.Now.Ticks
 			Try
+				' A new builder per run, created before the handler attaches, so this run's
+				' messages start empty.
+				_infoMessage = New System.Text.StringBuilder
 				_Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 				SQLCmd.Connection = _Conn.Conn
 				SQLCmd.CommandType = CommandType.StoredProcedure
 				SQLCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcedureKey.Permissions_ProcessSQLRoleMember_DropAll)
 				SQLCmd.CommandText = result.ProcName
 				SQLCmd.Parameters.AddRange(parameters.ToArray)
-				' A new builder per run, created before the handler attaches, so this run's
-				' messages start empty.
-				_infoMessage = New System.Text.StringBuilder
 				' InfoMessage is raised by the connection, not the command, so the handler
 				' attaches there.
 				AddHandler SQLCmd.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -68,6 +68,7 @@ Public Class API
 					_Conn.CloseConn()
 				End If
 				_Conn.Dispose()
+				SQLCmd.Dispose()
 			End Try
 			Return result
 		Finally
