@@ -38,8 +38,12 @@ Public Function [Get]() As CacheItem
     Try
 
         '' Expire previous cacheitems if any
-        For Each item In CacheItemList.Where(Function(outparam) outparam.ExpiryDateTime <= Date.Now)
-            CacheItemList.TryTake(item)
+        Dim pending As Int32 = CacheItemList.Count
+        Dim taken As CacheItem = Nothing
+        For i As Int32 = 1 To pending
+            If CacheItemList.TryTake(taken) AndAlso taken.ExpiryDateTime > Date.Now Then
+                CacheItemList.Add(taken)
+            End If
         Next
 
         '' Check if it's already in the cache
