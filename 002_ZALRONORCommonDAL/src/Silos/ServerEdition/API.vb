@@ -27,8 +27,12 @@ Public Class API
 		Dim errorMessage As String = Nothing
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try
-			For Each expiredItem As CacheItem In Me.CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-				Me.CacheItemList.TryTake(expiredItem)
+			Dim pendingCount As Integer = Me.CacheItemList.Count
+			For pass As Integer = 1 To pendingCount
+				Dim takenItem As CacheItem = Nothing
+				If Me.CacheItemList.TryTake(takenItem) AndAlso takenItem.ExpiryDateTime > DateTime.Now Then
+					Me.CacheItemList.Add(takenItem)
+				End If
 			Next
 			' Only the first item in descending expiry order is taken, which is the one expiring
 			' latest.
