@@ -40,8 +40,11 @@ Namespace Silos.StockAllocation_Available
 
                 ' Expired items are removed before the lookup so they are never served. An expiry
                 ' equal to now already counts as expired.
-                For Each ExpiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(ExpiredItem)
+                For intPass As Integer = 1 To CacheItemList.Count
+                    Dim ExpiredItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(ExpiredItem) AndAlso ExpiredItem.ExpiryDateTime > Date.Now Then
+                        CacheItemList.Add(ExpiredItem)
+                    End If
                 Next
 
                 ' Newest expiry comes first, so the latest load for a key wins. Both branches need
