@@ -36,8 +36,9 @@ Namespace Silos.StockAllocation_Available_List
 
                 ' Expired items are removed first so none is served. An expiry equal to now counts
                 ' as expired.
-                For Each ExpiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(ExpiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim ExpiredItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(ExpiredItem) AndAlso ExpiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(ExpiredItem)
                 Next
 
                 For Each CacheItem In CacheItemList.OrderByDescending(Function(item) item.ExpiryDateTime)
