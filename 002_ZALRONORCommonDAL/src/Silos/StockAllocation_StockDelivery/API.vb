@@ -46,14 +46,14 @@ Namespace Silos.StockAllocation_StockDelivery
     Dim cmd As New SqlClient.SqlCommand()
     Dim startTicks As Long = DateTime.Now.Ticks
     Try
+     ' A new builder on each call keeps server messages from an earlier run out of this result.
+     _infoMessage = New System.Text.StringBuilder()
      conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
      cmd.Connection = conn.Conn
      cmd.CommandType = CommandType.StoredProcedure
      cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12673)
      cmd.CommandText = retVal.ProcName
      cmd.Parameters.AddRange(parameters.ToArray())
-     ' A new builder on each call keeps server messages from an earlier run out of this result.
-     _infoMessage = New System.Text.StringBuilder()
      AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
      cmd.ExecuteNonQuery()
      retVal.Finalise(errorMessage, startTicks)
@@ -70,6 +70,7 @@ Namespace Silos.StockAllocation_StockDelivery
      CacheExpiry.ExpireProcessRelatedCache()
      If conn IsNot Nothing Then conn.CloseConn()
      conn.Dispose()
+     cmd.Dispose()
     End Try
 
     Return retVal
