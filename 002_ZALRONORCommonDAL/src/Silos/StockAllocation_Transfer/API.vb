@@ -74,6 +74,9 @@ Public Class API
             Dim gt As Long = DateTime.Now.Ticks
 
             Try
+                ' A fresh buffer for each call, hooked up before execution so PRINT and
+                ' low-severity messages from the procedure are collected.
+                _infoMessage = New StringBuilder
                 ' Open Connection.
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -83,9 +86,6 @@ Public Class API
                 cmd.CommandText = t.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
 
-                ' A fresh buffer for each call, hooked up before execution so PRINT and
-                ' low-severity messages from the procedure are collected.
-                _infoMessage = New StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 ' Execute command
@@ -127,6 +127,7 @@ Public Class API
                 ' Close and dispose the connection
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
+                cmd.Dispose()
             End Try
 
             Return t
