@@ -41,9 +41,11 @@ Public Class API
     Try
 
       ' Delete cache items with an expiry date in the past. 
-      For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
+      Dim pendingCount As Integer = CacheItemList.Count
+      For i As Integer = 1 To pendingCount
         Dim existingItem As CacheItem = Nothing
-        CacheItemList.TryTake(existingItem)
+        If Not CacheItemList.TryTake(existingItem) Then Exit For
+        If existingItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(existingItem)
       Next
 
       ' Find live items.
