@@ -51,6 +51,7 @@ Public Class API
       Dim cn As New Framework.Connection
       Dim cmd As New SqlClient.SqlCommand
       Dim fromDb As Long = DateTime.Now.Ticks
+      _infoMessage = New StringBuilder
 
       Try
         cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -60,7 +61,6 @@ Public Class API
         cmd.CommandText = result.ProcName
         cmd.Parameters.AddRange(SQLParameters.ToArray)
 
-        _infoMessage = New StringBuilder
         ' Attached before ExecuteNonQuery so that messages raised while the proc runs are
         ' captured.
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -83,6 +83,7 @@ Public Class API
         ' Close connection.
         cn?.CloseConn()
         cn.Dispose()
+        cmd.Dispose()
       End Try
 
       Return result
