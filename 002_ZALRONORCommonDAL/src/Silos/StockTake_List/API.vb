@@ -42,8 +42,8 @@ Namespace Silos.StockTake_List
 
                 ' Expired entries are dropped before the lookup so a stale result is not handed
                 ' out.
-                For Each item In Me.CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                    Me.CacheItemList.TryTake(item)
+                For n = 1 To Me.CacheItemList.Count
+                    If Me.CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(item)
                 Next
 
                 ' Entries that expire latest are tried first, so the most recently cached fit
