@@ -45,9 +45,14 @@ Namespace Silos.StocktakeItem
 
       Try
 
-        For Each deleteItem As CacheItem In Me.CacheItemList.Where(Function(expired) expired.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(deleteItem)
-        Next
+        If Me.CacheItemList.Any(Function(expired) expired.ExpiryDateTime <= Date.Now) Then
+          Dim itemCount As Integer = Me.CacheItemList.Count
+          For takeIndex As Integer = 1 To itemCount
+            Dim deleteItem As CacheItem = Nothing
+            If Not CacheItemList.TryTake(deleteItem) Then Exit For
+            If deleteItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(deleteItem)
+          Next
+        End If
 
         ' Newest expiry first, so the most recently loaded matching item is the one reused.
         For Each item In Me.CacheItemList.OrderByDescending(Function(cached) cached.ExpiryDateTime)
