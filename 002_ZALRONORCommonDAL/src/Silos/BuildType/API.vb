@@ -46,11 +46,10 @@ Namespace Silos.BuildType
       Dim pErrorHandle As String = Nothing
       RENNONOR.LastActivityDateTime = Date.Now()
       Try
-        Dim MyCacheItem = (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
         Dim n As CacheItem
 
-        For Each n In MyCacheItem
-          CacheItemList.TryTake(n)
+        For i = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(n) AndAlso n.ExpiryDateTime > Date.Now Then CacheItemList.Add(n)
         Next
 
         ' Newest expiry first, so the most recently fetched matching item is reused. A truncated
