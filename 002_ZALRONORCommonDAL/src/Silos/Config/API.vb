@@ -36,8 +36,9 @@ Public Class API
         Try
 
             '### Clear down those Silo'd items that have expired ###
-            For Each expiredCacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredCacheItem)
+            For n = 1 To CacheItemList.Count
+                Dim expiredCacheItem As CacheItem = Nothing
+                If CacheItemList.TryTake(expiredCacheItem) AndAlso expiredCacheItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(expiredCacheItem)
             Next
 
             '### Check if existing cacheItem overlaps ###
