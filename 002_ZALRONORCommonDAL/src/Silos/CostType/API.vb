@@ -42,10 +42,9 @@ Public Class API
 		RENNONOR.LastActivityDateTime = Date.Now
 
 		Try
-			For Each item In From i In CacheItemList
-					Where i.ExpiryDateTime <= Date.Now
-				Dim remove As CacheItem
-				CacheItemList.TryTake(remove)
+			For n = 1 To CacheItemList.Count
+				Dim remove As CacheItem = Nothing
+				If CacheItemList.TryTake(remove) AndAlso remove.ExpiryDateTime > Date.Now Then CacheItemList.Add(remove)
 			Next
 
 			' With no filters, the newest unexpired item is always the one taken.
