@@ -32,8 +32,9 @@ Namespace Silos.CreditType_ByPurchaseOrderCreditLine
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
-				For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim item As CacheItem = Nothing
+					If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
 				Next
 
 				' Items are scanned latest expiry first, so when several hold the same credit line
