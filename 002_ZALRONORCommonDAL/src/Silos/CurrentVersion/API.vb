@@ -33,8 +33,9 @@ Namespace Silos.CurrentVersion
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
-				For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-					CacheItemList.TryTake(item)
+				For n = 1 To CacheItemList.Count
+					Dim item As CacheItem = Nothing
+					If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
 				Next
 
 				' With no key to match, the item with the latest expiry is taken and the loop
