@@ -46,8 +46,9 @@ Public Class API
         Try
 
             'Delete expired caches first (old caches serve no purpose). 
-            For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim expiredItem As CacheItem = Nothing
+                If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(expiredItem)
             Next
 
             'get the newest cache item for this cache (query) which has not expired
