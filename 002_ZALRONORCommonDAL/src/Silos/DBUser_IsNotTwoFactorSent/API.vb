@@ -34,8 +34,9 @@ Namespace Silos.DBUser_IsNotTwoFactorSent
 			ZALRONOR.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 			Try
 				' Expired entries are taken out before the newest entry is picked.
-				For Each cachedItem In From cachedItems In Me.CacheItemList Where cachedItems.ExpiryDateTime <= Date.Now
-					Me.CacheItemList.TryTake(cachedItem)
+				For n = 1 To Me.CacheItemList.Count
+					Dim cachedItem As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(cachedItem) AndAlso cachedItem.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(cachedItem)
 				Next
 
 				' Takes the entry with the latest expiry and stops after the first one.
