@@ -42,9 +42,9 @@ Namespace Silos.DBWebCacheExpiry
 
         ' Remove expired items
         '  ..
-        For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
+        For n = 1 To CacheItemList.Count
           Dim temp As CacheItem = Nothing
-          CacheItemList.TryTake(temp)
+          If CacheItemList.TryTake(temp) AndAlso temp.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(temp)
         Next
 
         ' Get the most recently added item and return it to the caller
