@@ -39,8 +39,9 @@ Public Class API
       Try
 
          'Remove all the expired cache items
-         For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-            CacheItemList.TryTake(item)
+         For n = 1 To CacheItemList.Count
+            Dim item As CacheItem = Nothing
+            If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
          Next
 
          'try to retrieve the latest (they should all be the same!)
