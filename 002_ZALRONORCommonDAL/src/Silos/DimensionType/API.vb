@@ -48,8 +48,9 @@ Namespace Silos.DimensionType
 
                 ' Expired items are removed first. An item whose expiry equals the current time
                 ' counts as expired and is never served.
-                For Each tmpCacheItem As CacheItem In CacheItemList.Where(Function(item) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-                    CacheItemList.TryTake(tmpCacheItem)
+                For n = 1 To CacheItemList.Count
+                    Dim tmpCacheItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(tmpCacheItem) AndAlso tmpCacheItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(tmpCacheItem)
                 Next
 
                 ' Picks the entry with the latest expiry. If none remain, correctItem has no
