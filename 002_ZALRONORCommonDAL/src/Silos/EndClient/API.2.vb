@@ -25,8 +25,9 @@ Partial Public Class API
 
     Try
       ' Expired items are removed first so the search below can never pick them.
-      For Each item As CacheItem In (From ci As CacheItem In CacheItemList Where ci.ExpiryDateTime <= DateTime.Now)
-        CacheItemList.TryTake(item)
+      For n = 1 To CacheItemList.Count
+        Dim item As CacheItem = Nothing
+        If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
       Next
 
       ' Latest expiry first, so the most recently cached match is the one reused.
