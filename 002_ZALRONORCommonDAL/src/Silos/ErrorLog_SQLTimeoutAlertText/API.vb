@@ -55,8 +55,9 @@ Public Class API
 
         Try
             ' An item whose ExpiryDateTime equals the current time counts as expired.
-            For Each e In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(e)
+            For n = 1 To CacheItemList.Count
+                Dim e As CacheItem = Nothing
+                If CacheItemList.TryTake(e) AndAlso e.ExpiryDateTime > Date.Now Then CacheItemList.Add(e)
             Next
 
             ' Takes the item with the latest expiry. With an empty list, masterItem stays the new
