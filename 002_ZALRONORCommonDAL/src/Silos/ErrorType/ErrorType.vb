@@ -40,8 +40,9 @@ Namespace Silos.ErrorType
 			Try
 				' Items at or past ExpiryDateTime are removed before the lookup, so an expired
 				' item is never returned.
-				For Each cacheItemToRemove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					CacheItemList.TryTake(cacheItemToRemove)
+				For n = 1 To CacheItemList.Count
+					Dim cacheItemToRemove As CacheItem = Nothing
+					If CacheItemList.TryTake(cacheItemToRemove) AndAlso cacheItemToRemove.ExpiryDateTime > Date.Now Then CacheItemList.Add(cacheItemToRemove)
 				Next
 
 				' Get the latest non-expired cache version
