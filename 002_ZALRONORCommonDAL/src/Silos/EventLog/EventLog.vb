@@ -37,10 +37,11 @@ Namespace Silos.EventLog
 			RENNONOR.LastActivityDateTime = DateTime.Now
 
 			Try
-				For Each cacheItemToRemove In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-					' Items at or past ExpiryDateTime are removed before the lookup, so an expired
-					' item is never returned.
-					CacheItemList.TryTake(cacheItemToRemove)
+				' Items at or past ExpiryDateTime are removed before the lookup, so an expired
+				' item is never returned.
+				For n = 1 To CacheItemList.Count
+					Dim cacheItemToRemove As CacheItem = Nothing
+					If CacheItemList.TryTake(cacheItemToRemove) AndAlso cacheItemToRemove.ExpiryDateTime > Date.Now Then CacheItemList.Add(cacheItemToRemove)
 				Next
 
 				' Get the latest non-expired cache version
