@@ -49,8 +49,9 @@ Namespace Silos.ItemType
             Try
 
                 'Clean out any CacheItems that have expired
-                For Each item In CacheItemList.Where(Function(i) i.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
                 Next
 
                 'Look for any non-expired cached items with a master row cache item that matches
