@@ -45,9 +45,9 @@ Namespace Silos.Job_ByPurchaseOrder
             ' Stamped on every call, whether the result comes from the cache or the database.
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
-                For Each item In CacheItemList.Where(Function(cr) cr.ExpiryDateTime <= DateTime.Now)
-                    Dim removedItem As CacheItem
-                    CacheItemList.TryTake(removedItem)
+                For n = 1 To CacheItemList.Count
+                    Dim removedItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(removedItem) AndAlso removedItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(removedItem)
                 Next
 
 
