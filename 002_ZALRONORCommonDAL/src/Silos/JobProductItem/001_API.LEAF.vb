@@ -40,8 +40,9 @@ Namespace Silos.JobProductItem
             Try
 
                 'remove items from cache that have expired
-                For Each item In From i In CacheItemList Where i.ExpiryDateTime <= Now()
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Now() Then CacheItemList.Add(item)
                 Next
 
                 'iterate through cache items, order by newest first
