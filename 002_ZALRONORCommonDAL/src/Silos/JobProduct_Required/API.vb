@@ -51,8 +51,9 @@ Namespace Silos.JobProduct_Required
             Try
 
                 ' Firstly expire all caches
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim expiredItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItem)
                 Next
 
                 ' Using all available cache
