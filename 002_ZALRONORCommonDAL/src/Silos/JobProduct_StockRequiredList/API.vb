@@ -45,8 +45,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             ' Remove expired cache items.
-            For Each item As CacheItem In CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(item)
+            For n = 1 To CacheItemList.Count
+                Dim item As CacheItem = Nothing
+                If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
             Next
 
             ' Check result set in cache.
