@@ -46,8 +46,9 @@ Public Class API
         Try
 
             ' Purge expired cache.
-            For Each expired In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expired)
+            For n = 1 To CacheItemList.Count
+                Dim expired As CacheItem = Nothing
+                If CacheItemList.TryTake(expired) AndAlso expired.ExpiryDateTime > Date.Now Then CacheItemList.Add(expired)
             Next
 
             ' Return any relevant valid cache result.
