@@ -55,8 +55,9 @@ Namespace Silos.Location
 			Try
 
 				' Expiry is checked against the local clock on every call, before any lookup.
-				For Each item As CacheItem In Me.CacheItemList.Where(Function(i) i.ExpiryDateTime <= Date.Now)
-					Me.CacheItemList.TryTake(item)
+				For n = 1 To Me.CacheItemList.Count
+					Dim item As CacheItem = Nothing
+					If Me.CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(item)
 				Next
 
 				' Try to retrieve item from cached list. Get best match.
