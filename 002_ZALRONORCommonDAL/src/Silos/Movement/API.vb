@@ -46,8 +46,8 @@ Namespace Silos.Movement
 
       Try
 
-        For Each expiredItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(expiredItem)
+        For n = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItem)
         Next
 
         ' Entries with the latest expiry are tried first, so the freshest matching data wins when
