@@ -51,9 +51,8 @@ Public Class API
          ' clear out expired cache items
          Dim oldCacheItem As CacheItem = Nothing
          ' discard any expired cache items
-         For Each item In Me.CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-            oldCacheItem = item
-            CacheItemList.TryTake(oldCacheItem)
+         For n = 1 To CacheItemList.Count
+            If CacheItemList.TryTake(oldCacheItem) AndAlso oldCacheItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(oldCacheItem)
          Next
 
          ' determine if cache item already exists
