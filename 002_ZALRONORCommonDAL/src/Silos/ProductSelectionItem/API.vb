@@ -46,8 +46,8 @@ Public Class API
 			'Clean up expired items from the cache
 			Dim item As CacheItem
 			' An item whose expiry equals the current time already counts as expired.
-			For Each item In CacheItemList.Where(Function(item1) Date.Compare(item1.ExpiryDateTime, Date.Now) <= 0)
-				CacheItemList.TryTake(item)
+			For n = 1 To CacheItemList.Count
+				If CacheItemList.TryTake(item) AndAlso Date.Compare(item.ExpiryDateTime, Date.Now) > 0 Then CacheItemList.Add(item)
 			Next
 
 			'Find the first cache item that matches the parameters
