@@ -49,9 +49,10 @@ Namespace Silos.ProductionListType
             Try
 
                 'Expire cache
-                For Each item As CacheItem In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
+                For n = 1 To CacheItemList.Count
                     ' Expired items leave the cache here, so the lookup below never returns one.
-                    CacheItemList.TryTake(item)
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(item)
                 Next
 
                 ' The item expiring latest is used as is. There is nothing to match because there
