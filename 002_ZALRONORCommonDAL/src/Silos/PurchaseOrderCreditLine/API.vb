@@ -68,9 +68,9 @@ Namespace Silos.PurchaseOrderCreditLine
             Try
 
                 'Expire cache items that have passed their aliveTill date
-                For Each item As CacheItem In (From i In CacheItemList Where i.ExpiryDateTime <= Date.Now)
-                    Dim tryTakeCacheItem As CacheItem
-                    CacheItemList.TryTake(tryTakeCacheItem)
+                For n = 1 To CacheItemList.Count
+                    Dim tryTakeCacheItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(tryTakeCacheItem) AndAlso tryTakeCacheItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(tryTakeCacheItem)
                 Next
 
                 'Sort cached items (newest first) and find the most recent matching cache
