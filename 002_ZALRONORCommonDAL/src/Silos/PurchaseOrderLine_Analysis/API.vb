@@ -44,8 +44,9 @@ Public Class API
         Try
 
             'Remove expired cache items
-            For Each removeItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(removeItem)
+            For n = 1 To CacheItemList.Count
+                Dim removeItem As CacheItem = Nothing
+                If CacheItemList.TryTake(removeItem) AndAlso removeItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(removeItem)
             Next
 
             'Read from the cache
