@@ -50,8 +50,9 @@ Public Class API
         Try
 
             'Remove all expired items (this is a type of garbage collection)
-            For Each toRemove As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(toRemove)
+            For n = 1 To CacheItemList.Count
+                Dim toRemove As CacheItem = Nothing
+                If CacheItemList.TryTake(toRemove) AndAlso toRemove.ExpiryDateTime > Date.Now Then CacheItemList.Add(toRemove)
             Next
 
             'Thread safe LINQ query to find eligible data - Order by descending is essentially finding the latest item added, if more than one exists
