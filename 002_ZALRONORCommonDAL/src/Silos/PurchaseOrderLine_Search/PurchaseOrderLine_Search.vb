@@ -47,8 +47,8 @@ Namespace Silos.PurchaseOrderLine_Search
                 Dim result As CacheItem
 
                 'Flush expired cached data
-                For Each expiredItem As CacheItem In CacheItemList.Where(Function(expiring) expiring.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(result)
+                For n = 1 To CacheItemList.Count
+                    If CacheItemList.TryTake(result) AndAlso result.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(result)
                 Next
 
 
