@@ -49,12 +49,9 @@ Namespace Silos.PurchaseOrder_ByJob
             Try
 
                 'Clean expired cache items
-                Dim expiredItems = From item In CacheItemList
-                                   Where item.ExpiryDateTime <= Date.Now
-
-                For Each item In expiredItems
-                    'Remove the expired item
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
                 Next
 
                 'Check for a matching CacheItem
