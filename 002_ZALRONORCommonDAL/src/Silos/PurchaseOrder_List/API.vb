@@ -58,8 +58,9 @@ Namespace Silos.PurchaseOrder_List
 
       Try
         ' Expired items are dropped first so the match search below can never return stale data.
-        For Each oldItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          CacheItemList.TryTake(oldItem)
+        For n = 1 To CacheItemList.Count
+          Dim oldItem As CacheItem = Nothing
+          If CacheItemList.TryTake(oldItem) AndAlso oldItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(oldItem)
         Next
 
         ' Newest expiry first, so when several items match, the most recently loaded one wins.
