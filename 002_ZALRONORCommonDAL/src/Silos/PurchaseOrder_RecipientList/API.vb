@@ -56,10 +56,9 @@ Public Class API
             '************************************************************************************************************
             '* Remove any expired data from the cache
             '************************************************************************************************************
-            For Each cacheItem As CacheItem In CacheItemList.
-                Where(Function(ByVal item As CacheItem) _
-                          item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(cacheItem)
+            For n = 1 To CacheItemList.Count
+                Dim cacheItem As CacheItem = Nothing
+                If CacheItemList.TryTake(cacheItem) AndAlso cacheItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(cacheItem)
             Next
 
             '************************************************************************************************************
