@@ -38,8 +38,9 @@ Public Class API
 
         Try
             '-- expire
-            For Each ci As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(ci)
+            For n = 1 To CacheItemList.Count
+                Dim ci As CacheItem = Nothing
+                If CacheItemList.TryTake(ci) AndAlso ci.ExpiryDateTime > Date.Now Then CacheItemList.Add(ci)
             Next
 
             '-- find
