@@ -46,9 +46,9 @@ Namespace Silos.QuoteOption
             'Always start a method wrapped in a try/finally to ensure that the hourglass is removed
             Try
                 'Always remove any expired records from cache
-                Dim expiredRecords = From item In CacheItemList Where item.ExpiryDateTime <= Date.Now
-                For Each item In expiredRecords
-                    CacheItemList.TryTake(item)
+                For n = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
                 Next
                 'Look for the item in cache. 
                 'These item.PropertyName variables are declared automatically when linq expressions are created in the IDE. This is a beautiful and horrid feature.
