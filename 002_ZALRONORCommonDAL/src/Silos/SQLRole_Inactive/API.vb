@@ -38,8 +38,9 @@ Public Function [Get]() As CacheItem
     Try
 
         '' Expire previous cacheitems if any
-        For Each item In CacheItemList.Where(Function(outparam) outparam.ExpiryDateTime <= Date.Now)
-            CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+            Dim item As CacheItem = Nothing
+            If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
         Next
 
         '' Check if it's already in the cache
