@@ -65,8 +65,8 @@ Namespace Silos.StockAllocation
         Dim r As CacheItem
 
         ' cache housekeeping first. Then get the cache...
-        For Each r In CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-          CacheItemList.TryTake(r)
+        For n = 1 To CacheItemList.Count
+          If CacheItemList.TryTake(r) AndAlso r.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(r)
         Next
 
         ' Now, get correct cache, checking latest first
