@@ -39,8 +39,9 @@ Public Class API
 
         Try
             'retrieve cache data
-            For Each RemovedItem As CacheItem In CacheItemList.Where(Function(item) item.ExpiryDateTime <= System.DateTime.Now)
-                CacheItemList.TryTake(RemovedItem)
+            For n = 1 To CacheItemList.Count
+                Dim RemovedItem As CacheItem = Nothing
+                If CacheItemList.TryTake(RemovedItem) AndAlso RemovedItem.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(RemovedItem)
             Next
 
             ' Latest expiry first, so the most recently loaded matching item wins.
