@@ -35,8 +35,9 @@ Public Class API
 
         Try
             'Remove all the cache items that have expired
-            For Each expiredItem As CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim expiredItem As CacheItem = Nothing
+                If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItem)
             Next
 
             'Find the most active (has records) document (because there's only 1 row to return) based on user input
