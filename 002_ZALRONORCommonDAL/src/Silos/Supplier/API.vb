@@ -79,9 +79,10 @@ Namespace Silos.Supplier
                 'NOT using validFor on cache item as the retention policy is different for different LOB SQL queries
                 'there can be up to 36+ different cache policies for SQL queries on a silo entity
 
-                For Each item As CacheItem In From i As CacheItem In CacheItemList Where i.ExpiryDateTime <= Date.Now
-                    CacheItemList.TryTake(item)
-                Next item
+                For n = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
+                Next
 
                 'Check for a matching item
                 For Each item As CacheItem In (From i As CacheItem In CacheItemList Order By i.ExpiryDateTime Descending)
