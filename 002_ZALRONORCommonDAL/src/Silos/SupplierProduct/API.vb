@@ -40,8 +40,8 @@ Public Class API
         Try
             'Remove Expired Cached Items
             Dim removed As CacheItem
-            For Each removed In CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-                CacheItemList.TryTake(removed)
+            For n = 1 To CacheItemList.Count
+                If CacheItemList.TryTake(removed) AndAlso removed.ExpiryDateTime > Date.Now Then CacheItemList.Add(removed)
             Next
             'Find a match for the Cached Item
             Dim CachedItem As CacheItem
