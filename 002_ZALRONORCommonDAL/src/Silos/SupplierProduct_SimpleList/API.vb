@@ -33,8 +33,9 @@ Public Class API
 
     Try
 
-      For Each expiredItem In CacheItemList.Where(Function(item As CacheItem) DateTime.Compare(item.ExpiryDateTime, DateTime.Now) <= 0)
-        CacheItemList.TryTake(expiredItem)
+      For n = 1 To CacheItemList.Count
+        Dim expiredItem As CacheItem = Nothing
+        If CacheItemList.TryTake(expiredItem) AndAlso DateTime.Compare(expiredItem.ExpiryDateTime, DateTime.Now) > 0 Then CacheItemList.Add(expiredItem)
       Next
       ' Latest expiry first, so the most recently loaded matching entry wins.
       For Each cachedItem In CacheItemList.OrderByDescending(Function(CacheItem) CacheItem.ExpiryDateTime)
