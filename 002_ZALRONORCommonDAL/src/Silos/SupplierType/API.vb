@@ -43,11 +43,9 @@ Public Class API
         RENNONOR.LastActivityDateTime = Date.Now
         Try
             'If there is a cache flush it by removing any cache whose expiry time has passed
-            For Each expired In CacheItemList.Where(
-                Function(item)
-                    Return item.ExpiryDateTime <= Date.Now
-                End Function)
-                CacheItemList.TryTake(expired)
+            For n = 1 To CacheItemList.Count
+                Dim expired As CacheItem = Nothing
+                If CacheItemList.TryTake(expired) AndAlso expired.ExpiryDateTime > Date.Now Then CacheItemList.Add(expired)
             Next
             'If there is still a cache, select a cache that has same parameters and is Active or not Active
             'Sort on ExpiryDateTime descending. Select the first match
