@@ -32,9 +32,9 @@ Partial Public Class API
 		RENNONOR.LastActivityDateTime = DateTime.Now
 		Try 'to manage the hourglass
 			'delete expired entries
-			Dim expiredItems As IEnumerable(Of CacheItem) = CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-			For Each obsoleteitem As CacheItem In expiredItems
-				CacheItemList.TryTake(obsoleteitem)
+			For n = 1 To CacheItemList.Count
+				Dim obsoleteitem As CacheItem = Nothing
+				If CacheItemList.TryTake(obsoleteitem) AndAlso obsoleteitem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(obsoleteitem)
 			Next
 			' The entry that expires latest is tried first.
 			For Each item As CacheItem In CacheItemList.OrderByDescending(Function(i) i.ExpiryDateTime)
