@@ -38,8 +38,9 @@ Namespace Silos.SysDateTime
 
             Try
                 '########### EXPIRY
-                For Each expiredItem In (From item In CacheItemList Where item.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(expiredItem)
+                For n = 1 To CacheItemList.Count
+                    Dim expiredItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then CacheItemList.Add(expiredItem)
                 Next
                 '########### /EXPIRY
 
