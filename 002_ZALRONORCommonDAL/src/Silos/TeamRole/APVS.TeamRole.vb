@@ -56,8 +56,9 @@ Namespace Silos.TeamRole
             Try
 
                 'Find a candidate master cache item
-                For Each item As CacheItem In CacheItemList.Where(Function(candidate As CacheItem) candidate.ExpiryDateTime <= Date.Now)
-                    CacheItemList.TryTake(item)
+                For n As Integer = 1 To CacheItemList.Count
+                    Dim item As CacheItem = Nothing
+                    If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Date.Now Then CacheItemList.Add(item)
                 Next
 
                 ' Newest-expiring item first. A truncated item is reused only for the same
