@@ -41,8 +41,9 @@ Namespace Silos.Timesheet
       Try
 
         'Purge Cache
-        For Each item In CacheItemList.Where(Function(x) x.ExpiryDateTime <= System.DateTime.Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim item As CacheItem = Nothing
+          If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > System.DateTime.Now Then CacheItemList.Add(item)
         Next
 
         ' Entries with the latest expiry are checked first, so the most recently cached match
