@@ -30,8 +30,9 @@ Namespace Silos.Title
 
       Try
 
-        For Each expiredItem In Me.CacheItemList.Where(Function(item) item.ExpiryDateTime <= Date.Now)
-          Me.CacheItemList.TryTake(expiredItem)
+        For n = 1 To Me.CacheItemList.Count
+          Dim expiredItem As CacheItem = Nothing
+          If Me.CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > Date.Now Then Me.CacheItemList.Add(expiredItem)
         Next
 
         ' Entries that expire latest are tried first. An all-types entry can serve either filter
