@@ -48,12 +48,10 @@ Namespace Silos.TwoFactorType
             RENNONOR.LastActivityDateTime = DateTime.Now
             Try
 #Region "Drop Aged Items"
-                ' One TryTake runs for each item whose expiry is at or before now, each removing
-                ' one item from the list.
-                For Each item As CacheItem In (From item1 As CacheItem In CacheItemList
-                                                Where item1.ExpiryDateTime <= Date.Now)
+                ' Each item is taken once and put back only if its expiry is after now.
+                For n = 1 To CacheItemList.Count
                     Dim dumped As CacheItem = Nothing
-                    CacheItemList.TryTake(dumped)
+                    If CacheItemList.TryTake(dumped) AndAlso dumped.ExpiryDateTime > Date.Now Then CacheItemList.Add(dumped)
                 Next
 #End Region
 
