@@ -27,10 +27,9 @@ Namespace Silos.UnauthorisedSession
             Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now
 
             Try
-                For Each expiredItem As CacheItem In
-                    CacheItemList.Where(Function(item) item.ExpiryDateTime <= DateTime.Now)
-                    CacheItemList.TryTake(expiredItem)
-
+                For n = 1 To CacheItemList.Count
+                    Dim expiredItem As CacheItem = Nothing
+                    If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(expiredItem)
                 Next
 
                 For Each latestItem As CacheItem In
