@@ -39,8 +39,9 @@ Namespace Silos.VATRate
       RENNONOR.LastActivityDateTime = Now
       Try
         'check cache expiry
-        For Each item In (From i In CacheItemList Where i.ExpiryDateTime <= Now)
-          CacheItemList.TryTake(item)
+        For n = 1 To CacheItemList.Count
+          Dim item As CacheItem = Nothing
+          If CacheItemList.TryTake(item) AndAlso item.ExpiryDateTime > Now Then CacheItemList.Add(item)
         Next
 
         'Identify cache item
