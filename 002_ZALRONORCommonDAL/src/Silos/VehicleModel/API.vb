@@ -56,8 +56,8 @@ Public Class API
 		Try
 
 			' clear any expired cache items
-			For Each CacheItemToRemove In CacheItemList.Where(Function(ci) ci.ExpiryDateTime <= DateTime.Now)
-				CacheItemList.TryTake(CacheItemToRemove)
+			For n = 1 To CacheItemList.Count
+				If CacheItemList.TryTake(CacheItemToRemove) AndAlso CacheItemToRemove.ExpiryDateTime > DateTime.Now Then CacheItemList.Add(CacheItemToRemove)
 			Next
 
 			'Check if there are any other equivalent cache item
