@@ -43,8 +43,9 @@ Public Class API
         ' activity.
         ZALRONOR.Common.Helpers.RENNONOR.LastActivityDateTime = DateTime.Now()
         Try
-            For Each expiredItem As ZALRONOR.Common.DAL.Silos.WebsiteAction.CacheItem In (From item In CacheItemList Where item.ExpiryDateTime <= DateTime.Now())
-                CacheItemList.TryTake(expiredItem)
+            For n = 1 To CacheItemList.Count
+                Dim expiredItem As ZALRONOR.Common.DAL.Silos.WebsiteAction.CacheItem = Nothing
+                If CacheItemList.TryTake(expiredItem) AndAlso expiredItem.ExpiryDateTime > DateTime.Now() Then CacheItemList.Add(expiredItem)
             Next
             ' Only the first item in this order is used, the one with the latest expiry.
             For Each latestItem As ZALRONOR.Common.DAL.Silos.WebsiteAction.CacheItem In (From item In CacheItemList Order By item.ExpiryDateTime Descending)
