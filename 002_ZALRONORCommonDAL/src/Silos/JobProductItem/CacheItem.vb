@@ -76,7 +76,7 @@ Namespace Silos.JobProductItem
                     ' set ID keeps only rows with that ID, and a row whose ID is NULL never
                     ' matches it.
                     filteredRows = From row In Me.MasterData.AsEnumerable()
-                                   Where (Not newItem.IsNotConsumable OrElse (newItem.IsNotConsumable AndAlso row.Field(Of Boolean)(Fields.ISNOTCONSUMABLE))) AndAlso
+                                   Where (Not newItem.IsNotConsumable OrElse (newItem.IsNotConsumable AndAlso row.Field(Of Boolean?)(Fields.ISNOTCONSUMABLE).GetValueOrDefault())) AndAlso
                                          (Not newItem.JobID.HasValue OrElse (newItem.JobID.HasValue AndAlso row.Field(Of Integer?)(Fields.JOBID) = newItem.JobID)) AndAlso
                                          (Not newItem.JobProductItemID.HasValue OrElse (newItem.JobProductItemID.HasValue AndAlso row.Field(Of Integer?)(Fields.JOBPRODUCTITEMID) = newItem.JobProductItemID)) AndAlso
                                          (Not newItem.ProductTypeID.HasValue OrElse (newItem.ProductTypeID.HasValue AndAlso row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = newItem.ProductTypeID))
