@@ -69,7 +69,7 @@ Namespace Silos.Product_SimpleList
 				Try
 					foundData  = From row As DataRow In Me.MasterData Where CBool(
                       (Not _copy.IsActive OrElse (_copy.IsActive AndAlso row.Field(Of Boolean)(Fields.ISACTIVE)))  AndAlso  
-                      (If(Not _copy.ProductTypeID Is Nothing, If(Not _copy.ProductTypeID Is Nothing, row.Field(Of Integer?)(Fields.PRODUCTTYPEID) = _copy.ProductTypeID,Nothing), True))
+                      (If(Not _copy.ProductTypeID Is Nothing, If(Not _copy.ProductTypeID Is Nothing, Nullable.Equals(row.Field(Of Integer?)(Fields.PRODUCTTYPEID), _copy.ProductTypeID),Nothing), True))
                      )
                Select row
 				Catch ex As Exception
