@@ -148,6 +148,20 @@ Namespace Database
             Assert.Equal(5D, CDec(item("ITEMQTY")))
         End Sub
 
+        <Fact>
+        Public Sub ProductListIsFilteredBySupplierAfterTheWholeListWasRead()
+            Dim supplierID = NewSupplier()
+            Dim productID = NewProduct(1)
+            NewPrice(supplierID, productID, "LIST", True)
+            Dim products As New Silos.Product_List.API(_db.Credentials)
+            Assert.True(products.Get().Success)
+
+            Dim bySupplier = products.Get(SupplierID:=supplierID)
+
+            Assert.True(bySupplier.Success, bySupplier.ExtendedErrorMessage)
+            Assert.Equal(productID, CInt(Assert.Single(bySupplier.Data.Rows.Cast(Of DataRow)())("PRODUCTID")))
+        End Sub
+
     End Class
 
 End Namespace
