@@ -85,7 +85,8 @@ Public Class API
                     If item.IsNotProductSelection Then If item.IsNotProductSelection <> IsNotProductSelection Then Continue For
                     If item.IsProductSelection Then If item.IsProductSelection <> IsProductSelection Then Continue For
                     If item.ProductTypeID.HasValue Then If Not GeneralHelpers.ExactMatch(item.ProductTypeID, ProductTypeID) Then Continue For
-                    If item.SupplierID.HasValue Then If Not GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then Continue For
+                    ' Rows list each product once, not per supplier, so a supplier is matched exactly.
+                    If Not GeneralHelpers.ExactMatch(item.SupplierID, SupplierID) Then Continue For
                     cacheEntry = item
                     Exit For
                 End If
