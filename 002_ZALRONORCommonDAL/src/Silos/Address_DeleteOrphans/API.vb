@@ -75,15 +75,15 @@ Public Class API
             ' it.
             Dim start As Long = DateTime.Now.Ticks
             Try
+                ' Reset for each call, so Information holds only the server messages from this
+                ' run.
+                _infoMessage = New StringBuilder
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10403)
                 cmd.CommandText = vResult.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
-                ' Reset for each call, so Information holds only the server messages from this
-                ' run.
-                _infoMessage = New StringBuilder
                 ' Attached before ExecuteNonQuery so that messages the server raises during the
                 ' procedure are collected.
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -101,6 +101,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()  ' If a process make a cache set obsolete by calling related CacheExpiry functions
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
+                cmd.Dispose()
             End Try
             Return vResult
         Finally
