@@ -45,6 +45,9 @@ Namespace Silos.Config_IsWebsiteActionNotification
                 Dim sqlComm As New SqlCommand
                 Dim SQLStart As Long = Date.Now.Ticks
                 Try
+                    ' A new builder per call holds only this run's messages. The handler is
+                    ' attached just before execution so that no message is missed.
+                    _infoMessage = New StringBuilder
                     dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     With sqlComm
                         .Connection = dbConn.Conn
@@ -52,9 +55,6 @@ Namespace Silos.Config_IsWebsiteActionNotification
                         .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19783)
                         .CommandText = procResult.ProcName
                         .Parameters.AddRange(procParameterList.ToArray)
-                        ' A new builder per call holds only this run's messages. The handler is
-                        ' attached just before execution so that no message is missed.
-                        _infoMessage = New StringBuilder
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage
                         .ExecuteNonQuery()
                     End With
@@ -74,6 +74,7 @@ Namespace Silos.Config_IsWebsiteActionNotification
                     CacheExpiry.ExpireProcessRelatedCache()
                     dbConn.CloseConn()
                     dbConn.Dispose()
+                    sqlComm.Dispose()
                 End Try
                 Return procResult
             Finally
@@ -108,6 +109,8 @@ Namespace Silos.Config_IsWebsiteActionNotification
             ' is in ticks, at 10,000,000 per second.
             Dim dtStart As Long = DateTime.Now.Ticks
             Try
+              ' Get InfoMessage
+              _infoMessage = New StringBuilder()
               ' Opening sits inside the Try so connection failures reach Finalise and are not thrown
               ' to the caller.
               conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -117,8 +120,6 @@ Namespace Silos.Config_IsWebsiteActionNotification
               cmd.CommandText = result.ProcName
               cmd.Parameters.AddRange(prm.ToArray)
 
-              ' Get InfoMessage
-              _infoMessage = New StringBuilder()
               ' Attached before execution so server PRINT and low-severity messages are collected as
               ' they arrive.
               AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -152,6 +153,7 @@ Namespace Silos.Config_IsWebsiteActionNotification
                 conn.CloseConn()
               End If
               conn.Dispose()
+              cmd.Dispose()
             End Try
             ' Errors come back inside the result and are not thrown, so callers must check it.
             Return result
