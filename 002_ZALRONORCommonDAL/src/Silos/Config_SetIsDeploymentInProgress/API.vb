@@ -49,6 +49,8 @@ Namespace Silos.Config_SetIsDeploymentInProgress
         ' Taken before connecting, so the measured time includes the connection open.
         Dim dtStart As Long = DateTime.Now.Ticks
         Try
+          ' Get InfoMessage
+          _infoMessage = New StringBuilder()
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
@@ -56,8 +58,6 @@ Namespace Silos.Config_SetIsDeploymentInProgress
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(prm.ToArray)
 
-          ' Get InfoMessage
-          _infoMessage = New StringBuilder()
           ' Hooked before execution so server messages raised during the call are collected.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
@@ -88,6 +88,7 @@ Namespace Silos.Config_SetIsDeploymentInProgress
             conn.CloseConn()
           End If
           conn.Dispose()
+          cmd.Dispose()
         End Try
         Return result
       Finally
