@@ -56,6 +56,8 @@ Namespace Silos.DBUserRoleSecurity_Refresh
                 Dim startTicks As Long = Date.Now.Ticks
 
                 Try
+                    ' A new buffer on each call holds only the server messages from this run.
+                    _infoMessage = New StringBuilder
 
                     dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -65,8 +67,6 @@ Namespace Silos.DBUserRoleSecurity_Refresh
                     command.CommandText = result.ProcName
                     command.Parameters.AddRange(Params.ToArray)
 
-                    ' A new buffer on each call holds only the server messages from this run.
-                    _infoMessage = New StringBuilder
                     ' The handler is attached before execution so that no message from the
                     ' procedure is missed.
                     AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -93,6 +93,7 @@ Namespace Silos.DBUserRoleSecurity_Refresh
                     CacheExpiry.ExpireProcessRelatedCache()
                     dbConnection?.CloseConn()
                     dbConnection.Dispose()
+                    command.Dispose()
                 End Try
 
                 Return result
