@@ -65,6 +65,7 @@ Public Class API
 			Dim startTicks As Long = Date.Now.Ticks
 
 			Try
+				_infoMessage = New StringBuilder
 				cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 				cmd.Connection = cnn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
@@ -72,7 +73,6 @@ Public Class API
 				cmd.CommandText = processResult.ProcName
 				cmd.Parameters.AddRange(params.ToArray)
 
-				_infoMessage = New StringBuilder
 				AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 				cmd.ExecuteNonQuery()
 
@@ -96,6 +96,7 @@ Public Class API
 				CacheExpiry.ExpireProcessRelatedCache()
 				If cnn IsNot Nothing Then cnn.CloseConn()
 				cnn.Dispose()
+				cmd.Dispose()
 			End Try
 
 			Return processResult
