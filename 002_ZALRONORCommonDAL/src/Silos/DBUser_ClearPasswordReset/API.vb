@@ -52,6 +52,7 @@ Namespace Silos.DBUser_ClearPasswordReset
                 Dim sqlCommand As New SqlClient.SqlCommand
                 Dim startDateTime As Long = DateTime.Now.Ticks
                 Try
+                    _infoMessage = New Text.StringBuilder
 
                     'Always revisit the database to retrieve cached data.
                     If Not databaseConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
@@ -65,7 +66,6 @@ Namespace Silos.DBUser_ClearPasswordReset
                     sqlCommand.Parameters.AddRange(procedureParameters.ToArray) 'add the parameters to the command object
 
                     'Add a handler to capture the print statements
-                    _infoMessage = New Text.StringBuilder
                     ' Attached before ExecuteNonQuery so that PRINT and low-severity messages
                     ' raised during the call are captured.
                     AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -90,6 +90,7 @@ Namespace Silos.DBUser_ClearPasswordReset
 
                     If databaseConnection IsNot Nothing Then databaseConnection.CloseConn()
                     databaseConnection.Dispose()
+                    sqlCommand.Dispose()
 
                 End Try
 
