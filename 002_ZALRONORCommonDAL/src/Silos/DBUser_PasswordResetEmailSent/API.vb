@@ -64,13 +64,13 @@ Namespace Silos.DBUser_PasswordResetEmailSent
                 ' Taken before the connection opens, so the timing includes the open.
                 Dim executionStart As Long = DateTime.Now.Ticks
                 Try
+                    _infoMessage = New StringBuilder
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18218)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
-                    _infoMessage = New StringBuilder
                     ' PRINT and low-severity RAISERROR output arrive through this event during
                     ' ExecuteNonQuery.
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -93,6 +93,7 @@ Namespace Silos.DBUser_PasswordResetEmailSent
                     CacheExpiry.ExpireProcessRelatedCache()
                     conn?.CloseConn()
                     conn.Dispose()
+                    cmd.Dispose()
                 End Try
                 Return result
 
