@@ -73,6 +73,9 @@ Namespace Silos.DBUser_PasswordResetRequest
                 Dim ProcStart As Long = Date.Now.Ticks
 
                 Try
+                    ' A fresh builder per call keeps server messages from an earlier execution out
+                    ' of this result.
+                    _infoMessage = New StringBuilder
                     If Not Conn.OpenConn(_appDbCredentials.Server,
                                          _appDbCredentials.Database,
                                          _appDbCredentials.UserName,
@@ -89,9 +92,6 @@ Namespace Silos.DBUser_PasswordResetRequest
                     sqlComm.CommandText = ProcResult.ProcName
                     sqlComm.Parameters.AddRange(SqlParams.ToArray)
 
-                    ' A fresh builder per call keeps server messages from an earlier execution out
-                    ' of this result.
-                    _infoMessage = New StringBuilder
                     ' Must be attached before ExecuteNonQuery, or messages the procedure prints
                     ' would be missed.
                     AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -120,6 +120,7 @@ Namespace Silos.DBUser_PasswordResetRequest
                         Conn.CloseConn()
                     End If
                     Conn.Dispose()
+                    sqlComm.Dispose()
                 End Try
 
                 ' Errors are reported through ProcResult, not thrown to the caller.
