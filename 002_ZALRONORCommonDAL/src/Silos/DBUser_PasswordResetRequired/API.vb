@@ -56,6 +56,9 @@ Public Class API
             Dim startTicks = DateTime.Now.Ticks
 
             Try
+                ' Recreated on each call before the handler is attached, so messages from an
+                ' earlier call are not carried over.
+                _infoMessage = New Text.StringBuilder()
 
                 dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 cmd.Connection = dbConnection.Conn
@@ -63,9 +66,6 @@ Public Class API
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18219)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray())
-                ' Recreated on each call before the handler is attached, so messages from an
-                ' earlier call are not carried over.
-                _infoMessage = New Text.StringBuilder()
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 cmd.ExecuteNonQuery()
 
@@ -85,6 +85,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()
                 dbConnection?.CloseConn()
                 dbConnection.Dispose()
+                cmd.Dispose()
             End Try
 
             Return procResult
