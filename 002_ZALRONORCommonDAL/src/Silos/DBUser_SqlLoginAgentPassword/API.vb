@@ -77,6 +77,10 @@ Public Class API
 
 
             Try
+                ' A fresh builder per call keeps messages from an earlier call out of this result.
+                ' The handler must be attached before ExecuteNonQuery to catch messages raised
+                ' while the procedure runs.
+                _infoMessage = New StringBuilder
 
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -86,10 +90,6 @@ Public Class API
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(lproperties.ToArray)
 
-                ' A fresh builder per call keeps messages from an earlier call out of this result.
-                ' The handler must be attached before ExecuteNonQuery to catch messages raised
-                ' while the procedure runs.
-                _infoMessage = New StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
@@ -115,6 +115,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
+                cmd.Dispose()
             End Try
             Return procResult
 
