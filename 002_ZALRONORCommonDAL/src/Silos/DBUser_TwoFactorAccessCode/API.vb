@@ -43,6 +43,7 @@ Public Class API
             Dim start As Long = DateTime.Now.Ticks
 
             Try 'to execute the sql
+                _infoMessage = New Text.StringBuilder
 
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(connection.ConnectionError)
@@ -54,7 +55,6 @@ Public Class API
                 command.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(21729)
                 command.CommandText = pr.ProcName
                 command.Parameters.AddRange(procParams.ToArray())
-                _infoMessage = New Text.StringBuilder
                 AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 command.ExecuteNonQuery()
                 ' A DBNull output means no user identifier came back, so ReturnValue stays Nothing
@@ -86,6 +86,7 @@ Public Class API
                     connection.CloseConn()
                 End If
                 connection.Dispose()
+                command.Dispose()
             End Try
 
             Return pr
