@@ -45,6 +45,9 @@ Public Class API
             Dim start As Long = DateTime.Now.Ticks
 
             Try 'to execute the sql
+                ' A fresh builder on each call keeps earlier server messages out of this result.
+                ' It must exist before the handler below starts appending to it.
+                _infoMessage = New Text.StringBuilder
 
                 If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then
                     Throw New Exception(connection.ConnectionError)
@@ -56,9 +59,6 @@ Public Class API
                 command.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(21730)
                 command.CommandText = pr.ProcName
                 command.Parameters.AddRange(procParams.ToArray())
-                ' A fresh builder on each call keeps earlier server messages out of this result.
-                ' It must exist before the handler below starts appending to it.
-                _infoMessage = New Text.StringBuilder
                 AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
                 command.ExecuteNonQuery()
 
@@ -82,6 +82,7 @@ Public Class API
                     connection.CloseConn()
                 End If
                 connection.Dispose()
+                command.Dispose()
             End Try
 
             Return pr
