@@ -78,6 +78,9 @@ Public Class API
 			Dim procAPStart As Long = DateTime.Now.Ticks
 
 			Try
+				' A new builder on each call keeps messages from an earlier execution out of this
+				' result.
+				_infoMessage = New Text.StringBuilder
 
 				If Not dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.[Database], _appDbCredentials.UserName, _appDbCredentials.Password) Then
 					' Turning a failed open into an exception routes it through the catch blocks,
@@ -91,10 +94,6 @@ Public Class API
 				cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(timeoutSeconds)
 				cmd.CommandText = procResult.ProcName
 				cmd.Parameters.AddRange(parameters.ToArray)
-
-				' A new builder on each call keeps messages from an earlier execution out of this
-				' result.
-				_infoMessage = New Text.StringBuilder
 
 				' Attached just before execution and detached in Finally, so the handler does not
 				' stay on the connection after the call.
@@ -116,6 +115,7 @@ Public Class API
 				CacheExpiry.ExpireProcessRelatedCache()
 				If Not dbConnection Is Nothing Then dbConnection.CloseConn()
 				dbConnection.Dispose()
+				cmd.Dispose()
 			End Try
 
 			Return procResult
