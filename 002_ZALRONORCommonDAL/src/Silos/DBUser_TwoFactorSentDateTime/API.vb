@@ -77,6 +77,9 @@ Public Class API
 
 
             Try
+                ' A new builder per call keeps earlier messages out of this result. The handler
+                ' must be attached before ExecuteNonQuery to capture messages raised during it.
+                _infoMessage = New StringBuilder
 
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -86,9 +89,6 @@ Public Class API
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(lproperties.ToArray)
 
-                ' A new builder per call keeps earlier messages out of this result. The handler
-                ' must be attached before ExecuteNonQuery to capture messages raised during it.
-                _infoMessage = New StringBuilder
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 cmd.ExecuteNonQuery()
@@ -113,6 +113,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
+                cmd.Dispose()
             End Try
             Return procResult
 
