@@ -60,13 +60,13 @@ Namespace Silos.DBUser_Unauthorised
                 ' connecting.
                 Dim _loadTime As Int64 = DateTime.Now.Ticks
                 Try
+                    _infoMessage = New StringBuilder()
                     If Not connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password) Then Throw New Exception(connection.ConnectionError)
                     command.Connection = connection.Conn
                     command.CommandType = CommandType.StoredProcedure
                     command.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(21110)
                     command.CommandText = result.ProcName
                     command.Parameters.AddRange(_parameters.ToArray())
-                    _infoMessage = New StringBuilder()
                     ' Attached before ExecuteNonQuery so that messages the procedure prints while
                     ' running are collected.
                     AddHandler command.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -96,6 +96,7 @@ Namespace Silos.DBUser_Unauthorised
                     CacheExpiry.ExpireProcessRelatedCache()
                     connection?.CloseConn()
                     connection.Dispose()
+                    command.Dispose()
                 End Try
 
                 Return result
