@@ -46,6 +46,9 @@ Namespace Silos.DatabaseBackup
                 Dim t1 As Long = DateTime.Now.Ticks
 
                 Try
+                    ' A new builder per call, made before the handler is attached, so messages
+                    ' from a prior run are not carried over.
+                    _infoMessage = New StringBuilder
                     daoConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     daoCmd.Connection = daoConn.Conn
                     daoCmd.CommandType = CommandType.StoredProcedure
@@ -53,9 +56,6 @@ Namespace Silos.DatabaseBackup
                     daoCmd.CommandText = result.ProcName
                     daoCmd.Parameters.AddRange(daoParams.ToArray)
 
-                    ' A new builder per call, made before the handler is attached, so messages
-                    ' from a prior run are not carried over.
-                    _infoMessage = New StringBuilder
                     ' Messages the server raises during the procedure, such as PRINT output,
                     ' arrive through this event rather than as errors.
                     AddHandler daoCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -75,6 +75,7 @@ Namespace Silos.DatabaseBackup
                     CacheExpiry.ExpireProcessRelatedCache()
                     daoConn?.CloseConn()
                     daoConn.Dispose()
+                    daoCmd.Dispose()
                 End Try
 
                 Return result
