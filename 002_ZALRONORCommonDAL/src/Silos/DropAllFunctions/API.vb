@@ -58,6 +58,8 @@ Public Class API
 
         Dim dbConnDuration As Long = DateTime.Now.Ticks
         Try
+          'Record Info Messages sent from DB
+          _infoMessage = New StringBuilder()
 
           'Server Call
           dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
@@ -69,8 +71,6 @@ Public Class API
           dbCmd.CommandText = result.ProcName
           dbCmd.Parameters.AddRange(params.ToArray())
 
-          'Record Info Messages sent from DB
-          _infoMessage = New StringBuilder()
           ' The buffer is reset before each run. Server messages received during the call are
           ' appended to it.
           AddHandler dbCmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -94,6 +94,7 @@ Public Class API
           ' Runs whether or not the procedure succeeded.
           CacheExpiry.ExpireProcessRelatedCache()
           dbConn.CloseConn()
+          dbCmd.Dispose()
         End Try
       End Using
 
