@@ -58,6 +58,10 @@ Namespace Silos.EventLog_Overnight
         Dim Timer As Long = DateTime.Now.Ticks
 
         Try
+          ' A new buffer on each call keeps earlier messages out of this result. The handler is
+          ' attached before execution so informational messages raised by the procedure are
+          ' captured.
+          _infoMessage = New StringBuilder()
           cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
           cmd.Connection = cn.Conn
@@ -67,10 +71,6 @@ Namespace Silos.EventLog_Overnight
 
           cmd.Parameters.AddRange(params.ToArray)
 
-          ' A new buffer on each call keeps earlier messages out of this result. The handler is
-          ' attached before execution so informational messages raised by the procedure are
-          ' captured.
-          _infoMessage = New StringBuilder()
           AddHandler cmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
 
           cmd.ExecuteNonQuery()
@@ -96,6 +96,7 @@ Namespace Silos.EventLog_Overnight
             cn.CloseConn()
           End If
           cn.Dispose()
+          cmd.Dispose()
         End Try
 
         Return PR
