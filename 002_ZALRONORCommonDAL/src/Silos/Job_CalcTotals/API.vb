@@ -92,6 +92,7 @@ Namespace Silos.Job_CalcTotals
                 Dim startTime As Long = DateTime.Now.Ticks
 
                 Try
+                    _infoMessage = New StringBuilder
 
                     ''***************************************************************
                     '' Open the connection and prepare the proc
@@ -107,11 +108,10 @@ Namespace Silos.Job_CalcTotals
 
                     ''***************************************************************
                     '' Swap events for collecting info messages
-                    _infoMessage = New StringBuilder
 
-                    ' The buffer is reset just above and the handler is attached only now, so it
-                    ' holds only messages from this run. Low-severity messages such as PRINT
-                    ' arrive here; errors above severity 10 arrive as SqlException instead.
+                    ' The buffer is reset at the start of the Try and the handler is attached only
+                    ' now, so it holds only messages from this run. Low-severity messages such as
+                    ' PRINT arrive here; errors above severity 10 arrive as SqlException instead.
                     AddHandler storedProc.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     storedProc.ExecuteNonQuery()
 
@@ -157,6 +157,7 @@ Namespace Silos.Job_CalcTotals
 
                     If dbConn IsNot Nothing Then dbConn.CloseConn()
                     dbConn.Dispose()
+                    storedProc.Dispose()
                 End Try
                 ''***************************************************************
 
