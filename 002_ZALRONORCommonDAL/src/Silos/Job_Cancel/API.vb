@@ -91,6 +91,7 @@ Namespace Silos.Job_Cancel
                 Dim startTime As Long = DateTime.Now.Ticks
 
                 Try
+                    _infoMessage = New StringBuilder
 
                     ''***************************************************************
                     '' Open the connection and prepare the proc
@@ -104,7 +105,6 @@ Namespace Silos.Job_Cancel
 
                     ''***************************************************************
                     '' Swap events for collecting info messages
-                    _infoMessage = New StringBuilder
 
                     ' Attached after the buffer reset and before execution. Only low-severity
                     ' messages reach the handler; errors above severity 10 throw SqlException.
@@ -154,6 +154,7 @@ Namespace Silos.Job_Cancel
 
                     If dbConn IsNot Nothing Then dbConn.CloseConn()
                     dbConn.Dispose()
+                    storedProc.Dispose()
                 End Try
                 ''***************************************************************
 
