@@ -47,6 +47,10 @@ Namespace Silos.Job_MarkAsComplete
                 Dim cmd As New SqlCommand
                 Dim procStartTick = System.DateTime.Now.Ticks
                 Try
+                    ' A new buffer on each call, so server messages from an earlier call never
+                    ' appear in this result. The handler collects messages the server sends
+                    ' without raising an error, such as PRINT output.
+                    _infoMessage = New StringBuilder
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
@@ -55,10 +59,6 @@ Namespace Silos.Job_MarkAsComplete
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 
-                    ' A new buffer on each call, so server messages from an earlier call never
-                    ' appear in this result. The handler collects messages the server sends
-                    ' without raising an error, such as PRINT output.
-                    _infoMessage = New StringBuilder
                     AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                     cmd.ExecuteNonQuery()
@@ -91,6 +91,7 @@ Namespace Silos.Job_MarkAsComplete
                         conn.CloseConn()
                     End If
                     conn.Dispose()
+                    cmd.Dispose()
                 End Try
 
                 Return procResult
