@@ -59,6 +59,7 @@ Namespace Silos.Movement_CalcIsCurrent
           Dim startTicks As Int64 = System.DateTime.Now.Ticks
 
           Try
+            _infoMessage = New System.Text.StringBuilder
 
             ' ---------- ---------- ---------- ---------- ---------- ---------- ----------
             '  get connection and setup sqlCommand
@@ -70,7 +71,6 @@ Namespace Silos.Movement_CalcIsCurrent
             sqlCommand.Parameters.AddRange(procParameters.ToArray())
             ' ---------- ---------- ---------- ---------- ---------- ---------- ----------
             ' Call the Proc
-            _infoMessage = New System.Text.StringBuilder
             ' Attached before the call, so messages the server raises during the run are
             ' collected.
             AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -90,6 +90,7 @@ Namespace Silos.Movement_CalcIsCurrent
             ' Runs even when the proc fails.
             CacheExpiry.ExpireProcessRelatedCache()
             SQLConnection.CloseConn()
+            sqlCommand.Dispose()
           End Try
         End Using
       Finally
