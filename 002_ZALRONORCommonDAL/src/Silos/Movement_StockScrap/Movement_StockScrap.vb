@@ -62,6 +62,7 @@ Namespace Silos.Movement_StockScrap
                 ' connecting.
                 Dim startTicks As Long = DateTime.Now.Ticks
                 Try
+                    _infoMessage = New Text.StringBuilder
 
                     ' Set up the connection to the appropriate database.
                     webconn.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password)
@@ -72,7 +73,6 @@ Namespace Silos.Movement_StockScrap
                     cmd.CommandText = procasr.ProcName : cmd.Parameters.AddRange(sqlParams.ToArray())
 
                     ' Then execute the procedure
-                    _infoMessage = New Text.StringBuilder
                     ' Attached just before execution so that messages printed by the procedure are
                     ' collected into the fresh builder.
                     AddHandler cmd.Connection.InfoMessage, New SqlClient.SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -98,6 +98,7 @@ Namespace Silos.Movement_StockScrap
                     CacheExpiry.ExpireProcessRelatedCache()
                     If webconn IsNot Nothing Then webconn.CloseConn()
                     webconn.Dispose()
+                    cmd.Dispose()
                 End Try
 
                 ' Exceptions from building the parameters are not caught here. They propagate once
