@@ -63,15 +63,15 @@ Public Class API
             Dim cmd As New SqlCommand
             Dim startDateTime = Date.Now.Ticks
             Try
+                ' Each call starts with an empty buffer, so messages from an earlier Execute on
+                ' this instance are not carried into this result.
+                _infoMessage = New StringBuilder()
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
                 cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12442)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray)
-                ' Each call starts with an empty buffer, so messages from an earlier Execute on
-                ' this instance are not carried into this result.
-                _infoMessage = New StringBuilder()
 
                 ' Add event handler to receive output from PRINT
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -106,6 +106,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()
                 If conn IsNot Nothing Then conn.CloseConn()
                 conn.Dispose()
+                cmd.Dispose()
             End Try
             ' Errors are not rethrown. Callers must inspect the result that Finalise filled in.
             Return result
