@@ -48,6 +48,7 @@ Namespace Silos.ProductionList_Confirm
         Dim startTicks As Long = Date.Now.Ticks
 
         Try
+          _infoMessage = New StringBuilder()
           cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
           cm.Connection = cn.Conn
@@ -55,7 +56,6 @@ Namespace Silos.ProductionList_Confirm
           cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12475)
           cm.CommandText = result.ProcName
           cm.Parameters.AddRange(sqlParameters.ToArray())
-          _infoMessage = New StringBuilder()
           AddHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage
           cm.ExecuteNonQuery()
           result.Finalise(errorDetails, startTicks, Nothing, Nothing, Nothing)
@@ -79,6 +79,7 @@ Namespace Silos.ProductionList_Confirm
 
           If cn IsNot Nothing Then cn.CloseConn()
           cn.Dispose()
+          cm.Dispose()
         End Try
 
         Return result
