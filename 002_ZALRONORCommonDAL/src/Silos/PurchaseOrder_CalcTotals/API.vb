@@ -69,6 +69,7 @@ Namespace Silos.PurchaseOrder_CalcTotals
                 Dim starttime As Long = Date.Now.Ticks
 
                 Try
+                    _infoMessage = New StringBuilder
 
                     'Open the connection
                     conn.OpenConn(_appDbCredentials.Server,
@@ -83,7 +84,6 @@ Namespace Silos.PurchaseOrder_CalcTotals
                     sqlComm.Parameters.AddRange(sqlParams.ToArray)
 
                     'Add a handler for print statements
-                    _infoMessage = New StringBuilder
                     ' The handler is attached before ExecuteNonQuery, so PRINT and other
                     ' informational messages raised during the run are captured.
                     AddHandler sqlComm.Connection.InfoMessage, New SqlInfoMessageEventHandler(AddressOf Proc_InfoMessage)
@@ -114,6 +114,7 @@ Namespace Silos.PurchaseOrder_CalcTotals
 
                     conn?.CloseConn()
                     conn.Dispose()
+                    sqlComm.Dispose()
                 End Try
 
                 Return res
