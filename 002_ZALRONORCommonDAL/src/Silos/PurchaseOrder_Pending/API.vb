@@ -57,6 +57,7 @@ Namespace Silos.PurchaseOrder_Pending
         Dim StartTime As Long = DateTime.Now.Ticks
 
         Try
+          _infoMessage = New StringBuilder
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
@@ -64,7 +65,6 @@ Namespace Silos.PurchaseOrder_Pending
           cmd.CommandText = procResult.ProcName
           cmd.Parameters.AddRange(procParams.ToArray)
 
-          _infoMessage = New StringBuilder
           ' Attached before ExecuteNonQuery so informational messages raised during the run are
           ' captured.
           AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -89,6 +89,7 @@ Namespace Silos.PurchaseOrder_Pending
 
           conn?.CloseConn()
           conn.Dispose()
+          cmd.Dispose()
         End Try
 
         Return procResult
