@@ -72,6 +72,9 @@ Public Class API
             Dim startTime As Long = Date.Now.Ticks
 
             Try
+                ' A new builder on each call, so Information never carries messages left over from
+                ' an earlier call.
+                _infoMessage = New StringBuilder
 
                 objDBSave.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 '--- Create Query String ---
@@ -82,9 +85,6 @@ Public Class API
                 sqlComm.CommandText = result.ProcName
 
                 sqlComm.Parameters.AddRange(sqlParameterList.ToArray)
-                ' A new builder on each call, so Information never carries messages left over from
-                ' an earlier call.
-                _infoMessage = New StringBuilder
 
                 ' Attached before ExecuteNonQuery, because the messages arrive while it runs.
                 AddHandler sqlComm.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -119,6 +119,7 @@ Public Class API
 
                 If objDBSave IsNot Nothing Then objDBSave.CloseConn()
                 objDBSave.Dispose()
+                sqlComm.Dispose()
 
             End Try
 
