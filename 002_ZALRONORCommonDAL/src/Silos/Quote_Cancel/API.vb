@@ -63,6 +63,9 @@ Namespace Silos.Quote_Cancel
                 Dim StartTicks As Long = DateTime.Now.Ticks
 
                 Try
+                    ' Reset on every call so messages from an earlier run are not carried into
+                    ' this result.
+                    _infoMessage = New StringBuilder()
                     cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cm.Connection = cn.Conn
                     cm.CommandType = CommandType.StoredProcedure
@@ -70,9 +73,6 @@ Namespace Silos.Quote_Cancel
                     cm.CommandText = RetProcResult.ProcName
                     cm.Parameters.AddRange(Params.ToArray)
 
-                    ' Reset on every call so messages from an earlier run are not carried into
-                    ' this result.
-                    _infoMessage = New StringBuilder()
                     ' Attached before execution so server messages raised while the procedure runs
                     ' are captured. It is removed in Finally so the connection keeps no reference
                     ' to this handler.
@@ -109,6 +109,7 @@ Namespace Silos.Quote_Cancel
                     CacheExpiry.ExpireProcessRelatedCache()
                     If cn IsNot Nothing Then cn.CloseConn()
                     cn.Dispose()
+                    cm.Dispose()
 
 
                 End Try
