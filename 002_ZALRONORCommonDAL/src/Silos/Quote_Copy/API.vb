@@ -51,15 +51,15 @@ Namespace Silos.Quote_Copy
                 Dim [cmd] As New SqlClient.SqlCommand()
                 Dim startTime = Date.Now.Ticks
                 Try
+                    ' A fresh builder per call, so server messages from an earlier call never leak
+                    ' into this result.
+                    _infoMessage = New StringBuilder()
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     [cmd].Connection = conn.Conn
                     [cmd].CommandType = CommandType.StoredProcedure
                     [cmd].CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10205)
                     [cmd].CommandText = result.ProcName
                     [cmd].Parameters.AddRange(parameters.ToArray())
-                    ' A fresh builder per call, so server messages from an earlier call never leak
-                    ' into this result.
-                    _infoMessage = New StringBuilder()
                     AddHandler [cmd].Connection.InfoMessage, AddressOf Proc_InfoMessage
                     [cmd].ExecuteNonQuery()
                     ' The procedure may leave the id unset; DBNull becomes Nothing here instead of
@@ -87,6 +87,7 @@ Namespace Silos.Quote_Copy
                     CacheExpiry.ExpireProcessRelatedCache()
                     conn?.CloseConn()
                     conn.Dispose()
+                    [cmd].Dispose()
                 End Try
 
                 Return result
