@@ -57,6 +57,8 @@ Public Class API
             Dim sqlCommand As New SqlClient.SqlCommand
             Dim StartTime As Long = System.DateTime.Now.Ticks
             Try
+            'capture any messages (e.g. PRINT @MyText) returned from executing the procedure
+            _infoMessage = New StringBuilder
             sqlConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
             With sqlCommand
                 .Connection = sqlConnection.Conn
@@ -65,8 +67,6 @@ Public Class API
                 .CommandText = Result.ProcName
             End With
             sqlCommand.Parameters.AddRange(ListOfParams.ToArray)
-            'capture any messages (e.g. PRINT @MyText) returned from executing the procedure
-            _infoMessage = New StringBuilder
             ' Only messages raised while this handler is attached are collected. It is removed in
             ' Finally, so later work on the connection does not append to this result.
             AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -93,6 +93,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()
                 sqlConnection?.CloseConn()
                 sqlConnection.Dispose()
+                sqlCommand.Dispose()
             End Try
             Return Result
             'END Process Result logic
