@@ -54,6 +54,8 @@ Public Class API
       Dim msStart As Long = DateTime.Now.Ticks
 
       Try
+        ' Must exist before the handler is attached, because Proc_InfoMessage appends to it.
+        _infoMessage = New Text.StringBuilder
         'open the connection
         connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -65,8 +67,6 @@ Public Class API
           .Parameters.AddRange(mParameters.ToArray)
         End With
 
-        ' Must exist before the handler is attached, because Proc_InfoMessage appends to it.
-        _infoMessage = New Text.StringBuilder
         ' The handler goes on the connection, not the command. It is removed in Finally before the
         ' connection closes.
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -95,6 +95,7 @@ Public Class API
         CacheExpiry.ExpireProcessRelatedCache()
         connection?.CloseConn()
         connection.Dispose()
+        cmd.Dispose()
 
       End Try
 
