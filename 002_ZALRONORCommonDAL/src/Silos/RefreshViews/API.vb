@@ -55,6 +55,8 @@ Public Class API
       Dim msStart As Long = DateTime.Now.Ticks
 
       Try
+        ' Create this before attaching the handler, because Proc_InfoMessage appends to it.
+        _infoMessage = New Text.StringBuilder
         'open the connection
         connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
@@ -66,8 +68,6 @@ Public Class API
           .Parameters.AddRange(mParameters.ToArray)
         End With
 
-        ' Create this before attaching the handler, because Proc_InfoMessage appends to it.
-        _infoMessage = New Text.StringBuilder
         ' Listens on the connection rather than the command, and is detached in Finally before the
         ' close.
         AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -97,6 +97,7 @@ Public Class API
 
         connection?.CloseConn()
         connection.Dispose()
+        cmd.Dispose()
       End Try
 
       Return result
