@@ -53,6 +53,10 @@ Public Class API
             Dim lp_startTime As Long = DateTime.Now.Ticks
 
             Try
+                ' Reset on each call so Information holds only this run's messages. The handler is
+                ' attached before ExecuteNonQuery so messages raised during execution are
+                ' captured.
+                _infoMessage = New StringBuilder
                 lp_Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 lp_Comm.Connection = lp_Conn.Conn
                 lp_Comm.CommandType = CommandType.StoredProcedure
@@ -60,10 +64,6 @@ Public Class API
                 lp_Comm.CommandText = lp_ProcResult.ProcName
                 lp_Comm.Parameters.AddRange(lp_Params.ToArray)
 
-                ' Reset on each call so Information holds only this run's messages. The handler is
-                ' attached before ExecuteNonQuery so messages raised during execution are
-                ' captured.
-                _infoMessage = New StringBuilder
                 AddHandler lp_Comm.Connection.InfoMessage, AddressOf Proc_InfoMessage
 
                 lp_Comm.ExecuteNonQuery()
@@ -86,6 +86,7 @@ Public Class API
                 CacheExpiry.ExpireProcessRelatedCache()
                 If lp_Conn IsNot Nothing Then lp_Conn.CloseConn()
                 lp_Conn.Dispose()
+                lp_Comm.Dispose()
             End Try
 
             Return lp_ProcResult
