@@ -47,13 +47,13 @@ Namespace Silos.StockAllocation_Correction
     Dim cmd As New SqlClient.SqlCommand()
     Dim startTicks As Long = DateTime.Now.Ticks
     Try
+     _infoMessage = New System.Text.StringBuilder()
      conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
      cmd.Connection = conn.Conn
      cmd.CommandType = CommandType.StoredProcedure
      cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12674)
      cmd.CommandText = retVal.ProcName
      cmd.Parameters.AddRange(parameters.ToArray())
-     _infoMessage = New System.Text.StringBuilder()
      AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
      cmd.ExecuteNonQuery()
      ' A NULL output becomes Nothing, because DirectCast from DBNull to Nullable(Of Integer) would
@@ -76,6 +76,7 @@ Namespace Silos.StockAllocation_Correction
      CacheExpiry.ExpireProcessRelatedCache()
      If conn IsNot Nothing Then conn.CloseConn()
      conn.Dispose()
+     cmd.Dispose()
     End Try
 
     Return retVal
