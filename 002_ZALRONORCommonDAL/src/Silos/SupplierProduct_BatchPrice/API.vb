@@ -53,14 +53,14 @@ Public Class API
       Dim command As New SqlCommand
       Dim start = DateTime.Now.Ticks
       Try
+        ' A new buffer is created per call, so each result holds only this run's server messages.
+        _infoMessage = New StringBuilder()
         connection.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password)
         command.Connection = connection.Conn
         command.CommandType = CommandType.StoredProcedure
         command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13226)
         command.CommandText = executionItem.ProcName
         command.Parameters.AddRange(params.ToArray)
-        ' A new buffer is created per call, so each result holds only this run's server messages.
-        _infoMessage = New StringBuilder()
         ' The handler is attached before execution so that messages printed by the procedure are
         ' captured.
         AddHandler command.Connection.InfoMessage, AddressOf Proc_InfoMessage
@@ -82,6 +82,7 @@ Public Class API
           connection.CloseConn()
         End If
         connection.Dispose()
+        command.Dispose()
       End Try
 
       Return executionItem
