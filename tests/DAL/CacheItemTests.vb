@@ -58,6 +58,18 @@ Namespace DAL
         End Sub
 
         <Fact>
+        Public Sub AnExpiredEntryIsDroppedWhenItIsNotTheOldest()
+            Dim types As New Silos.CabType.API(_fixture.Credentials)
+            Dim activeID = types.Get(IsActive:=True).CacheItemID
+            Dim allID = types.Get().CacheItemID
+            types.CacheItemList.Single(Function(i) i.CacheItemID = allID).ExpiryDateTime = Date.Now.AddMinutes(-1)
+
+            ' The active-only entry, older but unexpired, serves the request; the expired one is gone.
+            Assert.Equal(activeID, types.Get(IsActive:=True).CacheItemID)
+            Assert.DoesNotContain(types.CacheItemList, Function(i) i.CacheItemID = allID)
+        End Sub
+
+        <Fact>
         Public Sub FailedReadIsExpiredAndHoldsNoData()
             Dim item As New CacheItem(New DataTable()) With {.ProcName = "usp_System_GetDayOfWeek", .CacheExpiryMins = 5}
             item.Finalise(Nothing, Nothing, Nothing, New InvalidOperationException("Connection lost"))
