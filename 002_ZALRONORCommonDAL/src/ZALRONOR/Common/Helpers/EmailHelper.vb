@@ -259,8 +259,8 @@ Namespace Global.ZALRONOR.Common.Helpers
 
             ' Simple Attachments
             For Each email_attachment As EmailAttachment In Me.Attachments
-                ' Only path-based attachments are read here. Their bytes are cached in Content and
-                ' a copy is written to the temp folder.
+                ' Path-based attachments are read here and their bytes are cached in Content. A
+                ' copy of every attachment is written to the temp folder.
                 If email_attachment.Content Is Nothing Then
                     Dim fileBytes As Byte()
                     Dim reader = New BinaryReader(File.OpenRead(email_attachment.FileName))
@@ -268,10 +268,10 @@ Namespace Global.ZALRONOR.Common.Helpers
                     email_attachment.Content = fileBytes
                     reader.Close()
                     reader.Dispose()
-                    Dim localFileName = Path.Combine(Path.GetTempPath(), email_attachment.FileName)
-                    File.WriteAllBytes(localFileName, fileBytes)
-                    localAttachmentsFiles.Add(localFileName)
                 End If
+                Dim localFileName = Path.Combine(Path.GetTempPath(), email_attachment.FileName)
+                File.WriteAllBytes(localFileName, email_attachment.Content)
+                localAttachmentsFiles.Add(localFileName)
             Next
 
             ' Reports Attachments
@@ -306,23 +306,23 @@ Namespace Global.ZALRONOR.Common.Helpers
 
                 Dim toSubject As String = ""
                 If Not String.IsNullOrEmpty(Me.Subject) Then
-                    ' Subject is rewritten in place, so the helper keeps the encoded text
+                    ' Subject is encoded into a local copy, so the helper keeps the original text
                     ' afterwards. Only space, "&" and "," are encoded, giving "A & B" →
                     ' "A%20%26%20B".
-                    Me.Subject = Me.Subject.Replace(" ", "%20")
-                    Me.Subject = Me.Subject.Replace("&", "%26")
-                    Me.Subject = Me.Subject.Replace(",", "%2C")
-                    toSubject = "&subject=" & Me.Subject
+                    Dim encodedSubject As String = Me.Subject.Replace(" ", "%20")
+                    encodedSubject = encodedSubject.Replace("&", "%26")
+                    encodedSubject = encodedSubject.Replace(",", "%2C")
+                    toSubject = "&subject=" & encodedSubject
                 End If
 
                 Dim bodySubject As String = ""
                 If Not String.IsNullOrEmpty(Me.Body) Then
-                    Me.Body = Me.Body.Replace(" ", "%20")
-                    Me.Body = Me.Body.Replace("&", "%26")
-                    ' A CRLF becomes "%0D" only. Body is changed in place, as Subject is above.
-                    Me.Body = Me.Body.Replace(vbCrLf, "%0D")
-                    Me.Body = Me.Body.Replace(",", "%2C")
-                    bodySubject = "&body=" & Me.Body
+                    Dim encodedBody As String = Me.Body.Replace(" ", "%20")
+                    encodedBody = encodedBody.Replace("&", "%26")
+                    ' A CRLF becomes "%0D" only. Body is encoded into a local copy, as Subject is above.
+                    encodedBody = encodedBody.Replace(vbCrLf, "%0D")
+                    encodedBody = encodedBody.Replace(",", "%2C")
+                    bodySubject = "&body=" & encodedBody
                 End If
 
                 Dim toEmailTo As String = ""
@@ -488,10 +488,10 @@ Namespace Global.ZALRONOR.Common.Helpers
                     End If
                     testEmailInfo &= $"This email is addressed to: {emailTo}"
                     If emailCc <> "" Then
-                        testEmailInfo &= $"<br/>This email is addressed in cc to: {emailCc}"
+                        testEmailInfo &= $"{If(isBodyHtml, "<br/>", vbCrLf)}This email is addressed in cc to: {emailCc}"
                     End If
                     If emailBcc <> "" Then
-                        testEmailInfo &= $"<br/>This email is addressed in bcc to: {emailBcc}"
+                        testEmailInfo &= $"{If(isBodyHtml, "<br/>", vbCrLf)}This email is addressed in bcc to: {emailBcc}"
                     End If
                     If isBodyHtml Then
                         testEmailInfo &= "<p>"
