@@ -175,9 +175,9 @@ Public Class JobHelper
 
 	''' <summary>
 	''' Backs up through a stored procedure to &lt;name&gt;_&lt;stamp&gt;.bak. In deployment mode
-	''' the folder is not created and the file is neither compressed nor deleted. Compress and
-	''' delete failures are only reported through AddInfo, so once the procedure succeeds the result
-	''' is always success.
+	''' the folder is not created and the file is neither compressed nor deleted. A compress failure
+	''' keeps the .bak file and returns an error result. A delete failure is only reported through
+	''' AddInfo.
 	''' </summary>
 	Public Function BAKBackup(ByVal AddInfo As Action(Of String, Boolean), Optional isDeployment As Boolean = False) As Common.Structures.JobHelperResult
 
@@ -222,10 +222,10 @@ Public Class JobHelper
 			Dim compressResult = CompressFile(New IO.FileInfo(backupFileName))
 
 			If compressResult.IsCriticalError Then
-				AddInfo.Invoke(compressResult.CriticalErrorMessage, False)
+				Return compressResult
 			End If
 
-			' Runs whatever the compress result was.
+			' Only reached after compression succeeded.
 			Dim deleteResult = DeleteFile(backupFileName)
 
 			If deleteResult.IsCriticalError Then
@@ -344,16 +344,16 @@ Public Class JobHelper
 	End Function
 
 	''' <summary>
-	''' Writes the full path with spaces changed to underscores, plus .gz, and leaves the source
-	''' file alone. Example: D:\My Backups\Sales.bak becomes D:\My_Backups\Sales.bak.gz, so a folder
-	''' with spaces needs its underscored twin to exist. Hidden files and files already ending in
+	''' Writes the file name with spaces changed to underscores, plus .gz, in the source folder, and
+	''' leaves the source file alone. Example: D:\My Backups\Sales Db.bak becomes
+	''' D:\My Backups\Sales_Db.bak.gz. Hidden files and files already ending in
 	''' lower-case .gz are skipped and still return success.
 	''' </summary>
 	Private Function CompressFile(ByVal fi As IO.FileInfo) As Common.Structures.JobHelperResult
 
 		Try
 
-			Dim rawFileName As String = fi.FullName.Replace(" ", "_")
+			Dim rawFileName As String = IO.Path.Combine(fi.DirectoryName, fi.Name.Replace(" ", "_"))
 
 			Using originalFileStream As System.IO.FileStream = fi.OpenRead()
 
