@@ -422,7 +422,7 @@ Namespace Global.ZALRONOR.Common.Jobs
             If GetType(T) Is GetType(DateTime?) Then
 
                 ' json dates are passed from the frontend using en-US invariant english localisation
-                Return CType(CObj(DateTime.ParseExact(dataObjectValue.ToString(), "MM/dd/yyyy hh:mm:ss", Globalization.DateTimeFormatInfo.InvariantInfo)), T)
+                Return CType(CObj(DateTime.ParseExact(dataObjectValue.ToString(), "MM/dd/yyyy HH:mm:ss", Globalization.DateTimeFormatInfo.InvariantInfo)), T)
             End If
 
             ' use try parse to attempt conversions to basic types
