@@ -14,12 +14,6 @@ Namespace Global.ZALRONOR.Common.Jobs
 ''' </summary>
 Public Class JobManager
     ''' <summary>
-    ''' Reloaded at the start of every Execute call and handed to CompleteJob at the end, so each
-    ''' call works with the value it loaded itself.
-    ''' </summary>
-    Private Shared _remoteServerCacheItem As CacheItem
-
-    ''' <summary>
     ''' Runs a Job based on the JobID, or the JobDefID
     ''' </summary>
     ''' <param name="jobID">This ID will be passed if called from the RENNONOR</param>
@@ -51,7 +45,7 @@ Public Class JobManager
         End If
 
         ' Loaded on every path, because CompleteJob below receives it whether or not the job runs.
-        _remoteServerCacheItem = RENNONOR.DataLayer.RemoteServer.Get(1, Nothing)
+        Dim _remoteServerCacheItem As CacheItem = RENNONOR.DataLayer.RemoteServer.Get(1, Nothing)
 
         ' The checks run in order: the remote server first, then the job row. Only the first
         ' failure is reported. Any failure leaves job as Nothing.
