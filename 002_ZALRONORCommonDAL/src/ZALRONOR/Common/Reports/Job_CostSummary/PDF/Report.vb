@@ -53,6 +53,9 @@ Namespace Global.ZALRONOR.Common.Reports.Job_CostSummary.PDF
             ' dates, then client and status. All four dates are Date?, so swapping two of them
             ' still compiles but filters on the wrong range.
             _job_CostSummaryCacheItem = Helpers.RENNONOR.DataLayer.Job_CostSummary.Get(_jobCompletionDateFrom, _jobCompletionDateTo, _jobStartDateFrom, _jobStartDateTo, _clientID, _jobStatusID)
+            If Not _job_CostSummaryCacheItem.Success Then
+                Throw New Structures.CacheItemException(_job_CostSummaryCacheItem, False)
+            End If
 
         End Sub
 
