@@ -36,6 +36,7 @@ Public Class Report
         ' Rows are loaded once here, so every GenerateReport call renders this same set. The
         ' production list ID narrows the rows but does not appear among the printed filters.
         _productionListItem_ReturnToStockCacheItem = Helpers.RENNONOR.DataLayer.ProductionListItem_ReturnToStock.Get(_dBSearchText, _productionListID, _productTypeID)
+        If Not _productionListItem_ReturnToStockCacheItem.Success Then Throw New Structures.CacheItemException(_productionListItem_ReturnToStockCacheItem, False)
     End Sub
 
     Public Function GenerateReport() As RalnoRoReport Implements IReport.GenerateReport
