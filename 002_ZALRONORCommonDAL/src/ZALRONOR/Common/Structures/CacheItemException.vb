@@ -29,6 +29,7 @@ Namespace Global.ZALRONOR.Common.Structures
             Else
                 Me.UserErrorMessage = cacheItem.UserErrorMessage
             End If
+            Me.CacheItem = cacheItem
             Me.ParameterText = cacheItem.ParameterText
             Me.IsDataError = isDataError
         End Sub
