@@ -175,7 +175,7 @@ Namespace Action.List
                         If result.Result <> DialogResult.Cancel OrElse result.HasRowVersionValidation Then _cfg.Refresh()
 
                     Case "GRID_EDITCLIENTBUTTON"
-                        If row.Value(Fields.Grid_Columns.ContactLogID) Is Nothing Then Exit Sub
+                        If row.Value(Fields.Grid_Columns.ClientID) Is Nothing Then Exit Sub
 
                         RalnoRo.WinForms.Base.App.MainForm.OpenScreen(
                             GetType(Client.Details.Configuration),
@@ -184,7 +184,7 @@ Namespace Action.List
                         )
 
                     Case "GRID_EDITSUPPLIERBUTTON"
-                        If row.Value(Fields.Grid_Columns.ContactLogID) Is Nothing Then Exit Sub
+                        If row.Value(Fields.Grid_Columns.SupplierID) Is Nothing Then Exit Sub
 
                         RalnoRo.WinForms.Base.App.MainForm.OpenScreen(
                             GetType(Supplier.Details.Configuration),
