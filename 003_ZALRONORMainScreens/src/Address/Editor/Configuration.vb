@@ -290,7 +290,12 @@ Public Class DataBinder
                 .AddressID = _cfg.SpawnParameters.AddressID
 
             End If
-            LoadScreenData()
+            Try
+                LoadScreenData()
+            Catch
+                Settings.WFSV.IsSuppressEvents = False
+                Throw
+            End Try
 
             ' Event flow must be restored before leaving, or later edits would go unnoticed.
             If _cfg.IsAbortAndClose Then
