@@ -283,8 +283,8 @@ Public Class BusinessLogic
             '// If the grid loses focus then delete any new row details if invalid
             '// so they can be lost if the screen is exited
 
-            If Not Grid_IsValid() AndAlso .Grid.CurrentRow IsNot Nothing AndAlso
-                        .Grid.CurrentRow.IsNewRow Then .Grid.DeleteCurrentRow()
+            If .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow AndAlso
+                        Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then .Grid.DeleteCurrentRow()
         End With
     End Sub
 
