@@ -90,6 +90,7 @@ Namespace Client.List
 				' Events stay off while the filters are reset and the lists reloaded, so filter
 				' handlers do not run on the partial state.
 				WFSV.IsSuppressEvents = True
+				Try
 				' Defaults apply only on the first bind. Later refreshes keep the user's choices.
 				If Not _cfg.IsInitialised Then
 					.ClientTypeIDFilterComboBox.SelectedValue = Nothing
@@ -108,7 +109,9 @@ Namespace Client.List
 						.IsActiveFilterCheckBox.IsChecked = True
 					End If
 				End If
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				If _cfg.DataBinder.Filters_IsValid Then
 					.FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
 				Else
