@@ -63,6 +63,7 @@ Namespace Config.Editor
       Public Sub RefreshControls()
          With _cfg.Fields
             Settings.WFSV.IsSuppressEvents = True
+            Try
 
             ' Controls are cleared and ConfigID is taken from SpawnParameters only on the first
             ' load. Later refreshes keep the current ConfigID, including one returned by a save.
@@ -84,9 +85,6 @@ Namespace Config.Editor
             LoadScreenData()
 
             If _cfg.IsAbortAndClose Then
-               ' Event suppression is undone before returning, so events are not left switched off
-               ' after an abort.
-               Settings.WFSV.IsSuppressEvents = False
                Return
             End If
 
@@ -119,7 +117,9 @@ Namespace Config.Editor
                .TestEmailAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(SILO.Config.Fields.TestEmailAddress, True)
             End If
 
+            Finally
             Settings.WFSV.IsSuppressEvents = False
+            End Try
             ' Values just loaded count as unchanged.
             IsDirty = False
          End With
