@@ -105,6 +105,7 @@ Public Class DataBinder
 
             ' Suppress events
             WFSV.IsSuppressEvents = True
+            Try
 
             ' On first initialisation every field is cleared before ContactID is taken from the
             ' spawn parameters. That spawn value decides the rest of the refresh: Nothing means a
@@ -137,12 +138,9 @@ Public Class DataBinder
             ' Fetch the latest set of screen data
             LoadScreenData()
 
-            ' Events must be restored before leaving early, otherwise they would stay suppressed
-            ' for the rest of the screen's life.
             If _cfg.IsAbortAndClose Then
 
                 ' If the screen is about to be closed, don't bother to update the controls
-                WFSV.IsSuppressEvents = False
                 Exit Sub
 
             End If
@@ -190,8 +188,10 @@ Public Class DataBinder
             ' whatever AddressID the fields currently hold.
             If .ContactID Is Nothing Then If Not .AddressID Is Nothing Then .ShortAddressTextBox.Value = CType(RENNONOR.DataLayer.Address.Get(.AddressID), Common.DAL.Framework.CacheItem).GetSingleValue(Of String)(Silos.Address.Fields.SHORTADDRESS, True)
 
+            Finally
             ' Restore events
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Don't let the screen appear to be dirty since it has just been refreshed
             IsDirty = False
