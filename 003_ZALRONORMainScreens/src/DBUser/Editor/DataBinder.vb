@@ -55,6 +55,7 @@ Public Class DataBinder
             ' Suppression keeps the value assignments below from reaching the BusinessLogic change
             ' handlers.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Only the first load resets every field and takes the ID from the spawn parameters.
             ' Later refreshes keep the current ID, which after a save of a new user is the ID
@@ -81,9 +82,7 @@ Public Class DataBinder
 
             Me.LoadScreenData()
 
-            ' Suppression is lifted before the early exit so events do not stay off.
             If _cfg.IsAbortAndClose Then
-                WFSV.IsSuppressEvents = False
                 Exit Sub
             End If
 
@@ -116,7 +115,9 @@ Public Class DataBinder
             If .DBUserID.HasValue Then .UserRoleIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.DBUser.Fields.USERROLEID, True)
             If .DBUserID.HasValue Then .UserSignatureTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.DBUser.Fields.USERSIGNATURE, True)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Set last so that nothing assigned during the load counts as an edit.
             Me.IsDirty = False
