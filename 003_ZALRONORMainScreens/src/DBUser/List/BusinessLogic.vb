@@ -395,9 +395,10 @@ Namespace DBUser.List
             With _cfg.Fields
 
                 ' The user is read again from the data layer, so the name and email checked below
-                ' are current. If the read fails, the click ends silently.
+                ' are current. If the read fails, a message is shown and the click ends.
                 Dim userCacheItem As CacheItem = RENNONOR.DataLayer.DBUser.Get(row.Value(.Grid_Columns.DBUserID))
                 If userCacheItem.Success = False Then
+                    MessageBoxHelper.ShowOK(userCacheItem.UserErrorMessage)
                     Exit Sub
                 End If
 
