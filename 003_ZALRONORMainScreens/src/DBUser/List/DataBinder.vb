@@ -114,6 +114,7 @@ Namespace DBUser.List
             With _cfg.Fields
                 ' Stops filter change handlers from firing while the filters are set in code.
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' Filters are reset only on first load; later refreshes keep the user's choices.
                 If Not _cfg.IsInitialised Then
@@ -137,7 +138,9 @@ Namespace DBUser.List
                 If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .IsActiveFilterCheckBox.IsChecked = True
                 If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .IsNotSystemFilter = True
 
+                Finally
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 'Enable Button if Filters Valid
                 If _cfg.DataBinder.Filters_IsValid Then
