@@ -221,6 +221,7 @@ Public Class BusinessLogic
     ''' flags.
     ''' </summary>
     Friend Function Main_PostSave_Action(isTabSuccess As Boolean) As Boolean
+        If Not isTabSuccess Then Return False
         With _cfg.Fields
             ' Not applies to the whole comparison. If IsChecked is Nothing, the condition is
             ' Nothing and counts as False, so the menu is expanded only for an explicit False.
