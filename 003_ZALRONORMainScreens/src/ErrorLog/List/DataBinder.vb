@@ -149,6 +149,7 @@ Namespace ErrorLog.List
             ' Set-up the data that the filter panel comobo-boxes etc
             ' bind to (set ITEMSOURCE for databinding etc):
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
 
@@ -193,8 +194,10 @@ Namespace ErrorLog.List
                 fields.IsErrorFilterCheckBox.IsChecked = True
             End If
 
+            Finally
             ' Re-enable: normal operation.
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' LET THE FILTER BUTTON FLASH FOR VERY OBVIOUS FILTER CHANGE!
             If _cfg.DataBinder.Filters_IsValid Then
