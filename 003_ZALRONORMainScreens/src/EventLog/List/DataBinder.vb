@@ -120,6 +120,7 @@ Public Class DataBinder
     With _cfg.Fields
       'suppress events while we do the control bindings to null
       WFSV.IsSuppressEvents = True
+      Try
 
       'no default values specified for filters, but we cant leave form to open with nothing filtered
       'and nothing selected, so force all filter/param defaults if screen hasnt been initialised
@@ -177,8 +178,10 @@ Public Class DataBinder
                       Throw New Common.Structures.ScreenDataException(FILTER_PANEL_DATA.JobID_CACHEITEM)
       .JobIDFilterComboBox.Initialize(FILTER_PANEL_DATA.JobID_CACHEITEM.Data, Common.DAL.Silos.DBScheduleJob.Fields.JOBID, Common.DAL.Silos.DBScheduleJob.Fields.JOBDISPLAYNAME)
 
+      Finally
       'resume events now the control bindings are done
       WFSV.IsSuppressEvents = False
+      End Try
 
       'apply main filter active highlights
       If _cfg.DataBinder.Filters_IsValid Then
