@@ -231,9 +231,9 @@ Public Class BusinessLogic
 
     Friend Sub Grid_Leave(sender As Object, e As EventArgs)
         With _cfg.Fields
-            ' Leaving the grid in an invalid state drops an unfinished new row, so a half-entered
-            ' row never blocks saving.
-            If Not Grid_IsValid() Then
+            ' Leaving the grid while the current row is invalid drops it if it is an unfinished
+            ' new row, so a half-entered row never blocks saving.
+            If .Grid.CurrentRow(False) IsNot Nothing AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(False)) Then
                 If .Grid.CurrentRow(False) IsNot Nothing Then
                     If .Grid.CurrentRow(False).IsNewRow Then
                         .Grid.DeleteCurrentRow()
