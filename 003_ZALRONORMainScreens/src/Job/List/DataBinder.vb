@@ -142,6 +142,7 @@ Public Class DataBinder
       ' Events are suppressed while filter values and lists are reset, so change handlers do not
       ' react to each assignment. They are switched back on after the quote display value is set.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' The filters are cleared only on first load. Later calls reload the lists but keep whatever
       ' the user has already selected.
@@ -218,7 +219,9 @@ Public Class DataBinder
       End If
 
       Me.QuoteIDFilterSelector_SetDisplayValue()
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' The filter button is hidden while any bounded filter is outside its range. This stops a
       ' search from running with invalid input.
@@ -261,7 +264,9 @@ Public Class DataBinder
     With _cfg.Fields
 
       If .QuoteID.HasValue Then
-        Dim _DataTable As DataTable = Helpers.RENNONOR.DataLayer.Quote_Search.Get(Nothing, False, .QuoteID, Nothing).Data
+        Dim Quote_CACHEITEM = Helpers.RENNONOR.DataLayer.Quote_Search.Get(Nothing, False, .QuoteID, Nothing)
+        If Not Quote_CACHEITEM.Success Then Throw New ScreenDataException(Quote_CACHEITEM, False)
+        Dim _DataTable As DataTable = Quote_CACHEITEM.Data
         ' If no quote is found for QuoteID, the selector is blanked while QuoteID itself stays
         ' set.
         If Helpers.GeneralHelpers.IsNotEmpty(_DataTable) Then
