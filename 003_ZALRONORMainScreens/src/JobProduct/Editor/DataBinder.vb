@@ -59,6 +59,7 @@ Public Class DataBinder
             End If
 
 
+            Try
             'JobID - integer (JOBLayerScreen.ppj)
             If .JobProductID IsNot Nothing Then .JobID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.JobProduct.Fields.JOBID)
             If .JobProductID Is Nothing Then
@@ -117,7 +118,9 @@ Public Class DataBinder
             'ProductOptionIDComboBox - Selected value integer (JOBLayerScreen.ppj)
             If .JobProductID IsNot Nothing Then .ProductOptionIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.JobProduct.Fields.PRODUCTOPTIONID)
 
+            Finally
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
             ' Values loaded here are not user edits, so the screen starts clean.
             Me.IsDirty = False
 
