@@ -82,9 +82,10 @@ Namespace Job_Cost.List
 
         Public Sub RefreshMainFilters() 
             With _cfg.Fields 
-            ' Filter values are set in code from here on. Events are turned back on only after all
-            ' lists are filled.
+            ' Filter values are set in code from here on. Events are turned back on once all
+            ' lists are filled or a load fails.
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True 
+            Try
             ' Filters are reset only on first load. Spawn values may then preset the client and
             ' job.
             If Not _cfg.IsInitialised Then 
@@ -120,9 +121,11 @@ Namespace Job_Cost.List
             If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then _cfg.Fields.JobIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.JobID 
                 .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadWride 
             Else 
-                .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled 
+                .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly 
             End If 
+            Finally
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False 
+            End Try
             ' The filter button can be used only when both client and job are chosen. Cost type is
             ' optional.
             If _cfg.DataBinder.Filters_IsValid Then 
