@@ -132,6 +132,7 @@ Namespace Job_CostSummary.List
 
 				'Suppress Events
 				RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+				Try
 
 				'Reset Value
 				If Not _cfg.IsInitialised Then
@@ -169,8 +170,10 @@ Namespace Job_CostSummary.List
 					If Not _cfg.SpawnParameters.HasSpawnCallValue Then .JobStatusIDFilterComboBox.SelectedValue = -1
 				End If
 
+				Finally
 				'Unsuppress Events
 				RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+				End Try
 
 				'Test If Enough Inputs
 				If _cfg.DataBinder.Filters_IsValid Then
