@@ -60,6 +60,7 @@ Public Class DataBinder
             ' Events stay suppressed while values are written, so the change handlers wired in
             ' Controller do not fire during binding.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Only on the first bind are all fields cleared and LocationID taken from the spawn
             ' parameters. Later rebinds keep the current LocationID and AddressID.
@@ -100,9 +101,6 @@ Public Class DataBinder
             LoadScreenData()
 
             If _cfg.IsAbortAndClose Then
-                ' Events must be re-enabled before the early return, or the screen would stay deaf
-                ' to user edits.
-                WFSV.IsSuppressEvents = False
                 Return
             End If
 
@@ -199,7 +197,9 @@ Public Class DataBinder
                 .TownTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.TOWN)
             End If
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' The values just bound become the unedited baseline.
             IsDirty = False
