@@ -299,6 +299,10 @@ Public Class BusinessLogic
 
 			' Pressing Enter in any of the four fields runs the Save path. That path exits early
 			' unless the Save button has full access.
+			RemoveHandler .ServerNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
+			RemoveHandler .DatabaseNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
+			RemoveHandler .UserNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
+			RemoveHandler .PasswordNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
 			AddHandler .ServerNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
 			AddHandler .DatabaseNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
 			AddHandler .UserNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
