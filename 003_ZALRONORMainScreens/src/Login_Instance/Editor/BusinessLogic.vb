@@ -344,6 +344,8 @@ Namespace Login_Instance.Editor
 
 
                 ' Enter in either text box acts as OK and goes through the same permission check.
+                RemoveHandler .UserNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
+                RemoveHandler .PasswordNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
                 AddHandler .UserNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
                 AddHandler .PasswordNameTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
 
