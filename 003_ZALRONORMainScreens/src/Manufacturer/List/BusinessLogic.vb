@@ -242,7 +242,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' A new row left behind invalid on leaving the grid (for example, one with no name) is
             ' dropped, so it does not keep Save disabled.
-            If Not Grid_IsValid() AndAlso .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow Then
+            If .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow) Then
                 .Grid.DeleteCurrentRow()
             End If
         End With
