@@ -53,6 +53,7 @@ Public Class DataBinder
 
       'RESET SCREEN CONTROLS
       WinForms.Settings.WFSV.IsSuppressEvents = True
+      Try
       ' Only the first load clears the controls and takes ProductID from the spawn parameters.
       If Not (_cfg.IsInitialised) Then
         'SCREEN LOAD DATA RESET
@@ -69,7 +70,6 @@ Public Class DataBinder
       'LOAD SCREEN DATA
       LoadScreenData()
       If _cfg.IsAbortAndClose Then
-        WinForms.Settings.WFSV.IsSuppressEvents = False
         Return
       End If
 
@@ -97,8 +97,10 @@ Public Class DataBinder
       End If
       'END - EndClientID Combo Box
 
+      Finally
       'ENABLE SCREEN EVENTS AND HANDLERS
       WinForms.Settings.WFSV.IsSuppressEvents = False
+      End Try
 
       'RESET THE VALUES AND APPEARANCES
       IsDirty = False
