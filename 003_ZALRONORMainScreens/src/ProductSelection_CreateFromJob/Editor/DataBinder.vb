@@ -64,6 +64,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 					End If
 				End If
 
+				Try
 				' The argument is True while no product exists yet. A failed fetch raises
 				' ScreenDataException, which the caller turns into abort-and-close.
 				SCREENDATA.ClientIDComboBox_CACHEITEM = RENNONOR.DataLayer.Client_SimpleList.Get(Not .ProductID.HasValue)
@@ -76,7 +77,9 @@ Namespace ProductSelection_CreateFromJob.Editor
 				.EndClientIDComboBox.Initialize(SCREENDATA.EndClientIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.EndClient.Fields.ENDCLIENTID, DAL.Silos.EndClient.Fields.ENDCLIENTNAME)
 				If .ProductID.HasValue Then .EndClientIDComboBox.SelectedValue = CType(SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(DAL.Silos.Product.Fields.ENDCLIENTID, True), Integer?)
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				' A fresh load counts as clean, so Save stays disabled until the user changes
 				' something.
