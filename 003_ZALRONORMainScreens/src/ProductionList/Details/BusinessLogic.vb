@@ -94,9 +94,11 @@ Namespace ProductionList.Details
             _cfg.BusinessLogic.FilterButton_Click(Nothing, Nothing)
           End If
         ElseIf e.Alt And e.KeyCode = Keys.L Then
-          ' Alt+L clears the filters without checking the Clear button's permission.
-          _cfg.Fields.FilterPanelClearButton.Select()
-          _cfg.BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+          ' Alt+L clears the filters only when the Clear button is editable.
+          If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable Then
+            _cfg.Fields.FilterPanelClearButton.Select()
+            _cfg.BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+          End If
         End If
       End With
     End Sub
