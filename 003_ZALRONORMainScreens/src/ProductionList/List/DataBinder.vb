@@ -90,6 +90,7 @@ Namespace ProductionList.List
                 ' assignments do not trigger filter handlers. Suppression is lifted before the
                 ' filter button state is worked out.
                 Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 ' Filters are cleared only on the first load. Later refreshes keep the user's
                 ' choices.
@@ -131,7 +132,9 @@ Namespace ProductionList.List
                     .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
 
+                Finally
                 Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 If _cfg.DataBinder.Filters_IsValid Then
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
