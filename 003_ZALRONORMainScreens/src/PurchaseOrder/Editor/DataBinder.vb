@@ -68,6 +68,7 @@ Public Class DataBinder
 
     If Not _cfg.IsAbortAndClose Then
 
+      Try
       If fld.PurchaseOrderID IsNot Nothing Then
         fld.DeliveryExcVAT = CacheItem.GetSingleValue(Of Decimal?)(DELIVERYEXCVAT, True)
       End If
@@ -137,7 +138,9 @@ Public Class DataBinder
         If Not _cfg.IsInitialised Then fld.IsAutoPopulateCheckBox.IsChecked = _cfg.SpawnParameters.IsAutoPopulate
       End If
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       ' Values just loaded do not count as user changes.
       IsDirty = False
