@@ -215,6 +215,7 @@ Namespace PurchaseOrder.List
                 'filters in any order.
 
                 WFSV.IsSuppressEvents = True
+                Try
 
 
                 ' Filters are cleared only on the first load; later refreshes keep what the user
@@ -271,9 +272,11 @@ Namespace PurchaseOrder.List
                     End If
                 End If
 
+                Finally
                 ' Events are switched back on only after all three lists are bound, so
                 ' filter-change handlers do not run on half-loaded combos.
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The filter button is hidden while any filter is out of range, so Refresh_Grid is
                 ' not run with such values.
