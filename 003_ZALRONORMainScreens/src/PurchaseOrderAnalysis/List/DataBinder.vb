@@ -132,6 +132,7 @@ Namespace PurchaseOrderAnalysis.List
                 ' Events are suppressed so that clearing values and re-initialising combos does
                 ' not fire filter change handlers mid-update.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 '-- Reset all filter fields
                 If Not _cfg.IsInitialised Then
@@ -170,7 +171,9 @@ Namespace PurchaseOrderAnalysis.List
                     .ProductIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Unchangeable
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The filter button is shown only when the current filters pass validation.
                 If _cfg.DataBinder.Filters_IsValid Then
