@@ -774,7 +774,7 @@ Namespace PurchaseOrderCreditLine.Editor
         End If
         ' The reset must stay after Main_PostSave, which reads PurchaseOrderID from the fields.
         ' Close-on-save is tested first, so it wins over reset.
-        If smv And isValidated AndAlso _cfg.IsResetOnSave Then
+        If smv And isValidated AndAlso Not _cfg.IsCloseOnSave AndAlso _cfg.IsResetOnSave Then
           'Close on save wins over reset on Save
           'Not Close and Not Reset = Keep On Save
           _cfg.IsInitialised = False
