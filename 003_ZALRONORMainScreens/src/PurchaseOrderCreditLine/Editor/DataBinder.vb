@@ -56,6 +56,7 @@ Namespace PurchaseOrderCreditLine.Editor
                 ' run for each assignment. Every exit from this method must set the flag back to
                 ' False.
                 WFSV.IsSuppressEvents = True
+                Try
 
 
                 ' Runs only on the first refresh. Later refreshes keep the current values,
@@ -86,10 +87,7 @@ Namespace PurchaseOrderCreditLine.Editor
 
                 LoadScreenData()
 
-                ' The suppression flag is restored before the early return; otherwise the screen
-                ' would stop raising events.
                 If (_cfg.IsAbortAndClose) Then
-                    WFSV.IsSuppressEvents = False
                     Return
                 End If
 
@@ -207,7 +205,9 @@ Namespace PurchaseOrderCreditLine.Editor
                 If (.PurchaseOrderCreditLineID Is Nothing) AndAlso (.PurchaseOrderLineID IsNot Nothing) Then _
                     .ProductOptionIDComboBox.SelectedValue = RENNONOR.DataLayer.PurchaseOrderLine.Get(.PurchaseOrderLineID).GetSingleValue(Of Integer?)(Silos.PurchaseOrderLine.Fields.PRODUCTOPTIONID)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' All assignments above were made in code, so the screen starts clean after a
                 ' refresh.
                 IsDirty = False
