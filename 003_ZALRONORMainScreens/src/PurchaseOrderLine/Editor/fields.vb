@@ -51,9 +51,9 @@ Public Class Fields
         BatchQtyTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Quantity (Batches): *"}
         BatchQtyTextBox_Label.ControlPermissions.SecurityGroup = "Purchasing"
 
-        ' Read-only, optional and without a MaxValue. "g2" means two significant digits, not two
-        ' decimals: 12 shows as 12, 1234 as 1.2E+03.
-        ItemQtyTextBox = New RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "ItemQtyTextBox", .MinValue = 0D, .FormatString = "g2", .Height = 23}
+        ' Read-only, optional and without a MaxValue. "n0" shows no decimals with group
+        ' separators, e.g. 1234 as 1,234 under en-US.
+        ItemQtyTextBox = New RalnoRo.WinForms.Controls.TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "ItemQtyTextBox", .MinValue = 0D, .FormatString = "n0", .Height = 23}
         ItemQtyTextBox.ControlPermissions.SecurityGroup = "Purchasing"
         ItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.[ReadOnly]
         ItemQtyTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label With {.Caption = "Item Quantity:"}
