@@ -59,6 +59,7 @@ Namespace PurchaseOrder_Delivery.Editor
 		Public Sub RefreshControls()
 			With _cfg.Fields
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Only on first load are fields cleared and the ID taken from SpawnParameters.
 				' Later refreshes reuse the current PurchaseOrderID.
@@ -73,10 +74,7 @@ Namespace PurchaseOrder_Delivery.Editor
 				End If
 
 				LoadScreenData()
-				' Events must be switched back on before leaving early, or later control changes
-				' would stay suppressed.
 				If _cfg.IsAbortAndClose Then
-					WFSV.IsSuppressEvents = False
 					Exit Sub
 				End If
 
@@ -87,7 +85,9 @@ Namespace PurchaseOrder_Delivery.Editor
 				If .PurchaseOrderID.HasValue Then .PurchaseOrderNoTextTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.PURCHASEORDERNOTEXT)
 				If .PurchaseOrderID.HasValue Then .SupplierNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.PurchaseOrder.Fields.SUPPLIERNAME)
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				' Freshly loaded values count as unchanged.
 				Me.IsDirty = False
 			End With
