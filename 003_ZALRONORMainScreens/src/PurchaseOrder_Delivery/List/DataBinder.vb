@@ -108,6 +108,7 @@ Public Class DataBinder
             ' Events are suppressed while filters are reset and the supplier list is reloaded, so
             ' these changes do not fire filter handlers.
             Settings.WFSV.IsSuppressEvents = True
+            Try
             If Not _cfg.IsInitialised Then
 
                 .SupplierIDFilterComboBox.SelectedValue = Nothing
@@ -132,7 +133,9 @@ Public Class DataBinder
                 End If
             End If
 
+            Finally
             Settings.WFSV.IsSuppressEvents = False
+            End Try
             ' The filter button is hidden while any filter is out of range.
             If _cfg.DataBinder.Filters_IsValid() Then
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = Security.PermissionType.Edit
