@@ -33,6 +33,7 @@ Public Class DataBinder
       ' Events stay suppressed while values are loaded so handlers do not react to them. Every
       ' exit must switch suppression off again.
       WFSV.IsSuppressEvents = True
+      Try
       ' On first load every field is reset and the ID is taken from the spawn parameters. Later
       ' refreshes keep the ID already set.
       If Not _cfg.IsInitialised Then
@@ -51,9 +52,7 @@ Public Class DataBinder
         .PurchaseOrderID = _cfg.SpawnParameters.PurchaseOrderID 
       End If       
       LoadScreenData()
-      ' Re-enable events before leaving early, or the screen would stay suppressed.
       If _cfg.IsAbortAndClose Then
-        WFSV.IsSuppressEvents = False
         Exit Sub
       End If
       ' LoadScreenData filled CacheItem whenever PurchaseOrderID has a value, so these reads
@@ -106,7 +105,9 @@ Public Class DataBinder
         Else
           .CommTypeIDComboBox.ControlPermissions.DependencyPermissionType = PermissionType.DisabledVisible
       End If 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' Loaded values are not user edits, so the screen starts clean.
       IsDirty = False
     End With
