@@ -46,9 +46,11 @@ Namespace Quote.Details
                 ' Only Nothing is rejected here. An empty string still goes on to send.
                 If .EmailAddressTextBox.Value Is Nothing Then
                     Return New Structures.CustomMethodValidation("Cannot send Quote as Client Contact has no email address")
+                ElseIf Not .QuoteID.HasValue Then
+                    Return New Structures.CustomMethodCancel
                 Else
-                    ' Only the email address is checked, so .QuoteID.Value assumes the quote
-                    ' already has an ID.
+                    ' The quote ID was checked above, so .QuoteID.Value holds a value
+                    ' here.
                     myResult = SendEmail_Quote(.QuoteID.Value)
                     If Not myResult.Success Then
                         Return myResult
