@@ -132,6 +132,7 @@ Public Class DataBinder
         With _cfg.Fields
             'Called on entry and exit of each row edit
             WFSV.IsSuppressEvents = True
+            Try
 
             'Reset on screen first entry
             If Not _cfg.IsInitialised Then
@@ -241,7 +242,9 @@ Public Class DataBinder
                 .VehicleModelIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
             End If
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Runs after events are back on. The filter button is enabled only when every filter
             ' value is within its bounds.
