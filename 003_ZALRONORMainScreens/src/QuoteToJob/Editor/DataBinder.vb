@@ -45,9 +45,10 @@ Public Class DataBinder
   Public Sub RefreshControls()
 
     With _cfg.Fields
-      ' Events stay suppressed while the controls are filled, so every return below must set this
+      ' Events stay suppressed while the controls are filled; the Finally sets this
       ' back to False.
       WFSV.IsSuppressEvents = True
+      Try
 
       'Initialise values; we are either Initialising or Resetting.
       If Not _cfg.IsInitialised Then
@@ -66,7 +67,6 @@ Public Class DataBinder
 
       ' After an abort the controls are left unfilled and IsDirty is not reset.
       If _cfg.IsAbortAndClose Then
-        WFSV.IsSuppressEvents = False
         Return
       End If
 
@@ -97,7 +97,9 @@ Public Class DataBinder
       End If
 
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' Cleared last, so values set above do not count as user edits.
       IsDirty = False
     End With
