@@ -53,6 +53,7 @@ Namespace QuoteVersion.Editor
 
 			With _cfg.Fields
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Only on first load: the fields are reset and QuoteID comes from the spawn
 				' parameters. After a save, QuoteID keeps the returned id.
@@ -68,9 +69,6 @@ Namespace QuoteVersion.Editor
 
 				LoadScreenData()
 				If _cfg.IsAbortAndClose Then
-					' Events must be switched back on before leaving early, or every later change
-					' handler stays silent.
-					WFSV.IsSuppressEvents = False
 					Return
 				End If
 				If .QuoteID.HasValue Then
@@ -104,7 +102,9 @@ Namespace QuoteVersion.Editor
 					.QuoteDateDatePicker.Value = SCREENDATA.CacheItem.GetSingleValue(Of Date?)(Silos.Quote_Editor.Fields.QUOTEDATE)
 				End If
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				IsDirty = False
 			End With
 
