@@ -56,6 +56,7 @@ Public Class DataBinder
 		With _cfg.Fields
 
 			WFSV.IsSuppressEvents = True
+			Try
 
 			' On first show every control is blanked and the ID is taken from the spawn
 			' parameters. Later refreshes keep the current ID, which may come from a save.
@@ -78,9 +79,7 @@ Public Class DataBinder
 
 			LoadScreenData()
 
-			' Suppression has to be lifted before this early exit too.
 			If (_cfg.IsAbortAndClose) Then
-				WFSV.IsSuppressEvents = False
 				Exit Sub
 			End If
 
@@ -148,7 +147,9 @@ Public Class DataBinder
 				.UserNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.RemoteServer.Fields.USERNAME)
 			End If
 
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 			' Freshly loaded values count as unchanged.
 			IsDirty = False
 
