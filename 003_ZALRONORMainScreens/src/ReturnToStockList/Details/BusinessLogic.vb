@@ -106,8 +106,10 @@ Namespace ReturnToStockList.Details
                     End If
 
                 ElseIf e.Alt And e.KeyCode = Keys.L Then
-                    .Fields.FilterPanelClearButton.Select()
-                    .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+                    If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
+                        .Fields.FilterPanelClearButton.Select()
+                        .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+                    End If
                 End If
             End With
         End Sub
