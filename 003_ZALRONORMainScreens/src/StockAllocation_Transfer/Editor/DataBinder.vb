@@ -51,8 +51,9 @@ Namespace StockAllocation_Transfer.Editor
 			With _cfg.Fields
 
 				' Events stay suppressed while values are written so change handlers don't fire
-				' during the load. The early return below must switch them back on too.
+				' during the load. The Finally switches them back on.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Only the first refresh clears the fields and takes RowID from the spawn
 				' parameters. Later refreshes keep the current RowID, such as the one a save
@@ -76,7 +77,6 @@ Namespace StockAllocation_Transfer.Editor
 				LoadScreenData()
 
 				If _cfg.IsAbortAndClose Then
-					WFSV.IsSuppressEvents = False
 					Return
 				End If
 
@@ -107,7 +107,9 @@ Namespace StockAllocation_Transfer.Editor
 				' the loaded list.
 				If .RowID IsNot Nothing Then .ToJobIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(DAL.Silos.StockAllocation_Available.Fields.TOJOBID, True)
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				IsDirty = False
 
