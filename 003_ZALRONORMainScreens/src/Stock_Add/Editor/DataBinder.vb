@@ -37,6 +37,7 @@ Namespace Stock_Add.Editor
             With _cfg.Fields
 
                 WFSV.IsSuppressEvents = True
+                Try
                 If Not _cfg.IsInitialised Then
                     .CurrentStockID = Nothing
                     .LocationIDComboBox.SelectedValue = Nothing
@@ -49,9 +50,6 @@ Namespace Stock_Add.Editor
                 LoadScreenData()
 
                 If _cfg.IsAbortAndClose Then
-                    ' Must be cleared before this early return, or the flag stays set after the
-                    ' method exits.
-                    WFSV.IsSuppressEvents = False
                     Return
                 End If
 
@@ -113,7 +111,9 @@ Namespace Stock_Add.Editor
                 If .CurrentStockID IsNot Nothing Then _
                 .ProductIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Nullable(Of Integer))(Movement_CurrentStock.Fields.ProductID, True)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' Values set here came from code, not the user, so the screen starts clean.
                 IsDirty = False
             End With
