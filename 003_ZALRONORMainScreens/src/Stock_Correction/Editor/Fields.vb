@@ -69,7 +69,7 @@ Namespace Stock_Correction.Editor
 			StockLocationNameTextBox_Label.ControlPermissions.SecurityGroup = "Stock" ' provided as an example. If screen has no perms this will have to be deleted.
 
 			' .Stock Qty
-			Me.StockQtyTextBox = New MaskedNumericTextBox(Of Decimal)() With {.Name = NameOf(StockQtyTextBox), .IsRequired = True, .FormatString = "g3", .Height = 23}
+			Me.StockQtyTextBox = New MaskedNumericTextBox(Of Decimal)() With {.Name = NameOf(StockQtyTextBox), .IsRequired = True, .FormatString = "g", .Height = 23}
 			StockQtyTextBox.ControlPermissions.SecurityGroup = "Stock"  ' provided as an example. If screen has no perms this will have to be deleted.
 			StockQtyTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
 			Me.StockQtyTextBox_Label = New Label() With {.Caption = "Expected Qty: *"} ' label for reference
