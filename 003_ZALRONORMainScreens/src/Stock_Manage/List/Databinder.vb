@@ -114,6 +114,7 @@ Namespace Stock_Manage.List
                 ' Events are suppressed while filter values are set in code, so the
                 ' SelectedValueChanged handlers do not fire mid-rebuild.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' The first load starts from empty filters. Later refreshes keep the user's
                 ' selections.
@@ -161,7 +162,9 @@ Namespace Stock_Manage.List
                     .ProductIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' The filter button is hidden while the filters are invalid.
                 If _cfg.DataBinder.Filters_IsValid() Then
