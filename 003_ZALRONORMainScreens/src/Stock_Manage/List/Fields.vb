@@ -234,7 +234,7 @@ Namespace Stock_Manage.List
 				},
 				Nothing, Nothing, Nothing)
 
-			Grid = New Controls.Grids.Grid("Grid", GetType(Grid_Columns), Silos.Movement_CurrentStock.Fields.PRODUCTID, Security.PermissionType.Hidden, False, False, False, False, False, False, "Stock", False, Nothing, Nothing, Nothing, False, False)
+			Grid = New Controls.Grids.Grid("Grid", GetType(Grid_Columns), Silos.Movement_CurrentStock.Fields.CURRENTSTOCKID, Security.PermissionType.Hidden, False, False, False, False, False, False, "Stock", False, Nothing, Nothing, Nothing, False, False)
 
 #End Region
 
