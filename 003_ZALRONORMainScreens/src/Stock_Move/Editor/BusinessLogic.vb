@@ -232,12 +232,6 @@ Public Class BusinessLogic
         ' IsCloseOnSave defaults to True, so normally the dialog closes with OK here.
         If _cfg.IsCloseOnSave Then
           _cfg.DialogForm.DialogResult = System.Windows.Forms.DialogResult.OK
-        ElseIf Not _cfg.IsResetOnSave Then
-          ' Clearing IsInitialised makes Refresh reload the controls, reopening on the same
-          ' CurrentStockID.
-          _cfg.IsInitialised = False
-          _cfg.SpawnParameters.CurrentStockID = .CurrentStockID
-          _cfg.Refresh
         End If
       End If
 
@@ -252,6 +246,12 @@ Public Class BusinessLogic
         ' This refresh comes after PostSave, so the reload sees the rebuilt current stock.
         If _cfg.IsResetOnSave Then
           _cfg.IsInitialised = False
+          _cfg.Refresh
+        ElseIf Not _cfg.IsCloseOnSave Then
+          ' Clearing IsInitialised makes Refresh reload the controls, reopening on the same
+          ' CurrentStockID.
+          _cfg.IsInitialised = False
+          _cfg.SpawnParameters.CurrentStockID = .CurrentStockID
           _cfg.Refresh
         End if              
       End If
