@@ -95,9 +95,9 @@ Public Class DataBinder
 				Else
 					Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
 				End If
-				' The grid holds unsaved rows, so it must stay dirty until they are saved or
+				' When the grid holds unsaved rows, it must stay dirty until they are saved or
 				' discarded.
-				.Grid.IsDirty = True
+				.Grid.IsDirty = .Grid.ErrorData.Rows.Count > ErrorReconciliationList.Count
 			Else
 				Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
 				.Grid.IsDirty = False
@@ -119,6 +119,7 @@ Public Class DataBinder
 		With _cfg.Fields
 			'zz suppress events so it doesn't try to repaint every time a value is set or reset
 			Settings.WFSV.IsSuppressEvents = True
+			Try
 
 			' Filters are reset only on first load. Later refreshes reload the lists but keep the
 			' user's selections.
@@ -190,8 +191,10 @@ Public Class DataBinder
 				.ProductIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Read
 			End If
 
+			Finally
 			'refresh events so it repaints
 			Settings.WFSV.IsSuppressEvents = False
+			End Try
 
 			'enable/disable the filter button depending on if filters are valid
 			If _cfg.DataBinder.Filters_IsValid Then
