@@ -233,10 +233,6 @@ Public Class BusinessLogic
             If saveSuccess And doCloseOnSave Then
                 If _cfg.IsCloseOnSave Then
                     _cfg.DialogForm.DialogResult = DialogResult.OK
-                ElseIf Not _cfg.IsResetOnSave Then
-                    _cfg.IsInitialised = False
-                    _cfg.SpawnParameters.CurrentStockID = .CurrentStockID
-                    _cfg.Refresh()
                 End If
             End If
 
@@ -244,6 +240,12 @@ Public Class BusinessLogic
             ' perform post save validations and operations
             '------------------------------------------------------------------------------------------
             If isPostSave Then _cfg.BusinessLogic.PostSave()
+
+            If saveSuccess And doCloseOnSave AndAlso Not _cfg.IsCloseOnSave AndAlso Not _cfg.IsResetOnSave Then
+                _cfg.IsInitialised = False
+                _cfg.SpawnParameters.CurrentStockID = .CurrentStockID
+                _cfg.Refresh()
+            End If
 
             ' The reset comes after PostSave, so the cleared screen reloads only once stock and
             ' allocations have been recalculated.
