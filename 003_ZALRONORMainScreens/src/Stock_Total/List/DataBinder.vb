@@ -110,6 +110,7 @@ Public Class DataBinder
 
             'This is the earliest we can safely start to suppress events
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Filters are reset only on the first load. Later refreshes keep what the user chose.
             If Not _cfg.IsInitialised Then
@@ -142,7 +143,9 @@ Public Class DataBinder
                 .ProductIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.StaticText
             End If
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             If _cfg.DataBinder.Filters_IsValid Then
                 .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Write
