@@ -254,7 +254,7 @@ Namespace Stock_Total.List
 					Drawing.ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
 			' Summed in the footer with "c2". For example, rows of 1000.25 and 234.25 show
 			' 1,234.50 with the current culture's currency symbol.
-			Grid_Columns.TotalStockValue = New GridColumn(StockFields.TOTALSTOCKVALUE, ColumnType.int, "Total" & vbCrLf & "Stock Value", 90, PinnedColumnPosition.None, PermissionType.Full,
+			Grid_Columns.TotalStockValue = New GridColumn(StockFields.TOTALSTOCKVALUE, ColumnType.[decimal], "Total" & vbCrLf & "Stock Value", 90, PinnedColumnPosition.None, PermissionType.Full,
 					False, False, False, False, Nothing, Nothing, Nothing, "Stock Value", ColumnSummaryType.Sum, "c2", False, Nothing,
 					Drawing.ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
 			' A 5-pixel separator pinned right. It and the columns after it stay in view while the
