@@ -41,6 +41,7 @@ Namespace Stocktake.Editor
             With _cfg.Fields
                 ' Events are suppressed while the combos are filled and selected from code.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' On first load, or after a save that reset the screen, the form returns to add
                 ' mode with nothing selected.
@@ -53,9 +54,6 @@ Namespace Stocktake.Editor
                 Call LoadScreenData()
 
                 If _cfg.IsAbortAndClose Then
-                    ' Suppression must be lifted on this early exit too, or later user changes
-                    ' would go unhandled.
-                    WFSV.IsSuppressEvents = False
                     Exit Sub
                 End If
 
@@ -83,7 +81,9 @@ Namespace Stocktake.Editor
 
 
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Loading does not count as a user change.
                 Me.IsDirty = False
