@@ -124,6 +124,7 @@ Namespace Supplier.List
 
                 '#Suppress all filters' SelectionChanged Events
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
 
                 '#Re-initialise filters which ONLY get initialised when the screen opens
@@ -161,8 +162,10 @@ Namespace Supplier.List
                 End If
 
 
+                Finally
                 '#Re-enable all filters' SelectionChanged Events
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
 
                 '#Filters CHANGED ... now force a REFRESH of the main filter PERMISSION STATE
