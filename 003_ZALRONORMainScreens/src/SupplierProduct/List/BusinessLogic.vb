@@ -73,8 +73,10 @@ Namespace SupplierProduct.List
                     End If
                   Else
                     If e.Alt And e.KeyCode = Windows.Forms.Keys.L Then
-                      _cfg.Fields.FilterPanelClearButton.Select()
-                      _cfg.BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+                      If .FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Yes Then
+                        _cfg.Fields.FilterPanelClearButton.Select()
+                        _cfg.BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+                      End If
                     End If
                   End If
                 End If
