@@ -90,9 +90,11 @@ Public Class BusinessLogic
 
             ElseIf e.Alt And e.KeyCode = Keys.L Then
 
-                ' Alt+L does not check the Clear button's permission before clearing.
-                .Fields.FilterPanelClearButton.Select()
-                .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+                ' Alt+L checks the Clear button's permission before clearing.
+                If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Editable Then
+                    .Fields.FilterPanelClearButton.Select()
+                    .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+                End If
 
             End If
 
