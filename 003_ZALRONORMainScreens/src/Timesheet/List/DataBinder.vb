@@ -126,6 +126,7 @@ Namespace Timesheet.List
         Sub RefreshMainFilters()
             With _cfg.Fields
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then
                     .TeamMemberUIDFilterComboBox.SelectedValue = Nothing
@@ -174,7 +175,9 @@ Namespace Timesheet.List
                 Else
                     .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.ReadOnly
                 End If
+                Finally
                 RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+                End Try
 
                 If _cfg.DataBinder.Filters_IsValid Then
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
