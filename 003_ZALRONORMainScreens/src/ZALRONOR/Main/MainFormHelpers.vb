@@ -101,6 +101,8 @@ Namespace Global.ZALRONOR.Main
             Catch ex As Exception
                 MessageBoxHelper.ShowOK($"An error occurred opening the dialog box:{vbCrLf}{vbCrLf}{ex.Message}", False)
                 Return Nothing
+            Finally
+                openFile?.Dispose()
             End Try
 
         End Function
@@ -129,6 +131,8 @@ Namespace Global.ZALRONOR.Main
             Catch ex As Exception
                 MessageBoxHelper.ShowOK($"An error occurred opening the dialog box:{vbCrLf}{vbCrLf}{ex.Message}", False)
                 Return Nothing
+            Finally
+                saveFile?.Dispose()
             End Try
 
         End Function
@@ -241,7 +245,9 @@ Namespace Global.ZALRONOR.Main
                             .UseShellExecute = True
                         })
                     }
-                    shellProcess.Start()
+                    Using shellProcess
+                        shellProcess.Start()
+                    End Using
 
                 End If
 
