@@ -46,6 +46,7 @@ Namespace Global.ZALRONOR.Common.Reports.Job_Cost.PDF
             ' Data is fetched once, when the report is constructed. Each GenerateReport call
             ' renders these same rows; build a new instance to pick up fresh data.
             _job_CostCacheItem = Helpers.RENNONOR.DataLayer.Job_Cost.Get(_clientID, _costTypeID, _jobID)
+            If Not _job_CostCacheItem.Success Then Throw New Structures.CacheItemException(_job_CostCacheItem, False)
 
         End Sub
 
