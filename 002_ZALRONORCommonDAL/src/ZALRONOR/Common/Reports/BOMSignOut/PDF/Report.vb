@@ -80,6 +80,7 @@ Public Class Report : Implements IReport
 
         'make the necessary data calls for the report
         _jobProduct_TotalCacheItem = Helpers.RENNONOR.DataLayer.JobProduct_Total.Get(_dBSearchText, _clientID, _isCurrent, False, _isNotConsumable, False, False, _jobID, _productTypeID)
+        If Not _jobProduct_TotalCacheItem.Success Then Throw New Structures.CacheItemException(_jobProduct_TotalCacheItem, False)
 
     End Sub
 
