@@ -50,6 +50,7 @@ Public Class Report
         ' The query runs once, here. GenerateReport renders this cached Data, so calling it again
         ' shows the same rows.
         _productionListItemCacheItem = Helpers.RENNONOR.DataLayer.ProductionListItem.Get(_dBSearchText, Nothing, _productionListID, _productTypeID)
+        If Not _productionListItemCacheItem.Success Then Throw New CacheItemException(_productionListItemCacheItem, False)
     End Sub
 
     Public Function GenerateReport() As RalnoRoReport Implements RalnoRo.Reporting.Interfaces.IReport.GenerateReport
