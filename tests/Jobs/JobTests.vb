@@ -78,6 +78,18 @@ Namespace Jobs
         End Sub
 
         <Fact>
+        Public Sub BakBackupToAFolderWithASpaceLeavesItsCompressedBackupThere()
+            Dim dir As String = JobsFixture.Folder & "/Backups 9002"
+            Process.Start("bash", $"-c ""mkdir -p '{dir}' && chmod 1777 '{dir}'""").WaitForExit()
+            _f.Sql($"INSERT INTO DBScheduleJob (JobID, JobDefID, JobName, JobDisplayName, AdminName, OperationTypeID, OperationSubTypeID, ProcName, SchedulerID, ScheduleID, BackupFileFolder, BackupRetentionDays) VALUES (9002, 9002, 'Backup{_f.Run}', 'Backup', 'Backup{_f.Run}', 5, 30, 'usp_Admin_ProcessDatabaseBackup', 1, 1, '{dir}', 14);")
+
+            Dim result = Schedule(9002)
+
+            Assert.True(result.Result = EventStatus.Completed, result.ResultText())
+            Assert.EndsWith(".bak.gz", Assert.Single(Directory.GetFiles(dir)))
+        End Sub
+
+        <Fact>
         Public Sub ManageBackupsDeletesBackupsPastTheRetentionDays()
             Dim dir As String = Directory.CreateDirectory(JobsFixture.Folder & "/472").FullName
             For Each name In {"old.bak.gz", "old.txt", "new.bak.gz"}
