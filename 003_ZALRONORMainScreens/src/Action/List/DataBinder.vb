@@ -109,6 +109,7 @@ Public Class DataBinder
       ' Suppresses change handlers while filter values are reset and the combo box lists are
       ' rebuilt.
       WFSV.IsSuppressEvents = True
+      Try
       ' Filter values are cleared only on first load. Later refreshes keep the user's selections.
       If Not _cfg.IsInitialised Then
         'Set filters to nothing.
@@ -154,7 +155,9 @@ Public Class DataBinder
       comboBox.Initialize(FILTER_PANEL_DATA.SupplierID_CACHEITEM.Data, Supplier_SimpleList.Fields.SUPPLIERID,
                           Supplier_SimpleList.Fields.SUPPLIERNAME)
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' Uses the same rule as Filters_IsValid, so the Filter button is hidden until an action
       ' filter is chosen.
       If _cfg.DataBinder.Filters_IsValid Then
