@@ -68,6 +68,7 @@ Namespace Client.Details
 
                 'Always suppress events while binding controls.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 'First stage initialises the screen for a new record.
                 If Not _cfg.IsInitialised Then
@@ -98,10 +99,7 @@ Namespace Client.Details
                 End If
 
                 LoadScreenData()
-                ' Events must be switched back on before leaving early. Otherwise the screen would
-                ' stay with events suppressed.
                 If _cfg.IsAbortAndClose Then
-                    WFSV.IsSuppressEvents = False
                     Exit Sub
                 End If
 
@@ -216,7 +214,9 @@ Namespace Client.Details
                     .TownTextBox.Value = RENNONOR.DataLayer.Address.Get(.MainAddressID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Address.Fields.Town)
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 Me.IsDirty = False
             End With
 
