@@ -91,6 +91,7 @@ Namespace ContactLog_Client.Editor
 				' trigger its business logic or count as a user edit. Suppression is lifted both
 				' on the abort path and at the end of the normal path.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Clearing and reading ContactLogID from the spawn parameters happens only on the
 				' first refresh. Later refreshes keep the current ContactLogID, including one
@@ -334,6 +335,10 @@ Namespace ContactLog_Client.Editor
 					IsDirty = False
 
 				End If
+				Catch
+				WFSV.IsSuppressEvents = False
+				Throw
+				End Try
 
 			End With
 
