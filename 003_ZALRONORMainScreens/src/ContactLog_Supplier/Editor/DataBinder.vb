@@ -65,9 +65,10 @@ Namespace ContactLog_Supplier.Editor
 
             With _cfg.Fields
 
-                ' Keeps change handlers from firing while controls are filled. Each normal exit
-                ' must turn it back off, as the abort return and the end of this method do.
+                ' Keeps change handlers from firing while controls are filled. The Finally below
+                ' turns it back off on every exit.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 'Set value of variables/controls in the event that screen is refreshed by control values changing
                 If Not _cfg.IsInitialised Then
@@ -94,7 +95,6 @@ Namespace ContactLog_Supplier.Editor
                 LoadScreenData()
 
                 If _cfg.IsAbortAndClose Then
-                    WFSV.IsSuppressEvents = False
                     Return
                 End If
 
@@ -169,7 +169,9 @@ Namespace ContactLog_Supplier.Editor
                 ' A new entry has no stored supplier name, so it is read from the supplier record.
                 If .ContactLogID Is Nothing Then If .SupplierID IsNot Nothing Then .SupplierNameTextBox.Value = RENNONOR.DataLayer.Supplier.Get(.SupplierID).GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Supplier.Fields.SUPPLIERNAME)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' Values set during a refresh are not user edits.
                 Me.IsDirty = False
             End With
