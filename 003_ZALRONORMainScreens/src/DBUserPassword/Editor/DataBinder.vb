@@ -30,6 +30,7 @@ Namespace DBUserPassword.Editor
 
 				'stop the controls being set dirty when we set the values.
 				RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+				Try
 
 				If _cfg.IsInitialised = False Then
 					.DBUserID = Nothing
@@ -65,6 +66,10 @@ Namespace DBUserPassword.Editor
 					RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
 					IsDirty = False
 				End If
+				Catch
+				RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+				Throw
+				End Try
 
 			End With
 
