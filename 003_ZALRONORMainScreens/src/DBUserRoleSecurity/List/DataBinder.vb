@@ -113,6 +113,7 @@ Public Class DataBinder
       ' Events are suppressed while the combos are reset and reloaded, so their
       ' SelectedValueChanged handlers do not run.
       WFSV.IsSuppressEvents = True
+      Try
       If Not _cfg.IsInitialised Then
         .UserRoleIDFilterComboBox.SelectedValue = Nothing
         .SecurityGroupIDFilterComboBox.SelectedValue = Nothing
@@ -143,7 +144,9 @@ Public Class DataBinder
           .IsUserDefinedFilter = True
         End If
       End If
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
 
       If _cfg.DataBinder.Filters_IsValid Then
         ' The filter button state follows Filters_IsValid.
