@@ -48,6 +48,7 @@ Public Class DataBinder
             ' Events are suppressed while values are set from code, so the combo change handler
             ' does not react to the load.
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 ' Runs only on the first load. The controls are cleared, then the ID comes from
@@ -62,9 +63,7 @@ Public Class DataBinder
 
             LoadScreenData()
 
-            ' Events are turned back on before leaving early.
             If _cfg.IsAbortAndClose Then
-                RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
                 Exit Sub
             End If
 
@@ -80,7 +79,9 @@ Public Class DataBinder
             If .UserRoleSecurityID.HasValue Then .SecurityGroupNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.DBUserRoleSecurity.Fields.SECURITYGROUPNAME, True)
             If .UserRoleSecurityID.HasValue Then .UserRoleNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(DAL.Silos.DBUserRoleSecurity.Fields.USERROLENAME, True)
             '-- Here is a good place to assign monitor the Control Change Events...
+            Finally
             RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+            End Try
             ' Cleared because the controls now match the stored record.
             Me.IsDirty = False
 
