@@ -40,6 +40,7 @@ Public Class DataBinder
         With _cfg.Fields
             '' Suppress Events
             WFSV.IsSuppressEvents = True
+            Try
             '' Load the screen data
             If Not _cfg.IsInitialised Then
                 '' Set any starting values
@@ -54,8 +55,6 @@ Public Class DataBinder
             LoadScreenData()
             '' Check for abort and close after load (exit sub without setting dirty to false)
             If _cfg.IsAbortAndClose Then
-                '' Turn off suppress events
-                WFSV.IsSuppressEvents = False
                 '' Exit
                 Exit Sub
             End If
@@ -72,8 +71,10 @@ Public Class DataBinder
                 '' Set any initial control state or values
                 .IsAutoCollapseLeftMenuCheckBox.IsChecked = False
             End If
+            Finally
             '' Turn off suppress events
             WFSV.IsSuppressEvents = False
+            End Try
             '' Set dirty to false
             Me.IsDirty = False
         End With
