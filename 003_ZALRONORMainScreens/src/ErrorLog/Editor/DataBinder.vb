@@ -44,6 +44,7 @@ Public Class DataBinder
             ' Control changes made here must not fire change handlers, so the flag is turned back
             ' off on both exits, at the abort check and at the end.
             WFSV.IsSuppressEvents = true
+            Try
 
             ' Set up default control values if necessary
             If not _cfg.IsInitialised then
@@ -69,7 +70,6 @@ Public Class DataBinder
 
             ' Stop refresh if screen closing (to avoid errors)
             If _cfg.IsAbortAndClose
-                WFSV.IsSuppressEvents = false
                 Exit Sub
             End If
 
@@ -124,7 +124,9 @@ Public Class DataBinder
                     Of String)(ZALRONOR.Common.DAL.Silos.ErrorLog.Fields.ParameterText, True)
             End If
 
+            Finally
             WFSV.IsSuppressEvents = false
+            End Try
             ' Values just loaded are not user edits, so the screen starts clean.
             IsDirty = false
         End With
