@@ -48,6 +48,7 @@ Public Class DataBinder
     With _cfg.Fields
       ' Event suppression is switched off again on both exits from this method.
       WFSV.IsSuppressEvents = True
+      Try
 
       ' Only the first load clears the controls and takes the id from the spawn parameters. Later
       ' refreshes reload the current id.
@@ -63,7 +64,6 @@ Public Class DataBinder
       Me.LoadScreenData()
 
       If _cfg.IsAbortAndClose Then
-        WFSV.IsSuppressEvents = False
         Exit Sub
       End If
 
@@ -79,7 +79,9 @@ Public Class DataBinder
         .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.EventLog.Fields.NOTES)
       End If
 
+      Finally
       WFSV.IsSuppressEvents = False
+      End Try
       ' The controls now match the loaded data.
       Me.IsDirty = False
     End With
