@@ -54,12 +54,13 @@ Public Class DataBinder
 
     ''' <summary>
     ''' Loads every control from the job record and reloads all lookup lists on each call. Events
-    ''' stay suppressed while values are assigned. They are switched back on only at the abort exit
-    ''' and at the end, so a ScreenDataException thrown in between leaves them suppressed.
+    ''' stay suppressed while values are assigned. They are switched back on at the abort exit and
+    ''' at the end, also when a ScreenDataException is thrown in between.
     ''' </summary>
     Public Sub RefreshControls()
         With _cfg.Fields
             WFSV.IsSuppressEvents = True
+            Try
             If Not _cfg.IsInitialised Then
                 'If user attempts to Refresh the screen before it has been "Initialised" then re-set values to defaults
                 .IsCancelled = False
@@ -114,10 +115,7 @@ Public Class DataBinder
             ' decide whether to fetch the record.
             LoadScreenData()
 
-            ' The abort exit turns events back on before leaving, so the screen is not left with
-            ' events suppressed.
             If _cfg.IsAbortAndClose Then
-                WFSV.IsSuppressEvents = False
                 Exit Sub
             End If
 
@@ -274,7 +272,9 @@ Public Class DataBinder
             If .JobID IsNot Nothing Then .VehicleModelIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(DAL.Silos.Job.Fields.VEHICLEMODELID, True)
 
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
             ' Values loaded here are not user edits, so the screen starts clean after every
             ' refresh.
             IsDirty = False
