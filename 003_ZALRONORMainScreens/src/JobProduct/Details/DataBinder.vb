@@ -560,6 +560,7 @@ Namespace JobProduct.Details
             With _cfg.Fields
 
                 WFSV.IsSuppressEvents = True
+                Try
 
                 If Not _cfg.IsInitialised Then
                     .ClientIDFilterComboBox.SelectedValue = Nothing
@@ -618,8 +619,10 @@ Namespace JobProduct.Details
                     .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.Clickable
                 End If
 
+                Finally
                 ' Events come back on before the button check, which only reads the combos.
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 'Main filter button disable logic
                 If _cfg.DataBinder.Filters_IsValid Then
