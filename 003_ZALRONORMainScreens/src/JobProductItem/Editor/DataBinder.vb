@@ -57,6 +57,7 @@ Namespace JobProductItem.Editor
                 ' SelectedValueChanged handlers. Suppression must be turned off again before each
                 ' exit.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Set initial values for some fields to include in parameters etc
                 If Not _cfg.IsInitialised Then
@@ -75,7 +76,6 @@ Namespace JobProductItem.Editor
 
                 ' Stops here when loading has already aborted the screen.
                 If _cfg.IsAbortAndClose Then
-                    WFSV.IsSuppressEvents = False
                     Exit Sub
                 End If
 
@@ -104,7 +104,9 @@ Namespace JobProductItem.Editor
                 ' an entry.
                 If .JobProductItemID IsNot Nothing Then .ProductOptionIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.JobProductItem.Fields.PRODUCTOPTIONID)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' The controls now match the stored data.
                 IsDirty = False
             End With
