@@ -70,6 +70,7 @@ Namespace Job_Copy.Editor
                 ' Events are held off so that setting values here does not run the
                 ' SelectedValueChanged handlers.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first load resets fields and takes JobID from SpawnParameters. Later
                 ' refreshes keep the current JobID.
@@ -84,7 +85,7 @@ Namespace Job_Copy.Editor
                 End If
 
                 LoadScreenData()
-                If _cfg.IsAbortAndClose Then WFSV.IsSuppressEvents = False : Exit Sub
+                If _cfg.IsAbortAndClose Then Exit Sub
 
                 ClientIDComboBox_CACHEITEM = RENNONOR.DataLayer.Client_SimpleList.Get(Not .JobID.HasValue)
                 ' Each list must load successfully before it is bound. A failure throws.
@@ -109,7 +110,9 @@ Namespace Job_Copy.Editor
                 End If
                 If .JobID.HasValue Then .ClientContactIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Job_Editor.Fields.CLIENTCONTACTID)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 IsDirty = False
             End With
         End Sub
