@@ -48,6 +48,7 @@ Public Class DataBinder
             ' This stops control events from treating the loaded values as user edits. It must be
             ' turned off again on every normal exit, including the abort path below.
             IsSuppressEvents = True
+            Try
 
             'Set default values for new records
             If (Not _cfg.IsInitialised) Then
@@ -76,7 +77,6 @@ Public Class DataBinder
 
             'Even if no data was retrieved we'll still want the screen to load for new records
             If (_cfg.IsAbortAndClose) Then
-                IsSuppressEvents = False
                 Exit Sub
             End If
 
@@ -136,7 +136,9 @@ Public Class DataBinder
             'Fields nbr
             If (.ProductID.HasValue) Then .TargetQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.Product.Fields.TARGETQTY, True)
 
+            Finally
             IsSuppressEvents = False
+            End Try
             ' Loading values is not a user edit, so the screen starts clean.
             Me.IsDirty = False
         End With
