@@ -116,6 +116,7 @@ Public Class DataBinder
         With _cfg.Fields
             ' Suppressed so setting filter values does not fire their change handlers.
             WFSV.IsSuppressEvents = True
+            Try
 
             'Set default values on intial load
             If Not _cfg.IsInitialised Then
@@ -161,7 +162,9 @@ Public Class DataBinder
                 End If
             End If
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Filters_IsValid always returns True, so the Filter button is always enabled.
             If _cfg.DataBinder.Filters_IsValid Then
