@@ -83,8 +83,9 @@ Namespace ProductSelection.Details
 			With _cfg.Fields
 
 				' Events stay suppressed while controls are filled. Every normal exit must clear
-				' the flag, which is why it is also reset before the early return.
+				' the flag.
 				WFSV.IsSuppressEvents = True
+				Try
 
 			If Not _cfg.IsInitialised Then
 
@@ -111,7 +112,6 @@ Namespace ProductSelection.Details
 
 			' don't proceed if Abort and Close has been invoked
 			If _cfg.IsAbortAndClose Then
-					WFSV.IsSuppressEvents = False
 				Return
 
 			End If
@@ -154,7 +154,9 @@ Namespace ProductSelection.Details
 				If .ProductID.HasValue Then .NotesTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Product.Fields.NOTES)
 				If .ProductID.HasValue Then .ProductNameTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Product.Fields.PRODUCTNAME)
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 
 				' set the IsDirty flag to False
