@@ -55,6 +55,7 @@ Namespace ProductionList.Details
                 ' treat loaded values as user edits. Every exit path must turn suppression off
                 ' again.
                 WFSV.IsSuppressEvents = True
+                Try
                 ' Defaults and the spawn parameter's ProductionListID are applied only on the
                 ' first refresh. Later refreshes keep the ID already on the screen.
                 If Not _cfg.IsInitialised Then
@@ -69,9 +70,6 @@ Namespace ProductionList.Details
                 End If
                 LoadScreenData()
                 If _cfg.IsAbortAndClose Then
-                    ' Suppression must be turned off before returning early, or events stay off
-                    ' for the whole screen.
-                    WFSV.IsSuppressEvents = False
                     Return
                 End If
                 'set control values
@@ -85,7 +83,9 @@ Namespace ProductionList.Details
                 If .ProductionListID IsNot Nothing Then .JobID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.ProductionList.Fields.JobID)
                 If .ProductionListID IsNot Nothing Then .ProductionListFullName = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.ProductionList.Fields.ProductionListFullName)
                 If .ProductionListID IsNot Nothing Then .ProductionListNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.ProductionList.Fields.ProductionListNo)
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' Values just loaded from data are not user changes.
                 IsDirty = False
             End With
@@ -271,6 +271,7 @@ Namespace ProductionList.Details
         Public Sub RefreshMainFilters()
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Filters are cleared only on first load, so the user's choices survive later
                 ' refreshes.
@@ -289,7 +290,9 @@ Namespace ProductionList.Details
                     Silos.ProductType.Fields.ProductTypeID,
                     Silos.ProductType.Fields.ProductTypeName)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Filters_IsValid always returns True, so the filter button is always editable.
                 If _cfg.DataBinder.Filters_IsValid Then
