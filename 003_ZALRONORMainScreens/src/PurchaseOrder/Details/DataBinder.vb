@@ -85,6 +85,7 @@ Namespace PurchaseOrder.Details
 
             'Suppress events until the binding is complete.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Load the record data into the SCREENDATA cache.
 
@@ -133,10 +134,6 @@ Namespace PurchaseOrder.Details
 
             ' If the delete records flag is true exit as the screen is being closed.
             If _cfg.IsAbortAndClose Then
-                'Unsuppress events
-                WFSV.IsSuppressEvents = False
-                ' Exiting here skips the later unsuppress and the IsDirty reset, so events must be
-                ' re-enabled before leaving.
                 Exit Sub
             End If
 
@@ -182,8 +179,10 @@ Namespace PurchaseOrder.Details
             If screenFields.PurchaseOrderID.HasValue Then screenFields.TotalItemQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(Silos.PurchaseOrder.Fields.TOTALITEMQTY, True)
 
 
+            Finally
             ' Unsuppress events
             WFSV.IsSuppressEvents = False
+            End Try
 
             'Reset the IsDirty flag.
             Me.IsDirty = False
