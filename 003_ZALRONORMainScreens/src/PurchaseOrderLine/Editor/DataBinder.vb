@@ -75,6 +75,7 @@ Namespace PurchaseOrderLine.Editor
 				' Events stay suppressed while the controls are filled so that each assignment
 				' does not fire change handlers.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' The reset and spawn defaults run only on the first pass, so a later refresh of a
 				' new line keeps what the user has already entered.
@@ -107,10 +108,7 @@ Namespace PurchaseOrderLine.Editor
 				' Screen data
 				LoadScreenData()
 
-				' The early exit must turn event suppression back off itself, because the reset at
-				' the end of this method is never reached on this path.
 				If _cfg.IsAbortAndClose Then
-					WFSV.IsSuppressEvents = False
 					Return
 				End If
 
@@ -220,7 +218,9 @@ Namespace PurchaseOrderLine.Editor
 				End If
 				If .PurchaseOrderLineID.HasValue Then .ProductOptionIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrderLine.Fields.PRODUCTOPTIONID, True)
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 				' Filling the controls in code is not a user edit, so the dirty flag is cleared
 				' once loading is complete.
 				IsDirty = False
