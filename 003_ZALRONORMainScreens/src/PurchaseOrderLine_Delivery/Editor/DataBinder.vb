@@ -58,9 +58,9 @@ Public Class DataBinder
     Public Sub RefreshControls()
 
         With _cfg.Fields
-            ' Event suppression covers the whole load. The early return below switches it off
-            ' again itself.
+            ' Event suppression covers the whole load.
             WFSV.IsSuppressEvents = True
+            Try
 
             ' Only on first load: every field is blanked and the line ID is taken from the spawn
             ' parameters. Later refreshes keep the current line ID, which a successful save may
@@ -92,7 +92,6 @@ Public Class DataBinder
 
             LoadScreenData()
             If _cfg.IsAbortAndClose Then
-                WFSV.IsSuppressEvents = False
                 Return
             End If
 
@@ -127,7 +126,9 @@ Public Class DataBinder
             If _cfg.Fields.PurchaseOrderLineID.HasValue Then If Not _cfg.IsInitialised Then _cfg.Fields.RejectQtyTextBox.Value = 0
             If Not _cfg.Fields.PurchaseOrderLineID.HasValue Then If Not _cfg.IsInitialised Then _cfg.Fields.RejectQtyTextBox.Value = 0
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Values just loaded count as unchanged.
             Me.IsDirty = False
