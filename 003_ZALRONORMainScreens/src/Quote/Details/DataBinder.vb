@@ -88,6 +88,7 @@ Public Class DataBinder
         ' Events are suppressed while values are pushed into the controls, so their change
         ' handlers do not fire during loading. Every normal exit below turns this back off.
         WFSV.IsSuppressEvents = True
+        Try
 			
 			' Initialise Values
 			If _cfg.IsInitialised = False Then
@@ -141,9 +142,6 @@ Public Class DataBinder
 
 			' Abort, do not initialise any controls if the form is closing
 			If _cfg.IsAbortAndClose Then
-				' Suppression has to be switched off before leaving early, or the screen's event
-				' handlers would stay silenced.
-				WFSV.IsSuppressEvents = False
 				Exit Sub
 			End If
 
@@ -360,7 +358,9 @@ Public Class DataBinder
                     .EmailAddressTextBox.Value = RENNONOR.DataLayer.Contact_SimpleList.Get(Nothing, .ClientContactIDComboBox.SelectedValue, False, Nothing).GetSingleValue(Of String)(Common.DAL.Silos.Contact_SimpleList.Fields.EmailAddress, True)
                 End If
             End If
+			Finally
 			WFSV.IsSuppressEvents = False
+			End Try
 			' Values loaded above do not count as user edits.
 			IsDirty = False
 		End With
