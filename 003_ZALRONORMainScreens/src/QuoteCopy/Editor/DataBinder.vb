@@ -47,8 +47,9 @@ Namespace QuoteCopy.Editor
       Dim fields As Fields = _cfg.Fields
 
           ' Suppresses control events while values are set from code, so change handlers do not
-          ' react to loading. The abort exit below re-enables them before returning.
+          ' react to loading.
           WFSV.IsSuppressEvents = True
+          Try
 
       'Ensure selections are cleared if this is a first pass initialisation (not a refresh). By default the controls retain their values until changed.
 
@@ -70,10 +71,8 @@ Namespace QuoteCopy.Editor
       ' Must run after QuoteID is set, because it loads the quote row by that ID.
       LoadScreenData()
 
-      ' On abort, the lists are never filled. Events are re-enabled before leaving, so the screen
-      ' does not stay suppressed.
+      ' On abort, the lists are never filled.
       If _cfg.IsAbortAndClose Then
-        WFSV.IsSuppressEvents = False
         Exit Sub
       End If
 
@@ -111,7 +110,9 @@ Namespace QuoteCopy.Editor
                         End If
                                 If fields.QuoteID IsNot Nothing Then fields.ClientContactIDComboBox.SelectedValue = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Quote_Editor.Fields.CLIENTCONTACTID)
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
       ' Reset last, so values written during the refresh do not count as user edits.
       IsDirty = False
