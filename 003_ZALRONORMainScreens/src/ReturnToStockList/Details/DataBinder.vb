@@ -46,6 +46,7 @@ Public Class DataBinder
         With _cfg.Fields
 
             WFSV.IsSuppressEvents = True
+            Try
 
             ' On the first refresh every field is cleared, and then the list ID is taken from the
             ' spawn parameters.
@@ -62,9 +63,7 @@ Public Class DataBinder
 
             LoadScreenData()
 
-            ' Events must be re-enabled before the early return, or they stay suppressed.
             If _cfg.IsAbortAndClose Then
-                WFSV.IsSuppressEvents = False
                 Return
             End If
 
@@ -82,7 +81,9 @@ Public Class DataBinder
             If .ProductionListID.HasValue Then .ProductionListFullName = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.ProductionList.Fields.PRODUCTIONLISTFULLNAME, True)
             If .ProductionListID.HasValue Then .ProductionListNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.ProductionList.Fields.PRODUCTIONLISTNO, True)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Values were set by code, not by the user, so the screen is not dirty.
             IsDirty = False
@@ -195,6 +196,7 @@ Public Class DataBinder
             ' Events stay suppressed while the filter controls are reset and refilled. This keeps
             ' those changes from being handled as user input.
             WFSV.IsSuppressEvents = True
+            Try
 
             If Not _cfg.IsInitialised Then
                 .ProductTypeIDFilterComboBox.SelectedValue = Nothing
@@ -206,7 +208,9 @@ Public Class DataBinder
             .ProductTypeIDFilterComboBox.Initialize( _
                 FILTER_PANEL_DATA.ProductTypeID_CACHEITEM.Data, Silos.ProductType.Fields.PRODUCTTYPEID, Silos.ProductType.Fields.PRODUCTTYPENAME)
 
+            Finally
             WFSV.IsSuppressEvents = False
+            End Try
 
             ' Filters_IsValid always returns True here, so the filter button is always enabled.
             If _cfg.DataBinder.Filters_IsValid Then
