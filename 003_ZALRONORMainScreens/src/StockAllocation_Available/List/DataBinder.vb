@@ -119,6 +119,7 @@ Namespace StockAllocation_Available.List
                 ' Suppresses events so that setting values and reinitialising the combos does not
                 ' fire their SelectedValueChanged handlers and cause cascading reloads.
                 WFSV.IsSuppressEvents = True
+                Try
                 ' only if not initialised
                 If Not _cfg.IsInitialised Then
                     ' clear filters first, and reset them
@@ -181,7 +182,9 @@ Namespace StockAllocation_Available.List
                     .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Editable
                 End If
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' Activate Filters
                 If _cfg.DataBinder.Filters_IsValid Then
                     ' The Filter button appears only when the required product type is chosen.
