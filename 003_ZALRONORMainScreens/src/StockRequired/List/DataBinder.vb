@@ -109,6 +109,7 @@ Namespace StockRequired.List
                 ' Events are held back while filters are reset and rebound so each change does not
                 ' start its own refresh.
                 WFSV.IsSuppressEvents = True
+                Try
                 If Not _cfg.IsInitialised Then
                     .ProductTypeIDFilterComboBox.SelectedValue = Nothing
                     .ProductIDFilterComboBox.SelectedValue = Nothing
@@ -166,7 +167,9 @@ Namespace StockRequired.List
                 Else
                     .JobIDFilterComboBox.ControlPermissions.DependencyPermissionType = PermissionType.ReadOnly
                 End If
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 If _cfg.DataBinder.Filters_IsValid Then
                     .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
