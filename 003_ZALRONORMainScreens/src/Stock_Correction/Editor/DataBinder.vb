@@ -49,6 +49,7 @@ Namespace Stock_Correction.Editor
 
             With _cfg.Fields
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first refresh clears every key and control and then takes the ID from
                 ' the spawn parameters. Later refreshes keep the current CurrentStockID, such as
@@ -74,10 +75,7 @@ Namespace Stock_Correction.Editor
                 ' that ID.
                 LoadScreenData()
 
-                ' Events are suppressed from the start of this method, so this early exit has to
-                ' switch them back on itself.
                 If _cfg.IsAbortAndClose Then
-                    WFSV.IsSuppressEvents = False
                     Exit Sub
                 End If
 
@@ -121,7 +119,9 @@ Namespace Stock_Correction.Editor
                 ' *** CONFIGURE DATA CONTROLS: END    ***
                 ' =======================================
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' Filling the controls from the record must not count as a user edit.
                 Me.IsDirty = False
             End With
