@@ -60,6 +60,7 @@ Public Class DataBinder
 
     'Initialise Controls (if required)
     With _cfg.Fields
+      Try
       ' Only the first refresh clears the fields and reads the id from the spawn parameters. Later
       ' refreshes keep the current id, such as the one set by a successful save.
       If Not _cfg.IsInitialised Then
@@ -83,7 +84,6 @@ Public Class DataBinder
 
       'Abort?
       If _cfg.IsAbortAndClose Then
-        RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
         Exit Sub
       End If
 
@@ -102,8 +102,10 @@ Public Class DataBinder
       If Not SCREENDATA.ToStockLocationIDComboBox_CACHEITEM.Success Then Throw New ScreenDataException(SCREENDATA.ToStockLocationIDComboBox_CACHEITEM, False)
       .ToStockLocationIDComboBox.Initialize(SCREENDATA.ToStockLocationIDComboBox_CACHEITEM.Data, ZALRONOR.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONID, ZALRONOR.Common.DAL.Silos.StockLocation.Fields.STOCKLOCATIONNAME)
 
+      Finally
       'Suppress Events - Off
       RalnoRo.WinForms.Settings.WFSV.IsSuppressEvents = False
+      End Try
 
       'Not Dirty
       Me.IsDirty = False
