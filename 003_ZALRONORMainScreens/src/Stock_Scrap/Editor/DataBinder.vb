@@ -43,6 +43,7 @@ Namespace Stock_Scrap.Editor
                 ' fire change handlers. Suppression is lifted on both the abort exit and the
                 ' normal end.
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Only the first refresh clears everything and takes CurrentStockID from the spawn
                 ' parameters. Later refreshes reload whatever ID is already set.
@@ -63,7 +64,7 @@ Namespace Stock_Scrap.Editor
                 End If
 
                 LoadScreenData()
-                If _cfg.IsAbortAndClose Then WFSV.IsSuppressEvents = False : Exit Sub
+                If _cfg.IsAbortAndClose Then Exit Sub
 
                 ' Each copy is guarded by CurrentStockID because CacheItem is Nothing when there
                 ' is no ID.
@@ -82,7 +83,9 @@ Namespace Stock_Scrap.Editor
                 If .CurrentStockID.HasValue Then .StockQtyTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(ZALRONOR.Common.DAL.Silos.Movement_CurrentStock.Fields.STOCKQTY, True)
 
 
+                Finally
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' Cleared last so that loading values does not count as a user edit.
                 IsDirty = False
             End With
