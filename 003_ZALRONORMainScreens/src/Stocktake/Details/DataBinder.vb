@@ -60,6 +60,7 @@ Namespace Stocktake.Details
 
                 ' Suppress events that could be triggered by referencing [Control].[dependent property]
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Clear control values before population
 
@@ -78,9 +79,7 @@ Namespace Stocktake.Details
 
                 LoadScreenData()
 
-                ' Events are restored before the early return so suppression is not left on.
                 If (_cfg.IsAbortAndClose) Then
-                    WFSV.IsSuppressEvents = False
                     Return
                 End If
 
@@ -102,9 +101,11 @@ Namespace Stocktake.Details
                 If Not (.StocktakeID Is Nothing) Then .StocktakeNo = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.StockTake.Fields.STOCKTAKENO, True)
                 If Not (.StocktakeID Is Nothing) Then .StockTakeSubTitle = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.StockTake.Fields.STOCKTAKESUBTITLE, True)
 
+                Finally
                 ' Restore events
 
                 WFSV.IsSuppressEvents = False
+                End Try
                 ' The values just came from the database, so nothing is unsaved.
                 IsDirty = False
 
@@ -366,6 +367,7 @@ Namespace Stocktake.Details
 
                 ' Suppress events that could be triggered by referencing [Control].[dependent property]
                 WFSV.IsSuppressEvents = True
+                Try
 
                 ' Clear control values before population
 
@@ -416,9 +418,11 @@ Namespace Stocktake.Details
                     .ProductIDFilterComboBox.ControlPermissions.DependencyPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
                 End If
 
+                Finally
                 ' Restore events
 
                 WFSV.IsSuppressEvents = False
+                End Try
 
                 ' Update modal control permissions
 
