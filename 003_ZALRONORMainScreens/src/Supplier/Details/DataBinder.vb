@@ -83,6 +83,7 @@ Namespace Supplier.Details
         ' Ensure that no events fire inside here. It is also vital that NO CALLS OF ANY KIND
         ' are made to the server while we initialise the screen!
         WFSV.IsSuppressEvents = True
+        Try
 
         ' On first load every field is cleared and SupplierID comes from the spawn parameters. On
         ' later calls, such as undo, this is skipped and the current SupplierID is kept, so after
@@ -121,10 +122,6 @@ Namespace Supplier.Details
         ' If you need to abort and close the screen (like the user is no longer permitted to view
         ' the data in this screen) then this is your check point, immediately after LoadScreenData()
         If _cfg.IsAbortAndClose Then
-
-          ' Events must be turned back on before leaving early, or the screen would stay with all
-          ' event handling suppressed.
-          WFSV.IsSuppressEvents = False
           Exit Sub
         End If
 
@@ -214,10 +211,12 @@ Namespace Supplier.Details
         End If
 
 
+        Finally
         ' UNSUPPRESS EVENTS
         ' Reset the WFSV.IsSuppressEvents flag to FALSE. If you left it as TRUE then no event
         ' handling would take place on the screen which would be very bad!
         WFSV.IsSuppressEvents = False
+        End Try
 
         ' Set the 'IsDirty' flag to FALSE. If the user then changes any datafields/controls in 
         ' the screen, the IsDirty flag will be set to TRUE.
