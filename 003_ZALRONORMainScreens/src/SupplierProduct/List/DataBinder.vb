@@ -143,6 +143,7 @@ Namespace SupplierProduct.List
 			With _cfg.Fields
 				' Setup combo boxes etc.
 				WFSV.IsSuppressEvents = True
+				Try
 
 				' Default Filter initialiser
 				If Not _cfg.IsInitialised Then
@@ -191,7 +192,9 @@ Namespace SupplierProduct.List
 				End If
 				' -------------------------------------------------------------
 
+				Finally
 				WFSV.IsSuppressEvents = False
+				End Try
 
 				' Configure Filter Panel
 				If _cfg.DataBinder.Filters_IsValid Then
