@@ -227,10 +227,12 @@ Namespace JobProduct.Details
           End If
         End If
 
-        ' Alt+L clears the filters without checking the Clear button's permission.
+        ' Alt+L clears the filters only when the Clear button is enabled.
         If e.Alt And e.KeyCode = Keys.L Then
-          .Fields.FilterPanelClearButton.Select()
-          .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+          If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled Then
+            .Fields.FilterPanelClearButton.Select()
+            .BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+          End If
         End If
 
       End With
