@@ -109,8 +109,10 @@ Public Class BusinessLogic
         End If
         'clear
       ElseIf e.Alt And e.KeyCode = Keys.L Then
-        _cfg.Fields.FilterPanelClearButton.Select()
-        _cfg.BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+        If .Fields.FilterPanelClearButton.ControlPermissions.CurrentPermissionType = PermissionType.Granted Then
+          _cfg.Fields.FilterPanelClearButton.Select()
+          _cfg.BusinessLogic.ClearFilterButton_Click(Nothing, Nothing)
+        End If
       End If
     End With
   End Sub
