@@ -225,18 +225,20 @@ Namespace Stock_Correction.Editor
                 If savedOK And isContinue Then
                     If _cfg.IsCloseOnSave() Then
                         _cfg.DialogForm.DialogResult = System.Windows.Forms.DialogResult.OK
-                    ElseIf Not _cfg.IsResetOnSave() Then
-                        _cfg.IsInitialised = False
-                        ' The saved record's ID is passed on so that the reload shows the same
-                        ' stock row.
-                        _cfg.SpawnParameters.CurrentStockID = .CurrentStockID
-                        _cfg.Refresh()
                     End If
                 End If
 
                 ' Recalculation runs only after a successful save. Its failures are shown to the
                 ' user but do not undo the save.
                 If isSaved Then _cfg.BusinessLogic.PostSave()
+
+                If savedOK And isContinue AndAlso Not _cfg.IsCloseOnSave() AndAlso Not _cfg.IsResetOnSave() Then
+                    _cfg.IsInitialised = False
+                    ' The saved record's ID is passed on so that the reload shows the same
+                    ' stock row.
+                    _cfg.SpawnParameters.CurrentStockID = .CurrentStockID
+                    _cfg.Refresh()
+                End If
 
                 ' if reset on save ...
                 If savedOK And isContinue AndAlso _cfg.IsResetOnSave Then
