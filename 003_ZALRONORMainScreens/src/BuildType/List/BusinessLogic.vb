@@ -337,9 +337,9 @@ Public Class BusinessLogic
   Friend Sub Grid_Leave(ByVal sender As Object, ByVal e As System.EventArgs)
 
     With _cfg.Fields
-      ' On leaving an invalid grid, the current row is dropped if it is an unsaved new row, so an
+      ' On leaving the grid, the current row is dropped if it is an invalid unsaved new row, so an
       ' abandoned entry is not left behind.
-      If Not Grid_IsValid() AndAlso .Grid.CurrentRow(False) IsNot Nothing AndAlso .Grid.CurrentRow(False).IsNewRow Then .Grid.DeleteCurrentRow()
+      If .Grid.CurrentRow(False) IsNot Nothing AndAlso .Grid.CurrentRow(False).IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then .Grid.DeleteCurrentRow()
     End With
   End Sub
 #End Region
