@@ -914,9 +914,9 @@ Namespace Client.Details
         Friend Sub ContactGrid_Leave(sender As Object, e As EventArgs)
             With _cfg.Fields
                 'Force remove an orphaned last blank row - it can trigger the 'This field is required' warning.
-                If Not ContactGrid_IsValid() Then
-                    If .ContactGrid.CurrentRow(False) IsNot Nothing Then
-                        If .ContactGrid.CurrentRow(False).IsNewRow Then
+                If .ContactGrid.CurrentRow(False) IsNot Nothing Then
+                    If .ContactGrid.CurrentRow(False).IsNewRow Then
+                        If Not ContactGrid_RowIsValid(.ContactGrid.CurrentRow(True)) Then
                             .ContactGrid.DeleteCurrentRow()
                         End If
                     End If
