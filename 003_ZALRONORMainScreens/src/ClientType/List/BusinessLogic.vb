@@ -209,9 +209,9 @@ Namespace ClientType.List
 
     Friend Sub Grid_Leave(ByVal sender As Object, ByVal e As System.EventArgs)
       With _cfg.Fields
-        ' Leaving the grid drops an unfinished new row when validation fails, so it cannot hold
+        ' Leaving the grid drops an unfinished new row when its validation fails, so it cannot hold
         ' the screen invalid.
-        If Not Grid_IsValid() AndAlso .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow Then
+        If .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then
           .Grid.DeleteCurrentRow()
         End If
       End With
