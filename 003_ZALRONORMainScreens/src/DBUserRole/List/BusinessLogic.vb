@@ -416,9 +416,9 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' A half-entered new row would keep the grid invalid and Save disabled, so it is
             ' removed when focus leaves.
-            If Not Grid_IsValid() Then
+            If .Grid.CurrentRow IsNot Nothing Then
                 'remove an invalid new row when leaving the grid
-                If .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow Then .Grid.DeleteCurrentRow()
+                If .Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then .Grid.DeleteCurrentRow()
             End If
         End With
     End Sub
