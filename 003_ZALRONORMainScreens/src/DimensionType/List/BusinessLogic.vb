@@ -327,7 +327,7 @@ Public Class BusinessLogic
         Dim screenFields As Fields = _cfg.Fields
         ' Leaving the grid removes an incomplete new row rather than leaving it to fail
         ' validation.
-        If Not Grid_IsValid() AndAlso Not screenFields.Grid.CurrentRow(False) Is Nothing AndAlso screenFields.Grid.CurrentRow(False).IsNewRow Then
+        If Not screenFields.Grid.CurrentRow(False) Is Nothing AndAlso screenFields.Grid.CurrentRow(False).IsNewRow AndAlso Not Grid_RowIsValid(screenFields.Grid.CurrentRow(True)) Then
             screenFields.Grid.DeleteCurrentRow()
         End If
 
