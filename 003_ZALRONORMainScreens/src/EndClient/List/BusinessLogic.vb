@@ -386,7 +386,7 @@ CleanExit:
         Friend Sub Grid_Leave(sender As Object, e As EventArgs)
             With _cfg.Fields
                 'Remove rows otherwise causes validation issues with an empty row in the grid
-                If Not Grid_IsValid() AndAlso .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow Then
+                If .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then
                     .Grid.DeleteCurrentRow()
                 End If
             End With
