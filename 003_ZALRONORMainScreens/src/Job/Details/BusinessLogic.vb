@@ -1891,17 +1891,16 @@ Namespace Job.Details
 
     Friend Sub JobItemGrid_Leave(sender As Object, e As EventArgs)
       With _cfg.Fields
-        ' When focus leaves an invalid grid, an unsaved new current row is dropped so it cannot
-        ' hold back the save. This applies when the grid as a whole is invalid, even if the
-        ' invalid row is a different one.
-        If Not JobItemGrid_IsValid() AndAlso .JobItemGrid.CurrentRow(False) IsNot Nothing _
-          AndAlso .JobItemGrid.CurrentRow(False).IsNewRow Then .JobItemGrid.DeleteCurrentRow()
+        ' When focus leaves the grid, an invalid unsaved new current row is dropped so it cannot
+        ' hold back the save.
+        If .JobItemGrid.CurrentRow(False) IsNot Nothing _
+          AndAlso .JobItemGrid.CurrentRow(False).IsNewRow AndAlso Not JobItemGrid_RowIsValid(.JobItemGrid.CurrentRow(True)) Then .JobItemGrid.DeleteCurrentRow()
       End With
     End Sub
     Friend Sub JobOptionGrid_Leave(sender As Object, e As EventArgs)
       With _cfg.Fields
-        If Not JobOptionGrid_IsValid() AndAlso .JobOptionGrid.CurrentRow(False) IsNot Nothing _
-          AndAlso .JobOptionGrid.CurrentRow(False).IsNewRow Then .JobOptionGrid.DeleteCurrentRow()
+        If .JobOptionGrid.CurrentRow(False) IsNot Nothing _
+          AndAlso .JobOptionGrid.CurrentRow(False).IsNewRow AndAlso Not JobOptionGrid_RowIsValid(.JobOptionGrid.CurrentRow(True)) Then .JobOptionGrid.DeleteCurrentRow()
       End With
     End Sub
 
