@@ -1392,9 +1392,8 @@ Namespace JobProduct.Details
 
     Friend Sub Grid_Leave(ByVal sender As Object, ByVal e As System.EventArgs)
       With _cfg.Fields
-        ' The new current row is dropped whenever any grid row is invalid, not only when that row
-        ' itself is.
-        If Not Grid_IsValid AndAlso Not .Grid.CurrentRow(False) Is Nothing AndAlso .Grid.CurrentRow(False).IsNewRow Then .Grid.DeleteCurrentRow()
+        ' The new current row is dropped only when that row itself is invalid.
+        If Not .Grid.CurrentRow(False) Is Nothing AndAlso .Grid.CurrentRow(False).IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then .Grid.DeleteCurrentRow()
       End With
     End Sub
 
