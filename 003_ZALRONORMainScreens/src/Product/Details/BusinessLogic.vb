@@ -964,9 +964,9 @@ Public Class BusinessLogic
 
         With _cfg.Fields
 
-            ' Leaving the grid while it is invalid and on a new row discards that row, so a
+            ' Leaving the grid on an invalid new row discards that row, so a
             ' half-entered option does not keep the grid invalid.
-            If Not ProductOptionGrid_IsValid() AndAlso .ProductOptionGrid.CurrentRow(False) IsNot Nothing AndAlso .ProductOptionGrid.CurrentRow(False).IsNewRow Then
+            If .ProductOptionGrid.CurrentRow(False) IsNot Nothing AndAlso .ProductOptionGrid.CurrentRow(False).IsNewRow AndAlso Not ProductOptionGrid_RowIsValid(.ProductOptionGrid.CurrentRow(True)) Then
                 .ProductOptionGrid.DeleteCurrentRow()
 
             End If
