@@ -718,10 +718,10 @@ Namespace ProductSelection.Details
 
         Friend Sub ProductSelectionItemGrid_Leave(sender As Object, e As EventArgs)
             With _cfg.Fields
-                ' Leaving the grid throws away a half-entered new row when the grid is invalid, so
+                ' Leaving the grid throws away a half-entered new row when that row is invalid, so
                 ' that row cannot keep Save disabled.
-                If Not ProductSelectionItemGrid_IsValid() AndAlso Not .ProductSelectionItemGrid.CurrentRow(False) Is Nothing Then
-                    If .ProductSelectionItemGrid.CurrentRow(False).IsNewRow Then
+                If Not .ProductSelectionItemGrid.CurrentRow(False) Is Nothing Then
+                    If .ProductSelectionItemGrid.CurrentRow(False).IsNewRow AndAlso Not ProductSelectionItemGrid_RowIsValid(.ProductSelectionItemGrid.CurrentRow(True)) Then
                         .ProductSelectionItemGrid.DeleteCurrentRow()
                     End If
                 End If
