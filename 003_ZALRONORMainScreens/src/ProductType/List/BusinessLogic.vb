@@ -310,10 +310,10 @@ Namespace ProductType.List
 
         Friend Sub Grid_Leave(sender As Object, e As EventArgs)
             With _cfg.Fields
-                ' Leaving the grid while it is invalid drops the current new row rather than
-                ' keeping it.
-                If Not Grid_IsValid() Then
-                    If .Grid.CurrentRow() IsNot Nothing AndAlso .Grid.CurrentRow().IsNewRow Then
+                ' Leaving the grid drops the current new row rather than keeping it when that row
+                ' is invalid.
+                If .Grid.CurrentRow() IsNot Nothing AndAlso .Grid.CurrentRow().IsNewRow Then
+                    If Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then
                         .Grid.DeleteCurrentRow()
                     End If
                 End If
