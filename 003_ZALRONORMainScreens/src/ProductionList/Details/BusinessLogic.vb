@@ -679,7 +679,7 @@ Namespace ProductionList.Details
     Friend Sub ProductionListItemGrid_Leave(sender As Object, e As EventArgs)
       With _cfg.Fields
         'leave on add mode with active row
-        If Not ProductionListItemGrid_IsValid AndAlso .ProductionListItemGrid.CurrentRow IsNot Nothing AndAlso .ProductionListItemGrid.CurrentRow.IsNewRow Then .ProductionListItemGrid.DeleteCurrentRow()
+        If .ProductionListItemGrid.CurrentRow IsNot Nothing AndAlso .ProductionListItemGrid.CurrentRow.IsNewRow AndAlso Not ProductionListItemGrid_RowIsValid(.ProductionListItemGrid.CurrentRow(True)) Then .ProductionListItemGrid.DeleteCurrentRow()
       End With
     End Sub
 
