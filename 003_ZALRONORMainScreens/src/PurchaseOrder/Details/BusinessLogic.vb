@@ -1289,8 +1289,8 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' An invalid, newly started row is dropped when focus leaves the grid, rather than
             ' kept as a half-entered line.
-            If Not PurchaseOrderLineGrid_IsValid() Then
-                If .PurchaseOrderLineGrid.CurrentRow(False) IsNot Nothing AndAlso .PurchaseOrderLineGrid.CurrentRow(False).IsNewRow Then
+            If .PurchaseOrderLineGrid.CurrentRow(False) IsNot Nothing AndAlso .PurchaseOrderLineGrid.CurrentRow(False).IsNewRow Then
+                If Not PurchaseOrderLineGrid_RowIsValid(.PurchaseOrderLineGrid.CurrentRow(True)) Then
                     .PurchaseOrderLineGrid.DeleteCurrentRow()
                 End If
             End If
