@@ -1777,9 +1777,9 @@ Namespace Quote.Details
         ''' </summary>
         Friend Sub QuoteItemGrid_Leave(sender As Object, e As EventArgs)
             With _cfg.Fields
-                If Not Me.QuoteItemGrid_IsValid AndAlso
-                    Not .QuoteItemGrid.CurrentRow(False) Is Nothing AndAlso
-                    .QuoteItemGrid.CurrentRow(False).IsNewRow Then
+                If Not .QuoteItemGrid.CurrentRow(False) Is Nothing AndAlso
+                    .QuoteItemGrid.CurrentRow(False).IsNewRow AndAlso
+                    Not Me.QuoteItemGrid_RowIsValid(.QuoteItemGrid.CurrentRow(True)) Then
 
                     .QuoteItemGrid.DeleteCurrentRow()
                 End If
@@ -1788,9 +1788,9 @@ Namespace Quote.Details
 
         Friend Sub QuoteOptionGrid_Leave(sender As Object, e As EventArgs)
             With _cfg.Fields
-                If Not Me.QuoteOptionGrid_IsValid AndAlso
-                    Not .QuoteOptionGrid.CurrentRow(False) Is Nothing AndAlso
-                    .QuoteOptionGrid.CurrentRow(False).IsNewRow Then
+                If Not .QuoteOptionGrid.CurrentRow(False) Is Nothing AndAlso
+                    .QuoteOptionGrid.CurrentRow(False).IsNewRow AndAlso
+                    Not Me.QuoteOptionGrid_RowIsValid(.QuoteOptionGrid.CurrentRow(True)) Then
 
                     .QuoteOptionGrid.DeleteCurrentRow()
                 End If
