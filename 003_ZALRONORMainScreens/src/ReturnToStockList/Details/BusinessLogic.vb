@@ -780,9 +780,9 @@ Namespace ReturnToStockList.Details
 
                 ' An invalid new row is removed when focus leaves the grid, so an abandoned
                 ' half-filled row cannot keep Save disabled.
-                If Not ProductionListItem_ReturnToStockGrid_IsValid() _
-                    AndAlso .ProductionListItem_ReturnToStockGrid.CurrentRow(False) IsNot Nothing _
-                    AndAlso .ProductionListItem_ReturnToStockGrid.CurrentRow(False).IsNewRow Then
+                If .ProductionListItem_ReturnToStockGrid.CurrentRow(False) IsNot Nothing _
+                    AndAlso .ProductionListItem_ReturnToStockGrid.CurrentRow(False).IsNewRow _
+                    AndAlso Not ProductionListItem_ReturnToStockGrid_RowIsValid(.ProductionListItem_ReturnToStockGrid.CurrentRow(True)) Then
                     .ProductionListItem_ReturnToStockGrid.DeleteCurrentRow()
                 End If
 
