@@ -427,9 +427,9 @@ Public Class BusinessLogic
 
         With _cfg.Fields
 
-            ' Leaving the grid while it is invalid and on a new row discards that row, so an
+            ' Leaving the grid on an invalid new row discards that row, so an
             ' unfinished row does not keep the grid invalid.
-            If Not Grid_IsValid() AndAlso .Grid.CurrentRow(False) IsNot Nothing AndAlso .Grid.CurrentRow(False).IsNewRow _
+            If .Grid.CurrentRow(False) IsNot Nothing AndAlso .Grid.CurrentRow(False).IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) _
                 Then .Grid.DeleteCurrentRow()
 
         End With
