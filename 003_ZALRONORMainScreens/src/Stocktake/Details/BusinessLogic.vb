@@ -855,7 +855,7 @@ Select row).Any
   Friend Sub StocktakeItemGrid_Leave(ByVal sender As System.Object, ByVal e As System.EventArgs)
     With _cfg.Fields
       ' Delete new blank row on leave
-      If Not StocktakeItemGrid_IsValid() AndAlso .StocktakeItemGrid.CurrentRow(False) IsNot Nothing AndAlso .StocktakeItemGrid.CurrentRow.IsNewRow Then
+      If .StocktakeItemGrid.CurrentRow(False) IsNot Nothing AndAlso .StocktakeItemGrid.CurrentRow.IsNewRow AndAlso Not StocktakeItemGrid_RowIsValid(.StocktakeItemGrid.CurrentRow(True)) Then
         .StocktakeItemGrid.DeleteCurrentRow()
       End If
     End With
