@@ -1153,7 +1153,7 @@ Namespace Supplier.Details
 
             With _cfg.Fields
 
-                If Not ContactGrid_IsValid() AndAlso Not .ContactGrid.CurrentRow(False) Is Nothing AndAlso .ContactGrid.CurrentRow(False).IsNewRow Then
+                If Not .ContactGrid.CurrentRow(False) Is Nothing AndAlso .ContactGrid.CurrentRow(False).IsNewRow AndAlso Not ContactGrid_RowIsValid(.ContactGrid.CurrentRow(True)) Then
                     .ContactGrid.DeleteCurrentRow()
                 End If
 
