@@ -771,11 +771,11 @@ Namespace SupplierProduct.List
 
     Friend Sub Grid_Leave(sender As Object, e As EventArgs)
       With _cfg.Fields
-        ' Leaving the grid with invalid rows discards the current row only if it is new. Invalid
+        ' Leaving the grid with an invalid current row discards it only if it is new. Invalid
         ' stored rows stay for correction.
-        If Grid_IsValid() = False Then
-          If .Grid.CurrentRow IsNot Nothing Then
-            If .Grid.CurrentRow.IsNewRow Then
+        If .Grid.CurrentRow IsNot Nothing Then
+          If .Grid.CurrentRow.IsNewRow Then
+            If Grid_RowIsValid(.Grid.CurrentRow(True)) = False Then
               .Grid.DeleteCurrentRow()
             End If
           End If
