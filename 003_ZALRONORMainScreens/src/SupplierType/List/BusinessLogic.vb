@@ -320,9 +320,9 @@ Public Class BusinessLogic
 
     Friend Sub Grid_Leave(ByVal sender As Object, ByVal e As EventArgs)
         With _cfg.Fields
-            ' Leaving the grid drops the current new row when the grid is invalid, so a
+            ' Leaving the grid drops the current new row when that row is invalid, so a
             ' half-entered new row does not keep Save disabled.
-            If Not Grid_IsValid() AndAlso .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow Then
+            If .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then
                 .Grid.DeleteCurrentRow()
             End If
         End With
