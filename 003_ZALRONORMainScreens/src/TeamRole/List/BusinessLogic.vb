@@ -302,7 +302,7 @@ Public Class BusinessLogic
   Friend Sub Grid_Leave(ByVal sender As Object, ByVal e As System.EventArgs)
     With _cfg.Fields
       ' Leaving the grid drops an invalid new row so it cannot keep the grid invalid.
-      If Not Grid_IsValid() AndAlso .Grid.CurrentRow(False) IsNot Nothing AndAlso .Grid.CurrentRow(False).IsNewRow Then
+      If .Grid.CurrentRow(False) IsNot Nothing AndAlso .Grid.CurrentRow(False).IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then
         .Grid.DeleteCurrentRow()
       End If
     End With
