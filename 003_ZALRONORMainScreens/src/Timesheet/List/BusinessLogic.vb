@@ -703,7 +703,7 @@ Public Class BusinessLogic
         With _cfg.Fields
             ' Leaving the grid while an invalid new row is current removes that row, so incomplete
             ' new rows are not left behind.
-            If Not Me.Grid_IsValid AndAlso Not .Grid.CurrentRow(False) Is Nothing AndAlso .Grid.CurrentRow(False).IsNewRow Then
+            If Not .Grid.CurrentRow(False) Is Nothing AndAlso .Grid.CurrentRow(False).IsNewRow AndAlso Not Me.Grid_RowIsValid(.Grid.CurrentRow(True)) Then
                 .Grid.DeleteCurrentRow()
             End If
         End With
