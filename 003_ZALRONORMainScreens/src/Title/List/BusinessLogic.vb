@@ -278,7 +278,7 @@ Namespace Title.List
             Dim ALM255 As Fields = _cfg.Fields
             ' Drops an invalid new row when focus leaves the grid, so a half-entered row does not
             ' leave the grid invalid.
-            If Not Grid_IsValid() AndAlso ALM255.Grid.CurrentRow IsNot Nothing AndAlso ALM255.Grid.CurrentRow.IsNewRow Then
+            If ALM255.Grid.CurrentRow IsNot Nothing AndAlso ALM255.Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(ALM255.Grid.CurrentRow(True)) Then
                 ALM255.Grid.DeleteCurrentRow()
             End If
             ALM255 = Nothing
