@@ -360,9 +360,8 @@ Namespace VATRate.List
 		Friend Sub Grid_Leave(sender As Object, e As EventArgs)
 			With _cfg.Fields
 
-				' Leaving the grid while it is invalid and on a new row drops that row; validity
-				' is checked for the whole grid, not just this row.
-				If Not Grid_IsValid() AndAlso .Grid.CurrentRow(False) IsNot Nothing AndAlso .Grid.CurrentRow(False).IsNewRow Then
+				' Leaving the grid on a new row drops that row when the row itself is invalid.
+				If .Grid.CurrentRow(False) IsNot Nothing AndAlso .Grid.CurrentRow(False).IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then
 					.Grid.DeleteCurrentRow()
 				End If
 			End With
