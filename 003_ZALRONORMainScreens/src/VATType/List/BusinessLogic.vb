@@ -264,9 +264,8 @@ Skip:
 
     Friend Sub Grid_Leave(sender As Object, e As EventArgs)
       With _cfg.Fields
-        ' Removes the current new row on leaving, but only when the grid as a whole fails
-        ' validation.
-        If Not Grid_IsValid() AndAlso .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow Then
+        ' Removes the current new row on leaving, but only when that row fails validation.
+        If .Grid.CurrentRow IsNot Nothing AndAlso .Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then
           .Grid.DeleteCurrentRow()
         End If
       End With
