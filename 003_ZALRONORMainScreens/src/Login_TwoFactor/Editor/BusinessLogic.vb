@@ -204,6 +204,7 @@ Public Class BusinessLogic
             .TwoFactorTypeIDComboBox.Initialize(twoFactorTypesTable, TwoFactorType.Fields.TWOFACTORTYPEID, TwoFactorType.Fields.TWOFACTORTYPENAME)
             ' Set again because Refresh ran RefreshControls before this list existed.
             .TwoFactorTypeIDComboBox.SelectedValue = _cfg.SpawnParameters.TwoFactorTypeID
+            RemoveHandler .TwoFactorTypeIDComboBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
             AddHandler .TwoFactorTypeIDComboBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
 
         End With
