@@ -221,6 +221,7 @@ Namespace Login_TwoFactorValidate.Editor
 
                 ' Enter in the code box acts as Continue and is subject to the same permission
                 ' check.
+                RemoveHandler .AccessCodeTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
                 AddHandler .AccessCodeTextBox.EnterKeyPressed, AddressOf _cfg.BusinessLogic.MainSaveButton_Click
 
                 _cfg.InitialControl = .AccessCodeTextBox
