@@ -249,7 +249,7 @@ Namespace Stock_Total.List
 					Drawing.ContentAlignment.MiddleCenter, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
 			' vbCrLf splits the header onto two lines so it fits the fixed 90-pixel width. The
 			' same pattern is used for the 60-pixel quantity headers.
-			Grid_Columns.ItemCostPrice = New GridColumn(StockFields.ITEMCOSTPRICE, ColumnType.int, "Item" & vbCrLf & "Stock Value", 90, PinnedColumnPosition.None, PermissionType.Full,
+			Grid_Columns.ItemCostPrice = New GridColumn(StockFields.ITEMCOSTPRICE, ColumnType.[decimal], "Item" & vbCrLf & "Stock Value", 90, PinnedColumnPosition.None, PermissionType.Full,
 					False, False, False, False, Nothing, Nothing, Nothing, "Stock", ColumnSummaryType.None, Nothing, False, Nothing,
 					Drawing.ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
 			' Summed in the footer with "c2". For example, rows of 1000.25 and 234.25 show
