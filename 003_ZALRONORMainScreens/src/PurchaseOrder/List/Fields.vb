@@ -144,7 +144,7 @@ Public Class Fields
         ' The c2 format shows currency with two decimals in the current culture, so 1234.5 appears
         ' as 1,234.50 with that culture's currency sign. Right alignment keeps the decimals lined
         ' up.
-        Grid_Columns.TotalExcVAT = New GridColumn(PurchaseOrder_List.Fields.TOTALEXCVAT, ColumnType.Integer, "Total" & vbCrLf & "Exc VAT", 90, PinnedColumnPosition.None, Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Purchasing", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
+        Grid_Columns.TotalExcVAT = New GridColumn(PurchaseOrder_List.Fields.TOTALEXCVAT, ColumnType.Numeric, "Total" & vbCrLf & "Exc VAT", 90, PinnedColumnPosition.None, Security.PermissionType.ReadOnly, False, False, False, False, Nothing, Nothing, Nothing, "Purchasing", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleRight, Nothing, Nothing, Nothing, "c2", "c2", Nothing)
         Grid_Columns.OrderStatusName = New GridColumn(PurchaseOrder_List.Fields.ORDERSTATUSNAME, ColumnType.Text, "Order Status", Nothing, PinnedColumnPosition.None, Security.PermissionType.ReadOnly, False, False, False, False, 25, Nothing, Nothing, "Purchasing", ColumnSummaryType.None, Nothing, False, Nothing, ContentAlignment.MiddleLeft, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
         ' This is not a data field, so its name is a literal rather than a
         ' PurchaseOrder_List.Fields constant. It is the only Editable column, since every visible
