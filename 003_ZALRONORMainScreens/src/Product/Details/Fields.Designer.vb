@@ -155,7 +155,7 @@ Namespace Product.Details
          ProductTypeIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
          ProductTypeIDComboBox_Label = New Label() With {.Caption = "Product Type: *"}
          ProductTypeIDComboBox_Label.ControlPermissions.SecurityGroup = "Products"
-         TargetQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "TargetQtyTextBox", .MinValue = 0D, .MaxValue = 100000000000D, .FormatString = "g3", .Height = 23}
+         TargetQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "TargetQtyTextBox", .MinValue = 0D, .MaxValue = 100000000000D, .FormatString = "g", .Height = 23}
          TargetQtyTextBox.ControlPermissions.SecurityGroup = "Products"
          TargetQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
          TargetQtyTextBox_Label = New Label() With {.Caption = "Target Stock Qty:"}
