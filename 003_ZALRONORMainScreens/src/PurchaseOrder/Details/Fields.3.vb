@@ -275,13 +275,13 @@ Namespace PurchaseOrder.Details
       SupplierNameTextBox_Label = New Label With {.Caption = "Supplier:"}
       SupplierNameTextBox_Label.ControlPermissions.SecurityGroup = "Purchasing"
 
-      TotalCreditItemQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCreditItemQtyTextBox", .FormatString = "g3", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
+      TotalCreditItemQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "TotalCreditItemQtyTextBox", .FormatString = "g", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
       TotalCreditItemQtyTextBox.ControlPermissions.SecurityGroup = "Purchasing"
       TotalCreditItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       TotalCreditItemQtyTextBox_Label = New Label With {.Caption = "Total Credit Item Qty:"}
       TotalCreditItemQtyTextBox_Label.ControlPermissions.SecurityGroup = "Purchasing"
 
-      TotalDeliveryItemQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "TotalDeliveryItemQtyTextBox", .FormatString = "g3", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
+      TotalDeliveryItemQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "TotalDeliveryItemQtyTextBox", .FormatString = "g", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
       TotalDeliveryItemQtyTextBox.ControlPermissions.SecurityGroup = "Purchasing"
       TotalDeliveryItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       TotalDeliveryItemQtyTextBox_Label = New Label With {.Caption = "Total Delivery Item Qty:"}
@@ -293,7 +293,7 @@ Namespace PurchaseOrder.Details
       TotalExcVATTextBox_Label = New Label With {.Caption = "Total:"}
       TotalExcVATTextBox_Label.ControlPermissions.SecurityGroup = "Purchasing"
 
-      TotalItemQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "TotalItemQtyTextBox", .FormatString = "g3", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
+      TotalItemQtyTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "TotalItemQtyTextBox", .FormatString = "g", .TextAlignment = HorizontalAlignment.Right, .Height = 23}
       TotalItemQtyTextBox.ControlPermissions.SecurityGroup = "Purchasing"
       TotalItemQtyTextBox.ControlPermissions.DesignPermissionType = PermissionType.ReadOnly
       TotalItemQtyTextBox_Label = New Label With {.Caption = "Total Item Qty:"}
