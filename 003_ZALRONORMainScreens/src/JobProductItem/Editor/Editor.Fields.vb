@@ -95,7 +95,7 @@ Namespace JobProductItem.Editor
                 .IsRequired = True,
                 .MinValue = Decimal.Zero,
                 .MaxValue = 100000000000D,
-                .FormatString = "g3",
+                .FormatString = "g",
                 .Height = 23
             }
             ItemQtyTextBox.ControlPermissions.SecurityGroup = "Bill of Materials"
