@@ -42,7 +42,7 @@ Public Class Fields
             .IsRequired = True,
             .MinValue = 0,
             .MaxValue = 100000000000D,
-            .FormatString = "g3",
+            .FormatString = "g",
             .Height = 23}
         Me.ItemQtyTextBox.ControlPermissions.SecurityGroup = "Bill of Materials"
         Me.ItemQtyTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Design
