@@ -171,9 +171,7 @@ Namespace Quote.Details
             FileLocationTextBox_Label = New Label With {.Caption = "File Location:"}
             FileLocationTextBox_Label.ControlPermissions.SecurityGroup = "Quotes"
 
-            ' "g3" keeps three significant digits, so 7.5 shows as 7.5 and 12.34 as 12.3. A value
-            ' of 1234 switches to scientific notation as 1.23E+03, far below the 100000000000 cap.
-            GVWTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "GVWTextBox", .MinValue = 0, .MaxValue = 100000000000, .FormatString = "g3", .Height = 23}
+            GVWTextBox = New MaskedNumericTextBox(Of Decimal) With {.Name = "GVWTextBox", .MinValue = 0, .MaxValue = 100000000000, .FormatString = "g", .Height = 23}
             GVWTextBox.ControlPermissions.SecurityGroup = "Quotes"
             GVWTextBox.ControlPermissions.DesignPermissionType = PermissionType.Update
             GVWTextBox_Label = New Label With {.Caption = "GVW (tonnes):"}
