@@ -310,9 +310,7 @@ Public Class Fields
         FileLocationTextBox_Label = New Controls.Labels.Label With {.Caption = "File Location:"}
         FileLocationTextBox_Label.ControlPermissions.SecurityGroup = "Jobs"
 
-        ' g3 keeps three significant digits, so 12.345 tonnes displays as 12.3. From 1000 upward
-        ' the value switches to exponent form, so 1234 shows as 1.23E+03.
-        GVWTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GVWTextBox", .MinValue = 0, .MaxValue = 100000000000D, .FormatString = "g3", .Height = 23}
+        GVWTextBox = New TextBoxes.MaskedNumericTextBox(Of Decimal) With {.Name = "GVWTextBox", .MinValue = 0, .MaxValue = 100000000000D, .FormatString = "g", .Height = 23}
         GVWTextBox.ControlPermissions.SecurityGroup = "Jobs"
         GVWTextBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
         GVWTextBox_Label = New Controls.Labels.Label With {.Caption = "GVW (tonnes):"}
