@@ -178,7 +178,8 @@ Namespace Global.ZALRONOR.Main
             Catch ex As Exception
                 MessageBoxHelper.ShowOK($"An error occurred creating folder browse dialog box:{vbCrLf}{vbCrLf}{ex.Message}", False)
                 Return Nothing
-
+            Finally
+                folderDialog?.Dispose()
             End Try
 
         End Function
@@ -266,7 +267,7 @@ Namespace Global.ZALRONOR.Main
                 End If
 
                 ' The quotes keep a path containing spaces as one argument to explorer.exe.
-                Process.Start("explorer.exe", Convert.ToChar(34) & filePath & Convert.ToChar(34))
+                Process.Start("explorer.exe", Convert.ToChar(34) & filePath & Convert.ToChar(34))?.Dispose()
 
             Catch ex As Exception
                 Dim msg As String = $"An error occurred while opening the file '{filePath}'"
@@ -283,7 +284,7 @@ Namespace Global.ZALRONOR.Main
                 End If
 
                 ' The quotes keep a folder path containing spaces as one argument to explorer.exe.
-                Process.Start("explorer.exe", Convert.ToChar(34) & folder & Convert.ToChar(34))
+                Process.Start("explorer.exe", Convert.ToChar(34) & folder & Convert.ToChar(34))?.Dispose()
 
             Catch ex As Exception
                 Dim msg As String = $"An error occurred while opening the folder '{folder}'"
