@@ -75,7 +75,7 @@ Public Class DataBinder
             ' While earlier errors are on screen, adding rows is blocked and the grid is marked
             ' dirty so the restored rows can be saved again.
             screenFields.Grid.IsInsertable = False
-            screenFields.Grid.IsDirty = True
+            screenFields.Grid.IsDirty = screenFields.Grid.ErrorData.Rows.Count > badRows.Count
         Else
             Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
             screenFields.Grid.IsInsertable = True
