@@ -72,7 +72,7 @@ Public Class DataBinder
                 End If
                 ' New rows cannot be added while failed rows are shown for resubmission.
                 .Grid.IsInsertable = False
-                .Grid.IsDirty = True 'THIS IS KEY TO RE-TRIGGERING A SAVE IN THE BUSINESS LAYER AFTER THE CONFIRMATION PROMPT
+                .Grid.IsDirty = .Grid.ErrorData.Rows.Count > errorRowDescription.Count 'THIS IS KEY TO RE-TRIGGERING A SAVE IN THE BUSINESS LAYER AFTER THE CONFIRMATION PROMPT
                 '.Grid.IsDirty is normally set to True on first data change and then stays true unless grid data is refreshed or grid is re-saved
             Else
                 Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.FullControl
