@@ -313,7 +313,7 @@ Namespace Client.Details
                             ' The grid stays dirty while error rows are shown. The copied rows
                             ' still have HASCHANGED set to True, so the next ContactGrid_Save
                             ' sends them again.
-                            _cfg.Fields.ContactGrid.IsDirty = True
+                            _cfg.Fields.ContactGrid.IsDirty = _cfg.Fields.ContactGrid.ErrorData.Rows.Count > _rowErrors.Count
                         Else
                             'Hide the error flag column and reset the IsDirty flag parameters
                             Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
@@ -402,7 +402,7 @@ Namespace Client.Details
                             Else
                                 Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
                             End If
-                            _cfg.Fields.ContactLogGrid.IsDirty = True
+                            _cfg.Fields.ContactLogGrid.IsDirty = _cfg.Fields.ContactLogGrid.ErrorData.Rows.Count > _rowErrors.Count
                         Else
                             'Hide the error flag column and reset the IsDirty flag parameters
                             Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
