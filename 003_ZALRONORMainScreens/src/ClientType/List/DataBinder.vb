@@ -84,7 +84,7 @@ Namespace ClientType.List
                         ' While failed rows are shown, adding rows is blocked and the grid stays
                         ' dirty so those rows can be saved again.
                         _cfg.Fields.Grid.IsInsertable = False
-                        _cfg.Fields.Grid.IsDirty = True
+                        _cfg.Fields.Grid.IsDirty = _cfg.Fields.Grid.ErrorData.Rows.Count > errDataUnhandled.Count
                     Else
                         Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
                         _cfg.Fields.Grid.IsInsertable = True
