@@ -72,7 +72,7 @@ Namespace DBUserRole.List
         ' While errors are shown, the grid stays dirty so the next save retries them, and no new
         ' rows can be added.
         f.Grid.IsInsertable = False
-        f.Grid.IsDirty = True
+        f.Grid.IsDirty = f.Grid.ErrorData.Rows.Count > unmatchedKeys.Count
       Else
         Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
         f.Grid.IsInsertable = True
