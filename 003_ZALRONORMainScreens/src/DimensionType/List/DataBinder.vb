@@ -94,7 +94,7 @@ Namespace DimensionType.List
                     ' While failed rows are shown, new rows cannot be added, and the grid stays
                     ' dirty so the next save tries them again.
                     f.Grid.IsInsertable = False
-                    f.Grid.IsDirty = True
+                    f.Grid.IsDirty = f.Grid.ErrorData.Rows.Count > errorRows.Count
                 Else
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Invisible
                     f.Grid.IsInsertable = True
