@@ -104,7 +104,7 @@ Public Class DataBinder
                 ' While rejected rows are shown, inserting is blocked and the grid stays dirty so
                 ' those rows can be saved again.
                 .Grid.IsInsertable = False
-                .Grid.IsDirty = True
+                .Grid.IsDirty = .Grid.ErrorData.Rows.Count > rowErrors.Count
             Else
                 Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.NoSearchScreenAccess
 
