@@ -83,7 +83,7 @@ Namespace ItemType.List
                     Fields.Grid_Columns.COLUMN_SORTORDERDOWNBUTTON.ControlPermissions.ModalPermissionType = PermissionType.IsReadOnly
 
                     ' Mark the grid dirty so the next save retries the restored rows.
-                    .Grid.IsDirty = True
+                    .Grid.IsDirty = .Grid.ErrorData.Rows.Count > errorIDs.Count
                 Else
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Disabled
                     .Grid.IsInsertable = True
