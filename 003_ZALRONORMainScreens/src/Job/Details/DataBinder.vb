@@ -360,7 +360,7 @@ Public Class DataBinder
                     ' While failed rows are shown, inserts are blocked and the grid stays dirty,
                     ' so the next JobItemGrid_Save sends those rows again.
                     .JobItemGrid.IsInsertable = False
-                    .JobItemGrid.IsDirty = True
+                    .JobItemGrid.IsDirty = .JobItemGrid.ErrorData.Rows.Count > rowData.Count
                 Else
                     Fields.JobItemGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
                     .JobItemGrid.IsInsertable = True
@@ -429,7 +429,7 @@ Public Class DataBinder
                         Fields.JobOptionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
                     End If
                     .JobOptionGrid.IsInsertable = False
-                    .JobOptionGrid.IsDirty = True
+                    .JobOptionGrid.IsDirty = .JobOptionGrid.ErrorData.Rows.Count > rowData.Count
                 Else
                     Fields.JobOptionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
                     .JobOptionGrid.IsInsertable = True
