@@ -162,7 +162,7 @@ Namespace JobProduct.Details
                     End If
 
                     'Only need to set dirty when user initiated
-                    .Grid.IsDirty = True
+                    .Grid.IsDirty = .Grid.ErrorData.Rows.Count > rowreport.Count
                 Else
 
                     'Make sure the error button is disabled
@@ -255,7 +255,7 @@ Namespace JobProduct.Details
                     End If
 
                     'Only need to set dirty when user initiated
-                    .JobProduct_TotalGrid.IsDirty = True
+                    .JobProduct_TotalGrid.IsDirty = .JobProduct_TotalGrid.ErrorData.Rows.Count > rowreport.Count
                 Else
 
                     'Make sure the error button is disabled
@@ -339,7 +339,7 @@ Namespace JobProduct.Details
                     End If
 
                     'Only need to set dirty when user initiated
-                    .StockAllocationGrid.IsDirty = True
+                    .StockAllocationGrid.IsDirty = .StockAllocationGrid.ErrorData.Rows.Count > rowreport.Count
                 Else
 
                     'Make sure the error button is disabled
@@ -425,7 +425,7 @@ Namespace JobProduct.Details
                     End If
 
                     'Only need to set dirty when user initiated
-                    .BOMCostingGrid.IsDirty = True
+                    .BOMCostingGrid.IsDirty = .BOMCostingGrid.ErrorData.Rows.Count > rowreport.Count
                 Else
 
                     'Make sure the error button is disabled
@@ -508,7 +508,7 @@ Namespace JobProduct.Details
                     End If
 
                     'Only need to set dirty when user initiated
-                    .BOMSignOutGrid.IsDirty = True
+                    .BOMSignOutGrid.IsDirty = .BOMSignOutGrid.ErrorData.Rows.Count > rowreport.Count
                 Else
 
                     'Make sure the error button is disabled
