@@ -101,7 +101,7 @@ Namespace Manufacturer.List
                         ' Restored error rows hold unsaved edits. Marking the grid dirty lets the
                         ' next save resend them, and blocking inserts keeps new rows out until
                         ' they are resolved.
-                        _cfg.Fields.Grid.IsDirty = True
+                        _cfg.Fields.Grid.IsDirty = _cfg.Fields.Grid.ErrorData.Rows.Count > lRowIDsInError.Count
                     Else
                         'There are no error rows in the error data
                         'so don't show the button and the grid should not be dirty
