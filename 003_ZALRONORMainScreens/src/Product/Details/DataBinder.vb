@@ -214,7 +214,7 @@ Public Class DataBinder
                     ' While failed rows are shown, inserts are blocked and the grid stays dirty,
                     ' so the next save sends the failed rows again.
                     .ProductOptionGrid.IsInsertable = False
-                    .ProductOptionGrid.IsDirty = True
+                    .ProductOptionGrid.IsDirty = .ProductOptionGrid.ErrorData.Rows.Count > errosNotDisplayed.Count
                 Else
                     Fields.ProductOptionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Design
                     .ProductOptionGrid.IsInsertable = True
