@@ -276,7 +276,7 @@ Namespace ProductSelection.Details
 						' that failed to save. This is important as it ensures that
 						' IsGridRowLevelDirty() returns True and will prevent the 
 						' security checks from preventing saving.
-						.ProductSelectionItemGrid.IsDirty = True
+						.ProductSelectionItemGrid.IsDirty = .ProductSelectionItemGrid.ErrorData.Rows.Count > RowMessages.Count
 
 					Else
 
