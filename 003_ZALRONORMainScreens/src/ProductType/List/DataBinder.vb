@@ -104,7 +104,7 @@ Namespace ProductType.List
 				' The grid stays dirty so the next save retries the restored rows, and inserting
 				' is off until then.
 				grid.Grid.IsInsertable = False 'hide the 'add row' button
-				grid.Grid.IsDirty = True
+				grid.Grid.IsDirty = grid.Grid.ErrorData.Rows.Count > errorRowsNotDisplayed.Count
 			Else
 				Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
 				grid.Grid.IsInsertable = True 'show the 'add row' button
