@@ -208,7 +208,7 @@ Namespace ProductionList.Details
                         ' the grid dirty means the next save resubmits them, and inserts stay
                         ' blocked while errors are on show.
                         .ProductionListItemGrid.IsInsertable = False
-                        .ProductionListItemGrid.IsDirty = True
+                        .ProductionListItemGrid.IsDirty = .ProductionListItemGrid.ErrorData.Rows.Count > untrackedProductionListItemIDs.Count
                     Else
                         Fields.ProductionListItemGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Restricted
                         .ProductionListItemGrid.IsInsertable = True
