@@ -317,7 +317,7 @@ Namespace PurchaseOrder.Details
                     End If
 
                     ' Set the grid to be Dirty.
-                    screenFields.PurchaseOrderLineGrid.IsDirty = True
+                    screenFields.PurchaseOrderLineGrid.IsDirty = screenFields.PurchaseOrderLineGrid.ErrorData.Rows.Count > unmatchedGridRows.Count
 
                 Else
                     ' If there are no error rows hide the error free button.
@@ -438,7 +438,7 @@ Namespace PurchaseOrder.Details
                     End If
 
                     ' Set the grid to be Dirty.
-                    screenFields.StockAllocationGrid.IsDirty = True
+                    screenFields.StockAllocationGrid.IsDirty = screenFields.StockAllocationGrid.ErrorData.Rows.Count > unmatchedGridRows.Count
 
                 Else
                     ' If there are no error rows hide the error free button.
@@ -550,7 +550,7 @@ Namespace PurchaseOrder.Details
                     End If
 
                     ' Set the grid to be Dirty.
-                    screenFields.PurchaseOrderLine_DeliveryGrid.IsDirty = True
+                    screenFields.PurchaseOrderLine_DeliveryGrid.IsDirty = screenFields.PurchaseOrderLine_DeliveryGrid.ErrorData.Rows.Count > unmatchedGridRows.Count
 
                 Else
                     ' If there are no error rows hide the error free button.
@@ -665,7 +665,7 @@ Namespace PurchaseOrder.Details
                     End If
 
                     ' Set the grid to be Dirty.
-                    screenFields.PurchaseOrderCreditLineGrid.IsDirty = True
+                    screenFields.PurchaseOrderCreditLineGrid.IsDirty = screenFields.PurchaseOrderCreditLineGrid.ErrorData.Rows.Count > unmatchedGridRows.Count
 
                 Else
                     ' If there are no error rows hide the error free button.
