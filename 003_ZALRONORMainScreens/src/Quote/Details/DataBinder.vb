@@ -468,7 +468,7 @@ Public Class DataBinder
                     ' While restored error rows are present, new rows cannot be added. Marking the
                     ' grid dirty makes the next save send the restored rows again.
                     _cfg.Fields.QuoteItemGrid.IsInsertable = False
-                    _cfg.Fields.QuoteItemGrid.IsDirty = True
+                    _cfg.Fields.QuoteItemGrid.IsDirty = _cfg.Fields.QuoteItemGrid.ErrorData.Rows.Count > rowsAffected.Count
                 End If
 
                 ' ErrorData is cleared so the same errors are restored only once. A later failed
@@ -561,7 +561,7 @@ Public Class DataBinder
                     ' Adding rows is blocked while errors are pending, and the grid stays dirty so
                     ' the next save retries them.
                     _cfg.Fields.QuoteOptionGrid.IsInsertable = False
-                    _cfg.Fields.QuoteOptionGrid.IsDirty = True
+                    _cfg.Fields.QuoteOptionGrid.IsDirty = _cfg.Fields.QuoteOptionGrid.ErrorData.Rows.Count > rowsAffected.Count
                 End If
 
                 ' Clearing ErrorData means the errors are restored once per failed save.
