@@ -156,7 +156,7 @@ Public Class DataBinder
                     End If
 
                     ' Marks the grid dirty so the failed rows can be saved again.
-                    .ProductionListItem_ReturnToStockGrid.IsDirty = True
+                    .ProductionListItem_ReturnToStockGrid.IsDirty = .ProductionListItem_ReturnToStockGrid.ErrorData.Rows.Count > notFoundList.Count
                 Else
                     Fields.ProductionListItem_ReturnToStockGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
                     .ProductionListItem_ReturnToStockGrid.IsDirty = False
