@@ -85,7 +85,7 @@ Namespace StockLocation.List
         ' The restored rows still count as pending changes, so the grid stays dirty and inserts
         ' are blocked until they are resolved.
         f.Grid.IsInsertable = False
-        f.Grid.IsDirty = True
+        f.Grid.IsDirty = f.Grid.ErrorData.Rows.Count > affectedRows.Count
       Else
         Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
         f.Grid.IsInsertable = True
