@@ -203,7 +203,7 @@ Namespace Stocktake.Details
                         ' While restored error rows are pending, inserting is blocked. The grid is
                         ' marked dirty so the next save retries them.
                         .StocktakeItemGrid.IsInsertable = False
-                        .StocktakeItemGrid.IsDirty = True
+                        .StocktakeItemGrid.IsDirty = .StocktakeItemGrid.ErrorData.Rows.Count > missingErrorMessages.Count
 
                     Else
 
@@ -329,7 +329,7 @@ Namespace Stocktake.Details
                         ' Unmatched error rows are listed one per line after the explanation.
                         If (missingErrorMessages.Count > 0) Then MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", vbNewLine & vbNewLine, vbNewLine & vbNewLine, String.Join(vbNewLine, missingErrorMessages.ToArray())))
                         If (.StocktakeItem_TotalsGrid.ErrorData.Rows.Count > missingErrorMessages.Count) Then Fields.StocktakeItem_TotalsGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled Else Fields.StocktakeItem_TotalsGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
-                        .StocktakeItem_TotalsGrid.IsDirty = True
+                        .StocktakeItem_TotalsGrid.IsDirty = .StocktakeItem_TotalsGrid.ErrorData.Rows.Count > missingErrorMessages.Count
 
                     Else
 
