@@ -328,7 +328,7 @@ Namespace Supplier.Details
             End If
             ' Keeps the grid dirty so the rows put back with errors are sent again on the next
             ' save.
-            .ContactGrid.IsDirty = True
+            .ContactGrid.IsDirty = .ContactGrid.ErrorData.Rows.Count > missingRowCaptions.Count
           Else
             Fields.ContactGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.None
             .ContactGrid.IsDirty = False
@@ -426,7 +426,7 @@ Namespace Supplier.Details
             Else
               Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.None
             End If
-            .ContactLogGrid.IsDirty = True
+            .ContactLogGrid.IsDirty = .ContactLogGrid.ErrorData.Rows.Count > missingRowCaptions.Count
           Else
             Fields.ContactLogGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.None
             .ContactLogGrid.IsDirty = False
