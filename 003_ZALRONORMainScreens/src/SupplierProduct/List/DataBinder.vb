@@ -104,7 +104,7 @@ Namespace SupplierProduct.List
 					End If
 					.Grid.IsInsertable = False ' Disable Inserts when Errors exist...!
 					' Restored error rows count as pending changes, so the next save retries them.
-					.Grid.IsDirty = True ' Trigger 'IsDirty' response
+					.Grid.IsDirty = .Grid.ErrorData.Rows.Count > key.Count ' Trigger 'IsDirty' response
 
 				Else
 					Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
