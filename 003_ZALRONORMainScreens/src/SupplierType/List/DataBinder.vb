@@ -104,8 +104,8 @@ Public Class DataBinder
                 'Disable insert rows if the user clicked the error button.
                 .Grid.IsInsertable = False
 
-                'Force the save button to enable.  In practice no chance we have data errors and an unchanged dataset.
-                .Grid.IsDirty = True
+                'Force the save button to enable if at least one error row reached the grid.
+                .Grid.IsDirty = .Grid.ErrorData.Rows.Count > duplicateRowKeys.Count
             Else
                 COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
 
