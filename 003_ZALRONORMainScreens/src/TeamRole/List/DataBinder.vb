@@ -91,7 +91,7 @@ Partial Public Class DataBinder
                 ' because restored rows keep their change and delete flags, so the next save
                 ' retries them.
                 .Grid.IsInsertable = False
-                .Grid.IsDirty = True
+                .Grid.IsDirty = .Grid.ErrorData.Rows.Count > failedToAddList.Count
             Else
                 Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.Hidden
                 .Grid.IsInsertable = True
