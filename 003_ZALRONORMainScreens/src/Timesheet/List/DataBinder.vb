@@ -75,7 +75,7 @@ Namespace Timesheet.List
                     Else : Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Visible
                     End If
                     .Grid.IsInsertable = False
-                    .Grid.IsDirty = True
+                    .Grid.IsDirty = .Grid.ErrorData.Rows.Count > affectedRows.Count
                 Else
                     Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Visible
                     .Grid.IsInsertable = True
