@@ -123,7 +123,7 @@ Namespace Title.List
 					.Grid.IsInsertable = False
 					' Marked dirty so the restored rows are sent again on the next save. Inserting
 					' stays off until then.
-					.Grid.IsDirty = True
+					.Grid.IsDirty = .Grid.ErrorData.Rows.Count > errorMessages.Count
 
 				Else
 
