@@ -122,7 +122,7 @@ Namespace VATRate.List
                     'Don't allow adding new rows on the existing datatable while we have error rows present
                     .Grid.IsInsertable = False
                     'Set the grid as dirty to allow them to save the current error state
-                    .Grid.IsDirty = True
+                    .Grid.IsDirty = .Grid.ErrorData.Rows.Count > errorList.Count
                 Else
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hide
                     .Grid.IsInsertable = True
