@@ -80,7 +80,7 @@ Public Class DataBinder
                 .Grid.IsInsertable = False
                 Fields.Grid_Columns.COLUMN_SORTORDERUPBUTTON.ControlPermissions.ModalPermissionType = PermissionType.View
                 Fields.Grid_Columns.COLUMN_SORTORDERDOWNBUTTON.ControlPermissions.ModalPermissionType = PermissionType.View
-                .Grid.IsDirty = True
+                .Grid.IsDirty = .Grid.ErrorData.Rows.Count > unrefreshableErrorKeys.Count
             Else
                 Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = PermissionType.None
                 .Grid.IsInsertable = True
