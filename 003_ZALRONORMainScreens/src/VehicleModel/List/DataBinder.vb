@@ -108,7 +108,7 @@ Namespace VehicleModel.List
         ' While restored error rows are shown, inserting is off and the grid stays dirty, so the
         ' next save sends them again with their kept flags.
         f.Grid.IsInsertable = False
-        f.Grid.IsDirty = True
+        f.Grid.IsDirty = f.Grid.ErrorData.Rows.Count > missingRows.Count
       Else
         Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = Security.PermissionType.Hidden
         f.Grid.IsInsertable = True
