@@ -167,11 +167,11 @@ Namespace VehicleModel.List
 
 		Friend Sub Grid_Leave(sender As Object, e As EventArgs)
 			With _cfg.Fields
-				' Leaving the grid while it is invalid drops an unfinished new row, so it cannot
+				' Leaving the grid drops a new row that is not valid yet, so it cannot
 				' block the save.
-				If Not Grid_IsValid() _
-				AndAlso Not .Grid.CurrentRow(False) Is Nothing _
-				AndAlso .Grid.CurrentRow(False).IsNewRow Then
+				If Not .Grid.CurrentRow(False) Is Nothing _
+				AndAlso .Grid.CurrentRow(False).IsNewRow _
+				AndAlso Not Grid_RowIsValid(.Grid.CurrentRow(True)) Then
 					.Grid.DeleteCurrentRow()
 				End If
 			End With
