@@ -123,9 +123,7 @@ Namespace Base
 
         Private Sub ContextMenuClicked(ByVal sender As Object, ByVal e As ContextMenuItemClickEventArgs)
 
-            Dim menuItem = e.Item.Name
-
-            Select Case menuItem
+            Select Case e.Item.Name
                 Case "CloseAll"
                     _ScreenDock.SuspendDrawing()
                     _ScreenDock.CloseAllWindows()
@@ -536,8 +534,8 @@ Namespace Base
             Finally
                 MousePointerHelper.HideUIHourGlass()
 
-                If Not config Is Nothing AndAlso Not config.ScreenWindow Is Nothing AndAlso Not CType(config.ScreenWindow, ScreenWindow).DockTabStrip Is Nothing Then
-                    CType(config.ScreenWindow, ScreenWindow).DockTabStrip.ResumeDrawing()
+                If Not config Is Nothing AndAlso Not config.ScreenWindow Is Nothing AndAlso Not config.ScreenWindow.DockTabStrip Is Nothing Then
+                    config.ScreenWindow.DockTabStrip.ResumeDrawing()
                 End If
 
                 Me._ScreenDock.ResumeDrawing()

@@ -412,8 +412,7 @@ Namespace Controls.Grids
         End Sub
 
         Private Sub Data_TableCleared(sender As Object, e As DataTableClearEventArgs)
-            Dim data As DataTable = _data
-            RefreshGrid(data)
+            RefreshGrid(_data)
         End Sub
 
         Public Sub ResetCounts()
