@@ -19,8 +19,6 @@ Namespace Layout.Panels
         Inherits TableLayoutPanel
         Public Property Id As String
 
-        Dim _isDisposed As Boolean = False
-
         Public ReadOnly Property ActiveControl As Control
             Get
                 ' Each of the three nested active controls must be a ContainerControl with an
@@ -181,9 +179,6 @@ Namespace Layout.Panels
             viewPanel.RowCount = panelRowCount
             viewPanel.ColumnCount = panelColumnCount
             viewPanel.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
-
-            Dim resized As Boolean = False
-            Dim userResized As Boolean = False
 
             If Not viewItem.ForeColor Is Nothing Then
                 viewPanel.ForeColor = viewItem.ForeColor
