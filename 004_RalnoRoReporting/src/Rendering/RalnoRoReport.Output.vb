@@ -254,7 +254,7 @@ Namespace Rendering
                     cell.Style.Font.Bold = True
                     cell.Style.Alignment.WrapText = True
                     cell.Style.Alignment.Horizontal = ExcelAlignment(columns(c).Alignment)
-                    cell.Style.Fill.BackgroundColor = XLColor.FromColor(If(grid.BackColor, Color.FromArgb(230, 230, 230)))
+                    cell.Style.Fill.BackgroundColor = XLColor.FromColor(If(grid.BackColor, ReportLayout.HeaderGrey))
                     If grid.BackColor.HasValue Then cell.Style.Font.FontColor = XLColor.White
                     Dim width = If(columns(c).Width.HasValue, columns(c).Width.Value / 5.0, 18)
                     If Not columnWidths.ContainsKey(c + 1) OrElse columnWidths(c + 1) < width Then columnWidths(c + 1) = width

@@ -38,7 +38,7 @@ Namespace Rendering
         Public Const PAGE_COUNT_TOKEN As String = "{pages}"
         Private Const MARGIN As Double = 28
         Private Const PAD As Double = 2
-        Private Shared ReadOnly HeaderGrey As Color = Color.FromArgb(230, 230, 230)
+        Friend Shared ReadOnly HeaderGrey As Color = Color.FromArgb(230, 230, 230)
 
         Public ReadOnly Property PageWidth As Double
         Public ReadOnly Property PageHeight As Double

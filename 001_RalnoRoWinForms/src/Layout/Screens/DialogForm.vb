@@ -43,7 +43,7 @@ Namespace Layout.Screens
         Protected Sub Form_Shown(sender As Object, e As EventArgs) Handles Me.Shown
             ' Configuration and ScreenPanel must be set before the dialog is shown.
             If (Not HasCustomFocus AndAlso Configuration.InitialControl Is Nothing) Then
-                Me.SelectNextControl(ScreenPanel.FindPanelById("HEADER_PANEL"), True, True, True, True)
+                Me.SelectNextControl(ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.HEADER_PANEL), True, True, True, True)
             End If
         End Sub
 
