@@ -895,12 +895,12 @@ Namespace Controls.Grids
 
         Private Sub View_CellFormatting(sender As Object, e As DataGridViewCellFormattingEventArgs) Handles _view.CellFormatting
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Exit Sub
-            Dim rowView As DataRow = TryCast(_view.Rows(e.RowIndex).Tag, DataRow)
-            If rowView Is Nothing OrElse rowView.RowState = DataRowState.Deleted OrElse rowView.RowState = DataRowState.Detached Then Exit Sub
-            Dim table As DataTable = rowView.Table
+            Dim row As DataRow = TryCast(_view.Rows(e.RowIndex).Tag, DataRow)
+            If row Is Nothing OrElse row.RowState = DataRowState.Deleted OrElse row.RowState = DataRowState.Detached Then Exit Sub
+            Dim table As DataTable = row.Table
 
             If _view.Columns(e.ColumnIndex).Name = COLUMN_ERRORBUTTON AndAlso table.Columns.Contains(COLUMN_ERRORFLAG) Then
-                Dim hasError As Boolean = rowView(COLUMN_ERRORFLAG) IsNot DBNull.Value AndAlso CBool(rowView(COLUMN_ERRORFLAG))
+                Dim hasError As Boolean = row(COLUMN_ERRORFLAG) IsNot DBNull.Value AndAlso CBool(row(COLUMN_ERRORFLAG))
                 e.Value = If(hasError, "!", "")
                 e.CellStyle.ForeColor = Color.White
                 e.CellStyle.BackColor = If(hasError, Color.Red, e.CellStyle.BackColor)
@@ -908,7 +908,7 @@ Namespace Controls.Grids
                 e.FormattingApplied = True
             End If
 
-            If table.Columns.Contains(COLUMN_ISDELETED) AndAlso rowView(COLUMN_ISDELETED) IsNot DBNull.Value AndAlso CBool(rowView(COLUMN_ISDELETED)) Then
+            If table.Columns.Contains(COLUMN_ISDELETED) AndAlso row(COLUMN_ISDELETED) IsNot DBNull.Value AndAlso CBool(row(COLUMN_ISDELETED)) Then
                 e.CellStyle.Font = New Font(_view.Font, FontStyle.Strikeout)
                 e.CellStyle.ForeColor = SystemColors.GrayText
             End If

@@ -24,7 +24,7 @@ Namespace Controls.Grids
             End Get
         End Property
 
-        Private Shared Function NameOf_(column As Object) As String
+        Private Shared Function ColumnNameOf(column As Object) As String
             If TypeOf column Is GridColumn Then Return CType(column, GridColumn).ColumnName
             Return CStr(column)
         End Function
@@ -35,7 +35,7 @@ Namespace Controls.Grids
         Default Public Property Value(column As Object) As Object
             Get
                 Dim row As DataRow = DataRow
-                Dim name As String = NameOf_(column)
+                Dim name As String = ColumnNameOf(column)
                 Dim result As Object
                 If row Is Nothing Then
                     If _viewRow.DataGridView Is Nothing OrElse Not _viewRow.DataGridView.Columns.Contains(name) Then Return Nothing
@@ -50,7 +50,7 @@ Namespace Controls.Grids
             End Get
             Set(value As Object)
                 Dim row As DataRow = DataRow
-                Dim name As String = NameOf_(column)
+                Dim name As String = ColumnNameOf(column)
                 If row Is Nothing Then
                     If _viewRow.DataGridView IsNot Nothing AndAlso _viewRow.DataGridView.Columns.Contains(name) Then _grid.SetNewLineValue(_viewRow.Cells(name), value)
                 ElseIf row.Table.Columns.Contains(name) Then
@@ -80,7 +80,7 @@ Namespace Controls.Grids
         ''' empty text reads as Nothing.
         ''' </summary>
         Public Function ValidationValue(column As Object) As Object
-            Dim name As String = NameOf_(column)
+            Dim name As String = ColumnNameOf(column)
             Dim view As DataGridView = _viewRow.DataGridView
             If view IsNot Nothing AndAlso view.IsCurrentCellInEditMode AndAlso view.CurrentCell IsNot Nothing AndAlso
                view.CurrentCell.OwningRow Is _viewRow AndAlso view.CurrentCell.OwningColumn.Name = name Then

@@ -23,10 +23,10 @@ Namespace Layout.Panels
             Get
                 ' Each of the three nested active controls must be a ContainerControl with an
                 ' active control, or this throws.
-                Dim palCon As ContainerControl = App.MainForm.CurrentForm.ActiveControl
-                Dim pCon As ContainerControl = palCon.ActiveControl
+                Dim outerContainer As ContainerControl = App.MainForm.CurrentForm.ActiveControl
+                Dim innerContainer As ContainerControl = outerContainer.ActiveControl
 
-                Return pCon.ActiveControl
+                Return innerContainer.ActiveControl
             End Get
         End Property
 
