@@ -607,13 +607,13 @@ Namespace Base
                     ' opens its own type. The inner exception lists the open dialog titles, top
                     ' first. The Catch below turns this into an abort.
                     If _openDialogs.Contains(config.DialogForm) Then
-                        Dim ex As String = $"{vbCrLf}{vbCrLf}Open Dialog Screens:"
+                        Dim openDialogTitles As String = $"{vbCrLf}{vbCrLf}Open Dialog Screens:"
 
                         For Each diag In _openDialogs
-                            ex += $"{vbCrLf}* {diag.Configuration.ScreenTitle}"
+                            openDialogTitles += $"{vbCrLf}* {diag.Configuration.ScreenTitle}"
                         Next
 
-                        Throw New Exception("The screen is already open", New Exception(ex))
+                        Throw New Exception("The screen is already open", New Exception(openDialogTitles))
                     End If
 
                     config.ShowScreen()
