@@ -13,14 +13,14 @@ Namespace DAL
     Public Class CacheItemTests
 
         Private Const DayOfWeekProcID As Integer = 10020
-        Private ReadOnly _fixture As Global.ZALRONOR.Tests.Database.SystemDatabaseFixture
+        Private ReadOnly _fixture As Global.ZALRONOR.Tests.Database.DatabaseFixture
 
-        Public Sub New(fixture As Global.ZALRONOR.Tests.Database.SystemDatabaseFixture)
+        Public Sub New(fixture As Global.ZALRONOR.Tests.Database.DatabaseFixture)
             _fixture = fixture
         End Sub
 
         Private Shared Sub SetProcData(settings As String)
-            Using mysql As Process = Process.Start(New ProcessStartInfo("mysql", "-uroot " & Global.ZALRONOR.Tests.Database.SystemDatabaseFixture.Database) With {
+            Using mysql As Process = Process.Start(New ProcessStartInfo("mysql", "-uroot " & Global.ZALRONOR.Tests.Database.DatabaseFixture.Database) With {
                     .UseShellExecute = False, .RedirectStandardInput = True})
                 mysql.StandardInput.Write($"UPDATE DBProcData SET {settings} WHERE ProcID = {DayOfWeekProcID};")
                 mysql.StandardInput.Close()

@@ -9,9 +9,9 @@ Namespace Database
     <Collection("Database")>
     Public Class StockTests
 
-        Private ReadOnly _db As SystemDatabaseFixture
+        Private ReadOnly _db As DatabaseFixture
 
-        Public Sub New(fixture As SystemDatabaseFixture)
+        Public Sub New(fixture As DatabaseFixture)
             _db = fixture
         End Sub
 

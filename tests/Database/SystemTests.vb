@@ -9,9 +9,9 @@ Namespace Database
     <Collection("Database")>
     Public Class SystemTests
 
-        Private ReadOnly _db As SystemDatabaseFixture
+        Private ReadOnly _db As DatabaseFixture
 
-        Public Sub New(fixture As SystemDatabaseFixture)
+        Public Sub New(fixture As DatabaseFixture)
             _db = fixture
         End Sub
 
@@ -19,7 +19,7 @@ Namespace Database
         Public Sub ConnectingLoadsTheProcedureSettingsAndTheConfig()
             Dim service As New AppDBService(_db.Credentials)
 
-            Assert.True(service.OpenConn(_db.Credentials.Server, SystemDatabaseFixture.Database, _db.Credentials.UserName, _db.Credentials.Password), service.DBConnection.ConnectionError)
+            Assert.True(service.OpenConn(_db.Credentials.Server, DatabaseFixture.Database, _db.Credentials.UserName, _db.Credentials.Password), service.DBConnection.ConnectionError)
             Assert.Equal(0, service.PerformanceLogThreshold)
             service.CloseConn()
         End Sub
@@ -29,7 +29,7 @@ Namespace Database
             Dim saved = RENNONOR.DataLayer
             Try
                 Dim service As New AppDBService(_db.Credentials)
-                Assert.True(service.OpenConn(_db.Credentials.Server, SystemDatabaseFixture.Database, _db.Credentials.UserName, _db.Credentials.Password), service.DBConnection.ConnectionError)
+                Assert.True(service.OpenConn(_db.Credentials.Server, DatabaseFixture.Database, _db.Credentials.UserName, _db.Credentials.Password), service.DBConnection.ConnectionError)
                 RENNONOR.DataLayer = service
 
                 Dim first = service.SysDateTime.Get()

@@ -1,6 +1,7 @@
-' Fixture for the database tests (permissions, system, stock): loads database/ with its load.sh
-' into a throwaway database, adds products to hold stock, two jobs needing one and a third needing two others, starts the
-' built SQL Server stand-in on its own port and signs the DAL in as the seeded administrator.
+' Fixture for the tests on the seeded database (each domain's procedures, the DAL's cache and
+' error log): loads database/ with its load.sh into a throwaway database, adds products to hold
+' stock, two jobs needing one and a third needing two others, starts the built SQL Server
+' stand-in on its own port and signs the DAL in as the seeded administrator.
 Imports System.IO
 Imports System.Net.Sockets
 Imports Xunit
@@ -11,11 +12,11 @@ Imports ZALRONOR.Common.Helpers
 Namespace Database
 
     <CollectionDefinition("Database")>
-    Public Class SystemDatabaseCollection
-        Implements ICollectionFixture(Of SystemDatabaseFixture)
+    Public Class DatabaseCollection
+        Implements ICollectionFixture(Of DatabaseFixture)
     End Class
 
-    Public Class SystemDatabaseFixture
+    Public Class DatabaseFixture
         Implements IDisposable
 
         Public Const Port As Integer = 14341
