@@ -153,7 +153,7 @@ Namespace Silos.DBUserRoleSecurity_List
 
                 ' The request's own filters are applied here, since the cached set may have been
                 ' fetched more broadly.
-                resultItem = CType(resultItem.ApplyLinq(IsUserDefined, SecurityGroupID, UserRoleID), CacheItem)
+                resultItem = resultItem.ApplyLinq(IsUserDefined, SecurityGroupID, UserRoleID)
 
                 Return resultItem
 
@@ -261,7 +261,7 @@ Namespace Silos.DBUserRoleSecurity_List
             End If
 
 
-            Return CType(Item, CacheItem)
+            Return Item
 
         End Function
 
