@@ -26,8 +26,7 @@ Namespace Silos.Config_Deployment
         ''' </summary>
         Public ReadOnly Property SQLParameters As List(Of SqlParameter)
             Get
-                Dim sqlParameterList = New List(Of SqlParameter)
-                Return sqlParameterList
+                Return New List(Of SqlParameter)
             End Get
         End Property
         ''' <summary>

@@ -12,9 +12,7 @@ Public Class CacheItem
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
 
-            Dim parameters = New List(Of SqlClient.SqlParameter)
-
-            Return parameters
+            Return New List(Of SqlClient.SqlParameter)
 
         End Get
     End Property

@@ -31,8 +31,7 @@ Namespace Silos.Job_ByPurchaseOrder
             Get
                 ' True only when exactly one entry has this ID; zero entries or duplicates both
                 ' give False.
-                Dim exists = CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
-                Return exists
+                Return CacheItemList.Where(Function(item) item.CacheItemID = id).Count = 1
             End Get
         End Property
 

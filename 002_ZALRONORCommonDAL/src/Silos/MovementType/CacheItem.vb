@@ -10,9 +10,7 @@ Public Class CacheItem
     ''' </summary>
     Public ReadOnly Property SQLParameters As List(Of SqlClient.SqlParameter)
         Get
-            Dim p = New List(Of SqlClient.SqlParameter)
-
-            Return p
+            Return New List(Of SqlClient.SqlParameter)
         End Get
     End Property
 

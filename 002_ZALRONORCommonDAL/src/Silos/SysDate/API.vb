@@ -167,8 +167,7 @@ Namespace Silos.SysDate
             Get
                 ' A new list is built on every read, so adding to it changes nothing. This
                 ' procedure takes no parameters.
-                Dim list = New List(Of SqlParameter)
-                Return list
+                Return New List(Of SqlParameter)
             End Get
         End Property
 

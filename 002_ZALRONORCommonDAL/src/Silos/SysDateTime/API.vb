@@ -164,8 +164,7 @@ Namespace Silos.SysDateTime
             Get
                 ' A new list is built on every read, so adding to the returned list changes
                 ' nothing. This procedure takes no parameters.
-                Dim list = New List(Of SqlParameter)
-                Return list
+                Return New List(Of SqlParameter)
             End Get
         End Property
 
