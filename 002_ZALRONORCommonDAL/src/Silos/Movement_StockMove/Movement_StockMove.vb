@@ -29,7 +29,7 @@ Namespace Silos.Movement_StockMove
 #Region "Execute"
         Public Function Execute(Optional ByVal FromStockLocationID As System.Nullable(Of Int32) = Nothing, Optional ByVal Notes As String = Nothing, Optional ByVal ProductID As System.Nullable(Of Int32) = Nothing, Optional ByVal ProductOptionID As System.Nullable(Of Int32) = Nothing, Optional ByVal StockQty As System.Nullable(Of Decimal) = Nothing, Optional ByVal ToStockLocationID As System.Nullable(Of Int32) = Nothing) As ZALRONOR.Common.DAL.Framework.ProcResult
 
-            Dim procasr As ZALRONOR.Common.DAL.Framework.ProcResult
+            Dim procResult As ZALRONOR.Common.DAL.Framework.ProcResult
             Dim sqlParams As New List(Of SqlClient.SqlParameter)
             Dim username As String = Nothing
 
@@ -47,7 +47,7 @@ Namespace Silos.Movement_StockMove
                 sqlParams.Add(ZALRONOR.Common.DAL.Helpers.ParameterHelper.CreateParameter("ToStockLocationID", SqlDbType.Int, ParameterDirection.Input, ToStockLocationID))
 
                 ' Create the DAL Instance.
-                procasr = New Framework.ProcResult With {
+                procResult = New Framework.ProcResult With {
                                 .ProcName = "usp_ProcessMovement_StockMove",
                                 .RootName = "Movement_StockMove",
                                 .Parameters = sqlParams,
@@ -72,7 +72,7 @@ Namespace Silos.Movement_StockMove
                     ' set up the parameters for the SQL command
                     cmd.Connection = webconn.Conn : cmd.CommandType = CommandType.StoredProcedure
                     cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12454)
-                    cmd.CommandText = procasr.ProcName : cmd.Parameters.AddRange(sqlParams.ToArray())
+                    cmd.CommandText = procResult.ProcName : cmd.Parameters.AddRange(sqlParams.ToArray())
 
                     ' Then execute the procedure
                     ' Attached just before execution so that messages printed by the procedure are
@@ -81,19 +81,19 @@ Namespace Silos.Movement_StockMove
                     cmd.ExecuteNonQuery()
 
                     ' Process the return value(s)
-                    If cmd.Parameters("@ProductID").Value Is DBNull.Value Then procasr.ReturnValue = Nothing Else procasr.ReturnValue = cmd.Parameters("@ProductID").Value
+                    If cmd.Parameters("@ProductID").Value Is DBNull.Value Then procResult.ReturnValue = Nothing Else procResult.ReturnValue = cmd.Parameters("@ProductID").Value
 
-                    procasr.Finalise(username, startTicks)
+                    procResult.Finalise(username, startTicks)
 
                 Catch ex As SqlClient.SqlException
                     ' SqlException must be caught before Exception or this branch is never
                     ' reached. It is passed in a different Finalise argument position.
-                    procasr.Finalise(username, startTicks, , , ex)
+                    procResult.Finalise(username, startTicks, , , ex)
                 Catch ex As Exception
-                    procasr.Finalise(username, startTicks, , ex)
+                    procResult.Finalise(username, startTicks, , ex)
                 Finally
                     ' Close the connection
-                    procasr.Information = _infoMessage
+                    procResult.Information = _infoMessage
                     ' cmd.Connection is still Nothing if OpenConn threw before it was assigned.
                     If cmd.Connection IsNot Nothing Then RemoveHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage
                     ' Runs after every attempt, whether the procedure succeeded or failed.
@@ -105,7 +105,7 @@ Namespace Silos.Movement_StockMove
 
                 ' Exceptions from building the parameters are not caught here. They propagate once
                 ' the outer Finally has run.
-                Return procasr
+                Return procResult
 
             Finally
                 ' Runs on every exit, including when parameter building throws before the

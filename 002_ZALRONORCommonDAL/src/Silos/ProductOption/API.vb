@@ -94,8 +94,8 @@ Namespace Silos.ProductOption
                         dt.BeginLoadData()
                         da.Fill(dt)
                         dt.EndLoadData()
-                        Dim t3 As Integer = dt.Rows.Count
-                        If t3 > ret.MaxRows Then
+                        Dim rowCount As Integer = dt.Rows.Count
+                        If rowCount > ret.MaxRows Then
                             ret.IsMaxRows = True
                             dt = dt.AsEnumerable.Take(ret.MaxRows).CopyToDataTable
                         End If
