@@ -9,7 +9,7 @@ Partial Public Class AppDBService
 
     ' MULTIGEN Variables for Connections.
     ' DBConnection, InfoMessage, APPNAMESPACE, IsAzure and PerformanceLogThreshold are declared once,
-    ' in AppDBService.2.vb, where the constructors and OpenConn set them.
+    ' in AppDBService.Connection.vb, where the constructors and OpenConn set them.
 
 #Region "Actions"
 
