@@ -63,17 +63,17 @@ Public Class Report
 
     Private Sub ProductionListItem_ReturnToStockGrid()
         ' The grid binds to the same data the report was built with.
-        Dim gridSection As New GridSection(_report.PageType, _productionListItem_ReturnToStockCacheItem.Data, CType(6, AbstractBorderType), False, 8, False, Nothing, False, False, "Total", Nothing, Nothing, Nothing, False, Nothing, False, False)
+        Dim gridSection As New GridSection(_report.PageType, _productionListItem_ReturnToStockCacheItem.Data, AbstractBorderType.RowOver, False, 8, False, Nothing, False, False, "Total", Nothing, Nothing, Nothing, False, Nothing, False, False)
 
-        gridSection.AddColumn(Fields.PRODUCTTYPENAME, ColumnType.NonCurrencyText, CType(0, ColumnSummaryType), CType(0, AlignmentH), "Product Type", "", Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
-        gridSection.AddColumn(Fields.PRODUCTNAME, ColumnType.NonCurrencyText, CType(0, ColumnSummaryType), CType(0, AlignmentH), "Product", "", Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
-        gridSection.AddColumn(Fields.PRODUCTOPTIONNAME, ColumnType.NonCurrencyText, CType(0, ColumnSummaryType), CType(0, AlignmentH), "Product Option", "", Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
+        gridSection.AddColumn(Fields.PRODUCTTYPENAME, ColumnType.NonCurrencyText, ColumnSummaryType.None, AlignmentH.Left, "Product Type", "", Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
+        gridSection.AddColumn(Fields.PRODUCTNAME, ColumnType.NonCurrencyText, ColumnSummaryType.None, AlignmentH.Left, "Product", "", Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
+        gridSection.AddColumn(Fields.PRODUCTOPTIONNAME, ColumnType.NonCurrencyText, ColumnSummaryType.None, AlignmentH.Left, "Product Option", "", Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
 
         ' The AVAILABLEQTY field is headed "Used Prod Qty". "{0:###,0.###}" groups thousands and
         ' keeps up to three decimals: 1234.5 shows as "1,234.5", 2.12345 as "2.123" and 0 as "0".
-        gridSection.AddColumn(Fields.AVAILABLEQTY, ColumnType.NonCurrencyNumber, CType(0, ColumnSummaryType), PdfRightI, "Used" & vbCrLf & "Prod Qty", "", Nothing, 90, Nothing, Nothing, "{0:###,0.###}", False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
-        gridSection.AddColumn(Fields.ACTUALITEMQTY, ColumnType.NonCurrencyNumber, CType(0, ColumnSummaryType), PdfRightI, "Stock" & vbCrLf & "Return Qty", "", Nothing, 90, Nothing, Nothing, "{0:###,0.###}", False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
-        gridSection.AddColumn(Fields.STOCKLOCATIONNAME, ColumnType.NonCurrencyText, CType(0, ColumnSummaryType), CType(0, AlignmentH), "To Stock Location", "", Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
+        gridSection.AddColumn(Fields.AVAILABLEQTY, ColumnType.NonCurrencyNumber, ColumnSummaryType.None, AlignmentH.Right, "Used" & vbCrLf & "Prod Qty", "", Nothing, 90, Nothing, Nothing, "{0:###,0.###}", False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
+        gridSection.AddColumn(Fields.ACTUALITEMQTY, ColumnType.NonCurrencyNumber, ColumnSummaryType.None, AlignmentH.Right, "Stock" & vbCrLf & "Return Qty", "", Nothing, 90, Nothing, Nothing, "{0:###,0.###}", False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
+        gridSection.AddColumn(Fields.STOCKLOCATIONNAME, ColumnType.NonCurrencyText, ColumnSummaryType.None, AlignmentH.Left, "To Stock Location", "", Nothing, Nothing, Nothing, Nothing, Nothing, False, False, False, Nothing, Nothing, Nothing, Nothing, Nothing, False, False)
 
         _report.AddSection(gridSection, ItemBorder)
     End Sub
