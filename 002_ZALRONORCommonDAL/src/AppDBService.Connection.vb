@@ -95,8 +95,8 @@ Partial Public Class AppDBService
   Friend Function GetQueryTimeout(ProcID As Integer) As Integer
     Dim defaultQueryTimeout As Integer = 30
 
-    ' ProcID 18510 never looks up the settings and always gets the default.
-    If ProcID = 18510 Then
+    ' usp_System_GetDBProcData never looks up the settings and always gets the default.
+    If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then
       Return defaultQueryTimeout
     End If
 
@@ -110,7 +110,7 @@ Partial Public Class AppDBService
   Friend Function GetCacheExpiryMins(ProcID As Integer) As Integer
     Dim defaultCacheExpiryMins As Integer = 900
 
-    If ProcID = 18510 Then
+    If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then
       Return defaultCacheExpiryMins
     End If
 
@@ -123,7 +123,7 @@ Partial Public Class AppDBService
   Friend Function GetMaxRows(ProcID As Integer) As Nullable(Of Integer)
     Dim returnValue As Nullable(Of Integer)
 
-    If ProcID = 18510 Then
+    If ProcID = Constants.Enums.DBProcData.usp_System_GetDBProcData Then
       Return returnValue
     End If
 

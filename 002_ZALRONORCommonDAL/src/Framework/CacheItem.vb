@@ -299,7 +299,7 @@ Namespace Framework
         RennoNor.DataLayer.ErrorLog.Save(Nothing, ErrorNumber, ErrorMessageText, ErrorType, EventName, ExecutionTime, ParameterText, webUserName)
       ElseIf SelectCommand Is Nothing AndAlso (ExecutionTime / 1000 >= PerformanceLogThreshold) Then
         ' Log performance to the DB (only if no error) - only log if there isn't a SelectCommand as they aren't profiled
-        RennoNor.DataLayer.ErrorLog.Save(Nothing, Nothing, String.Format("Row Count: {0}", RowCount), 2, ProcName, ExecutionTime, ParameterText, webUserName)
+        RennoNor.DataLayer.ErrorLog.Save(Nothing, Nothing, String.Format("Row Count: {0}", RowCount), Enums.ErrorType.SQLPerformance, ProcName, ExecutionTime, ParameterText, webUserName)
       End If
     End Sub
 

@@ -191,7 +191,7 @@ Namespace Global.ZALRONOR.Common.Jobs
         Private Sub SaveErrorLog()
             ' The name stored here is the one from the data row, not a custom job name. Execution
             ' time is stored as whole milliseconds.
-            Dim result As ProcResult = RENNONOR.DataLayer.ErrorLog.Save(Nothing, Nothing, JobExecutionResult.ErrorLog, 8, _jobName, CInt(JobExecutionResult.ExecutionTime.TotalMilliseconds), Nothing, Nothing)
+            Dim result As ProcResult = RENNONOR.DataLayer.ErrorLog.Save(Nothing, Nothing, JobExecutionResult.ErrorLog, ErrorType.JobException, _jobName, CInt(JobExecutionResult.ExecutionTime.TotalMilliseconds), Nothing, Nothing)
             If Not result.Success Then JobExecutionResult.SaveErrorLogError = result.ExtendedErrorMessage
         End Sub
 

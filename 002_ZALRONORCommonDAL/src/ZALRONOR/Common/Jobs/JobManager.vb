@@ -45,7 +45,7 @@ Public Class JobManager
         End If
 
         ' Loaded on every path, because CompleteJob below receives it whether or not the job runs.
-        Dim _remoteServerCacheItem As CacheItem = RENNONOR.DataLayer.RemoteServer.Get(1, Nothing)
+        Dim _remoteServerCacheItem As CacheItem = RENNONOR.DataLayer.RemoteServer.Get(Enums.RemoteServer.MainEmail, Nothing)
 
         ' The checks run in order: the remote server first, then the job row. Only the first
         ' failure is reported. Any failure leaves job as Nothing.
@@ -102,22 +102,22 @@ Public Class JobManager
                         ' An unlisted subtype, or an unlisted JOBID under 54, aborts with a
                         ' critical error. New jobs need a Case here.
                         Select Case dataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.OPERATIONSUBTYPEID) 'Find and execute the correct job
-                            Case 30
+                            Case OperationSubType.BackupDatabase
                                 job = New Jobs.BakBackup(jobExecution)
 
-                            Case 33
+                            Case OperationSubType.ManageBackups
                                 job = New Jobs.ManageBackups(jobExecution)
 
-                            Case 46
+                            Case OperationSubType.BackupToBlob
                                 job = New Jobs.BackupToBlob(jobExecution)
 
-                            Case 49
+                            Case OperationSubType.ManageBlobBackups
                                 job = New Jobs.ManageBlobBackups(jobExecution)
 
-                            Case 45
+                            Case OperationSubType.SecurityRefresh
                                 job = New Jobs.SecurityRefresh(jobExecution)
 
-                            Case 54
+                            Case OperationSubType.ExecProc
                                 ' Each job class is listed under two JOBIDs. For example, 389 and
                                 ' 1711 both run RefreshIndexes. Every ID needs its own Case.
                                 Select Case dataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBID)
@@ -185,7 +185,7 @@ Public Class JobManager
 
                             ' A subtype 27 row runs its custom job by JOBID; an unlisted one aborts
                             ' and no job object is created, so job stays Nothing.
-                            Case 27
+                            Case OperationSubType.Custom
                                 Dim customJobID = dataRow.Field(Of Integer?)(Silos.DBScheduleJob.Fields.JOBID)
 
                                 Select Case customJobID

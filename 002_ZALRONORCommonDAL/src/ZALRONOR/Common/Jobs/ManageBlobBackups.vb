@@ -14,7 +14,7 @@ Public Class ManageBlobBackups
     Public Overrides Function Execute() As Models.JobExecutionResult
         Dim containerName As String = _jobExecution.DBScheduleJobDataRow.Field(Of String)(DBScheduleJob.Fields.BACKUPCONTAINERNAME)
         Dim retentionDays As Integer = _jobExecution.DBScheduleJobDataRow.Field(Of Integer)(DBScheduleJob.Fields.BACKUPRETENTIONDAYS)
-        Dim bsh As New BlobStorageHelper(2)
+        Dim bsh As New BlobStorageHelper(BlobStorageHelper.BlobStorageConnection.ZALRONOR)
         Dim jobResult = bsh.Initialise(AddressOf AddInfo)
         Dim blobContainer As CloudBlobContainer
 

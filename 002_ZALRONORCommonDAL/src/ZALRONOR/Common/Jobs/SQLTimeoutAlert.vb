@@ -126,7 +126,7 @@ Namespace Global.ZALRONOR.Common.Jobs
                 sb.AppendLine(dr.Field(Of String)(ErrorLog_SQLTimeoutList.Fields.EVENTNAMECOUNT))
             Next
 
-            Dim eh As New EmailHelper(1, Nothing)
+            Dim eh As New EmailHelper(DAL.Constants.Enums.RemoteServer.MainEmail, Nothing)
             eh.Subject = $"SQL Timeout Alert for {RENNONOR.AppNamespace}"
             eh.Body = sb.ToString
             eh.AddRecipientData(config_SMSAlertRecipientListCacheItem, Config_SMSAlertRecipientList.Fields.EMAILADDRESS, Config_SMSAlertRecipientList.Fields.DISPLAYNAME)

@@ -28,7 +28,7 @@ Namespace Global.ZALRONOR.Common.Structures
             ' its own line.
             ErrorMessage = String.Format("{0}{1}{2}File Path: {3}{4}Method Name: {5}", UserErrorMessage, vbNewLine, vbNewLine, GeneralHelpers.TrimAfter(filePath.ToString, ".Main\"), vbNewLine, methodName)
             ' Each construction writes one error log entry.
-            ZALRONOR.Common.Helpers.RENNONOR.DataLayer?.ErrorLog.Save(Nothing, Nothing, ErrorMessage, 16, methodName, Nothing, Nothing, Nothing)
+            ZALRONOR.Common.Helpers.RENNONOR.DataLayer?.ErrorLog.Save(Nothing, Nothing, ErrorMessage, Enums.ErrorType.CustomMethodDataError, methodName, Nothing, Nothing, Nothing)
         End Sub
 
         Public ReadOnly Property HasUserErrorMessage As Boolean Implements ICustomMethodResult.HasUserErrorMessage

@@ -63,7 +63,7 @@ Public Class CustomMethodError
 		Dim errorDescription As String = String.Format("{0} - {1}", GeneralHelpers.TrimBeforeFirst(GeneralHelpers.TrimAfter(filePath.ToString, ".Main\Screens\Custom\"), "\"), methodName)
 
 		' Logs with code 18. When DataLayer is not set, logging is skipped without an error.
-		RENNONOR.DataLayer?.ErrorLog.Save(Nothing, Nothing, Me.UserErrorMessage, 18, errorDescription, Nothing, cacheItem.ParameterText, Nothing)
+		RENNONOR.DataLayer?.ErrorLog.Save(Nothing, Nothing, Me.UserErrorMessage, DAL.Constants.Enums.ErrorType.CustomMethodCacheItemError, errorDescription, Nothing, cacheItem.ParameterText, Nothing)
 
 	End Sub
 
@@ -77,7 +77,7 @@ Public Class CustomMethodError
 		' Only failures that are not validation failures are logged, with code 23.
 		If procResult.IsNotValidation Then
 
-			RENNONOR.DataLayer?.ErrorLog.Save(Nothing, Nothing, Me.UserErrorMessage, 23, errorDescription, Nothing, procResult.ParameterText, Nothing)
+			RENNONOR.DataLayer?.ErrorLog.Save(Nothing, Nothing, Me.UserErrorMessage, DAL.Constants.Enums.ErrorType.CustomMethodProcResultError, errorDescription, Nothing, procResult.ParameterText, Nothing)
 
 		End If
 

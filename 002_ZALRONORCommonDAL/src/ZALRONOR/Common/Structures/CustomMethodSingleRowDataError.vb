@@ -35,7 +35,7 @@ Namespace Global.ZALRONOR.Common.Structures
       Message = cacheItem.SingleRowDataErrorMessage
       IsSingleRowDataError = True
       IsScreenDataException = True
-      ZALRONOR.Common.Helpers.GeneralHelpers.LogError($"{ZALRONOR.Common.Helpers.GeneralHelpers.GetScreenNameFromFilePath(filePath)} - {methodName}", 16, UserMessage, Message, Nothing, Nothing, Nothing, Nothing, Nothing, cacheItem.ParameterText, Nothing, Nothing, Nothing, Nothing)
+      ZALRONOR.Common.Helpers.GeneralHelpers.LogError($"{ZALRONOR.Common.Helpers.GeneralHelpers.GetScreenNameFromFilePath(filePath)} - {methodName}", DAL.Constants.Enums.ErrorType.CustomMethodDataError, UserMessage, Message, Nothing, Nothing, Nothing, Nothing, Nothing, cacheItem.ParameterText, Nothing, Nothing, Nothing, Nothing)
     End Sub
 
   End Class
