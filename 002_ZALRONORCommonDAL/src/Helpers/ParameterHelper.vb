@@ -16,7 +16,7 @@ Public Module ParameterHelper
         sqlParam.SqlDbType = sqlType
         If value Is Nothing Then
             If sqlParam.SqlDbType.Equals(SqlDbType.Bit) Then
-                sqlParam.Value = CBool(False)
+                sqlParam.Value = False
             Else
                 sqlParam.Value = DBNull.Value
             End If

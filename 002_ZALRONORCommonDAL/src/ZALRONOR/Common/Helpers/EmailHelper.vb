@@ -394,18 +394,18 @@ Namespace Global.ZALRONOR.Common.Helpers
 #Region "Private Methods"
 
         Private Function TrySend(Optional ByRef isBodyHtml As Boolean = True, Optional ByVal timeout As Integer? = Nothing) As JobHelperResult
-            Dim hostName As String = DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of String)(RemoteServer.Fields.SERVERNAME)
-            Dim isSecure As Boolean = DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of Boolean)(RemoteServer.Fields.ISSECURE)
-            Dim port As Integer? = DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of Integer?)(RemoteServer.Fields.PORT)
-            Dim password As String = DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of String)(RemoteServer.Fields.LOGINPASSWORD)
-            Dim emailSignature As String = DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of String)(RemoteServer.Fields.EMAILSIGNATURE)
-            Dim remoteServerName As String = DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of String)(RemoteServer.Fields.DISPLAYNAME)
+            Dim hostName As String = Me._remoteServerCacheItem.Data.Rows(0).Field(Of String)(RemoteServer.Fields.SERVERNAME)
+            Dim isSecure As Boolean = Me._remoteServerCacheItem.Data.Rows(0).Field(Of Boolean)(RemoteServer.Fields.ISSECURE)
+            Dim port As Integer? = Me._remoteServerCacheItem.Data.Rows(0).Field(Of Integer?)(RemoteServer.Fields.PORT)
+            Dim password As String = Me._remoteServerCacheItem.Data.Rows(0).Field(Of String)(RemoteServer.Fields.LOGINPASSWORD)
+            Dim emailSignature As String = Me._remoteServerCacheItem.Data.Rows(0).Field(Of String)(RemoteServer.Fields.EMAILSIGNATURE)
+            Dim remoteServerName As String = Me._remoteServerCacheItem.Data.Rows(0).Field(Of String)(RemoteServer.Fields.DISPLAYNAME)
             Dim testEmailAddress As MailAddress = Nothing
             ' The USERNAME column serves as both the From address and the SMTP login. DISPLAYNAME
             ' gives the sender name.
-            Dim username As New MailAddress(DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of String)(RemoteServer.Fields.USERNAME), DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of String)(RemoteServer.Fields.DISPLAYNAME))
-            If Not String.IsNullOrEmpty(DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of String)(RemoteServer.Fields.TESTEMAILADDRESS)) Then
-                testEmailAddress = New MailAddress(DirectCast(Me._remoteServerCacheItem.Data.Rows(0), DataRow).Field(Of String)(RemoteServer.Fields.TESTEMAILADDRESS))
+            Dim username As New MailAddress(Me._remoteServerCacheItem.Data.Rows(0).Field(Of String)(RemoteServer.Fields.USERNAME), Me._remoteServerCacheItem.Data.Rows(0).Field(Of String)(RemoteServer.Fields.DISPLAYNAME))
+            If Not String.IsNullOrEmpty(Me._remoteServerCacheItem.Data.Rows(0).Field(Of String)(RemoteServer.Fields.TESTEMAILADDRESS)) Then
+                testEmailAddress = New MailAddress(Me._remoteServerCacheItem.Data.Rows(0).Field(Of String)(RemoteServer.Fields.TESTEMAILADDRESS))
             End If
 
             ' Create the SMTP client

@@ -39,7 +39,7 @@ Namespace Global.ZALRONOR.Common.Helpers
         End Function
         <Extension>
         Public Function ExactMatch(value As Boolean, other As Boolean?) As Boolean
-            Return Object.Equals(CType(value, Boolean?), other)
+            Return Object.Equals(value, other)
         End Function
         <Extension>
         Public Function ExactMatch(value As String, other As String) As Boolean

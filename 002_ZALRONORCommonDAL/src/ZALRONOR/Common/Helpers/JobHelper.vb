@@ -111,7 +111,7 @@ Public Class JobHelper
 
 			' The export reads the database named <name>_SNAPSHOT, so that database must exist on
 			' the target server.
-			dacServices.ExportBacpac(backupFileName, String.Format("{0}", snapshotName))
+			dacServices.ExportBacpac(backupFileName, snapshotName)
 
 		Catch dacEx As Microsoft.SqlServer.Dac.DacServicesException
 
