@@ -32,7 +32,7 @@ Module CustomCommon
 
         ' Company address goes in the fixed 200-wide left column and contact details on the right.
         ' Both come from row 0, which the checks above guarantee exists.
-        Dim props As New HeaderProperties With {
+        Return New HeaderProperties With {
                 .Logo = RENNONOR.AdditionalReportImage,
                 .TitleText = titleText,
                 .TitleFontSize = 14,
@@ -45,8 +45,6 @@ Module CustomCommon
                 .LogoScaleFactor = 1,
                 .LogoAlignment = ContentAlignment.MiddleRight
             }
-
-        Return props
     End Function
 
     ''' <summary>
@@ -54,7 +52,7 @@ Module CustomCommon
     ''' configuration. It uses ReportImage rather than AdditionalReportImage.
     ''' </summary>
     Public Function StandardHeader(titleText As String) As HeaderProperties
-        Dim props As New HeaderProperties With {
+        Return New HeaderProperties With {
                 .Logo = RENNONOR.ReportImage,
                 .TitleText = titleText,
                 .TitleFontSize = 14,
@@ -63,8 +61,6 @@ Module CustomCommon
                 .LogoAlignment = ContentAlignment.MiddleRight,
                 .HeaderHeight = 55
             }
-
-        Return props
     End Function
 
 
@@ -72,7 +68,7 @@ Module CustomCommon
     ''' The subtitle defaults to Nothing and uses the same size 14 as the title.
     ''' </summary>
     Public Function DeliveryHeader(titleText As String, Optional subTitleText As String = Nothing) As HeaderProperties
-        Dim props As New HeaderProperties With {
+        Return New HeaderProperties With {
                 .Logo = RENNONOR.AdditionalReportImage,
                 .TitleText = titleText,
                 .TitleFontSize = 14,
@@ -82,8 +78,6 @@ Module CustomCommon
                 .LogoScaleFactor = 1,
                 .LogoAlignment = ContentAlignment.MiddleRight
             }
-
-        Return props
     End Function
 
     ''' <summary>
@@ -101,13 +95,11 @@ Module CustomCommon
         If IsJob Then strFooterText = cache.Data.Rows(0).Field(Of String)(Config.Fields.JOBFOOTERTEXT)
         If IsQuote Then strFooterText = cache.Data.Rows(0).Field(Of String)(Config.Fields.QUOTEFOOTERTEXT)
 
-        Dim props As New FooterProperties() With {
+        Return New FooterProperties() With {
                 .RunDateTime =  RENNONOR.SysDateTime,
                 .Height = 20,
                 .FooterText = strFooterText
             }
-
-        Return props
     End Function
 
 End Module
