@@ -21,16 +21,16 @@ Namespace Global.ZALRONOR.Common.Helpers
         Private Const FILE_NOT_FOUND_ERROR As String = "This file could not be found on the server"
 
         ''' <summary>
-        ''' Carried in JobHelperResult.ReturnValue. FileExists is returned when the blob exists and
-        ''' overwrite is not allowed.
-        ''' </summary>
-        ''' <summary>
         ''' The remote server rows that hold blob storage connections, by name.
         ''' </summary>
         Public Enum BlobStorageConnection
             ZALRONOR = Global.ZALRONOR.Common.DAL.Constants.Enums.RemoteServer.BackupBlobStorage
         End Enum
 
+        ''' <summary>
+        ''' Carried in JobHelperResult.ReturnValue. FileExists is returned when the blob exists and
+        ''' overwrite is not allowed.
+        ''' </summary>
         Public Enum UploadStatus
             Success = 0
             FileExists = 1
