@@ -555,8 +555,8 @@ Namespace Global.ZALRONOR.Common.Helpers
                     msg.Attachments.Add(New Attachment(New MemoryStream(email_attachment.Content), Path.GetFileName(email_attachment.FileName)))
                 Next
 
-                For Each _posible_report_attachment In Me._reportAttachments
-                    msg.Attachments.Add(New Attachment(_posible_report_attachment.MemoryStream, _posible_report_attachment.FileName))
+                For Each report_attachment In Me._reportAttachments
+                    msg.Attachments.Add(New Attachment(report_attachment.MemoryStream, report_attachment.FileName))
                 Next
 
                 ' Set the value for the EnableSsl property
