@@ -79,7 +79,7 @@ Namespace About.Editor
       Catch ex As Exception
         ' Exceptions that are not ScreenDataException are reported as error type 19, with the
         ' stack trace as the parameter text.
-        SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
       Finally
         If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
       End Try
@@ -133,7 +133,7 @@ Namespace About.Editor
       Catch ex As ScreenDataException
         SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
       Finally
         If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
       End Try

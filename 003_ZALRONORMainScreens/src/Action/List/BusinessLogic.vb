@@ -315,7 +315,7 @@ Namespace Action.List
             Catch ex As Exception
                 ' Unexpected exceptions are recorded with error type 19 and the stack trace as
                 ' parameter text, with no user message.
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 Return
             Finally
                 ' Finally runs after both Return statements, so either caught failure reaches the
@@ -352,7 +352,7 @@ Namespace Action.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Return
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 Return
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -398,7 +398,7 @@ Namespace Action.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Return
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 Return
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -437,7 +437,7 @@ Namespace Action.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Return
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 Return
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -471,7 +471,7 @@ Namespace Action.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Return
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 Return
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -533,7 +533,7 @@ Namespace Action.List
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
                 Return
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
                 Return
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)

@@ -79,7 +79,7 @@ Public Class Configuration
             ' exception is reported as error type 19, with the stack trace as the parameter text.
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19,
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,
                              ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Runs after either catch, so a failure is reported to MainForm once.
@@ -154,7 +154,7 @@ Public Class Configuration
         Catch ex As Common.Structures.ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19,
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError,
                              ex.Message, ex.StackTrace, Nothing)
         Finally
             If IsAbortAndClose Then

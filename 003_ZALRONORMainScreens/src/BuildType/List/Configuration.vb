@@ -103,7 +103,7 @@ Public Class Configuration
 
     Catch ex As Exception
       ' Unexpected exceptions are reported with error type 19 and their stack trace.
-      SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
     Finally
 
@@ -185,7 +185,7 @@ Public Class Configuration
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
     Catch ex As Exception
-      SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
     Finally
       If IsAbortAndClose Then

@@ -447,7 +447,7 @@ Namespace Client.Details
             Catch ex As ScreenDataException
                 _cfg.SetAbortAndClose(ex)
             Catch x As Exception
-                _cfg.SetAbortAndClose(19, x.Message, x.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, x.Message, x.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg)
             End Try

@@ -88,7 +88,7 @@ Namespace Client.List
 			Catch ex As ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
 			End Try
@@ -176,7 +176,7 @@ Namespace Client.List
 			Catch ex As ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
 			End Try

@@ -91,7 +91,7 @@ Namespace ContactLog_Supplier.Editor
             Catch ex As Exception
                 ' Any exception other than a ScreenDataException is reported with the fixed error
                 ' type 19 and its stack trace.
-                SetAbortAndClose(19, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
                 ' The main window is told only when one of the catches above has set the abort
@@ -199,7 +199,7 @@ Namespace ContactLog_Supplier.Editor
                 SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
             Catch ex As Exception
-                SetAbortAndClose(19, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
             Finally
                 If IsAbortAndClose Then

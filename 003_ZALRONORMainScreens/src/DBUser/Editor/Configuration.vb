@@ -76,7 +76,7 @@ Public Class Configuration
         Catch screenDataEx As ScreenDataException
             Me.SetAbortAndClose(screenDataEx.ErrorType, screenDataEx.Message, screenDataEx.ParameterText, screenDataEx.UserErrorMessage)
         Catch ex As Exception
-            Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\DBUser\DBUser.Editor\Configuration.vb", "Initialise")
         End Try
@@ -161,7 +161,7 @@ Public Class Configuration
         Catch screenDataEx As ScreenDataException
             Me.SetAbortAndClose(screenDataEx.ErrorType, screenDataEx.Message, screenDataEx.ParameterText, screenDataEx.UserErrorMessage)
         Catch ex As Exception
-            Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\DBUser\DBUser.Editor\Configuration.vb", "Refresh")
         End Try

@@ -54,7 +54,7 @@ Inherits RalnoRo.WinForms.Base.Configuration
             ' then reports it to the main form.
             Me.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            Me.SetAbortAndClose(19, ex2.Message, ex2.StackTrace)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex2.Message, ex2.StackTrace)
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
@@ -116,7 +116,7 @@ Inherits RalnoRo.WinForms.Base.Configuration
         Catch ex1 As ScreenDataException
             Me.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
         Catch ex2 As Exception
-            Me.SetAbortAndClose(19, ex2.Message, ex2.StackTrace)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex2.Message, ex2.StackTrace)
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

@@ -84,7 +84,7 @@ Public Class Configuration
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Any failure caught above ends here and reports a critical error for the screen.
       If IsAbortAndClose Then Main.MainForm.ScreenCriticalError(Me, Nothing)
@@ -173,7 +173,7 @@ Public Class Configuration
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If IsAbortAndClose Then Main.MainForm.ScreenCriticalError(Me, Nothing)
     End Try

@@ -74,7 +74,7 @@ Namespace ErrorLog.List
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				' Either Catch sets the abort flag, so a failure is reported here once, whichever
 				' exception type was thrown.
@@ -168,7 +168,7 @@ Namespace ErrorLog.List
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then
 					MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ErrorLog\ErrorLog.List\Configuration.vb", "Refresh")

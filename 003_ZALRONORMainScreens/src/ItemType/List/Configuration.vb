@@ -59,7 +59,7 @@ Public Class Configuration
         Catch ex2 As Structures.ScreenDataException
             SetAbortAndClose(ex2.ErrorType, ex2.Message, ex2.ParameterText, ex2.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' This runs for either catch, and whenever an abort was set it reports a critical
             ' error.
@@ -118,7 +118,7 @@ Public Class Configuration
         Catch ex2 As Structures.ScreenDataException
             SetAbortAndClose(ex2.ErrorType, ex2.Message, ex2.ParameterText, ex2.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If IsAbortAndClose Then
                 ' Clearing the binder's dirty flag first means the permission refresh does not

@@ -259,7 +259,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -306,7 +306,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -494,7 +494,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         ' This checks the screen-wide flag, so it also reports if an earlier step left the screen
@@ -521,7 +521,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -546,7 +546,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -571,7 +571,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -618,7 +618,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -643,7 +643,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -668,7 +668,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -693,7 +693,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -718,7 +718,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -743,7 +743,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -768,7 +768,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -793,7 +793,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -818,7 +818,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -843,7 +843,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -891,7 +891,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -916,7 +916,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -941,7 +941,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -966,7 +966,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -991,7 +991,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1016,7 +1016,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1041,7 +1041,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1066,7 +1066,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1091,7 +1091,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1116,7 +1116,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1141,7 +1141,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1166,7 +1166,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1191,7 +1191,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1217,7 +1217,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then
@@ -1738,7 +1738,7 @@ Namespace Job.Details
         _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
       Finally
         If _cfg.IsAbortAndClose Then

@@ -117,7 +117,7 @@ Namespace Job.Details
             Catch exception As Exception
                 ' Any other exception is reported with error type 19, the message and the stack
                 ' trace.
-                SetAbortAndClose(19, exception.Message, exception.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, exception.Message, exception.StackTrace)
             Finally
                 ' This sits in Finally so the critical error is raised after either catch. It is
                 ' skipped when no abort was set.
@@ -335,7 +335,7 @@ Namespace Job.Details
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch exception As Exception
-                SetAbortAndClose(19, exception.Message, exception.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, exception.Message, exception.StackTrace)
             Finally
                 ' On abort the binder is set clean and the Main tab permissions are refreshed
                 ' before the critical error is reported.

@@ -336,7 +336,7 @@ Public Class BusinessLogic
             ' is reported with the fixed type 19 and its stack trace.
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Runs after either catch has flagged the screen for abort, and hands the screen to
             ' the main form's critical error handling.
@@ -372,7 +372,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -401,7 +401,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -430,7 +430,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -459,7 +459,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -489,7 +489,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -518,7 +518,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -547,7 +547,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -576,7 +576,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -606,7 +606,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -635,7 +635,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -664,7 +664,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -693,7 +693,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -723,7 +723,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -753,7 +753,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -782,7 +782,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -811,7 +811,7 @@ Public Class BusinessLogic
         Catch sde As ScreenDataException
             _cfg.SetAbortAndClose(CType(sde.ErrorType, Integer), sde.Message, sde.ParameterText, sde.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then
                 My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing)

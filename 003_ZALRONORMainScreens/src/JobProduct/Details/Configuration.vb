@@ -120,7 +120,7 @@ Namespace JobProduct.Details
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As System.Exception
-                SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' Checked in Finally so that both catch paths reach ScreenCriticalError.
                 If IsAbortAndClose Then
@@ -331,7 +331,7 @@ Namespace JobProduct.Details
             Catch ex As ScreenDataException
                 SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As System.Exception
-                SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' Clearing IsDirty and re-applying permissions leaves the screen in a settled
                 ' state before it is reported as a critical error.

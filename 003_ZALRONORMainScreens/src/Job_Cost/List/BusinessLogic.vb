@@ -151,7 +151,7 @@ Namespace Job_Cost.List
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				' The method name is passed so the critical error report shows where the abort
 				' happened.
@@ -178,7 +178,7 @@ Namespace Job_Cost.List
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , , "JobIDFilterComboBox_SelectedValueChanged")
 			End Try
@@ -203,7 +203,7 @@ Namespace Job_Cost.List
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, , , "CostTypeIDFilterComboBox_SelectedValueChanged")
 			End Try

@@ -78,7 +78,7 @@ Namespace Job_Cost.List
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, , , "Initialise")
 			End Try
@@ -161,7 +161,7 @@ Namespace Job_Cost.List
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, , , "Refresh")
 			End Try
