@@ -28,7 +28,7 @@ Public Class DataBinder
       Grid_DATA.CacheItem = RENNONOR.DataLayer.ContactLog_ActionList.Get(.ActionByUIDFilterComboBox.SelectedValue,
                                                                      .ActionFilterIDFilterComboBox.SelectedValue, _
                                                                      .ClientIDFilterComboBox.SelectedValue, _
-                                                                     CStr(.SubjectFilterTextBox.Value),
+                                                                     .SubjectFilterTextBox.Value,
                                                                      .SupplierIDFilterComboBox.SelectedValue)
       If Not Grid_DATA.CacheItem.Success Then _
         Throw New ScreenDataException(Grid_DATA.CacheItem, False)

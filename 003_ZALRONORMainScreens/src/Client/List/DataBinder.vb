@@ -130,7 +130,7 @@ Namespace Client.List
 			With _cfg.Fields
 				Try
 					' The report takes the same filters as the grid.
-					.Report_TabReport = New Reports.Client.Excel.Report(.ClientTypeIDFilterComboBox.SelectedValue, .AccountManagerUIDFilterComboBox.SelectedValue, .IsActiveFilterCheckBox.IsChecked.Value, CStr(.DBSearchTextFilterTextBox.Value))
+					.Report_TabReport = New Reports.Client.Excel.Report(.ClientTypeIDFilterComboBox.SelectedValue, .AccountManagerUIDFilterComboBox.SelectedValue, .IsActiveFilterCheckBox.IsChecked.Value, .DBSearchTextFilterTextBox.Value)
 				Catch ex As Common.Structures.CacheItemException
 					.Report_TabReport = Nothing
 					MessageBoxHelper.ShowOK(ex.UserErrorMessage, False)

@@ -25,7 +25,7 @@ Namespace ClientType.List
                 AddHandler .Fields.Grid.ButtonClick, AddressOf .BusinessLogic.Grid_ButtonClick
                 AddHandler .Fields.Grid.GridChanged, AddressOf .BusinessLogic.Grid_GridChanged
                 ' Leave is attached through the Control type rather than the grid's own type.
-                AddHandler CType(.Fields.Grid, Control).Leave, AddressOf .BusinessLogic.Grid_Leave
+                AddHandler .Fields.Grid.Leave, AddressOf .BusinessLogic.Grid_Leave
                 AddHandler .Fields.Grid.RowClick, AddressOf .BusinessLogic.Grid_RowClick
             End With
         End Sub

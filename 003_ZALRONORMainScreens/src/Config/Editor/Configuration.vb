@@ -138,8 +138,8 @@ Namespace Config.Editor
          Refresh() 'Populate Values
 
          ' Enter triggers save and Esc triggers cancel.
-         DirectCast(DialogForm, Form).AcceptButton = Fields.MainSaveButton.ButtonControl
-         DirectCast(DialogForm, Form).CancelButton = Fields.MainCancelButton.ButtonControl
+         DialogForm.AcceptButton = Fields.MainSaveButton.ButtonControl
+         DialogForm.CancelButton = Fields.MainCancelButton.ButtonControl
 
          DataBinder.SetControlInitialValues()
 

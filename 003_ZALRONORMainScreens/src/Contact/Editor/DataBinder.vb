@@ -186,7 +186,7 @@ Public Class DataBinder
             If Not .ContactID Is Nothing Then .ShortAddressTextBox.Value = SCREENDATA.CacheItem.GetSingleValue(Of String)(Silos.Contact.Fields.SHORTADDRESS, True)
             ' A new contact has no row to read the short address from, so it is looked up through
             ' whatever AddressID the fields currently hold.
-            If .ContactID Is Nothing Then If Not .AddressID Is Nothing Then .ShortAddressTextBox.Value = CType(RENNONOR.DataLayer.Address.Get(.AddressID), Common.DAL.Framework.CacheItem).GetSingleValue(Of String)(Silos.Address.Fields.SHORTADDRESS, True)
+            If .ContactID Is Nothing Then If Not .AddressID Is Nothing Then .ShortAddressTextBox.Value = RENNONOR.DataLayer.Address.Get(.AddressID).GetSingleValue(Of String)(Silos.Address.Fields.SHORTADDRESS, True)
 
             Finally
             ' Restore events

@@ -168,8 +168,8 @@ Namespace ContactLog_Client.Editor
       Refresh()
 
       ' Select save and cancel buttons on initial load only.
-      CType(DialogForm, Form).AcceptButton = Fields.MainSaveButton.ButtonControl
-      CType(DialogForm, Form).CancelButton = Fields.MainCancelButton.ButtonControl
+      DialogForm.AcceptButton = Fields.MainSaveButton.ButtonControl
+      DialogForm.CancelButton = Fields.MainCancelButton.ButtonControl
 
       DataBinder.SetControlInitialValues()
 
@@ -282,8 +282,8 @@ Namespace ContactLog_Client.Editor
         AddHandler .Fields.Main_CompleteContactLogButton.Click, AddressOf .BusinessLogic.Main_CompleteContactLogButton_Click
 
         AddHandler .Fields.ActionByUIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.ActionByUIDComboBox_SelectedValueChanged
-        AddHandler CType(.Fields.ActionDateDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).ValueChanged, AddressOf .BusinessLogic.ActionDateDatePicker_ValueChanged
-        AddHandler CType(.Fields.ActionDateDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).Validated, AddressOf .BusinessLogic.ActionDateDatePicker_Validated
+        AddHandler .Fields.ActionDateDatePicker.ValueChanged, AddressOf .BusinessLogic.ActionDateDatePicker_ValueChanged
+        AddHandler .Fields.ActionDateDatePicker.Validated, AddressOf .BusinessLogic.ActionDateDatePicker_Validated
         AddHandler .Fields.ActionPriorityIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.ActionPriorityIDComboBox_SelectedValueChanged
         AddHandler .Fields.AddedByUIDComboBox.SelectedValueChanged, AddressOf .BusinessLogic.AddedByUIDComboBox_SelectedValueChanged
         AddHandler .Fields.AddedDateTimeDateTimePicker.ValueChanged, AddressOf .BusinessLogic.AddedDateTimeDateTimePicker_ValueChanged

@@ -203,7 +203,7 @@ Namespace ContactLog_Supplier.Editor
 #Region "Set Screen SubTitle"
 
         Public Function GetScreenSubTitle() As String
-            Return CStr(_cfg.Fields.SubjectTextBox.Value)
+            Return _cfg.Fields.SubjectTextBox.Value
         End Function
 
 #End Region
@@ -248,7 +248,7 @@ Namespace ContactLog_Supplier.Editor
                                                        .ActionPriorityIDComboBox.SelectedValue, .AddedByUIDComboBox.SelectedValue, _
                                                        .AddedDateTimeDateTimePicker.Value, .CompletedByUIDComboBox.SelectedValue, _
                                                        .CompletedDateTimeDateTimePicker.Value, .ContactIDComboBox.SelectedValue, _
-                                                       .ContactLogID, CStr(.NotesTextBox.Value), CStr(.SubjectTextBox.Value), _
+                                                       .ContactLogID, .NotesTextBox.Value, .SubjectTextBox.Value, _
                                                        .SupplierID)
                 If result.Success Then
                     ' Storing the returned ID makes the screen treat the entry as existing from

@@ -251,7 +251,7 @@ Namespace DBUser.List
             App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
             ' Focus moves forward from the first control of the content panel, so it does not stay
             ' inside the collapsed filter panel.
-            _cfg.SelectNextControl(CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), LayoutPanel), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
+            _cfg.SelectNextControl(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL), System.Windows.Forms.TableLayoutPanel).Controls(0), True)
             '
         End Sub
 

@@ -25,7 +25,7 @@ Namespace DBUser.List
             With _cfg.Fields
 
                 'GET DB CALL
-                Grid_DATA.CacheItem = RENNONOR.DataLayer.DBUser_List.Get(CStr(.DBSearchTextFilterTextBox.Value),
+                Grid_DATA.CacheItem = RENNONOR.DataLayer.DBUser_List.Get(.DBSearchTextFilterTextBox.Value,
                                 .IsActiveFilterCheckBox.IsChecked.Value, .IsNotSystemFilter, .UserRoleIDFilterComboBox.SelectedValue, False, False)
                 ' A failed fetch stops the refresh before the grid is touched.
                 If Not Grid_DATA.CacheItem.Success Then Throw New ScreenDataException(Grid_DATA.CacheItem, False)
@@ -169,7 +169,7 @@ Namespace DBUser.List
                 Try
                     ' The report uses the same filters as the grid. On a CacheItemException no
                     ' report is kept and the user sees the message.
-                    .Report_TabReport = New ZALRONOR.Common.Reports.DBUser.Excel.Report(.UserRoleIDFilterComboBox.SelectedValue, .IsActiveFilterCheckBox.IsChecked.Value, CStr(.DBSearchTextFilterTextBox.Value), .IsNotSystemFilter)
+                    .Report_TabReport = New ZALRONOR.Common.Reports.DBUser.Excel.Report(.UserRoleIDFilterComboBox.SelectedValue, .IsActiveFilterCheckBox.IsChecked.Value, .DBSearchTextFilterTextBox.Value, .IsNotSystemFilter)
                 Catch ex As CacheItemException
                     .Report_TabReport = Nothing
                     MessageBoxHelper.ShowOK(ex.UserErrorMessage, False)

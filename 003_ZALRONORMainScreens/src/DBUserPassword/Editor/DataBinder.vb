@@ -98,7 +98,7 @@ Namespace DBUserPassword.Editor
 		Public Function Main_Save() As Boolean
 			With _cfg.Fields
 
-				Dim ProcResult As ZALRONOR.Common.DAL.Framework.ProcResult = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserPassword.Save(.DBUserID, CStr(.UserPasswordTextBox.Value), Nothing)
+				Dim ProcResult As ZALRONOR.Common.DAL.Framework.ProcResult = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.DBUserPassword.Save(.DBUserID, .UserPasswordTextBox.Value, Nothing)
 				If ProcResult.Success Then
 					.DBUserID = ProcResult.ReturnValue
 					IsDirty = False

@@ -73,9 +73,7 @@ Namespace DBUserRole.List
             Me.FilterPanelFilterButton = New Button() With {.Caption = "&Filter", .Height = 29}
             Me.FilterPanelClearButton = New Button() With {.Caption = "C&lear", .Height = 29}
 
-            ' CType to Byte throws OverflowException for values outside 0 to 255, so each colour
-            ' component must stay in that range.
-            Me.Filter_ValidationLabel = New Label() With {.Caption = "", .Font = StyleHelper.GetFont(8, True), .ForeColor = System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(247, Byte), Integer), CType(CType(91, Byte), Integer))}
+            Me.Filter_ValidationLabel = New Label() With {.Caption = "", .Font = StyleHelper.GetFont(8, True), .ForeColor = System.Drawing.Color.FromArgb(255, 247, 91)}
 
             Me.FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Visible
             Me.FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Visible

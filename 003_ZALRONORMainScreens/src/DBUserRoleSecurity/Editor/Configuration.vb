@@ -85,8 +85,8 @@ Inherits RalnoRo.WinForms.Base.Configuration
         Me.Refresh()
 
         '-- Set Button Accept and Cancels... --
-        DirectCast(Me.DialogForm, System.Windows.Forms.Form).AcceptButton = Me.Fields.MainSaveButton.ButtonControl
-        DirectCast(Me.DialogForm, System.Windows.Forms.Form).CancelButton = Me.Fields.MainCancelButton.ButtonControl
+        Me.DialogForm.AcceptButton = Me.Fields.MainSaveButton.ButtonControl
+        Me.DialogForm.CancelButton = Me.Fields.MainCancelButton.ButtonControl
 
         'Set Control Initial Values...
         Me.DataBinder.SetControlInitialValues()

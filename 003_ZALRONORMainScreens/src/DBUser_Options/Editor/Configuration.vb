@@ -98,7 +98,7 @@ Public Class Configuration
             Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             '' Deal with error conditions
-            If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(DirectCast(Me, RalnoRo.WinForms.Base.Configuration))
+            If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
     End Sub
 #End Region
@@ -160,7 +160,7 @@ Public Class Configuration
         Catch ex As Exception
             Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
-            If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(DirectCast(Me, RalnoRo.WinForms.Base.Configuration))
+            If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
     End Sub
 #End Region

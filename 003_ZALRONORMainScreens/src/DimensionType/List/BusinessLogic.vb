@@ -201,8 +201,8 @@ Public Class BusinessLogic
 
             ' The menus take the same modalType as other windows, so navigation follows the same
             ' rule while changes are pending.
-            RalnoRo.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = CType(modalType, RalnoRo.WinForms.Security.PermissionType)
-            RalnoRo.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = CType(modalType, RalnoRo.WinForms.Security.PermissionType)
+            RalnoRo.WinForms.Base.App.MainForm.LeftMenu.ControlPermissions.ModalPermissionType = modalType
+            RalnoRo.WinForms.Base.App.MainForm.TopMenu.ControlPermissions.ModalPermissionType = modalType
 
         End If
 

@@ -22,7 +22,7 @@ Namespace ErrorLog.List
 
             Grid_DATA.CacheItem = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.ErrorLog.Get(fields.DateFromFilterDatePicker.Value,
                                                                                fields.DateToFilterDatePicker.Value,
-                                                                               CStr(fields.DBSearchTextFilterTextBox.Value),
+                                                                               fields.DBSearchTextFilterTextBox.Value,
                                                                                Nothing,
                                                                                fields.ErrorNoFilterTextBox.Value,
                                                                                fields.ErrorTypeIDFilterComboBox.SelectedValue,
@@ -30,7 +30,7 @@ Namespace ErrorLog.List
                                                                                fields.MajorVersionFilterTextBox.Value,
                                                                                fields.MinorVersionFilterTextBox.Value,
                                                                                fields.UserNameFilterTextBox.Value,
-                                                                               CStr(fields.WebUserNameFilterTextBox.Value))
+                                                                               fields.WebUserNameFilterTextBox.Value)
 
             ' This throws before any columns are added, so a failed fetch leaves the grid
             ' unchanged.

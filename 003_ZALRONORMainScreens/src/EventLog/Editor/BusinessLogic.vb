@@ -29,7 +29,7 @@ Public Class BusinessLogic
 
     With _cfg.Fields
       ' Setting DialogResult closes a form that was shown with ShowDialog.
-      DirectCast(_cfg.DialogForm, Form).DialogResult = DialogResult.Cancel
+      _cfg.DialogForm.DialogResult = DialogResult.Cancel
     End With
 
   End Sub

@@ -107,12 +107,12 @@ Public Class Configuration
 
     With Fields
       ' basic permission type on all visible controls 
-      DirectCast(.CompositeEventStatusNameTextBox, Controls.TextBoxes.NonMaskedTextBox).ControlPermissions.ApplyPermissionType()
-      DirectCast(.CompositeEventStatusNameTextBox_Label, Controls.Labels.Label).ControlPermissions.ApplyPermissionType()
-      DirectCast(.JobDisplayNameTextBox, Controls.TextBoxes.NonMaskedTextBox).ControlPermissions.ApplyPermissionType()
-      DirectCast(.JobDisplayNameTextBox_Label, Controls.Labels.Label).ControlPermissions.ApplyPermissionType()
-      DirectCast(.NotesTextBox, Controls.TextBoxes.NonMaskedTextBox).ControlPermissions.ApplyPermissionType()
-      DirectCast(.NotesTextBox_Label, Controls.Labels.Label).ControlPermissions.ApplyPermissionType()
+      .CompositeEventStatusNameTextBox.ControlPermissions.ApplyPermissionType()
+      .CompositeEventStatusNameTextBox_Label.ControlPermissions.ApplyPermissionType()
+      .JobDisplayNameTextBox.ControlPermissions.ApplyPermissionType()
+      .JobDisplayNameTextBox_Label.ControlPermissions.ApplyPermissionType()
+      .NotesTextBox.ControlPermissions.ApplyPermissionType()
+      .NotesTextBox_Label.ControlPermissions.ApplyPermissionType()
     
     End With
 
@@ -132,7 +132,7 @@ Public Class Configuration
     Me.Refresh()
 
     ' Esc then acts as the Close button.
-    DirectCast(MyBase.DialogForm, Form).CancelButton = Me.Fields.MainCancelButton.ButtonControl
+    MyBase.DialogForm.CancelButton = Me.Fields.MainCancelButton.ButtonControl
 
     Me.DataBinder.SetControlInitialValues()
     ' This is set only after Refresh, so that first Refresh still takes the uninitialised path

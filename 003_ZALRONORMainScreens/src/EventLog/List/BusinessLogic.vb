@@ -243,7 +243,7 @@ Public Class BusinessLogic
 			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			' The handler name is passed so the critical error report shows which event failed.
-			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "EventDateFilterDatePicker_ValueChanged")
+			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, , "EventDateFilterDatePicker_ValueChanged")
 		End Try
 
 	End Sub
@@ -271,7 +271,7 @@ Public Class BusinessLogic
 		Catch ex As Exception
 			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
-			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "FilterEventStatusIDFilterComboBox_SelectedValueChanged")
+			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, , "FilterEventStatusIDFilterComboBox_SelectedValueChanged")
 		End Try
 
 	End Sub
@@ -325,7 +325,7 @@ Public Class BusinessLogic
 		Catch ex As Exception
 			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
-			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "SchedulerIDFilterComboBox_SelectedValueChanged")
+			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, , "SchedulerIDFilterComboBox_SelectedValueChanged")
 		End Try
 
 	End Sub
@@ -353,7 +353,7 @@ Public Class BusinessLogic
 		Catch ex As Exception
 			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
-			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "ScheduleIDFilterComboBox_SelectedValueChanged")
+			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, , "ScheduleIDFilterComboBox_SelectedValueChanged")
 		End Try
 
 	End Sub
@@ -381,7 +381,7 @@ Public Class BusinessLogic
 		Catch ex As Exception
 			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
-			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "JobIDFilterComboBox_SelectedValueChanged")
+			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, , "JobIDFilterComboBox_SelectedValueChanged")
 		End Try
 
 	End Sub
@@ -409,7 +409,7 @@ Public Class BusinessLogic
 		Catch ex As Exception
 			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
-			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "IsScheduledFilterCheckBox_ToggleStateChanged")
+			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, , "IsScheduledFilterCheckBox_ToggleStateChanged")
 		End Try
 
 	End Sub
@@ -437,7 +437,7 @@ Public Class BusinessLogic
 		Catch ex As Exception
 			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
-			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), Nothing, , "DBSearchTextFilterTextBox_TextChanged")
+			If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, , "DBSearchTextFilterTextBox_TextChanged")
 		End Try
 
 	End Sub

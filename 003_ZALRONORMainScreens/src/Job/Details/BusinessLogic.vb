@@ -256,7 +256,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -303,7 +303,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -491,7 +491,7 @@ Namespace Job.Details
       Catch ex As Common.Structures.ScreenDataException
         ' A ScreenDataException brings its own error type, parameter text and user message. Any
         ' other exception is recorded with fixed error type 19 and its stack trace.
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -518,7 +518,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -543,7 +543,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -568,7 +568,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -615,7 +615,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -640,7 +640,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -665,7 +665,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -690,7 +690,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -715,7 +715,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -740,7 +740,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -765,7 +765,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -790,7 +790,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -815,7 +815,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -840,7 +840,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -888,7 +888,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -913,7 +913,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -938,7 +938,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -963,7 +963,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -988,7 +988,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1013,7 +1013,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1038,7 +1038,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1063,7 +1063,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1088,7 +1088,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1113,7 +1113,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1138,7 +1138,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1163,7 +1163,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1188,7 +1188,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1214,7 +1214,7 @@ Namespace Job.Details
         End With
 
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
@@ -1735,7 +1735,7 @@ Namespace Job.Details
           If .Tabs.SelectedTab = .JobCardTab.Name Then .JobCardTab.ControlPermissions.ApplyPermissionType()
         End With
       Catch ex As Common.Structures.ScreenDataException
-        _cfg.SetAbortAndClose(CType(ex.ErrorType, ZALRONOR.Common.DAL.Constants.Enums.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
+        _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
       Catch ex As Exception
         _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)

@@ -403,7 +403,7 @@ Namespace JobProduct.Details
                 ' With no content panel there is nothing to show or hide, and the collapse
                 ' button's permission stays unchanged.
                 If (mainPanel Is Nothing) Then Exit Sub
-                CType(mainPanel, Control).Visible = isVisible
+                mainPanel.Visible = isVisible
 
                 ' The collapse button is editable only while content is visible. With content
                 ' hidden it is ignored.

@@ -318,7 +318,7 @@ Public Class BusinessLogic
                 If _cfg.IsCloseOnSave Then
                     ' PostSave still runs after this line, because setting DialogResult closes a
                     ' modal form only after this handler returns.
-                    CType(_cfg.DialogForm, Form).DialogResult = DialogResult.OK
+                    _cfg.DialogForm.DialogResult = DialogResult.OK
                 ElseIf _cfg.IsResetOnSave = False Then
                     _cfg.IsInitialised = False
                     _cfg.Refresh()
@@ -340,7 +340,7 @@ Public Class BusinessLogic
     Public Sub CancelButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         'Close the dialog screen with an Cancel result
         With _cfg.Fields
-            CType(_cfg.DialogForm, Form).DialogResult = DialogResult.Cancel
+            _cfg.DialogForm.DialogResult = DialogResult.Cancel
         End With
     End Sub
 

@@ -123,8 +123,8 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
         WFSV.IsSuppressEvents = False
         Me.Refresh()
         ' Enter triggers Save and Esc triggers Cancel through the form's default buttons.
-        CType(DialogForm, Form).AcceptButton = Fields.MainSaveButton.ButtonControl
-        CType(DialogForm, Form).CancelButton = Fields.MainCancelButton.ButtonControl
+        DialogForm.AcceptButton = Fields.MainSaveButton.ButtonControl
+        DialogForm.CancelButton = Fields.MainCancelButton.ButtonControl
         Me.DataBinder.SetControlInitialValues()
         ' Stays False through Refresh and SetControlInitialValues, so the first Refresh always
         ' reloads the controls.

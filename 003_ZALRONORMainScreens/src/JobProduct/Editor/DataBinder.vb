@@ -178,7 +178,7 @@ Public Class DataBinder
         With _cfg.Fields
 
             Dim launchResult As ZALRONOR.Common.DAL.Framework.ProcResult = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.JobProduct.Save(
-                DirectCast(.ItemQtyTextBox.Value, Decimal?),
+                .ItemQtyTextBox.Value,
                 .JobID,
                 .JobProductID,
                 .ProductIDComboBox.SelectedValue,
