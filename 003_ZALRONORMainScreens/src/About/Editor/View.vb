@@ -133,8 +133,7 @@ Namespace About.Editor
 
             mainPanelContentSections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.MainCancelButton, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
 
-            Dim viewPanel = New Panel(mainPanelContentSections, Nothing, Nothing)
-            Return viewPanel
+            Return New Panel(mainPanelContentSections, Nothing, Nothing)
         End Function
     End Class
 End Namespace

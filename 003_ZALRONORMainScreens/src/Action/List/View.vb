@@ -164,8 +164,7 @@ Namespace Action.List
                                                 }
                                                 })
 
-            Dim screenPanel As LayoutPanel = New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
-            Return screenPanel
+            Return New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
         End Function
 

@@ -151,8 +151,7 @@ Namespace Client.List
                         }
                                                          })
 
-            Dim layoutPanel As New RalnoRo.WinForms.Layout.Panels.LayoutPanel(views) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
-            Return layoutPanel
+            Return New RalnoRo.WinForms.Layout.Panels.LayoutPanel(views) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
         End Function
 
         ''' <summary>

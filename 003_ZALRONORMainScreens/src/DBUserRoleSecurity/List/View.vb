@@ -69,8 +69,6 @@ Namespace DBUserRoleSecurity.List
       ' _cfg.Fields.Tabs.TabDock.autosize and the _cfg.Fields.Tabs.TabDock.dockstyle for screen sizing, there is no need
       ' for a grid like usercontrol filling the available space. Once you change to a standard TabControl, you can use
       ' the grid usercontrol method
-      Dim screenPanel As LayoutPanel
-
       ' Define Layout
       '1.0 Top Section
       '1.1  Expanded Filter Panel
@@ -118,9 +116,7 @@ Namespace DBUserRoleSecurity.List
       _sections(1).ViewColumns(2).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
 
-      screenPanel = New LayoutPanel(_sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
-
-      Return screenPanel
+      Return New LayoutPanel(_sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
     End Function
 
@@ -140,9 +136,7 @@ Namespace DBUserRoleSecurity.List
 
 
       ' Below 935 by 200 the panel scrolls instead of shrinking the grid further.
-      Dim panel = New Panel(sections) With {.AutoScrollMinSize = New Size(935, 200), .AutoScroll = True}
-
-      Return panel
+      Return New Panel(sections) With {.AutoScrollMinSize = New Size(935, 200), .AutoScroll = True}
     End Function
 
     ''' <summary>
@@ -165,9 +159,7 @@ Namespace DBUserRoleSecurity.List
       ' This is a trailing row added without a fixed height, after the two picker pairs.
       sections(0).ViewColumns(0).AddRow()
 
-      Dim panel = New Panel(sections, 169)
-
-      Return panel
+      Return New Panel(sections, 169)
     End Function
 
 #End Region

@@ -248,11 +248,9 @@ CleanExit:
 
                 ' A new current row that has no flag yet is validated directly.
                 If Not rowList.Any() AndAlso .Grid.IsDirty AndAlso .Grid.IsCurrentRowNew Then
-                    Dim rowIsValid As Boolean = Grid_RowIsValid(.Grid.CurrentRow(True))
-                    Return rowIsValid
+                    Return Grid_RowIsValid(.Grid.CurrentRow(True))
                 Else
-                    Dim rowIsValid As Boolean = Not rowList.Any()
-                    Return rowIsValid
+                    Return Not rowList.Any()
                 End If
 
             End With

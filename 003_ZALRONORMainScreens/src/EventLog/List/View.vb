@@ -122,8 +122,7 @@ Namespace EventLog.List
       sectionsGrid(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.Grid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
 
       ' Below 935 by 200 the panel scrolls instead of shrinking the grid.
-      Dim oGridPanel = New Panel(sectionsGrid) With {.AutoScrollMinSize = New System.Drawing.Size(935, 200), .AutoScroll = True}
-      Return oGridPanel
+      Return New Panel(sectionsGrid) With {.AutoScrollMinSize = New System.Drawing.Size(935, 200), .AutoScroll = True}
     End Function
 
     ''' <summary>
@@ -210,8 +209,7 @@ Namespace EventLog.List
       ' 425 equals the fixed row heights above: five 64 groups for date, status, scheduler,
       ' schedule and job, plus 41 for the flag and 64 for the search text. The section's 20 top
       ' padding is not counted. Adding or resizing a row changes this sum.
-      Dim filterPanel = New Panel(sectionsFilter, 425)
-      Return filterPanel
+      Return New Panel(sectionsFilter, 425)
     End Function
 
 #End Region

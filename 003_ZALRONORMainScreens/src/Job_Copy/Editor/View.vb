@@ -85,9 +85,7 @@ Namespace Job_Copy.Editor
             sections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
 
             '---------------------------------------------------------------------------------------------------------------
-            Dim mainPanel = New RalnoRo.WinForms.Layout.Panels.Panel(sections)
-
-            Return mainPanel
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(sections)
         End Function
 
 #End Region

@@ -249,9 +249,7 @@ Namespace Job_CostSummary.List
 
             ' With AutoScroll on, a tab area narrower than 935 px or shorter than 200 px shows
             ' scroll bars instead of shrinking the grid further.
-            Dim scrollablePanel = New Panels.Panel(sections) With {.AutoScrollMinSize = New Size(935, 200), .AutoScroll = True}
-
-            Return scrollablePanel
+            Return New Panels.Panel(sections) With {.AutoScrollMinSize = New Size(935, 200), .AutoScroll = True}
         End Function
 
 		''' <summary>
@@ -422,9 +420,7 @@ Namespace Job_CostSummary.List
 			' Rows for any new filter belong above this call, so they stay ahead of this last row.
 			sections(0).ViewColumns(0).AddRow()
 
-			Dim scrollablePanel = New Panels.Panel(sections, 384)
-
-			Return scrollablePanel
+			Return New Panels.Panel(sections, 384)
 		End Function
 
 
