@@ -243,20 +243,20 @@ Namespace DBUser.Editor
         ''' Last dirty state seen by Main_RefreshControlPermissions. It starts as False, which
         ''' matches a form that has not been edited.
         ''' </summary>
-        Private go As Boolean
+        Private lastIsDirty As Boolean
 
 
         Public Sub Main_RefreshControlPermissions(ByVal userInteractionType As UserInteractionType, Optional ByVal gridName As String = Nothing)
-            Dim add As Boolean = True
+            Dim isValid As Boolean = True
             With _cfg.Fields
-                Dim formState As Boolean = _cfg.DataBinder.IsDirty
-                add = add And Me.Main_IsValid()
+                Dim isDirty As Boolean = _cfg.DataBinder.IsDirty
+                isValid = isValid And Me.Main_IsValid()
                 Dim buttonEditPermission, buttonDeletePermission As PermissionType
-                ' go keeps the dirty state from the previous call, so this block runs only when
+                ' lastIsDirty keeps the dirty state from the previous call, so this block runs only when
                 ' IsDirty changes between refreshes.
-                If formState <> go Then
-                    go = formState
-                    If formState Then
+                If isDirty <> lastIsDirty Then
+                    lastIsDirty = isDirty
+                    If isDirty Then
                         buttonEditPermission = PermissionType.ReadOnly
                         buttonDeletePermission = PermissionType.None
                     Else
@@ -264,18 +264,18 @@ Namespace DBUser.Editor
                         buttonDeletePermission = PermissionType.Editable
                     End If
                 End If
-                If Not formState Then
+                If Not isDirty Then
                     .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.None
                 Else
                     ' Save becomes usable only when the form is dirty and Main_IsValid passes. A
                     ' clean form or a missing required field leaves it disabled.
-                    If add Then
+                    If isValid Then
                         .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Editable
                     Else
                         .MainSaveButton.ControlPermissions.ModalPermissionType = PermissionType.None
                     End If
                 End If
-                If Not formState Then
+                If Not isDirty Then
                     .MainCancelButton.ResetCaption()
                 Else
                     ' While there are unsaved changes the button reads "&Cancel", so Alt+C is its

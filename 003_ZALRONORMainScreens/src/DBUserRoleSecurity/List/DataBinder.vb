@@ -50,20 +50,20 @@ Public Class DataBinder
           For Each errorRow As DataRow In _cfg.Fields.Grid.ErrorData.Rows
             ' Find the main grid record we want to put the data back in to 
 
-            Dim uSERROLESECURITYID As Nullable(Of Integer) = errorRow.Field(Of Nullable(Of Integer))(
+            Dim userRoleSecurityID As Nullable(Of Integer) = errorRow.Field(Of Nullable(Of Integer))(
               Fields.Grid_Columns.UserRoleSecurityID.ColumnName)
             ' A null ID marks a row that was never stored. It is inserted at the top of the grid
             ' instead of being matched.
-            If uSERROLESECURITYID IsNot Nothing Then
+            If userRoleSecurityID IsNot Nothing Then
               ' Rows are matched on UserRoleSecurityID, and only the first match is overwritten.
               Dim foundRows = (From row As DataRow In .Rows Where
-                               (row.Field(Of Nullable(Of Integer))(Fields.Grid_Columns.UserRoleSecurityID.ColumnName) = uSERROLESECURITYID)
+                               (row.Field(Of Nullable(Of Integer))(Fields.Grid_Columns.UserRoleSecurityID.ColumnName) = userRoleSecurityID)
                                Select row)
               ' A stored row that is gone is reported instead of being shown. For example, ID 42
               ' appears as "UserRoleSecurityID: 42", then its error text on the next line.
               If Not foundRows.Any() Then
                 ' Warn the user the row we want to update is no longer there
-                errors.Add($"{Fields.Grid_Columns.UserRoleSecurityID.ColumnName}: {uSERROLESECURITYID}" + _
+                errors.Add($"{Fields.Grid_Columns.UserRoleSecurityID.ColumnName}: {userRoleSecurityID}" + _
                            vbNewLine + errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName))
               Else
                 ' Overwrite the row in the table with the error data

@@ -36,11 +36,11 @@ Namespace Job.Details
         Dim result As RalnoRo.WinForms.Layout.Screens.ScreenResult = App.MainForm.OpenDialog(GetType(Screens.Job_Copy.Editor.Configuration), _
           New Screens.Job_Copy.Editor.SpawnParameters With {.JobID = _cfg.Fields.JobID})
 
-        Dim o As Screens.Job_Copy.Editor.Fields = result.Fields
+        Dim copyFields As Screens.Job_Copy.Editor.Fields = result.Fields
 
-        If result.Result <> DialogResult.Cancel AndAlso o.JobID.HasValue Then
+        If result.Result <> DialogResult.Cancel AndAlso copyFields.JobID.HasValue Then
           MainForm.OpenScreen(GetType(Screens.Job.Details.Configuration), _
-            New Screens.Job.Details.SpawnParameters With {.JobID = o.JobID}, False)
+            New Screens.Job.Details.SpawnParameters With {.JobID = copyFields.JobID}, False)
         End If
       End With
     End Sub

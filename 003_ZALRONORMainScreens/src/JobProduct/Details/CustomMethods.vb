@@ -34,14 +34,14 @@ Namespace JobProduct.Details
 				End If
 
 				' The selected job is passed as is; nothing here checks that a job is selected.
-				Dim ls As DAL.Framework.ProcResult = DataLayer.ProductionList_Generate.Execute(.JobIDFilterComboBox.SelectedValue, Nothing)
+				Dim procResult As DAL.Framework.ProcResult = DataLayer.ProductionList_Generate.Execute(.JobIDFilterComboBox.SelectedValue, Nothing)
 
-				If Not ls.Success Then
-					Return New CustomMethodError(ls)
+				If Not procResult.Success Then
+					Return New CustomMethodError(procResult)
 				Else
 					' The new list's ID is stored only when generation succeeds; on failure the
 					' earlier value stays.
-					.NewProductionListID = ls.ReturnValue
+					.NewProductionListID = procResult.ReturnValue
 				End If
 
 			End With
@@ -63,12 +63,12 @@ Namespace JobProduct.Details
 					Return New CustomMethodCancel
 				End If
 
-				Dim ls As DAL.Framework.ProcResult = DataLayer.ProductionList_GenerateReturnToStock.Execute(.JobIDFilterComboBox.SelectedValue, Nothing)
+				Dim procResult As DAL.Framework.ProcResult = DataLayer.ProductionList_GenerateReturnToStock.Execute(.JobIDFilterComboBox.SelectedValue, Nothing)
 
-				If Not ls.Success Then
-					Return New CustomMethodError(ls)
+				If Not procResult.Success Then
+					Return New CustomMethodError(procResult)
 				Else
-					.NewProductionListID = ls.ReturnValue
+					.NewProductionListID = procResult.ReturnValue
 				End If
 
 			End With
@@ -113,20 +113,20 @@ Namespace JobProduct.Details
 				'the production list type, this button should have been enabled for a job with an open production list of
 				'either type
 
-				Dim cri As DAL.Framework.CacheItem = DataLayer.Job.Get(.JobIDFilterComboBox.SelectedValue)
+				Dim cacheItem As DAL.Framework.CacheItem = DataLayer.Job.Get(.JobIDFilterComboBox.SelectedValue)
 
-				If Not cri.Success Then
-					Return New CustomMethodError(cri)
-				ElseIf Not cri.IsSingleRow Then
-					Return New CustomMethodDataError(cri)
+				If Not cacheItem.Success Then
+					Return New CustomMethodError(cacheItem)
+				ElseIf Not cacheItem.IsSingleRow Then
+					Return New CustomMethodDataError(cacheItem)
 				End If
 
 				' This read is nullable, so a job with no open list passes Nothing as the list ID
 				' to the opened screen.
-				Dim currentOpenProdutionListID As Integer? = cri.Data.Rows(0).Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Job.Fields.OPENPRODUCTIONLISTID)
+				Dim currentOpenProdutionListID As Integer? = cacheItem.Data.Rows(0).Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Job.Fields.OPENPRODUCTIONLISTID)
 
 				'Need to check the production list type --- if it is return to stock list then we need to open that form
-				Dim productionListTypeID As Integer? = cri.Data.Rows(0).Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Job.Fields.OPENPRODUCTIONLISTTYPEID)
+				Dim productionListTypeID As Integer? = cacheItem.Data.Rows(0).Field(Of Integer?)(ZALRONOR.Common.DAL.Silos.Job.Fields.OPENPRODUCTIONLISTTYPEID)
 
 				' If the list type is Nothing, the nullable comparison gives Nothing, which If
 				' treats as False, so such a job opens the return-to-stock screen.
