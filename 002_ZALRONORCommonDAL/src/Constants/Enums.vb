@@ -783,34 +783,5 @@ Namespace Constants
             Zero = 2
         End Enum
 
-        ''' <summary>
-        ''' Procedure ids under the names the Job and JobStatus silos look their settings up by. Each
-        ''' value is the DBProcData id of the procedure named beside it.
-        ''' </summary>
-        Public Enum CacheNames
-            Job = DBProcData.usp_GetJob
-            SaveJob = DBProcData.usp_SaveJob
-            DeleteJob = DBProcData.usp_DeleteJob
-            JobStatus = DBProcData.usp_GetJobStatus
-        End Enum
-
-        ''' <summary>
-        ''' Procedure ids under the names some user silos look their settings up by (DBProcData ids).
-        ''' </summary>
-        Public Enum DatabaseOperation
-            GetDBUser_IsNotVerified = DBProcData.usp_Permissions_GetDBUser_IsNotVerified
-            GetDBUser_IsPasswordResetRequired = DBProcData.usp_Permissions_GetDBUser_IsPasswordResetRequired
-            ProcessDBUser_IsTemporaryPassword = DBProcData.usp_Permissions_ProcessDBUser_IsTemporaryPassword
-        End Enum
-
-        ''' <summary>
-        ''' Procedure ids under the names the ProductOption silo looks its settings up by (DBProcData ids).
-        ''' </summary>
-        Public Enum Silo
-            ProductOption = DBProcData.usp_GetProductOption
-            _SaveProductOption = DBProcData.usp_SaveProductOption
-            _DeleteProductOption = DBProcData.usp_DeleteProductOption
-        End Enum
-
     End Module
 End Namespace

@@ -49,9 +49,9 @@ Namespace Silos.ActionFilter
                     cache.ProcName = "usp_GetActionFilter"
                     cache.RootName = "ActionFilter"
                     cache.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(SystemProcedure.usp_GetActionFilter)
-                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(SystemProcedure.usp_GetActionFilter)
-                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(SystemProcedure.usp_GetActionFilter)
+                    cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetActionFilter)
+                    cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetActionFilter)
+                    cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetActionFilter)
 
                     Dim conn As New Connection
                     Dim sqlCmd As SqlClient.SqlCommand

@@ -74,9 +74,9 @@ Namespace Silos.CabType
           ' The logging threshold, timeout, expiry and row cap all come from RENNONOR.DataLayer. The
           ' last three use the read permission's settings.
           newCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(EntityPermission.CabType_Read)
-          newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(EntityPermission.CabType_Read)
-          newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(EntityPermission.CabType_Read)
+          newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCabType)
+          newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCabType)
+          newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCabType)
 
           Dim connection As New Connection
 
@@ -178,7 +178,7 @@ Namespace Silos.CabType
 
           connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           ' Save uses the read-write permission's timeout, while Get and Delete use their own.
-          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(EntityPermission.CabType_ReadWrite), .CommandText = procResult.ProcName}
+          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveCabType), .CommandText = procResult.ProcName}
           command.Parameters.AddRange(paramList.ToArray)
 
           command.ExecuteNonQuery()
@@ -235,7 +235,7 @@ Namespace Silos.CabType
         Try
 
           connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(EntityPermission.CabType_Delete), .CommandText = procResult.ProcName}
+          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteCabType), .CommandText = procResult.ProcName}
           command.Parameters.AddRange(paramList.ToArray)
 
           command.ExecuteNonQuery()

@@ -115,11 +115,11 @@ Public Class API
 
                 currentItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
-                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ZALRONOR.Common.Enumerations.DatabaseIDs.DBSchedule)
+                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
 
-                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ZALRONOR.Common.Enumerations.DatabaseIDs.DBSchedule)
+                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
 
-                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ZALRONOR.Common.Enumerations.DatabaseIDs.DBSchedule)
+                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBSchedule)
 
                 Dim connectionProvider = New Connection()
 

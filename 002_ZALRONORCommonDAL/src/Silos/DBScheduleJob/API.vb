@@ -101,9 +101,9 @@ Public Class API
 				cache.RootName = "DBScheduleJob"
 
 				cache.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-				cache.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(CacheType.DBSCHEDULEJOB)
-				cache.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(CacheType.DBSCHEDULEJOB)
-				cache.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(CacheType.DBSCHEDULEJOB)
+				cache.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBScheduleJob)
+				cache.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBScheduleJob)
+				cache.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBScheduleJob)
 
 				Dim conn As New Framework.Connection
 				Dim cmd As SqlClient.SqlCommand

@@ -81,7 +81,7 @@ Public Class API
 
 				cmd.Connection = conn.Conn
 				cmd.CommandType = CommandType.StoredProcedure
-				cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(CacheType.DBSCHEDULEJOB_RESET)
+				cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessDBScheduleJob_Reset)
 				cmd.CommandText = ProcResult.ProcName
 
 				cmd.Parameters.AddRange(paramList.ToArray)

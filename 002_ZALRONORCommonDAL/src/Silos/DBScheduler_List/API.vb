@@ -89,11 +89,11 @@ Public Class API
 
                 currentItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
-                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ZALRONOR.Common.Enumerations.DatabaseIDs.DBScheduler_List)
+                currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBScheduler_List)
 
-                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ZALRONOR.Common.Enumerations.DatabaseIDs.DBScheduler_List)
+                currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBScheduler_List)
 
-                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(ZALRONOR.Common.Enumerations.DatabaseIDs.DBScheduler_List)
+                currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBScheduler_List)
 
                 Dim connectionProvider = New Connection()
 

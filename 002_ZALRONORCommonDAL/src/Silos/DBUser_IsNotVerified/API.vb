@@ -78,9 +78,9 @@ Public Class API
                 Result.ProcName = "usp_Permissions_GetDBUser_IsNotVerified"
                 Result.RootName = "DBUser_IsNotVerified"
                 Result.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
-                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
-                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsNotVerified)
+                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsNotVerified)
+                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsNotVerified)
+                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsNotVerified)
 
                 Dim cn As New DAL.Framework.Connection
                 Dim Cmd As SqlClient.SqlCommand

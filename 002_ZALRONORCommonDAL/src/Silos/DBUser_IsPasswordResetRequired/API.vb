@@ -78,9 +78,9 @@ Public Class API
                 Result.ProcName = "usp_Permissions_GetDBUser_IsPasswordResetRequired"
                 Result.RootName = "DBUser_IsPasswordResetRequired"
                 Result.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsPasswordResetRequired)
-                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsPasswordResetRequired)
-                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(DAL.Constants.Enums.DatabaseOperation.GetDBUser_IsPasswordResetRequired)
+                Result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsPasswordResetRequired)
+                Result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsPasswordResetRequired)
+                Result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsPasswordResetRequired)
 
                 Dim cn As New DAL.Framework.Connection
                 Dim Cmd As SqlClient.SqlCommand

@@ -71,7 +71,7 @@ Public Class API
                 cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 Cmd.Connection = cn.Conn
                 Cmd.CommandType = CommandType.StoredProcedure
-                Cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(DAL.Constants.Enums.DatabaseOperation.ProcessDBUser_IsTemporaryPassword)
+                Cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_IsTemporaryPassword)
                 Cmd.CommandText = Result.ProcName
                 Cmd.Parameters.AddRange(SQLParameters.ToArray)
 

@@ -66,7 +66,7 @@ Public Class API
 
           dbCmd.Connection = dbConn.Conn
           dbCmd.CommandType = CommandType.StoredProcedure
-          dbCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(QueryCodeTimeOuts.Admin_ProcessDropAllFunctions)
+          dbCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessDropAllFunctions)
 
           dbCmd.CommandText = result.ProcName
           dbCmd.Parameters.AddRange(params.ToArray())

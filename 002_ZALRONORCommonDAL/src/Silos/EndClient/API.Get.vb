@@ -59,9 +59,9 @@ Partial Public Class API
         cacheItem.ProcName = "usp_GetEndClient"
         cacheItem.RootName = "EndClient"
         cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(QueryCodeTimeOuts.EndClient_Get)
-        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(QueryCodeTimeOuts.EndClient_Get)
-        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(QueryCodeTimeOuts.EndClient_Get)
+        cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetEndClient)
+        cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetEndClient)
+        cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetEndClient)
 
         Using dbConn As New ZALRONOR.Common.DAL.Framework.Connection
           Dim dbCmd As SqlClient.SqlCommand

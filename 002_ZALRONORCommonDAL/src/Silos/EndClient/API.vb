@@ -57,7 +57,7 @@ Partial Public Class API
           dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
           ' The timeout is looked up per query code, so each procedure can be tuned on its own.
-          dbCmd = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(QueryCodeTimeOuts.EndClient_Save), .CommandText = result.ProcName}
+          dbCmd = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveEndClient), .CommandText = result.ProcName}
           dbCmd.Parameters.AddRange(params.ToArray())
 
           dbCmd.ExecuteNonQuery()
@@ -116,7 +116,7 @@ Partial Public Class API
           'Server Call
           dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
-          dbCmd = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(QueryCodeTimeOuts.EndClient_Delete), .CommandText = result.ProcName}
+          dbCmd = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteEndClient), .CommandText = result.ProcName}
           dbCmd.Parameters.AddRange(params.ToArray())
 
           dbCmd.ExecuteNonQuery()

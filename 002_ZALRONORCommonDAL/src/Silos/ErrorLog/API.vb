@@ -161,9 +161,9 @@ Public Class API
 
                 ' Get uses the System keys for timeout, expiry and row limit; Save uses its own
                 ' SystemSave timeout.
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(TimeoutKey.System)
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ExpiryKey.System)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(MaxRowKey.System)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetErrorLog)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetErrorLog)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetErrorLog)
 
                 '****************************************************************
 
@@ -323,7 +323,7 @@ Public Class API
                 command = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(TimeoutKey.SystemSave),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveErrorLog),
                     .CommandText = p.ProcName
                 }
 

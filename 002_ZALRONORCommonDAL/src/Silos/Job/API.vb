@@ -78,9 +78,9 @@ Namespace Silos.Job
                     cacheRow.ProcName = "usp_GetJob"
                     cacheRow.RootName = "Job"
                     cacheRow.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    cacheRow.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.CacheNames.Job)
-                    cacheRow.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.CacheNames.Job)
-                    cacheRow.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.CacheNames.Job)
+                    cacheRow.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJob)
+                    cacheRow.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJob)
+                    cacheRow.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJob)
 
                     Dim conn As New Connection
                     Dim cmd As SqlClient.SqlCommand
@@ -230,7 +230,7 @@ Namespace Silos.Job
                     cmd = New SqlClient.SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.CacheNames.SaveJob),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveJob),
                         .CommandText = result.ProcName
                         }
 
@@ -305,7 +305,7 @@ Namespace Silos.Job
                     cmd = New SqlClient.SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.CacheNames.DeleteJob),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteJob),
                         .CommandText = result.ProcName
                         }
 

@@ -121,9 +121,9 @@ Namespace Silos.JobProduct
                         .ProcName = "usp_GetJobProduct"
                         .RootName = "JobProduct"
                         .PerformanceLogThreshold = DataLayer.PerformanceLogThreshold
-                        .QueryTimeout = DataLayer.GetQueryTimeout(CoreAction.GETJOBPRODUCT)
-                        .CacheExpiryMins = DataLayer.GetCacheExpiryMins(CoreAction.GETJOBPRODUCT)
-                        .MaxRows = DataLayer.GetMaxRows(CoreAction.GETJOBPRODUCT)
+                        .QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobProduct)
+                        .CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobProduct)
+                        .MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobProduct)
                     End With
 
                     Dim conn As New Connection
@@ -260,7 +260,7 @@ Namespace Silos.JobProduct
                     {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = DataLayer.GetQueryTimeout(CoreAction.SAVEJOBPRODUCT),
+                        .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveJobProduct),
                         .CommandText = returnValue.ProcName
                     }
                     command.Parameters.AddRange(procParams.ToArray)
@@ -331,7 +331,7 @@ Namespace Silos.JobProduct
                     {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = DataLayer.GetQueryTimeout(CoreAction.DELETEJOBPRODUCT),
+                        .CommandTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteJobProduct),
                         .CommandText = returnValue.ProcName
                     }
                     command.Parameters.AddRange(procParams.ToArray)

@@ -66,9 +66,9 @@ Namespace Silos.JobStatus
                     cacheRow.ProcName = "usp_GetJobStatus"
                     cacheRow.RootName = "JobStatus"
                     cacheRow.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    cacheRow.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.CacheNames.JobStatus)
-                    cacheRow.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.CacheNames.JobStatus)
-                    cacheRow.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.CacheNames.JobStatus)
+                    cacheRow.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobStatus)
+                    cacheRow.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobStatus)
+                    cacheRow.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobStatus)
 
                     Dim conn As New Connection
                     Dim cmd As SqlClient.SqlCommand

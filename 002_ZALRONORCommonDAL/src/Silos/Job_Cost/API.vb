@@ -84,9 +84,9 @@ Namespace Silos.Job_Cost
           item.ProcName = "usp_GetJob_Cost"
           item.RootName = "Job_Cost"
           item.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-          item.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(QueryTypeEnum.GetJob_Cost)
-          item.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(QueryTypeEnum.GetJob_Cost)
-          item.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(QueryTypeEnum.GetJob_Cost)
+          item.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJob_Cost)
+          item.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJob_Cost)
+          item.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJob_Cost)
 
           Dim conn As New ZALRONOR.Common.DAL.Framework.Connection
 

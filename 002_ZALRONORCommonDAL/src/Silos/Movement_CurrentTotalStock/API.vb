@@ -93,9 +93,9 @@ Public Class API
 				lookup.RootName = "Movement_CurrentTotalStock"
 				lookup.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 				' Timeout, expiry and row limit are configured per proc in DataLayer.
-				lookup.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.ProcId.usp_GetMovement_CurrentTotalStock)
-				lookup.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.ProcId.usp_GetMovement_CurrentTotalStock)
-				lookup.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.ProcId.usp_GetMovement_CurrentTotalStock)
+				lookup.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_CurrentTotalStock)
+				lookup.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_CurrentTotalStock)
+				lookup.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_CurrentTotalStock)
 				
 				Dim conn = New Connection()
 				Dim sqlCommand As SqlCommand

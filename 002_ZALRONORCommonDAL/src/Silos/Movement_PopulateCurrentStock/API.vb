@@ -71,7 +71,7 @@ Public Class API
 				conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 				sqlCommand.Connection = conn.Conn
 				sqlCommand.CommandType = CommandType.StoredProcedure
-				sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.ProcId.usp_ProcessMovement_PopulateCurrentStock)
+				sqlCommand.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PopulateCurrentStock)
 				sqlCommand.CommandText = result.ProcName
 				sqlCommand.Parameters.AddRange(sqlParams.ToArray)
 				AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -70,9 +70,9 @@ Namespace Silos.ProductOption
                     ret.ProcName = "usp_GetProductOption"
                     ret.RootName = "ProductOption"
                     ret.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.Silo.ProductOption)
-                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Enums.Silo.ProductOption)
-                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Enums.Silo.ProductOption)
+                    ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductOption)
+                    ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductOption)
+                    ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductOption)
 
                     Dim Conn As New Connection()
                     Dim cmd As SqlClient.SqlCommand
@@ -155,7 +155,7 @@ Namespace Silos.ProductOption
                     cmd = New SqlClient.SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.Silo._SaveProductOption),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductOption),
                         .CommandText = Results.ProcName}
                     cmd.Parameters.AddRange(Paras.ToArray)
                     cmd.ExecuteNonQuery()
@@ -206,7 +206,7 @@ Namespace Silos.ProductOption
                     cmd = New SqlClient.SqlCommand() With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Enums.Silo._DeleteProductOption),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductOption),
                         .CommandText = Results.ProcName
                     }
                     cmd.Parameters.AddRange(Paras.ToArray)

@@ -98,9 +98,9 @@ Public Class API
                 cacheEntry.ProcName = "usp_GetProduct_List"
                 cacheEntry.RootName = "Product_List"
                 cacheEntry.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(DataLayerMethod.Product_ListGet_)
-                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(DataLayerMethod.Product_ListGet_)
-                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(DataLayerMethod.Product_ListGet_)
+                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_List)
+                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_List)
+                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_List)
                 Dim cn As New DAL.Framework.Connection
                 Dim cmd As SqlCommand
                 Dim dts As New SqlDataAdapter

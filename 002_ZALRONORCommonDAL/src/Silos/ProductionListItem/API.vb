@@ -94,9 +94,9 @@ Public Class API
                 cacheItemData.ProcName = "usp_GetProductionListItem"
                 cacheItemData.RootName = "ProductionListItem"
                 cacheItemData.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                cacheItemData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcTimeout.usp_GetProductionListItem)
-                cacheItemData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcTimeout.usp_GetProductionListItem)
-                cacheItemData.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcTimeout.usp_GetProductionListItem)
+                cacheItemData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductionListItem)
+                cacheItemData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductionListItem)
+                cacheItemData.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductionListItem)
 
                 Dim cn As New Connection
                 Dim cmd As SqlCommand
@@ -185,7 +185,7 @@ Public Class API
             Dim startTicks As Long = DateTime.Now.Ticks
             Try
                 cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-                cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcTimeout.usp_SaveProductionListItem), .CommandText = procResult.ProcName}
+                cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductionListItem), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
                 cmd.ExecuteNonQuery()
                 ' A null output id is treated as a failure through the general exception path.
@@ -225,7 +225,7 @@ Public Class API
             Dim startTicks As Long = DateTime.Now.Ticks
             Try
                 cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-                cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcTimeout.usp_DeleteProductionListItem), .CommandText = procResult.ProcName}
+                cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductionListItem), .CommandText = procResult.ProcName}
                 cmd.Parameters.AddRange(sqlParameters.ToArray)
                 cmd.ExecuteNonQuery()
                 procResult.Finalise(spName, startTicks, Nothing, Nothing, Nothing)

@@ -71,9 +71,9 @@ Namespace Silos.PurchaseOrderLine
 					qc.ProcName = "usp_GetPurchaseOrderLine"
 					qc.RootName = "PurchaseOrderLine"
 					qc.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-					qc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(APSVAPI.PurchaseOrderLine)
-					qc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(APSVAPI.PurchaseOrderLine)
-					qc.MaxRows = RENNONOR.DataLayer.GetMaxRows(APSVAPI.PurchaseOrderLine)
+					qc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine)
+					qc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine)
+					qc.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine)
 
 					Dim p As New Connection()
 					Dim command As SqlCommand
@@ -201,7 +201,7 @@ Namespace Silos.PurchaseOrderLine
 					c = New SqlCommand With {
 						.Connection = DALProv.Conn,
 						.CommandType = Data.CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(APSVAPI.SavePurchaseOrderLine),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrderLine),
 						.CommandText = p.ProcName
 						}
 
@@ -275,7 +275,7 @@ Namespace Silos.PurchaseOrderLine
 					c = New SqlCommand With {
 						.Connection = DALProv.Conn,
 						.CommandType = Data.CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(APSVAPI.DeletePurchaseOrderLine),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePurchaseOrderLine),
 						.CommandText = p.ProcName
 						}
 

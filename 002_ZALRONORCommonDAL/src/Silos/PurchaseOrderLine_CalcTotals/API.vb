@@ -64,7 +64,7 @@ Public Class API
                 DBConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 Cmd.Connection = DBConn.Conn
                 Cmd.CommandType = CommandType.StoredProcedure
-                Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(TimeoutQueryType.PurchaseOrder_Queue)
+                Cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrderLine_CalcTotals)
                 Cmd.CommandText = Result.ProcName
                 Cmd.Parameters.AddRange(Params.ToArray)
                 ' Attached before ExecuteNonQuery so messages raised while the procedure runs are

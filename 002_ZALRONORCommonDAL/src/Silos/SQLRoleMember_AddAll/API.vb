@@ -43,7 +43,7 @@ Public Class API
 				_Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 				SQLCmd.Connection = _Conn.Conn
 				SQLCmd.CommandType = CommandType.StoredProcedure
-				SQLCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcedureKey.Permissions_ProcessSQLRoleMember_AddAll)
+				SQLCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessSQLRoleMember_AddAll)
 				SQLCmd.CommandText = result.ProcName
 				SQLCmd.Parameters.AddRange(parameters.ToArray)
 				' InfoMessage is raised by the connection, not the command, so the handler

@@ -48,9 +48,9 @@ Public Class API
 				item.ProcName = "usp_System_GetServerEdition"
 				item.RootName = "ServerEdition"
 				item.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-				item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(ProcedureKey.System_GetServerEdition)
-				item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(ProcedureKey.System_GetServerEdition)
-				item.MaxRows = RENNONOR.DataLayer.GetMaxRows(ProcedureKey.System_GetServerEdition)
+				item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetServerEdition)
+				item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetServerEdition)
+				item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetServerEdition)
 				Dim conn As New Framework.Connection
 				Dim SQLCmd As SqlCommand
 				Dim adapter As New SqlDataAdapter
