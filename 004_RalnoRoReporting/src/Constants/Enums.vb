@@ -42,9 +42,7 @@ Namespace Constants
         Left = 0
         Center = 1
         Centre = 1
-        PdfCenterI = 1
         Right = 2
-        PdfRightI = 2
     End Enum
 
     ''' <summary>What follows a section on the page.</summary>
