@@ -37,7 +37,7 @@ Namespace ProductType.List
 			'
 			'build grid
 			'
-			Dim grid As ZALRONOR.Main.Screens.ProductType.List.Fields = _cfg.Fields
+			Dim screenFields As ZALRONOR.Main.Screens.ProductType.List.Fields = _cfg.Fields
 			'
 			'get cache item
 			'
@@ -46,7 +46,7 @@ Namespace ProductType.List
 			' fetch never reaches the grid.
 			If Not Grid_DATA.CacheItem.Success Then Throw New Common.Structures.ScreenDataException( Grid_DATA.CacheItem, False )
             
-            grid.Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
+            screenFields.Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Enabled
 			'
 			'add in extra columns
 			'
@@ -62,9 +62,9 @@ Namespace ProductType.List
 			'
 			'add in my old error data (if any)
 			'
-			If Not grid.Grid.ErrorData Is Nothing Then
+			If Not screenFields.Grid.ErrorData Is Nothing Then
 				Dim errorRowsNotDisplayed As New List( Of String )
-				For Each errorRow As DataRow In grid.Grid.ErrorData.Rows
+				For Each errorRow As DataRow In screenFields.Grid.ErrorData.Rows
 					' A row with an ID already existed. Its fetched values are overwritten with
 					' the failed values, so the user's edit and its error text appear again.
 					Dim thisProductTypeId As Integer? = errorRow.Field( Of Integer? )( Fields.Grid_Columns.ProductTypeID.ColumnName )
@@ -96,27 +96,27 @@ Namespace ProductType.List
 				Next
                 If errorRowsNotDisplayed.Count > 0 Then MessageBoxHelper.ShowOK($"Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{vbNewLine & vbNewLine}Rows affected:{vbNewLine & vbNewLine}{String.Join(vbNewLine, errorRowsNotDisplayed.ToArray)}", False)
                 'if any errors show the error column button
-                If grid.Grid.ErrorData.Rows.Count > errorRowsNotDisplayed.Count Then
+                If screenFields.Grid.ErrorData.Rows.Count > errorRowsNotDisplayed.Count Then
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Visible
                 Else
                     Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
 				End If
 				' The grid stays dirty so the next save retries the restored rows, and inserting
 				' is off until then.
-				grid.Grid.IsInsertable = False 'hide the 'add row' button
-				grid.Grid.IsDirty = grid.Grid.ErrorData.Rows.Count > errorRowsNotDisplayed.Count
+				screenFields.Grid.IsInsertable = False 'hide the 'add row' button
+				screenFields.Grid.IsDirty = screenFields.Grid.ErrorData.Rows.Count > errorRowsNotDisplayed.Count
 			Else
 				Fields.Grid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Hidden
-				grid.Grid.IsInsertable = True 'show the 'add row' button
-				grid.Grid.IsDirty = False
+				screenFields.Grid.IsInsertable = True 'show the 'add row' button
+				screenFields.Grid.IsDirty = False
 			End If
 
 			'
 			'assign data
 			'
-			grid.Grid.ErrorData = Nothing
-			grid.Grid.RefreshGrid( dt, Nothing )
-            grid.Grid.ControlPermissions.ApplyPermissionType()
+			screenFields.Grid.ErrorData = Nothing
+			screenFields.Grid.RefreshGrid( dt, Nothing )
+            screenFields.Grid.ControlPermissions.ApplyPermissionType()
 
         End Sub
 
@@ -133,19 +133,19 @@ Namespace ProductType.List
 				'
 				'get fields
 				'
-                Dim grid = _cfg.Fields
+                Dim screenFields = _cfg.Fields
 				'
 				'if there is anything to save
 				'
-				If grid.Grid.IsDirty Then
+				If screenFields.Grid.IsDirty Then
 					'
 					'reset counters
 					'
-					grid.Grid.ResetCounts()
+					screenFields.Grid.ResetCounts()
 					'
 					'First delete records marked for delete
 					'
-					For Each deletedRow As DataRow In (From row As DataRow In grid.Grid.Data Where row.Field( Of Boolean? )( Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName ).GetValueOrDefault() Select row)
+					For Each deletedRow As DataRow In (From row As DataRow In screenFields.Grid.Data Where row.Field( Of Boolean? )( Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName ).GetValueOrDefault() Select row)
 						' Deletes run before updates. The update query skips deleted rows, so a
 						' row that is both changed and deleted is never saved after its delete.
 						Dim dpr As DAL.Framework.ProcResult = RENNONOR.DataLayer.ProductType.Delete( deletedRow.Field( Of Integer? )( DAL.Silos.ProductType.Fields.PRODUCTTYPEID ) )
@@ -161,17 +161,17 @@ Namespace ProductType.List
 							'
 							'create a record of all the errors. If they cannot modify now, create a report which can be filtered / sorted on.
 							'
-							If grid.Grid.ErrorData Is Nothing Then grid.Grid.ErrorData = grid.Grid.Data.Clone()
-							grid.Grid.ErrorData.ImportRow( deletedRow )
-							grid.Grid.ErrorCount += 1
+							If screenFields.Grid.ErrorData Is Nothing Then screenFields.Grid.ErrorData = screenFields.Grid.Data.Clone()
+							screenFields.Grid.ErrorData.ImportRow( deletedRow )
+							screenFields.Grid.ErrorCount += 1
 						Else
-							grid.Grid.SuccessCount += 1
+							screenFields.Grid.SuccessCount += 1
 						End If
 					Next
 					'
 					'then update records which have a changed flag
 					'
-					For Each changedRow As DataRow In (From row As DataRow In grid.Grid.Data Where row.Field( Of Boolean? )( Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName ) AndAlso Not row.Field( Of Boolean? )( Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName ) Select row)
+					For Each changedRow As DataRow In (From row As DataRow In screenFields.Grid.Data Where row.Field( Of Boolean? )( Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName ) AndAlso Not row.Field( Of Boolean? )( Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName ) Select row)
 						' Null flags are saved as False.
 						Dim dpr As DAL.Framework.ProcResult = RENNONOR.DataLayer.ProductType.Save( changedRow.Field( Of Boolean? )( DAL.Silos.ProductType.Fields.HASPRODUCTOPTION ).GetValueOrDefault(), changedRow.Field( Of Boolean? )( DAL.Silos.ProductType.Fields.ISACTIVE ).GetValueOrDefault(), changedRow.Field( Of Integer? )( DAL.Silos.ProductType.Fields.PRODUCTTYPEID ), changedRow.Field( Of String )( DAL.Silos.ProductType.Fields.PRODUCTTYPENAME ) )
 						If Not dpr.Success Then
@@ -184,16 +184,16 @@ Namespace ProductType.List
 							'
 							'create a record of all the errors. If they cannot modify now, create a report which can be filtered / sorted on.
 							'
-							If grid.Grid.ErrorData Is Nothing Then grid.Grid.ErrorData = grid.Grid.Data.Clone()
-							grid.Grid.ErrorData.ImportRow( changedRow )
-							grid.Grid.ErrorCount += 1
+							If screenFields.Grid.ErrorData Is Nothing Then screenFields.Grid.ErrorData = screenFields.Grid.Data.Clone()
+							screenFields.Grid.ErrorData.ImportRow( changedRow )
+							screenFields.Grid.ErrorCount += 1
 						Else
-							grid.Grid.SuccessCount += 1
+							screenFields.Grid.SuccessCount += 1
 						End If
 					Next
 				End If
 
-				Return grid.Grid.IsSuccess
+				Return screenFields.Grid.IsSuccess
 			Finally
 			End Try
 		End Function

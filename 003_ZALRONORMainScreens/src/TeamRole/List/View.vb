@@ -70,29 +70,29 @@ Namespace TeamRole.List
 
         Private Function GetGridPanel() As Panels.Panel
 
-            Dim ALM405_LeftpanelTab As New List(Of ViewSection) From {
+            Dim sections As New List(Of ViewSection) From {
                 New ViewSection() With {.HeightSizeType = SizeType.Percent, .Height = 100}
             }
 
-            ALM405_LeftpanelTab(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
-            ALM405_LeftpanelTab(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Percent, .Height = 100})
+            sections(0).AddViewColumn(New ViewColumn() With {.WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(10, 10, 10, 10)})
+            sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Percent, .Height = 100})
 
             ' The bottom padding of 6 keeps the grid apart from the button row below.
-            ALM405_LeftpanelTab(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.Grid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
+            sections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.Grid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
 
             ' Bottom Row with Save and Cancel Buttons
-            ALM405_LeftpanelTab.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 35})
-            ALM405_LeftpanelTab(1).AddViewColumn(New ViewColumn())
-            ALM405_LeftpanelTab(1).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 30})
+            sections.Add(New ViewSection() With {.HeightSizeType = SizeType.Absolute, .Height = 35})
+            sections(1).AddViewColumn(New ViewColumn())
+            sections(1).ViewColumns(0).AddViewRow(New ViewRow() With {.HeightSizeType = SizeType.Absolute, .Height = 30})
             ' The empty leading cell has no fixed width, so the two 100-wide buttons follow it,
             ' with Cancel to the left of Save.
-            ALM405_LeftpanelTab(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell())
-            ALM405_LeftpanelTab(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
-            ALM405_LeftpanelTab(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
+            sections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell())
+            sections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
+            sections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
 
             ' When the panel is smaller than 1150 by 240, it shows scroll bars instead of
             ' shrinking the grid and buttons further.
-            Return New Panels.Panel(ALM405_LeftpanelTab) With {.AutoScrollMinSize = New Size(1150, 240), .AutoScroll = True}
+            Return New Panels.Panel(sections) With {.AutoScrollMinSize = New Size(1150, 240), .AutoScroll = True}
 
         End Function
 

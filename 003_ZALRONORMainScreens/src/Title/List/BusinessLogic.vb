@@ -28,33 +28,33 @@ Namespace Title.List
         ''' </summary>
         Public Sub KeyDown(ByVal e As KeyEventArgs)
 
-            Dim ALM255 As Configuration = _cfg
+            Dim config As Configuration = _cfg
             If e.KeyCode = Keys.F12 Then
-                If ALM255.Fields.Tabs.SelectedTab = "Grid" Then
+                If config.Fields.Tabs.SelectedTab = "Grid" Then
                     _cfg.Fields.GridSaveButton.Select()
                 End If
             Else
                 If e.Alt And e.KeyCode = Keys.S Then
-                    If ALM255.Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
-                        If ALM255.Fields.Tabs.SelectedTab = "Grid" Then
-                            ALM255.Fields.GridSaveButton.Select()
+                    If config.Fields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
+                        If config.Fields.Tabs.SelectedTab = "Grid" Then
+                            config.Fields.GridSaveButton.Select()
                             ' The handlers ignore sender and e, so Nothing is passed for both.
-                            ALM255.BusinessLogic.GridSaveButton_Click(Nothing, Nothing)
+                            config.BusinessLogic.GridSaveButton_Click(Nothing, Nothing)
                         End If
                     End If
                 ElseIf e.KeyCode = Keys.F11 Then
-                    If ALM255.Fields.Tabs.SelectedTab = "Grid" Then
+                    If config.Fields.Tabs.SelectedTab = "Grid" Then
                         _cfg.Fields.GridCancelButton.Select()
                     End If
                 ElseIf e.Alt And e.KeyCode = Keys.C Then
-                    If ALM255.Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
-                        If ALM255.Fields.Tabs.SelectedTab = "Grid" Then
-                            ALM255.Fields.GridCancelButton.Select()
-                            ALM255.BusinessLogic.CancelButton_Click(Nothing, Nothing)
+                    If config.Fields.GridCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
+                        If config.Fields.Tabs.SelectedTab = "Grid" Then
+                            config.Fields.GridCancelButton.Select()
+                            config.BusinessLogic.CancelButton_Click(Nothing, Nothing)
                         End If
                     End If
                 Else
-                    ALM255 = Nothing
+                    config = Nothing
                 End If
             End If
         End Sub
@@ -84,40 +84,40 @@ Namespace Title.List
         End Sub
 
         Public Sub Grid_ButtonClick(sender As Object, buttonName As String, row As GridRow)
-            Dim ALM255 As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
             Select Case buttonName
                 Case "GRID_DELETEBUTTON"
 
                     ' A row that is neither newly added nor carrying a TitleID has no database
                     ' record, so it is refused.
-                    If Not ALM255.Grid.CurrentRow(False).IsAdded AndAlso ALM255.Grid.CurrentRow(False).Value(Fields.Grid_Columns.TitleID) Is Nothing Then
+                    If Not screenFields.Grid.CurrentRow(False).IsAdded AndAlso screenFields.Grid.CurrentRow(False).Value(Fields.Grid_Columns.TitleID) Is Nothing Then
                         MessageBoxHelper.ShowOK("This row cannot be deleted as it does not exist in the database", False)
                         Exit Sub
                     Else
                         ' Rows without an ID are removed at once. Saved rows only toggle the
                         ' deleted flag, so a second click restores them.
-                        If ALM255.Grid.CurrentRow(False).Value(Fields.Grid_Columns.TitleID) Is Nothing OrElse ALM255.Grid.CurrentRow(False).Value(Fields.Grid_Columns.TitleID) Is DBNull.Value Then
-                            ALM255.Grid.DeleteCurrentRow()
+                        If screenFields.Grid.CurrentRow(False).Value(Fields.Grid_Columns.TitleID) Is Nothing OrElse screenFields.Grid.CurrentRow(False).Value(Fields.Grid_Columns.TitleID) Is DBNull.Value Then
+                            screenFields.Grid.DeleteCurrentRow()
                         Else
-                            ALM255.Grid.CurrentRow().Value(Fields.Grid_Columns.COLUMN_ISDELETED) = Not ALM255.Grid.CurrentRow.Value(Fields.Grid_Columns.COLUMN_ISDELETED)
+                            screenFields.Grid.CurrentRow().Value(Fields.Grid_Columns.COLUMN_ISDELETED) = Not screenFields.Grid.CurrentRow.Value(Fields.Grid_Columns.COLUMN_ISDELETED)
                         End If
 
                     End If
-                    ALM255.Grid.RepaintCurrentRow()
-                    ALM255.Grid.IsDirty = True
+                    screenFields.Grid.RepaintCurrentRow()
+                    screenFields.Grid.IsDirty = True
 
                     ' Revalidates the row and refreshes permissions, which locks other windows now
                     ' that the grid is dirty.
-                    Grid_GridChanged(ALM255.Grid, ALM255.Grid.CurrentRow())
+                    Grid_GridChanged(screenFields.Grid, screenFields.Grid.CurrentRow())
 
             End Select
 
-            ALM255 = Nothing
+            screenFields = Nothing
         End Sub
 
 
         Friend Sub Grid_RowClick(sender As Object, column As GridColumn, row As GridRow)
-            Dim ALM255 As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
             ' A message appears only when the error button column is clicked on a row flagged with
             ' an error.
             If column.Equals(Fields.Grid_Columns.COLUMN_ERRORBUTTON) AndAlso row.Value(Fields.Grid_Columns.COLUMN_ERRORFLAG) Then
@@ -127,7 +127,7 @@ Namespace Title.List
                     MessageBoxHelper.ShowOK("The error message could not be retrieved", False)
                 End If
             End If
-            ALM255 = Nothing
+            screenFields = Nothing
         End Sub
 
         Dim m_modalMode As Boolean
@@ -135,7 +135,7 @@ Namespace Title.List
 
             Dim on_Off = True ' This is to avoid a margin of error with permissions when an update is being done when saving; when permissions are switched on, the control is still disabled
 
-            Dim ALM255 As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
             ' The screen is modal while either the data binder or the grid holds unsaved changes.
             Dim IsModal = _cfg.DataBinder.IsDirty Or _cfg.Fields.Grid.IsDirty
             Dim isValid = on_Off And Grid_IsValid()
@@ -168,40 +168,40 @@ Namespace Title.List
 
             ' Save needs both pending changes and a valid grid. Cancel needs only pending changes.
             If IsModal AndAlso isValid Then
-                ALM255.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+                screenFields.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                ALM255.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
+                screenFields.GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
             End If
 
             If IsModal Then
-                ALM255.GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
+                screenFields.GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
             Else
-                ALM255.GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
+                screenFields.GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.DisabledNoWhitewash
             End If
 
-            ALM255.Grid.ApplyPermissionType()
+            screenFields.Grid.ApplyPermissionType()
 
-            ALM255 = Nothing
+            screenFields = Nothing
         End Sub
 
         Public Function Grid_IsValid() As Boolean
-            Dim ALM255 As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
 
             '' if grid is disabled, then it should be valid
-            If ALM255.Grid.ControlPermissions.CurrentPermissionType = PermissionType.DisabledNoWhitewash OrElse ALM255.Grid.Data Is Nothing Then
+            If screenFields.Grid.ControlPermissions.CurrentPermissionType = PermissionType.DisabledNoWhitewash OrElse screenFields.Grid.Data Is Nothing Then
                 Return True
             Else
 
                 ' In a VB query, a Where on a null Boolean? counts as False, so rows whose ISVALID
                 ' was never set do not count as invalid.
-                Dim rows = From row In ALM255.Grid.Data
+                Dim rows = From row In screenFields.Grid.Data
                            Where Not row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISVALID.ColumnName)
                            Select row
 
                 '' if no row is invalid and the current row is new, the grid is valid if that row is valid
-                If Not rows.Any AndAlso ALM255.Grid.IsDirty AndAlso ALM255.Grid.IsCurrentRowNew Then
+                If Not rows.Any AndAlso screenFields.Grid.IsDirty AndAlso screenFields.Grid.IsCurrentRowNew Then
                     ' A new current row may not have ISVALID set yet, so it is validated directly.
-                    Return Grid_RowIsValid(ALM255.Grid.CurrentRow(True))
+                    Return Grid_RowIsValid(screenFields.Grid.CurrentRow(True))
                 Else
                     '' grid is valid if you have no invalid rows
                     Return Not rows.Any
@@ -211,7 +211,7 @@ Namespace Title.List
         End Function
 
         Public Function Grid_RowIsValid(row As GridRow) As Boolean
-            Dim ALM255 As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
             ' A row marked deleted always passes, so it never blocks Save. Otherwise, only a
             ' missing TitleName fails.
             If row.ValidationValue(Fields.Grid_Columns.COLUMN_ISDELETED) Then
@@ -227,25 +227,25 @@ Namespace Title.List
             Dim gridIsValid As Boolean = True
             Dim saveSuccess = True
             Dim isPartialSave = False
-            Dim ALM255 As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
 
             ' Guards the direct call made by the Alt+S shortcut as well as a button click.
-            If Not ALM255.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
+            If Not screenFields.GridSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Enabled Then
                 Exit Sub
             End If
 
             If gridIsValid Then
                 If saveSuccess Then saveSuccess = _cfg.DataBinder.Grid_Save()
 
-                If ALM255.Grid.IsPartialSuccess Then
+                If screenFields.Grid.IsPartialSuccess Then
                     isPartialSave = True
                 End If
 
-                If ALM255.Grid.HasError Then
+                If screenFields.Grid.HasError Then
                     ' For example, 3 failed rows give "3 record(s) could not be saved...".
-                    ALM255.Grid.SaveErrorMessage = String.Format("{0} record(s) could not be saved. Please click the red error icon(s) to view details then amend and save, or cancel your changes.", ALM255.Grid.ErrorCount)
+                    screenFields.Grid.SaveErrorMessage = String.Format("{0} record(s) could not be saved. Please click the red error icon(s) to view details then amend and save, or cancel your changes.", screenFields.Grid.ErrorCount)
                 Else
-                    ALM255.Grid.SaveErrorMessage = Nothing
+                    screenFields.Grid.SaveErrorMessage = Nothing
                 End If
             End If
 
@@ -256,32 +256,32 @@ Namespace Title.List
             Else
                 If gridIsValid Then
                     _cfg.DataBinder.Refresh_Grid()
-                    If ALM255.Grid.HasError Then
-                        MessageBoxHelper.ShowOK(ALM255.Grid.SaveErrorMessage, False)
+                    If screenFields.Grid.HasError Then
+                        MessageBoxHelper.ShowOK(screenFields.Grid.SaveErrorMessage, False)
                     End If
                 End If
             End If
 
-            ALM255 = Nothing
+            screenFields = Nothing
         End Sub
 
         Sub CancelButton_Click(sender As Object, e As EventArgs)
-            Dim ALM255 As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
 
             ' Cancel discards all pending edits by reloading the whole configuration.
             _cfg.Refresh()
 
-            ALM255 = Nothing
+            screenFields = Nothing
         End Sub
 
         Friend Sub Grid_Leave(sender As Object, e As EventArgs)
-            Dim ALM255 As Fields = _cfg.Fields
+            Dim screenFields As Fields = _cfg.Fields
             ' Drops an invalid new row when focus leaves the grid, so a half-entered row does not
             ' leave the grid invalid.
-            If ALM255.Grid.CurrentRow IsNot Nothing AndAlso ALM255.Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(ALM255.Grid.CurrentRow(True)) Then
-                ALM255.Grid.DeleteCurrentRow()
+            If screenFields.Grid.CurrentRow IsNot Nothing AndAlso screenFields.Grid.CurrentRow.IsNewRow AndAlso Not Grid_RowIsValid(screenFields.Grid.CurrentRow(True)) Then
+                screenFields.Grid.DeleteCurrentRow()
             End If
-            ALM255 = Nothing
+            screenFields = Nothing
         End Sub
 
 #End Region
