@@ -83,8 +83,7 @@ Namespace Manufacturer.List
             rowSections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
 
             ' AutoScroll is set with a minimum size of 1150 x 240.
-            Dim panel As New RalnoRo.WinForms.Layout.Panels.Panel(rowSections) With {.AutoScrollMinSize = New Size(1150, 240), .AutoScroll = True}
-            Return panel
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(rowSections) With {.AutoScrollMinSize = New Size(1150, 240), .AutoScroll = True}
         End Function
 
     End Class

@@ -688,9 +688,8 @@ Public Class BusinessLogic
         With _cfg.Fields
 
             ' Add and Edit are exact opposites, both based only on whether ProductID is set.
-            Dim state As State = New State(.ProductID Is Nothing, .ProductID IsNot Nothing, ExactMatch(.HasProductOption, False), ExactMatch(.IsConsumableCheckBox.IsChecked, True), ExactMatch(.IsConsumableCheckBox.IsChecked, False))
+            Return New State(.ProductID Is Nothing, .ProductID IsNot Nothing, ExactMatch(.HasProductOption, False), ExactMatch(.IsConsumableCheckBox.IsChecked, True), ExactMatch(.IsConsumableCheckBox.IsChecked, False))
 
-            Return state
 
         End With
 

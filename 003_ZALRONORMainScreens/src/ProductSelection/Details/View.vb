@@ -59,8 +59,7 @@ Public Class View
                                                                        New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}
                                                                        }})
 
-        Dim screenPanel As New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
-        Return screenPanel
+        Return New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
     End Function
 
     '## Configure Main Tab
@@ -116,11 +115,10 @@ Public Class View
         viewSections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
 
         ' The tab scrolls below 1150 by 447 rather than squeezing the fixed-size rows and columns.
-        Dim mainPanel As New Panel(
+        Return New Panel(
                 viewSections
             ) With {.AutoScrollMinSize = New Size(1150, 447), .AutoScroll = True}
 
-        Return mainPanel
     End Function
 
     '## Configure ProductSelectionItem Tab
@@ -160,11 +158,10 @@ Public Class View
 
         ' The minimum height here is 269 against 447 on the Main tab because this tab has no fixed
         ' field rows, only the filter bar, grid and buttons.
-        Dim mainPanel As New Panel(
+        Return New Panel(
                 viewSections
             ) With {.AutoScrollMinSize = New Size(1150, 269), .AutoScroll = True}
 
-        Return mainPanel
     End Function
 
 #End Region

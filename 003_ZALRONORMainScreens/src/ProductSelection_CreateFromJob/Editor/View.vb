@@ -159,9 +159,8 @@ Namespace ProductSelection_CreateFromJob.Editor
 
             ' The panel is built from both sections in list order: entry fields first, then the
             ' separator and buttons.
-            Dim panel = New RalnoRo.WinForms.Layout.Panels.Panel(sectionList)
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(sectionList)
 
-            Return panel
         End Function
 
 #End Region

@@ -555,14 +555,13 @@ Namespace ProductionList.Details
     ''' </summary>
     Protected Function GetState() As State
       With _cfg.Fields
-        Dim newState As New State( _
+        Return New State( _
           Not .ProductionListID.HasValue, _
           .ProductionListID.HasValue, _
           GeneralHelpers.ExactMatch(.IsUnconfirmed, False), _
           GeneralHelpers.ExactMatch(.IsUnconfirmed, True) _
         )
 
-        Return newState
       End With
     End Function
 

@@ -863,7 +863,7 @@ Public Class BusinessLogic
     ''' </summary>
     Protected Function GetState() As State
         With _cfg.Fields
-            Dim currentState As New State( _
+            Return New State( _
                 .PurchaseOrderID Is Nothing, _
                 .PurchaseOrderID IsNot Nothing, _
                 GeneralHelpers.ExactMatch(.HasLineItems, False), _
@@ -877,7 +877,6 @@ Public Class BusinessLogic
                 GeneralHelpers.ExactMatch(.OrderStatusID, 12) _
                 )
 
-            Return currentState
         End With
     End Function
 

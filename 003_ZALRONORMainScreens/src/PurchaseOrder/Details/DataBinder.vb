@@ -771,10 +771,9 @@ Namespace PurchaseOrder.Details
         Public Function StockAllocationTabFilters_IsValid() As Boolean
             ' No filter rules exist for this tab, so this always returns True.
             Dim screenFields As Fields = _cfg.Fields
-            Dim blnFiltersValid As Boolean = True
+            Return True
 
 
-            Return blnFiltersValid
         End Function
 
         ''' <summary>
@@ -783,10 +782,9 @@ Namespace PurchaseOrder.Details
         Public Function PurchaseOrderLine_DeliveryTabFilters_IsValid() As Boolean
             ' No filter rules exist for this tab, so this always returns True.
             Dim screenFields As Fields = _cfg.Fields
-            Dim blnFiltersValid As Boolean = True
+            Return True
 
 
-            Return blnFiltersValid
         End Function
 
 #End Region

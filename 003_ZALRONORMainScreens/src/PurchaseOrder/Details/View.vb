@@ -222,8 +222,7 @@ Namespace PurchaseOrder.Details
             ' The minimum scroll width of 1150 equals the two fixed columns, 650 + 500. When the
             ' visible area is narrower than 1150 or shorter than 447 pixels, scroll bars appear
             ' instead of the layout shrinking further.
-            Dim panel = New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 447), .AutoScroll = True}
-            Return panel
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 447), .AutoScroll = True}
         End Function
 
         ''' <summary>
@@ -287,8 +286,7 @@ Namespace PurchaseOrder.Details
 
             ' The 1150-pixel minimum width matches the Main tab, so every tab with AutoScroll
             ' starts scrolling at the same width.
-            Dim panel = New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 356), .AutoScroll = True}
-            Return panel
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 356), .AutoScroll = True}
         End Function
 
         ''' <summary>
@@ -331,8 +329,7 @@ Namespace PurchaseOrder.Details
             panelLayout(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New RalnoRo.WinForms.Layout.Views.ViewCell() With {.Control = _cfg.Fields.StockAllocationGrid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
 
 
-            Dim panel = New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 258), .AutoScroll = True}
-            Return panel
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 258), .AutoScroll = True}
         End Function
 
         ''' <summary>
@@ -376,8 +373,7 @@ Namespace PurchaseOrder.Details
 
             panelLayout(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New RalnoRo.WinForms.Layout.Views.ViewCell() With {.Control = _cfg.Fields.PurchaseOrderLine_DeliveryGrid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
 
-            Dim panel = New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 229), .AutoScroll = True}
-            Return panel
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 229), .AutoScroll = True}
         End Function
 
         ''' <summary>
@@ -408,8 +404,7 @@ Namespace PurchaseOrder.Details
 
             panelLayout(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New RalnoRo.WinForms.Layout.Views.ViewCell() With {.Control = _cfg.Fields.PurchaseOrderCreditLineGrid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
 
-            Dim panel = New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 229), .AutoScroll = True}
-            Return panel
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout) With {.AutoScrollMinSize = New System.Drawing.Size(1150, 229), .AutoScroll = True}
 
         End Function
 
@@ -426,8 +421,7 @@ Namespace PurchaseOrder.Details
             panelLayout(0).AddViewColumn(New RalnoRo.WinForms.Layout.Views.ViewColumn())
             panelLayout(0).ViewColumns(0).AddViewRow(New RalnoRo.WinForms.Layout.Views.ViewRow() With {.ViewCells = New List(Of RalnoRo.WinForms.Layout.Views.ViewCell) From {New RalnoRo.WinForms.Layout.Views.ViewCell() With {.Report = _cfg.Fields.Report_TabReport}}})
 
-            Dim panel = New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout)
-            Return panel
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(panelLayout)
         End Function
 
     End Class

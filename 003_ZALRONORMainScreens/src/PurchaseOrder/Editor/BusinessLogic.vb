@@ -161,8 +161,7 @@ Public Class BusinessLogic
     Protected Function GetState() As State
         With _cfg.Fields
             ' With no PurchaseOrderID yet, the order is new.
-            Dim state = New State(Not .PurchaseOrderID.HasValue, .PurchaseOrderID.HasValue)
-            Return state
+            Return New State(Not .PurchaseOrderID.HasValue, .PurchaseOrderID.HasValue)
         End With
     End Function
 

@@ -335,11 +335,10 @@ Namespace PurchaseOrderAnalysis.List
             )
 
             ' The grid panel has AutoScroll on and a minimum scroll size of 935 by 200.
-            Dim retp As New Panel(viewSections) With {
+            Return New Panel(viewSections) With {
                     .AutoScrollMinSize = New Size(935, 200),
                     .AutoScroll = True
                 }
-            Return retp
         End Function
 
         ''' <summary>
@@ -678,8 +677,7 @@ Namespace PurchaseOrderAnalysis.List
 
             End With
 
-            Dim retp As New Panel(viewSections)
-            Return retp
+            Return New Panel(viewSections)
         End Function
 
 

@@ -552,7 +552,7 @@ Public Class BusinessLogic
             ' HasNoProductOption is true when no supplier product is selected, or when the
             ' selected row's HASPRODUCTOPTION is not True. In either case the option combo is
             ' locked.
-            Dim state As New State(
+            Return New State(
                 Not .PurchaseOrderLineID.HasValue,
                 .PurchaseOrderLineID.HasValue,
                 Not .SupplierProductIDComboBox.SelectedValue.HasValue OrElse
@@ -562,7 +562,6 @@ Public Class BusinessLogic
                 ExactMatch(.IsPending, True)
                 )
 
-            Return state
         End With
     End Function
 

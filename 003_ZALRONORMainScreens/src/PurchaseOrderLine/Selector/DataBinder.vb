@@ -112,9 +112,8 @@ Namespace PurchaseOrderLine.Selector
         ''' </summary>
         Public Function Filters_IsSelected() As Boolean
             With _cfg.Fields
-                Dim isSelected As Boolean = False
+                Return False
 
-                Return isSelected
             End With
         End Function
     End Class

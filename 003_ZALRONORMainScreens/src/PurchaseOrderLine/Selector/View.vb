@@ -201,9 +201,8 @@ Public Class View
         .Padding = New Padding(0, 10, 0, 0)
       })
 
-    Dim panel = New WinForms.Layout.Panels.Panel(view, Nothing, Nothing)
+    Return New WinForms.Layout.Panels.Panel(view, Nothing, Nothing)
 
-    Return panel
   End Function
 
 #End Region

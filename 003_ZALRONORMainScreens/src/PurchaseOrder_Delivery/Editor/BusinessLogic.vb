@@ -112,8 +112,7 @@ Namespace PurchaseOrder_Delivery.Editor
 		Protected Function GetState() As State
 			With _cfg.Fields
 				' Add is true with no purchase order ID and Edit with one, so exactly one is set.
-				Dim cs As New State(Not .PurchaseOrderID.HasValue, .PurchaseOrderID.HasValue)
-				Return cs
+				Return New State(Not .PurchaseOrderID.HasValue, .PurchaseOrderID.HasValue)
 			End With
 		End Function
 
@@ -238,8 +237,7 @@ Namespace PurchaseOrder_Delivery.Editor
 					If MessageBoxHelper.ShowYesNo(confirmMessage) = DialogResult.No Then Return False
 				End If
 
-				Dim result As Boolean = True
-				Return result
+				Return True
 			End With
 		End Function
 

@@ -221,8 +221,7 @@ Public Class View
 				.Padding = New Padding(0, 10, 0, 0)
 			})
 
-		Dim mainPanel As New RalnoRo.WinForms.Layout.Panels.Panel(layoutViews)
-		Return mainPanel
+		Return New RalnoRo.WinForms.Layout.Panels.Panel(layoutViews)
 	End Function
 End Class
 End Namespace

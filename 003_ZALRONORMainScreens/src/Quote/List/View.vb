@@ -114,9 +114,8 @@ Public Class View
             New ViewCell() With {.Control = _cfg.Fields.Tabs.TabDock}
         }
 
-        Dim screenPanel = New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
-        Return screenPanel
     End Function
 
     Private Function GetGridPanel() As Panel
@@ -127,8 +126,7 @@ Public Class View
         sections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.Grid, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
         ' With AutoScroll on, the grid tab scrolls instead of shrinking the grid below 935 by 200
         ' pixels.
-        Dim gridPanel As Panel = New Panel(sections) With {.AutoScrollMinSize = New Size(935, 200), .AutoScroll = True}
-        Return gridPanel
+        Return New Panel(sections) With {.AutoScrollMinSize = New Size(935, 200), .AutoScroll = True}
     End Function
 
     Private Function GetFilterPanel() As Panel
@@ -211,9 +209,8 @@ Public Class View
         ' The fixed rows above come to 11 × (23 + 29 + 12) = 704 pixels, or 724 with the section's
         ' 20-pixel top padding. Each extra field adds 64.
         sections(0).ViewColumns(0).AddRow()
-        Dim filterPanel As Panel = New Panel(sections, 768)
+        Return New Panel(sections, 768)
 
-        Return filterPanel
     End Function
     Private Function GetReportReportPanel() As Panel
         Dim sections As New List(Of ViewSection) From
@@ -223,8 +220,7 @@ Public Class View
         sections(0).AddViewColumn(New ViewColumn())
         ' The report goes into the cell through its Report property, not Control.
         sections(0).ViewColumns(0).AddViewRow(New ViewRow() With {.ViewCells = New List(Of ViewCell) From {New ViewCell() With {.Report = _cfg.Fields.Report_TabReport}}})
-        Dim reportPanel As Panel = New Panel(sections)
-        Return reportPanel
+        Return New Panel(sections)
     End Function
 
 End Class

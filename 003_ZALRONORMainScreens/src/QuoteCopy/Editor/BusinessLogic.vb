@@ -25,11 +25,10 @@ Public Class BusinessLogic
 
     Dim screenFields As Fields = Me._cfg.Fields
 
-    Dim result As New State(
+    Return New State(
       Not screenFields.QuoteID.HasValue, ' Add
       screenFields.QuoteID.HasValue) ' Edit
 
-    Return result
 
   End Function
 

@@ -47,9 +47,8 @@ Public Class View
             }
              })
 
-        Dim form = New LayoutPanel (listOfSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel (listOfSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
         
-        Return form
 
     End Function
 
@@ -95,8 +94,7 @@ Public Class View
         listOfSeciton(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 10, 0)})
         listOfSeciton(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
 
-        Dim mainPanel = New Panel(listOfSeciton)
-        Return mainPanel
+        Return New Panel(listOfSeciton)
 
     End Function
 

@@ -305,8 +305,7 @@ Namespace RemoteServer.Editor
                 ' record.
                 Dim isIns As Boolean = Not .RemoteServerID.HasValue
                 Dim is_Upd As Boolean = .RemoteServerID.HasValue
-                Dim newState As New State(isIns, is_Upd)
-                Return newState
+                Return New State(isIns, is_Upd)
             End With
         End Function
 

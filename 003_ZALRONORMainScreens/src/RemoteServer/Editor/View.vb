@@ -353,8 +353,7 @@ Namespace RemoteServer.Editor
             })
             )
 
-            Dim Main = New RalnoRo.WinForms.Layout.Panels.Panel(sections)
-            Return Main
+            Return New RalnoRo.WinForms.Layout.Panels.Panel(sections)
         End Function
 
     End Class

@@ -598,11 +598,10 @@ Namespace ReturnToStockList.Details
                 ' The flags passed are: no ID, has ID, IsUnconfirmed exactly False, and
                 ' IsUnconfirmed exactly True. When IsUnconfirmed is null, neither of the last two
                 ' holds, so none of the confirmed or unconfirmed rules apply.
-                Dim currentState As New State(Not .ProductionListID.HasValue,
+                Return New State(Not .ProductionListID.HasValue,
                                               .ProductionListID.HasValue,
                                               ExactMatch(.IsUnconfirmed, False),
                                               ExactMatch(.IsUnconfirmed, True))
-                Return currentState
             End With
         End Function
 

@@ -204,8 +204,7 @@ Namespace StockAllocation_Transfer.Editor
 				' Exactly one of Add and Edit is True. No RowID means Add.
 				Dim _SpawnedFromNew As Boolean = (.RowID Is Nothing)
 				Dim _SpawnedFromEdit As Boolean = (.RowID IsNot Nothing)
-				Dim screenState As New State(_SpawnedFromNew, _SpawnedFromEdit)
-				Return screenState
+				Return New State(_SpawnedFromNew, _SpawnedFromEdit)
 			End With
 		End Function
 

@@ -297,9 +297,8 @@ Public Class BusinessLogic
     ''' </summary>
     Protected Function GetState() As State
         With _cfg.Fields
-            Dim returnState As New State(.CurrentStockID Is Nothing, .CurrentStockID IsNot Nothing)
+            Return New State(.CurrentStockID Is Nothing, .CurrentStockID IsNot Nothing)
 
-            Return returnState
         End With
     End Function
 

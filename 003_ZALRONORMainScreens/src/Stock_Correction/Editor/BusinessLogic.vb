@@ -175,9 +175,8 @@ Namespace Stock_Correction.Editor
         ''' </summary>
         Protected Function GetState() As State
             With _cfg.Fields
-                Dim currentState As New State(Add:=Not .CurrentStockID.HasValue, Edit:=.CurrentStockID.HasValue)
+                Return New State(Add:=Not .CurrentStockID.HasValue, Edit:=.CurrentStockID.HasValue)
 
-                Return currentState
             End With
         End Function
 

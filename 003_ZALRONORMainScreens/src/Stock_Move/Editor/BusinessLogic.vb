@@ -173,9 +173,8 @@ Public Class BusinessLogic
   ''' </summary>
   Protected Function GetState() As State
     With _cfg.Fields
-      Dim state As New State(.CurrentStockID Is Nothing, Not (.CurrentStockID Is Nothing))
+      Return New State(.CurrentStockID Is Nothing, Not (.CurrentStockID Is Nothing))
 
-      Return state
     End With
   End Function
 

@@ -56,8 +56,7 @@ Namespace Stock_Move.Editor
             ' ''''''' ****************************************************************************************************************************************
             ' ''''''' ******************************************************* Screen Section ******************************************************************
             ' '''''''' ****************************************************************************************************************************************
-            Dim screen As New LayoutPanel(screenSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
-            Return screen
+            Return New LayoutPanel(screenSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
         End Function
 
@@ -111,9 +110,8 @@ Namespace Stock_Move.Editor
             ' none.
             mainPanelSections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.MainCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 10, 0)})
             mainPanelSections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
-            Dim mainPanel As New Panel(mainPanelSections)
+            Return New Panel(mainPanelSections)
 
-            Return mainPanel
         End Function
     End Class
 End Namespace

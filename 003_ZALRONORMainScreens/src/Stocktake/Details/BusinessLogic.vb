@@ -718,11 +718,10 @@ Select row).Any
 
   Protected Function GetState() As State
     With _cfg.Fields
-      Dim state As State = New State(.StocktakeID Is Nothing, _
+      Return New State(.StocktakeID Is Nothing, _
        .StocktakeID IsNot Nothing, _
        ZALRONOR.Common.Helpers.GeneralHelpers.ExactMatch(.IsUnconfirmed, False), ZALRONOR.Common.Helpers.GeneralHelpers.ExactMatch(.IsUnconfirmed, True))
 
-      Return state
     End With
   End Function
 #End Region

@@ -208,9 +208,8 @@ Namespace Stocktake.Details
 
             ' Two sections: the fixed-height header and the body holding the filter columns and
             ' the tab dock.
-            Dim s = New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
+            Return New LayoutPanel(sections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
-            Return s
 
         End Function
 

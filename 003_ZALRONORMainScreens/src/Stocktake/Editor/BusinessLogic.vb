@@ -167,9 +167,8 @@ Namespace Stocktake.Editor
 
                 ' Exactly one flag is True. With no StocktakeID the state is Add; once an ID
                 ' exists it is Edit.
-                Dim newState As New State(Not (.StocktakeID.HasValue), .StocktakeID.HasValue)
+                Return New State(Not (.StocktakeID.HasValue), .StocktakeID.HasValue)
 
-                Return newState
             End With
         End Function
 

@@ -930,8 +930,7 @@ Namespace Supplier.Details
             With _cfg.Fields
                 ' The first argument is read below as s.Add, which is true when the supplier has
                 ' no ID yet, meaning it has not been saved.
-                Dim states As New State(Not .SupplierID.HasValue, .SupplierID.HasValue)
-                Return states
+                Return New State(Not .SupplierID.HasValue, .SupplierID.HasValue)
             End With
         End Function
 

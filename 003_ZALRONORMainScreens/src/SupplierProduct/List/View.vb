@@ -81,9 +81,8 @@ Public Class View
 
         viewSections(1).ViewColumns(2).AddViewRow(New ViewRow With {.ViewCells = New List(Of ViewCell) From {New ViewCell With {.Control = _cfg.Fields.Tabs.TabDock}}})
 
-        Dim layoutPanel As New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
+        Return New LayoutPanel(viewSections) With {.Id = RalnoRo.WinForms.Constants.View.SCREEN_PANEL}
 
-        Return layoutPanel
 
     End Function
 
@@ -109,8 +108,7 @@ Public Class View
         viewSections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.GridSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
 
         ' Below 935 by 240 the panel scrolls rather than shrinking the grid and buttons further.
-        Dim displayPanel As New Panel(viewSections) With {.AutoScrollMinSize = New Size(935, 240), .AutoScroll = True}
-        Return displayPanel
+        Return New Panel(viewSections) With {.AutoScrollMinSize = New Size(935, 240), .AutoScroll = True}
 
     End Function
 
@@ -149,9 +147,8 @@ Public Class View
         ' gap). This last row has no set height.
         viewSections(0).ViewColumns(0).AddRow()
 
-        Dim displayPanel As New Panel(viewSections, 338)
+        Return New Panel(viewSections, 338)
 
-        Return displayPanel
 
     End Function
 
@@ -167,8 +164,7 @@ Public Class View
         viewSections(0).ViewColumns(0).AddViewRow(New ViewRow With {
                                                   .ViewCells = New List(Of ViewCell) From {New ViewCell With {.Report = _cfg.Fields.Report_TabReport}}})
 
-        Dim displayPanel As New Panel(viewSections)
-        Return displayPanel
+        Return New Panel(viewSections)
 
     End Function
 

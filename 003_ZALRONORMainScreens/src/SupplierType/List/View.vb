@@ -65,9 +65,8 @@ Namespace SupplierType.List
 			content(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell() With {.Control = _cfg.Fields.GridSaveButton, .WidthSizeType = Windows.Forms.SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 10, 0)})
 
 			' Below 1150 by 240 the panel scrolls instead of squeezing the grid and buttons.
-			Dim scrollablePanel = New Panel(content) With {.AutoScrollMinSize = New Size(1150, 240), .AutoScroll = True}
+			Return New Panel(content) With {.AutoScrollMinSize = New Size(1150, 240), .AutoScroll = True}
 
-			Return scrollablePanel
 		End Function
 
 	End Class

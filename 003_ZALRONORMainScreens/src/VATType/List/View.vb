@@ -114,11 +114,10 @@ Namespace VATType.List
 
 			' If the panel is smaller than 1150 by 240, it scrolls instead of shrinking the grid
 			' and buttons any further.
-			Dim gridPanel As New RalnoRo.WinForms.Layout.Panels.Panel(sections, Nothing, Nothing) With {
+			Return New RalnoRo.WinForms.Layout.Panels.Panel(sections, Nothing, Nothing) With {
 				.AutoScrollMinSize = New Size(1150, 240),
 				.AutoScroll = True
 			}
-			Return gridPanel
 		End Function
 
 	End Class
