@@ -605,14 +605,11 @@ Public Class BusinessLogic
     Protected Function GetState() As State
         'Efficient state checking coding
 
-        Dim pGetState As State
-
-
         With _cfg.Fields
 
             ' The arguments are positional and their order must match the State constructor. The
             ' postcode value is read once here instead of on each check.
-            pGetState = New State _
+            Return New State _
             ( _
             Not .LocationID.HasValue, _
             .LocationID.HasValue, _
@@ -620,8 +617,6 @@ Public Class BusinessLogic
             )
 
         End With
-
-        Return pGetState
 
     End Function
 

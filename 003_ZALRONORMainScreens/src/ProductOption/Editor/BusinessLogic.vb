@@ -138,13 +138,11 @@ Namespace ProductOption.Editor
         End Function
 
         Protected Function GetState() As State
-            Dim returnState As State
             With _cfg.Fields
                 ' Exactly one argument is True: the first when there is no ProductOptionID, the
                 ' second when there is one.
-                returnState = New State(Not .ProductOptionID.HasValue, .ProductOptionID.HasValue)
+                Return New State(Not .ProductOptionID.HasValue, .ProductOptionID.HasValue)
             End With
-            Return returnState
         End Function
 
         Public Sub RefreshState()

@@ -182,13 +182,11 @@ Namespace ProductSelection_CreateFromJob.Editor
 		End Function
 
 		Protected Function GetState() As State
-			Dim thisState As State
 
 			With _cfg.Fields
 				' Add and Edit are always opposites: Add while no ProductID exists, Edit once one
 				' does.
-				thisState = New State(Not .ProductID.HasValue, .ProductID.HasValue)
-				Return thisState
+				Return New State(Not .ProductID.HasValue, .ProductID.HasValue)
 			End With
 		End Function
 

@@ -149,12 +149,10 @@ End Function
 	Protected Function GetState() As State
 
 		'Structure to define State - Add/Edit Only, if desired this could be expanded to be Add/Edit/View
-		Dim screenState As New State
 		With _cfg.Fields
 			' Exactly one flag is true: Add when there is no QuoteID, Edit when there is one.
-			screenState = New State(Not .QuoteID.HasValue, .QuoteID.HasValue)
+			Return New State(Not .QuoteID.HasValue, .QuoteID.HasValue)
 		End With
-		Return screenState
 
 	End Function
 	

@@ -169,15 +169,11 @@ Public Class BusinessLogic
 
     Protected Function GetState () As State
         
-        Dim state As State
-
         With _cfg.Fields
              ' A missing QuoteID means a new record: the first argument is True only then, the
              ' second only when an ID exists.
-             state = New State (Not .QuoteID.HasValue, .QuoteID.HasValue)
+             Return New State (Not .QuoteID.HasValue, .QuoteID.HasValue)
         End With
-
-        Return state
 
     End Function
 
