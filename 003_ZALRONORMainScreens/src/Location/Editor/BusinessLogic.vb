@@ -55,13 +55,13 @@ Public Class BusinessLogic
               New ZALRONOR.Main.Screens.Address.Editor.SpawnParameters() With {.AddressID = _cfg.Fields.AddressID})
 
             ' Get a reference to the child screen fields
-            Dim FCFields = CType(result.Fields, ZALRONOR.Main.Screens.Address.Editor.Fields)
+            Dim addressFields = CType(result.Fields, ZALRONOR.Main.Screens.Address.Editor.Fields)
 
             ' Handle the result
             If Not result.Result = System.Windows.Forms.DialogResult.Cancel Then
 
                 'Copy the values
-                .AddressID = FCFields.AddressID
+                .AddressID = addressFields.AddressID
 
                 'now reload all of the other fields
                 _cfg.BusinessLogic.AddressID_TextChanged(sender, e)

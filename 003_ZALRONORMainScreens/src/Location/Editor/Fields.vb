@@ -95,9 +95,9 @@ Namespace Location.Editor
 			Main_ExtPostcodeMapButton.ControlPermissions.SecurityGroup = "Admin"
 
 
-			Dim checkboxIsActeive As New CheckBoxes.CheckBox With {.Name = "IsActiveCheckBox"}
-			checkboxIsActeive.Height = 23
-			IsActiveCheckBox = checkboxIsActeive
+			Dim checkboxIsActive As New CheckBoxes.CheckBox With {.Name = "IsActiveCheckBox"}
+			checkboxIsActive.Height = 23
+			IsActiveCheckBox = checkboxIsActive
 			IsActiveCheckBox.ControlPermissions.SecurityGroup = "Admin"
 			' Locked is used here and on name, notes, phone and default stock location. The
 			' address, county, postcode and town fields use Visible instead, so the two sets are
@@ -161,9 +161,9 @@ Namespace Location.Editor
 			CountyTextBox_Label = New Labels.Label With {.Caption = "County:"}
 			CountyTextBox_Label.ControlPermissions.SecurityGroup = "Admin"
 
-			Dim textboxDefaultStockLocationComboxBox As New ComboBoxes.ComboBox With {.Name = "DefaultStockLocationIDComboBox"}
-			textboxDefaultStockLocationComboxBox.Height = 23
-			DefaultStockLocationIDComboBox = textboxDefaultStockLocationComboxBox
+			Dim comboboxDefaultStockLocation As New ComboBoxes.ComboBox With {.Name = "DefaultStockLocationIDComboBox"}
+			comboboxDefaultStockLocation.Height = 23
+			DefaultStockLocationIDComboBox = comboboxDefaultStockLocation
 			DefaultStockLocationIDComboBox.ControlPermissions.SecurityGroup = "Admin"
 			DefaultStockLocationIDComboBox.ControlPermissions.DesignPermissionType = PermissionType.Edit
 			DefaultStockLocationIDComboBox_Label = New Labels.Label With {.Caption = "Default Stock Location:"}

@@ -22,11 +22,11 @@ Namespace Login_Instance.Editor
         Public Sub New(configuration As Configuration)
             _cfg = configuration
 
-            Dim fonttitle12 As System.Drawing.Font = StyleHelper.GetFont(14, False, False)
-            Dim fontsubtitle10 As System.Drawing.Font = StyleHelper.GetFont(12, False, False)
+            Dim titleFont As System.Drawing.Font = StyleHelper.GetFont(14, False, False)
+            Dim subtitleFont As System.Drawing.Font = StyleHelper.GetFont(12, False, False)
 
-            HeaderPanelTitleLabel = New Labels.Label With {.Font = fonttitle12, .ForeColor = Color.White, .Caption = "Login"}
-            HeaderPanelSubTitleLabel = New Labels.Label With {.Font = fontsubtitle10, .ForeColor = Color.Yellow}
+            HeaderPanelTitleLabel = New Labels.Label With {.Font = titleFont, .ForeColor = Color.White, .Caption = "Login"}
+            HeaderPanelSubTitleLabel = New Labels.Label With {.Font = subtitleFont, .ForeColor = Color.Yellow}
 
             MainCancelButton = New Buttons.Button With {.Caption = "&Close", .Height = 29, .DefaultTabStop = False}
             MainSaveButton = New Buttons.Button With {.IsDataAction = True, .Caption = "&Save", .Height = 29, .DefaultTabStop = False}

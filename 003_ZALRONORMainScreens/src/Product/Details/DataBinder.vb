@@ -176,7 +176,7 @@ Public Class DataBinder
 
                 'Merge the error data back into the current data (replace fresh data with the related error data if it exists)
                 If (.ProductOptionGrid.ErrorData IsNot Nothing) Then
-                    Dim errosNotDisplayed As New List(Of String)
+                    Dim errorsNotDisplayed As New List(Of String)
                     For Each rowError As DataRow In .ProductOptionGrid.ErrorData.Rows
                         Dim productOptionID As Integer? = rowError.Field(Of Integer?)(Fields.ProductOptionGrid_Columns.ProductOptionID.ColumnName)
                         If (productOptionID.HasValue) Then
@@ -185,7 +185,7 @@ Public Class DataBinder
                             ' The row was removed since the failed save, so its error is listed in
                             ' a message instead of being lost silently.
                             If (Not rowsExisting.Any) Then
-                                errosNotDisplayed.Add(String.Format("{0}: {1}{2}", Fields.ProductOptionGrid_Columns.ProductOptionID.ColumnName, productOptionID, ControlChars.NewLine & rowError.Field(Of String)(Fields.ProductOptionGrid_Columns.COLUMN_ERRORTEXT.ColumnName)))
+                                errorsNotDisplayed.Add(String.Format("{0}: {1}{2}", Fields.ProductOptionGrid_Columns.ProductOptionID.ColumnName, productOptionID, ControlChars.NewLine & rowError.Field(Of String)(Fields.ProductOptionGrid_Columns.COLUMN_ERRORTEXT.ColumnName)))
                             Else
                                 ' ItemArray copies by position, so this relies on ErrorData having
                                 ' the same columns in the same order as tbl, including the special
@@ -201,12 +201,12 @@ Public Class DataBinder
                             tbl.Rows.InsertAt(r, 0)
                         End If
                     Next
-                    If (errosNotDisplayed.Count > 0) Then
-                        MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", ControlChars.NewLine & ControlChars.NewLine, ControlChars.NewLine & ControlChars.NewLine, String.Join(ControlChars.NewLine, errosNotDisplayed.ToArray)), False)
+                    If (errorsNotDisplayed.Count > 0) Then
+                        MessageBoxHelper.ShowOK(String.Format("Some row error(s) could not be displayed on the grid as the related grid row no longer exists. The related grid row may have been updated or deleted by another user.{0}Rows affected:{1}{2}", ControlChars.NewLine & ControlChars.NewLine, ControlChars.NewLine & ControlChars.NewLine, String.Join(ControlChars.NewLine, errorsNotDisplayed.ToArray)), False)
                     End If
                     ' Error rows without an ID are always shown, so the error button is active
                     ' whenever at least one error row reached the grid.
-                    If (.ProductOptionGrid.ErrorData.Rows.Count > errosNotDisplayed.Count) Then
+                    If (.ProductOptionGrid.ErrorData.Rows.Count > errorsNotDisplayed.Count) Then
                         Fields.ProductOptionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Active
                     Else
                         Fields.ProductOptionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Design
@@ -214,7 +214,7 @@ Public Class DataBinder
                     ' While failed rows are shown, inserts are blocked and the grid stays dirty,
                     ' so the next save sends the failed rows again.
                     .ProductOptionGrid.IsInsertable = False
-                    .ProductOptionGrid.IsDirty = .ProductOptionGrid.ErrorData.Rows.Count > errosNotDisplayed.Count
+                    .ProductOptionGrid.IsDirty = .ProductOptionGrid.ErrorData.Rows.Count > errorsNotDisplayed.Count
                 Else
                     Fields.ProductOptionGrid_Columns.COLUMN_ERRORBUTTON.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.Design
                     .ProductOptionGrid.IsInsertable = True

@@ -49,15 +49,15 @@ Public Class DataBinder
             If .Grid.ErrorData IsNot Nothing Then
                 Dim listOfRowsError As New List(Of String)
                 For Each rowWithError As DataRow In .Grid.ErrorData.Rows
-                    Dim vgKey = rowWithError.Field(Of Int32?)(Fields.Grid_Columns.ProductID.ColumnName)
-                    If vgKey.HasValue Then
+                    Dim productID = rowWithError.Field(Of Int32?)(Fields.Grid_Columns.ProductID.ColumnName)
+                    If productID.HasValue Then
                         'Get row from selected data table
-                        Dim results = From row As DataRow In gridTable.Rows Where row.Field(Of Int32?)(Fields.Grid_Columns.ProductID.ColumnName) = vgKey Select row
+                        Dim results = From row As DataRow In gridTable.Rows Where row.Field(Of Int32?)(Fields.Grid_Columns.ProductID.ColumnName) = productID Select row
                         ' The product is not in the new results, so only its ID and error text are
                         ' reported, for example "ProductID: 42" with the error on the next line.
                         If Not results.Any Then
                             'Show message if no row found
-                            listOfRowsError.Add(String.Format("{0}: {1}{2}", Fields.Grid_Columns.ProductID.ColumnName, vgKey, vbNewLine & rowWithError.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)))
+                            listOfRowsError.Add(String.Format("{0}: {1}{2}", Fields.Grid_Columns.ProductID.ColumnName, productID, vbNewLine & rowWithError.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)))
                         Else
                             'Update row from selected data table with error row values
                             gridTable.Rows(gridTable.Rows.IndexOf(results(0))).ItemArray = rowWithError.ItemArray

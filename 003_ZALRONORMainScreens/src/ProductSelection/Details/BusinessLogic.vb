@@ -608,11 +608,11 @@ Namespace ProductSelection.Details
 
         'USERSAVE Button  Click- MAIN Tab
         Public Sub MainSaveButton_Click(sender As Object, e As System.EventArgs)
-            Const jobDTL_Give_Focus As Boolean = True
-            Const jobDTL_Refresh As Boolean = True
-            Const jobDTL_Refresh_ProductSelectionItemGrid As Boolean = False
+            Const Main_Give_Focus As Boolean = True
+            Const Main_Refresh As Boolean = True
+            Const Main_Refresh_ProductSelectionItemGrid As Boolean = False
 
-            Dim jobDTL_Save_OK As Boolean = True
+            Dim Main_Save_OK As Boolean = True
             Dim ProductSelectionItemGrid_Save_OK As Boolean = True
             Dim populateProduct As Boolean = False
 
@@ -625,16 +625,16 @@ Namespace ProductSelection.Details
                 If Not _cfg.DataBinder.Main_PreSave() Then Return
 
                 'Save the data
-                jobDTL_Save_OK = _cfg.DataBinder.Main_Save()
+                Main_Save_OK = _cfg.DataBinder.Main_Save()
 
                 'Determine whether a grid and/or the whole form needs to be updated with the data just saved.
-                If jobDTL_Save_OK Then
+                If Main_Save_OK Then
                     populateProduct = True
                 End If
 
                 ' The grid flag is never changed in this handler, so the main save alone decides
                 ' whether the screen refreshes.
-                If jobDTL_Save_OK And ProductSelectionItemGrid_Save_OK Then
+                If Main_Save_OK And ProductSelectionItemGrid_Save_OK Then
                     'Everything saved fine so refresh dialog
                     _cfg.Refresh()
                 End If
@@ -643,11 +643,11 @@ Namespace ProductSelection.Details
 
         'USERSAVE Button  Click- ProductSelectionItem Tab
         Public Sub ProductSelectionItemSaveButton_Click(sender As Object, e As System.EventArgs)
-            Const jobDTL_Give_Focus As Boolean = True
-            Const jobDTL_Refresh As Boolean = True
-            Const jobDTL_Refresh_ProductSelectionItemGrid As Boolean = False
+            Const Main_Give_Focus As Boolean = True
+            Const Main_Refresh As Boolean = True
+            Const Main_Refresh_ProductSelectionItemGrid As Boolean = False
 
-            Dim jobDTL_Save_OK As Boolean = True
+            Dim Main_Save_OK As Boolean = True
             Dim ProductSelectionItemGrid_Save_OK As Boolean = True
             Dim populateProduct As Boolean = False
 
@@ -656,7 +656,7 @@ Namespace ProductSelection.Details
                 ' This check also guards the Alt+S shortcut, which calls the handler directly.
                 If .ProductSelectionItemSaveButton.ControlPermissions.CurrentPermissionType <> Security.PermissionType.Enabled Then Return
 
-                If jobDTL_Save_OK Then
+                If Main_Save_OK Then
                     ' Only grid rows are saved here. The main fields are left to the Main tab's
                     ' save button.
                     If ProductSelectionItemGrid_Save_OK Then ProductSelectionItemGrid_Save_OK = _cfg.DataBinder.ProductSelectionItemGrid_Save()
@@ -670,11 +670,11 @@ Namespace ProductSelection.Details
                     End If
                 End If
 
-                If jobDTL_Save_OK And ProductSelectionItemGrid_Save_OK Then
+                If Main_Save_OK And ProductSelectionItemGrid_Save_OK Then
                     'Everything saved fine so refresh dialog
                     _cfg.Refresh()
                 Else
-                    If jobDTL_Save_OK Then
+                    If Main_Save_OK Then
                         ' After a failed grid save, the grid is reloaded instead of the whole
                         ' screen. The failed rows then keep their red error icons for RowClick to
                         ' explain.

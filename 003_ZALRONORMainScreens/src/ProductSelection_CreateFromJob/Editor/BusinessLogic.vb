@@ -217,7 +217,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 		''' user's values.
 		''' </summary>
 		Public Sub MainSaveButton_Click(ByVal sender As Object, ByVal e As EventArgs)
-			Dim showMessage As Boolean = True
+			Dim isSaved As Boolean = True
 			Dim closeScreen As Boolean = True
 			Dim okToSpawn As Boolean = False
 			With _cfg.Fields
@@ -228,10 +228,10 @@ Namespace ProductSelection_CreateFromJob.Editor
 				If Not _cfg.DataBinder.[Main_PreSave]() Then Return
 
 				' If we are not closing screen we will show our own messages so stop base method showing message
-				showMessage = _cfg.DataBinder.Main_Save()
-				If showMessage Then okToSpawn = True
+				isSaved = _cfg.DataBinder.Main_Save()
+				If isSaved Then okToSpawn = True
 				' Close the screen if only sucsessful
-				If (showMessage And closeScreen) Then
+				If (isSaved And closeScreen) Then
 					If _cfg.IsCloseOnSave Then
 						' With the default IsCloseOnSave, setting DialogResult closes the dialog
 						' and returns OK to the caller.
@@ -245,7 +245,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 						End If
 					End If
 				End If
-				If showMessage And closeScreen Then
+				If isSaved And closeScreen Then
 					If _cfg.IsResetOnSave Then
 						_cfg.IsInitialised = False
 						_cfg.Refresh()

@@ -629,7 +629,7 @@ Namespace ProductionList.Details
 
       'check, button clicked backdoor during screen construction
       Dim mainTabValid As Boolean = True
-      Dim rverTabValid As Boolean = True
+      Dim itemTabValid As Boolean = True
       Dim isPartialSuccess As Boolean = False
 
       With _cfg.Fields
@@ -640,7 +640,7 @@ Namespace ProductionList.Details
         If mainTabValid Then
           ' Save the grid. If it fully succeeds, the whole screen is refreshed. Otherwise only the
           ' grid is reloaded and the error count is shown.
-          If rverTabValid Then rverTabValid = _cfg.DataBinder.ProductionListItemGrid_Save
+          If itemTabValid Then itemTabValid = _cfg.DataBinder.ProductionListItemGrid_Save
           If .ProductionListItemGrid.IsPartialSuccess Then isPartialSuccess = True
           If .ProductionListItemGrid.HasError Then
             ' For example, with 2 failing rows the message starts "2 record(s) could not be
@@ -651,7 +651,7 @@ Namespace ProductionList.Details
           End If
         End If
 
-        If mainTabValid And rverTabValid Then
+        If mainTabValid And itemTabValid Then
           _cfg.Refresh()
         ElseIf mainTabValid Then
           _cfg.DataBinder.Refresh_ProductionListItemGrid()

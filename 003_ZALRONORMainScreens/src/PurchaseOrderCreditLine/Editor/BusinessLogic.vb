@@ -738,7 +738,7 @@ Namespace PurchaseOrderCreditLine.Editor
     End Sub
 
     Public Sub MainSaveButton_Click(sender As Object, e As EventArgs)
-      Dim smv As Boolean = True
+      Dim mainSaved As Boolean = True
       Dim isValidated As Boolean = True
       Dim hasBeenSaved As Boolean = False
       With _cfg.Fields
@@ -750,11 +750,11 @@ Namespace PurchaseOrderCreditLine.Editor
         If Not _cfg.DataBinder.Main_PreSave() Then
           Exit Sub
         End If
-        smv = _cfg.DataBinder.Main_Save()
-        If smv Then
+        mainSaved = _cfg.DataBinder.Main_Save()
+        If mainSaved Then
           hasBeenSaved = True
         End If
-        If smv And isValidated Then
+        If mainSaved And isValidated Then
           If _cfg.IsCloseOnSave Then
             _cfg.DialogForm.DialogResult = System.Windows.Forms.DialogResult.OK
           ElseIf Not _cfg.IsResetOnSave Then
@@ -774,7 +774,7 @@ Namespace PurchaseOrderCreditLine.Editor
         End If
         ' The reset must stay after Main_PostSave, which reads PurchaseOrderID from the fields.
         ' Close-on-save is tested first, so it wins over reset.
-        If smv And isValidated AndAlso Not _cfg.IsCloseOnSave AndAlso _cfg.IsResetOnSave Then
+        If mainSaved And isValidated AndAlso Not _cfg.IsCloseOnSave AndAlso _cfg.IsResetOnSave Then
           'Close on save wins over reset on Save
           'Not Close and Not Reset = Keep On Save
           _cfg.IsInitialised = False

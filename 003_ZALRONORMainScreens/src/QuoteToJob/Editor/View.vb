@@ -55,9 +55,9 @@ Public Class View
 
     Private Function GetMainPanel() As Panel
 
-        Dim listOfSeciton As New List(Of ViewSection)
+        Dim listOfSections As New List(Of ViewSection)
         
-        listOfSeciton.Add(New ViewSection With
+        listOfSections.Add(New ViewSection With
                 {
                 .HeightSizeType = SizeType.Absolute,
                 .Height = 78
@@ -65,36 +65,36 @@ Public Class View
 
         ' Height 78 holds the two 29-high rows plus 10 padding top and bottom: 29 + 29 + 10 + 10 =
         ' 78.
-        listOfSeciton(0).AddViewColumn(New ViewColumn With {.WidthSizeType = SizeType.Absolute, .Width = 600, .Padding = New Padding(10, 10, 10, 10)})
-        listOfSeciton(0).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29})
+        listOfSections(0).AddViewColumn(New ViewColumn With {.WidthSizeType = SizeType.Absolute, .Width = 600, .Padding = New Padding(10, 10, 10, 10)})
+        listOfSections(0).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29})
         '' Job Row
-        listOfSeciton(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.JobByUIDComboBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
-        listOfSeciton(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.JobByUIDComboBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
+        listOfSections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.JobByUIDComboBox_Label, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
+        listOfSections(0).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.JobByUIDComboBox, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
         '' Start Date Row
-        listOfSeciton (0).ViewColumns (0).AddViewRow (New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29})
-        listOfSeciton(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.StartDateDatePicker_Label, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
-        listOfSeciton(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.StartDateDatePicker, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
+        listOfSections (0).ViewColumns (0).AddViewRow (New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 29})
+        listOfSections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.StartDateDatePicker_Label, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
+        listOfSections(0).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.StartDateDatePicker, .WidthSizeType = SizeType.Percent, .Width = 100, .Padding = New Padding(0, 0, 0, 6)})
 
         '' Button Panel
-        listOfSeciton.Add(New ViewSection With
+        listOfSections.Add(New ViewSection With
                 {
                 .HeightSizeType = SizeType.Absolute,
                 .Height = 55
                 })
         ' Height 55 is the 5-high separator row, the 40-high button row and 10 bottom padding: 5 +
         ' 40 + 10 = 55.
-        listOfSeciton(1).AddViewColumn(New ViewColumn With {.Padding = New Padding(5, 0, 5, 10)})
-        listOfSeciton(1).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 5})
-        listOfSeciton(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = New Separator()})
-        listOfSeciton(1).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 40})
+        listOfSections(1).AddViewColumn(New ViewColumn With {.Padding = New Padding(5, 0, 5, 10)})
+        listOfSections(1).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 5})
+        listOfSections(1).ViewColumns(0).ViewRows(0).ViewCells.Add(New ViewCell With {.Control = New Separator()})
+        listOfSections(1).ViewColumns(0).AddViewRow(New ViewRow With {.HeightSizeType = SizeType.Absolute, .Height = 40})
         ' This cell holds no control; it comes before the buttons so Cancel and Save are the last
         ' two cells of the row.
-        listOfSeciton(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell())
+        listOfSections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell())
         ' The 10 right padding keeps a gap between Cancel and Save, which has none.
-        listOfSeciton(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 10, 0)})
-        listOfSeciton(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
+        listOfSections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainCancelButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 10, 0)})
+        listOfSections(1).ViewColumns(0).ViewRows(1).ViewCells.Add(New ViewCell With {.Control = _cfg.Fields.MainSaveButton, .WidthSizeType = SizeType.Absolute, .Width = 100, .Padding = New Padding(0, 10, 0, 0)})
 
-        Return New Panel(listOfSeciton)
+        Return New Panel(listOfSections)
 
     End Function
 

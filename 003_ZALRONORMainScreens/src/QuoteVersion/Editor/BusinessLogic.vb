@@ -210,7 +210,7 @@ Public Class BusinessLogic
 
     Public Sub MainSaveButton_Click (sender As Object, e As EventArgs)
 
-        Dim validationPassed As Boolean = True
+        Dim isSaved As Boolean = True
         Dim inputPassed As Boolean = True
         Dim contentsModified As Boolean = False
 
@@ -227,13 +227,13 @@ Public Class BusinessLogic
                 Exit Sub
             End If
             
-            validationPassed = _cfg.DataBinder.Main_Save()
+            isSaved = _cfg.DataBinder.Main_Save()
             
-            If (validationPassed)
+            If (isSaved)
                 contentsModified = True
             End If
             
-            If (validationPassed) AndAlso (inputPassed)
+            If (isSaved) AndAlso (inputPassed)
                 ' Setting DialogResult does not leave this method, so Main_PostSave below still
                 ' runs on the close-on-save path.
                 If _cfg.IsCloseOnSave
@@ -255,7 +255,7 @@ Public Class BusinessLogic
 
             ' The full reset runs only after Main_PostSave, which still needs .QuoteID from the
             ' saved record.
-            If (validationPassed) AndAlso (inputPassed) AndAlso (_cfg.IsResetOnSave)
+            If (isSaved) AndAlso (inputPassed) AndAlso (_cfg.IsResetOnSave)
                 _cfg.Initialise(_cfg.SpawnParameters)
                 _cfg.Refresh()
             End If

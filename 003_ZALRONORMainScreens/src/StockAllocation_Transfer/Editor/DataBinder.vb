@@ -130,16 +130,16 @@ Namespace StockAllocation_Transfer.Editor
 		''' </summary>
 		Public Function Main_PreSave() As Boolean
 
-			Dim vd As New List(Of String)
+			Dim validationMessages As New List(Of String)
 
 			With _cfg.Fields
 
-				If .ItemQtyTextBox.Value IsNot Nothing AndAlso .ItemQtyTextBox.Value < .ItemQtyTextBox.MinValue Then vd.Add($"* Transfer Qty is less than the minimum value ({ .ItemQtyTextBox.MinValue})")
-				If .ItemQtyTextBox.Value IsNot Nothing AndAlso .ItemQtyTextBox.Value > .ItemQtyTextBox.MaxValue Then vd.Add($"* Transfer Qty is greater than the maximum value ({ .ItemQtyTextBox.MaxValue})")
+				If .ItemQtyTextBox.Value IsNot Nothing AndAlso .ItemQtyTextBox.Value < .ItemQtyTextBox.MinValue Then validationMessages.Add($"* Transfer Qty is less than the minimum value ({ .ItemQtyTextBox.MinValue})")
+				If .ItemQtyTextBox.Value IsNot Nothing AndAlso .ItemQtyTextBox.Value > .ItemQtyTextBox.MaxValue Then validationMessages.Add($"* Transfer Qty is greater than the maximum value ({ .ItemQtyTextBox.MaxValue})")
 
-				If vd.Count > 0 Then MessageBoxHelper.ShowOK(String.Join(ControlChars.NewLine, vd), False)
+				If validationMessages.Count > 0 Then MessageBoxHelper.ShowOK(String.Join(ControlChars.NewLine, validationMessages), False)
 
-				Return vd.Count = 0
+				Return validationMessages.Count = 0
 
 			End With
 

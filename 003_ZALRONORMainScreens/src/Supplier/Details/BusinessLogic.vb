@@ -1013,7 +1013,7 @@ Namespace Supplier.Details
         Public Sub MainSaveButton_Click(ByVal sender As Object, ByVal e As EventArgs)
 
             'If new record validate
-            Dim preSaveOK As Boolean = True
+            Dim mainSaved As Boolean = True
             Dim updateSucceeded As Boolean = True
             Dim partialSave As Boolean = False
 
@@ -1024,11 +1024,11 @@ Namespace Supplier.Details
                 ' If the pre-save checks fail, the save is abandoned and nothing is refreshed.
                 If Not _cfg.DataBinder.Main_PreSave() Then Exit Sub
 
-                preSaveOK = _cfg.DataBinder.Main_Save()
+                mainSaved = _cfg.DataBinder.Main_Save()
 
-                If preSaveOK Then partialSave = True
+                If mainSaved Then partialSave = True
 
-                If preSaveOK And updateSucceeded Then
+                If mainSaved And updateSucceeded Then
                     ' The screen reloads only when Main_Save reports success, so a failed save
                     ' keeps the user's edits on screen.
                     _cfg.Refresh()

@@ -39,18 +39,18 @@ Public Class DataBinder
             If .Grid.ErrorData IsNot Nothing Then
                 Dim unrefreshableErrorKeys As New List(Of String)
                 For Each errorRow As DataRow In .Grid.ErrorData.Rows
-                    Dim vATTYPEID = errorRow.Field(Of Integer?)(Fields.Grid_Columns.VATTypeID.ColumnName)
+                    Dim vatTypeID = errorRow.Field(Of Integer?)(Fields.Grid_Columns.VATTypeID.ColumnName)
                     ' A row with an ID exists in the database. A row without one was never saved
                     ' and is added back as new.
-                    If vATTYPEID IsNot Nothing Then 'key fields
-                        Dim oldRow = From row As DataRow In gridData.Rows Where row.Field(Of Integer?)(Fields.Grid_Columns.VATTypeID.ColumnName) = vATTYPEID Select row
+                    If vatTypeID IsNot Nothing Then 'key fields
+                        Dim oldRow = From row As DataRow In gridData.Rows Where row.Field(Of Integer?)(Fields.Grid_Columns.VATTypeID.ColumnName) = vatTypeID Select row
 
                         ' If no reloaded row has this ID, the error is listed in a message instead
                         ' of on the grid. Otherwise the user's values and error text replace the
                         ' reloaded row, and both tables share the same columns.
                         If Not oldRow.Any() Then
                             'Original grid row was deleted
-                            unrefreshableErrorKeys.Add(String.Format("{0}: {1}{2}", Fields.Grid_Columns.VATTypeID.ColumnName, vATTYPEID, ControlChars.NewLine & errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)))
+                            unrefreshableErrorKeys.Add(String.Format("{0}: {1}{2}", Fields.Grid_Columns.VATTypeID.ColumnName, vatTypeID, ControlChars.NewLine & errorRow.Field(Of String)(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName)))
                         Else
                             'Update the processed row
                             gridData.Rows(gridData.Rows.IndexOf(oldRow(0))).ItemArray = errorRow.ItemArray
