@@ -74,7 +74,7 @@ Namespace Location.List
 			Finally
 				' Runs whenever the abort flag is set, including when the flag came from an
 				' earlier call.
-				If IsAbortAndClose Then MainForm.ScreenCriticalError(DirectCast(Me, Base.Configuration), Nothing)
+				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
 			End Try
 		End Sub
 
@@ -119,7 +119,7 @@ Namespace Location.List
 			Catch ex As Exception
 				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
-				If IsAbortAndClose Then MainForm.ScreenCriticalError(DirectCast(Me, Base.Configuration), Nothing)
+				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
 			End Try
 		End Sub
 

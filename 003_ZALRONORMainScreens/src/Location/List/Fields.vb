@@ -107,7 +107,7 @@ Namespace Location.List
                                 "Grid")
             ' Throws InvalidCastException if the configuration is not of the base WinForms
             ' Configuration type.
-            Tabs.UseCustomKeyHandlers(CType(_cfg, RalnoRo.WinForms.Base.Configuration))
+            Tabs.UseCustomKeyHandlers(_cfg)
 
         End Sub
 

@@ -193,12 +193,12 @@ Public Class BusinessLogic
             twoFactorTypesTable.Columns.Add(New DataColumn(TwoFactorType.Fields.TWOFACTORTYPENAME, GetType(String)))
             Dim newEmailRow As DataRow = twoFactorTypesTable.NewRow()
             newEmailRow(TwoFactorType.Fields.TWOFACTORTYPEID) = DAL.Constants.Enums.TwoFactorType.Email
-            newEmailRow(TwoFactorType.Fields.TWOFACTORTYPENAME) = CStr("Email")
+            newEmailRow(TwoFactorType.Fields.TWOFACTORTYPENAME) = "Email"
             twoFactorTypesTable.Rows.Add(newEmailRow)
 
             Dim newAppRow As DataRow = twoFactorTypesTable.NewRow()
             newAppRow(TwoFactorType.Fields.TWOFACTORTYPEID) = DAL.Constants.Enums.TwoFactorType.Authenticator_App
-            newAppRow(TwoFactorType.Fields.TWOFACTORTYPENAME) = CStr("Authenticator App")
+            newAppRow(TwoFactorType.Fields.TWOFACTORTYPENAME) = "Authenticator App"
             twoFactorTypesTable.Rows.Add(newAppRow)
             ' The column names added above must match the value and display members given here.
             .TwoFactorTypeIDComboBox.Initialize(twoFactorTypesTable, TwoFactorType.Fields.TWOFACTORTYPEID, TwoFactorType.Fields.TWOFACTORTYPENAME)

@@ -93,10 +93,10 @@ Namespace PurchaseOrderCreditLine.Editor
 
                 '////////////////  Bind Data To Controls  \\\\\\\\\\\\\\\\\
 
-                If (.PurchaseOrderCreditLineID IsNot Nothing) Then .IsCancelled = CBool(SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Silos.PurchaseOrderCreditLine.Fields.ISCANCELLED))
+                If (.PurchaseOrderCreditLineID IsNot Nothing) Then .IsCancelled = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Silos.PurchaseOrderCreditLine.Fields.ISCANCELLED)
                 If (.PurchaseOrderCreditLineID Is Nothing) AndAlso (Not _cfg.IsInitialised) Then .IsCancelled = False
 
-                If (.PurchaseOrderCreditLineID IsNot Nothing) Then .IsPending = CBool(SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Silos.PurchaseOrderCreditLine.Fields.ISPENDING))
+                If (.PurchaseOrderCreditLineID IsNot Nothing) Then .IsPending = SCREENDATA.CacheItem.GetSingleValue(Of Boolean)(Silos.PurchaseOrderCreditLine.Fields.ISPENDING)
                 If (.PurchaseOrderCreditLineID Is Nothing) AndAlso (Not _cfg.IsInitialised) Then .IsPending = False
 
                 If (.PurchaseOrderCreditLineID IsNot Nothing) Then .PurchaseOrderID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Silos.PurchaseOrderCreditLine.Fields.PURCHASEORDERID)

@@ -65,15 +65,15 @@ Public Class Fields
         Me.HeaderPanelTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label() With {.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(14.0F, False, False), .ForeColor = System.Drawing.Color.White, .Caption = "Select Purchase Order Line"}
         Me.HeaderPanelSubTitleLabel = New RalnoRo.WinForms.Controls.Labels.Label() With {.Font = RalnoRo.WinForms.Helpers.StyleHelper.GetFont(12.0F, False, False), .ForeColor = System.Drawing.Color.Yellow}
         Me.MainCancelButton = New RalnoRo.WinForms.Controls.Buttons.Button() With {.Caption = "&Cancel"}
-        DirectCast(Me.MainCancelButton, RalnoRo.WinForms.Controls.Base.BaseControl).DefaultTabStop = False
+        Me.MainCancelButton.DefaultTabStop = False
         Me.MainClearButton = New RalnoRo.WinForms.Controls.Buttons.Button() With {.Caption = "C&lear"}
-        DirectCast(Me.MainClearButton, RalnoRo.WinForms.Controls.Base.BaseControl).DefaultTabStop = False
+        Me.MainClearButton.DefaultTabStop = False
         Me.SearchTextBox_Label = New RalnoRo.WinForms.Controls.Labels.Label() With {.Caption = "Search:"}
-        DirectCast(Me.SearchTextBox_Label, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.FullAccess
+        Me.SearchTextBox_Label.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.FullAccess
         Me.SearchTextBox = New RalnoRo.WinForms.Controls.TextBoxes.NonMaskedTextBox()
-        DirectCast(Me.SearchTextBox, System.Windows.Forms.Control).Name = "SearchTextBox"
-        DirectCast(Me.SearchTextBox, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.SecurityGroup = "Universal Full Access"
-        DirectCast(Me.SearchTextBox, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.FullAccess
+        Me.SearchTextBox.Name = "SearchTextBox"
+        Me.SearchTextBox.ControlPermissions.SecurityGroup = "Universal Full Access"
+        Me.SearchTextBox.ControlPermissions.DesignPermissionType = RalnoRo.WinForms.Security.PermissionType.FullAccess
 
         '----------------
         Fields.Grid_Columns.PurchaseOrderID = New RalnoRo.WinForms.Controls.Grids.GridColumn(PurchaseOrderLine_Search.Fields.PURCHASEORDERID, RalnoRo.WinForms.Controls.Grids.ColumnType.Hidden, Nothing, Nothing,

@@ -95,7 +95,7 @@ Namespace RemoteServer.List
 
         Public Overrides Sub ApplyInitialPermissions()
             With Fields
-                CType(.AddRemoteServerButton, BaseControl).ControlPermissions.ApplyPermissionType()
+                .AddRemoteServerButton.ControlPermissions.ApplyPermissionType()
                 .GridTab.ControlPermissions.ApplyPermissionType()
             End With
         End Sub

@@ -23,7 +23,7 @@ Namespace RemoteServer.List
                     Throw New ScreenDataException(Grid_DATA.CacheItem, False)
                 End If
 
-                DirectCast(.Grid, BaseControl).ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Write
+                .Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Write
 
                 Dim gridTable As Data.DataTable = Grid_DATA.CacheItem.Data
 
@@ -80,7 +80,7 @@ Namespace RemoteServer.List
 
                 .Grid.RefreshGrid(gridTable, Nothing)
 
-                DirectCast(.Grid, BaseControl).ControlPermissions.ApplyPermissionType()
+                .Grid.ControlPermissions.ApplyPermissionType()
 
             End With
         End Sub

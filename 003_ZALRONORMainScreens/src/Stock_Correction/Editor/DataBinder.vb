@@ -87,16 +87,16 @@ Namespace Stock_Correction.Editor
                     ' Every read below is guarded by CurrentStockID because the cache item is
                     ' Nothing without it. With no ID, each field keeps its previous value, which
                     ' is cleared only on the first run.
-                    .LocationID = CType(SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Movement_CurrentStock.Fields.LOCATIONID, True), Integer?)
+                    .LocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Movement_CurrentStock.Fields.LOCATIONID, True)
                 End If
                 If .CurrentStockID.HasValue Then
-                    .ProductID = CType(SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Movement_CurrentStock.Fields.PRODUCTID, True), Integer?)
+                    .ProductID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Movement_CurrentStock.Fields.PRODUCTID, True)
                 End If
                 If .CurrentStockID.HasValue Then
-                    .ProductOptionID = CType(SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Movement_CurrentStock.Fields.PRODUCTOPTIONID, True), Integer?)
+                    .ProductOptionID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Movement_CurrentStock.Fields.PRODUCTOPTIONID, True)
                 End If
                 If .CurrentStockID.HasValue Then
-                    .StockLocationID = CType(SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Movement_CurrentStock.Fields.STOCKLOCATIONID, True), Integer?)
+                    .StockLocationID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(Common.DAL.Silos.Movement_CurrentStock.Fields.STOCKLOCATIONID, True)
                 End If
 
                 If .CurrentStockID.HasValue Then

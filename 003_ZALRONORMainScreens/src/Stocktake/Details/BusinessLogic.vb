@@ -689,10 +689,10 @@ Public Class BusinessLogic
       .StocktakeItemGrid.Data Is Nothing Then Return True
       Return Not _
 (From row In .StocktakeItemGrid.Data
-Where CBool(Not CBool(row.Field(Of Boolean?)(Main.Screens.Stocktake.Details.Fields.StocktakeItemGrid_Columns.COLUMN_ISVALID.ColumnName)))
+Where Not CBool(row.Field(Of Boolean?)(Main.Screens.Stocktake.Details.Fields.StocktakeItemGrid_Columns.COLUMN_ISVALID.ColumnName))
 Select row).Any AndAlso (.StocktakeItemGrid.IsDirty AndAlso .StocktakeItemGrid.IsCurrentRowNew AndAlso StocktakeItemGrid_RowIsValid(.StocktakeItemGrid.CurrentRow)) OrElse Not _
 (From row In .StocktakeItemGrid.Data
-Where CBool(Not CBool(row.Field(Of Boolean?)(Main.Screens.Stocktake.Details.Fields.StocktakeItemGrid_Columns.COLUMN_ISVALID.ColumnName)))
+Where Not CBool(row.Field(Of Boolean?)(Main.Screens.Stocktake.Details.Fields.StocktakeItemGrid_Columns.COLUMN_ISVALID.ColumnName))
 Select row).Any
     End With
   End Function

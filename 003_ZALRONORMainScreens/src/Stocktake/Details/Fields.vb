@@ -215,7 +215,7 @@ Public Class Fields
         FilterPanelFilterButton = New Button() With {.Caption = "&Filter", .Height = 29}
         FilterPanelClearButton = New Button() With {.Caption = "C&lear", .Height = 29}
         ' The colour is given as RGB (255, 247, 91).
-        Filter_ValidationLabel = New Label() With {.Caption = "", .Font = StyleHelper.GetFont(8, True), .ForeColor = Global.System.Drawing.Color.FromArgb(CType(CType(255, Byte), Integer), CType(CType(247, Byte), Integer), CType(CType(91, Byte), Integer))}
+        Filter_ValidationLabel = New Label() With {.Caption = "", .Font = StyleHelper.GetFont(8, True), .ForeColor = Global.System.Drawing.Color.FromArgb(255, 247, 91)}
         FilterPanelExpandedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Write
         FilterPanelCollapsedFilterLabel.ControlPermissions.DesignPermissionType = PermissionType.Write
         Filter_ValidationLabel.ControlPermissions.DesignPermissionType = PermissionType.Write

@@ -45,7 +45,7 @@ Namespace Stocktake.Editor
                     ' The shortcut checks the same permission the click handler checks, so a
                     ' locked Save cannot be reached from the keyboard. Selecting the button first
                     ' moves focus off the current field before the save runs.
-                    If CType(.Fields.MainSaveButton, BaseControl).ControlPermissions.CurrentPermissionType = PermissionType.Normal Then
+                    If .Fields.MainSaveButton.ControlPermissions.CurrentPermissionType = PermissionType.Normal Then
                         .Fields.MainSaveButton.Select()
                         ' Sender and event args are passed as Nothing; neither handler reads them.
                         .BusinessLogic.MainSaveButton_Click(Nothing, Nothing)
@@ -55,7 +55,7 @@ Namespace Stocktake.Editor
                     _cfg.Fields.MainCancelButton.Highlight()
                     Exit Sub
                 ElseIf e.Alt And e.KeyCode = Windows.Forms.Keys.C Then
-                    If CType(.Fields.MainCancelButton, BaseControl).ControlPermissions.CurrentPermissionType = PermissionType.Normal Then
+                    If .Fields.MainCancelButton.ControlPermissions.CurrentPermissionType = PermissionType.Normal Then
                         .Fields.MainCancelButton.Select()
                         .BusinessLogic.CancelButton_Click(Nothing, Nothing)
                     End If
@@ -84,7 +84,7 @@ Namespace Stocktake.Editor
             Finally
                 ' The Finally block reads the flag whether or not this call set it, so an abort
                 ' flagged earlier is also reported here.
-                If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), , , "LocationIDComboBox_SelectedValueChanged")
+                If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, , , "LocationIDComboBox_SelectedValueChanged")
             End Try
         End Sub
 
@@ -101,7 +101,7 @@ Namespace Stocktake.Editor
             Catch ex As Exception
                 _cfg.SetAbortAndClose(Constants.ErrorTypeID.General, ex.Message, ex.StackTrace)
             Finally
-                If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration), , , "StocktakeTypeIDComboBox_SelectedValueChanged")
+                If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg, , , "StocktakeTypeIDComboBox_SelectedValueChanged")
             End Try
         End Sub
 
@@ -186,7 +186,7 @@ Namespace Stocktake.Editor
             Catch ex As Exception
                 _cfg.SetAbortAndClose(Constants.ErrorTypeID.General, ex.Message, ex.StackTrace)
             Finally
-                If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(CType(_cfg, RalnoRo.WinForms.Base.Configuration))
+                If (_cfg.IsAbortAndClose) Then MainForm.ScreenCriticalError(_cfg)
             End Try
         End Sub
 
@@ -202,7 +202,7 @@ Namespace Stocktake.Editor
 
             With _cfg.Fields
                 'Exit if button permission is not normal'
-                If CType(.MainSaveButton, BaseControl).ControlPermissions.CurrentPermissionType <> PermissionType.Normal Then Exit Sub
+                If .MainSaveButton.ControlPermissions.CurrentPermissionType <> PermissionType.Normal Then Exit Sub
 
                 'First: allow user defined rule checks to abort save'
                 If Not (_cfg.DataBinder.Main_PreSave()) Then Exit Sub

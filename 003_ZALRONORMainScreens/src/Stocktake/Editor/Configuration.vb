@@ -89,11 +89,11 @@ Namespace Stocktake.Editor
         Public Overrides Sub ApplyInitialPermissions()
             With Fields
 
-                CType(.LocationIDComboBox, BaseControl).ControlPermissions.ApplyPermissionType()
-                CType(.LocationIDComboBox_Label, BaseControl).ControlPermissions.ApplyPermissionType()
-                CType(.StocktakeTypeIDComboBox, BaseControl).ControlPermissions.ApplyPermissionType()
-                CType(.StocktakeTypeIDComboBox_Label, BaseControl).ControlPermissions.ApplyPermissionType()
-                CType(.MainSaveButton, BaseControl).ControlPermissions.ApplyPermissionType()
+                .LocationIDComboBox.ControlPermissions.ApplyPermissionType()
+                .LocationIDComboBox_Label.ControlPermissions.ApplyPermissionType()
+                .StocktakeTypeIDComboBox.ControlPermissions.ApplyPermissionType()
+                .StocktakeTypeIDComboBox_Label.ControlPermissions.ApplyPermissionType()
+                .MainSaveButton.ControlPermissions.ApplyPermissionType()
 
             End With
         End Sub

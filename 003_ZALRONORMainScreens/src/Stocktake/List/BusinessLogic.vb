@@ -300,13 +300,13 @@ Namespace Stocktake.List
                 ' Range checks run on Leave, not on ValueChanged, so an out-of-range date is
                 ' cleared with a warning only when focus moves away. The second check tests for
                 ' Nothing again, so a date cleared by the first check raises no second message.
-                If .DateFromFilterDatePicker.Value IsNot Nothing AndAlso .DateFromFilterDatePicker.Value < CType(.DateFromFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then
-                    MessageBoxHelper.ShowOK(String.Format("* From Date is before the minimum date ({0:dd/MM/yyyy})", CType(.DateFromFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue), False)
+                If .DateFromFilterDatePicker.Value IsNot Nothing AndAlso .DateFromFilterDatePicker.Value < .DateFromFilterDatePicker.MinValue Then
+                    MessageBoxHelper.ShowOK(String.Format("* From Date is before the minimum date ({0:dd/MM/yyyy})", .DateFromFilterDatePicker.MinValue), False)
                     .DateFromFilterDatePicker.Value = Nothing
                 End If
 
-                If .DateFromFilterDatePicker.Value IsNot Nothing AndAlso .DateFromFilterDatePicker.Value > CType(.DateFromFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then
-                    MessageBoxHelper.ShowOK(String.Format("* From Date is after the maximum date ({0:dd/MM/yyyy})", CType(.DateFromFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue), False)
+                If .DateFromFilterDatePicker.Value IsNot Nothing AndAlso .DateFromFilterDatePicker.Value > .DateFromFilterDatePicker.MaxValue Then
+                    MessageBoxHelper.ShowOK(String.Format("* From Date is after the maximum date ({0:dd/MM/yyyy})", .DateFromFilterDatePicker.MaxValue), False)
                     .DateFromFilterDatePicker.Value = Nothing
                 End If
             End With
@@ -317,13 +317,13 @@ Namespace Stocktake.List
             With _cfg.Fields
                 ' Same rules as the From date on Leave: a date outside MinValue or MaxValue is
                 ' cleared after one warning.
-                If .DateToFilterDatePicker.Value IsNot Nothing AndAlso .DateToFilterDatePicker.Value < CType(.DateToFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue Then
-                    MessageBoxHelper.ShowOK(String.Format("* To Date is before the minimum date ({0:dd/MM/yyyy})", CType(.DateToFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MinValue), False)
+                If .DateToFilterDatePicker.Value IsNot Nothing AndAlso .DateToFilterDatePicker.Value < .DateToFilterDatePicker.MinValue Then
+                    MessageBoxHelper.ShowOK(String.Format("* To Date is before the minimum date ({0:dd/MM/yyyy})", .DateToFilterDatePicker.MinValue), False)
                     .DateToFilterDatePicker.Value = Nothing
                 End If
 
-                If .DateToFilterDatePicker.Value IsNot Nothing AndAlso .DateToFilterDatePicker.Value > CType(.DateToFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue Then
-                    MessageBoxHelper.ShowOK(String.Format("* To Date is after the maximum date ({0:dd/MM/yyyy})", CType(.DateToFilterDatePicker, RalnoRo.WinForms.Controls.DateTimePickers.DateTimePicker).MaxValue), False)
+                If .DateToFilterDatePicker.Value IsNot Nothing AndAlso .DateToFilterDatePicker.Value > .DateToFilterDatePicker.MaxValue Then
+                    MessageBoxHelper.ShowOK(String.Format("* To Date is after the maximum date ({0:dd/MM/yyyy})", .DateToFilterDatePicker.MaxValue), False)
                     .DateToFilterDatePicker.Value = Nothing
                 End If
             End With

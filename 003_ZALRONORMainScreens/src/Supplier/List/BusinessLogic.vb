@@ -145,13 +145,13 @@ Public Class BusinessLogic
     Public Sub CollapseFilterButton_Click(sender As System.Object, e As System.EventArgs)
         ' Focus moves to the first control of the content panel. That panel must be a
         ' TableLayoutPanel with at least one child, or the cast or index throws.
-        App.MainForm.CollapseFilterPanel(CBool(_cfg.IsContentShowing))
+        App.MainForm.CollapseFilterPanel(_cfg.IsContentShowing)
         _cfg.SelectNextControl((CType(CType(_cfg.ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.CONTENT_PANEL, Nothing), TableLayoutPanel).Controls(0), Control)), True)
 
     End Sub
 
     Public Sub ExpandFilterButton_Click(sender As Object, e As System.EventArgs)
-        App.MainForm.ExpandFilterPanel(CBool(_cfg.IsContentShowing))
+        App.MainForm.ExpandFilterPanel(_cfg.IsContentShowing)
         _cfg.SelectFirstFilter()
     End Sub
 

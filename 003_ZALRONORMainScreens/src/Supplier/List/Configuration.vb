@@ -162,12 +162,12 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
             End If
 
 
-            SetContentPanelVisibility(CBool(IsContentShowing))
+            SetContentPanelVisibility(IsContentShowing)
             ' Only the grid tab loads data, and only while results are showing.
             Select Case Fields.Tabs.SelectedTab
                 Case TAB_GRID
                     'Main grid data
-                    If CBool(IsContentShowing) Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
+                    If IsContentShowing Then _businessLogic.RefreshGrids_GridTab(Nothing, Nothing)
             End Select
 
             ScreenWindow.ScreenPanel.FindPanelById(RalnoRo.WinForms.Constants.View.FILTER_PANEL, Nothing).ResetScrollbars()
@@ -180,9 +180,9 @@ Public Class Configuration : Inherits RalnoRo.WinForms.Base.Configuration
             ' The filter panel collapses automatically only when results are showing and
             ' auto-collapse is on.
             If IsContentShowing AndAlso WFSV.IsAutoCollapseFilterPanel Then
-                App.MainForm.CollapseFilterPanel(CBool(IsContentShowing))
+                App.MainForm.CollapseFilterPanel(IsContentShowing)
             Else
-                App.MainForm.ExpandFilterPanel(CBool(IsContentShowing))
+                App.MainForm.ExpandFilterPanel(IsContentShowing)
             End If
             Fields.Tabs.ResumeDrawing()
 

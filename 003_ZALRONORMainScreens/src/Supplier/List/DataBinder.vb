@@ -33,7 +33,7 @@ Namespace Supplier.List
 
 
                 '#Set the 'RuntimePermissionLevel' to the base permission level
-                CType(.Grid, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Visibility
+                .Grid.ControlPermissions.RuntimePermissionType = RalnoRo.WinForms.Security.PermissionType.Visibility
 
 
                 '#Add error columns (IsValid & IsDeleted & HasChanged & ErrorFlag & ErrorText)
@@ -112,7 +112,7 @@ Namespace Supplier.List
                 .Grid.RefreshGrid(table, Nothing)
                 ' Apply after RefreshGrid so the permission types set above take effect on the
                 ' rebuilt grid.
-                CType(.Grid, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.ApplyPermissionType()
+                .Grid.ControlPermissions.ApplyPermissionType()
 
             End With
         End Sub
@@ -171,9 +171,9 @@ Namespace Supplier.List
                 '#Filters CHANGED ... now force a REFRESH of the main filter PERMISSION STATE
                 '..Update the color of the MAIN filter button  ('BB.4')
                 If _cfg.DataBinder.Filters_IsValid() Then
-                    CType(.FilterPanelFilterButton, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Visibility
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Visibility
                 Else
-                    CType(.FilterPanelFilterButton, RalnoRo.WinForms.Controls.Base.BaseControl).ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
+                    .FilterPanelFilterButton.ControlPermissions.ModalPermissionType = RalnoRo.WinForms.Security.PermissionType.Disabled
                 End If
 
             End With

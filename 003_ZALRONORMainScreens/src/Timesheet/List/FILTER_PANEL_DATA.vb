@@ -28,7 +28,7 @@ Module FILTER_PANEL_DATA
 
         ' A lookup cache is needed only when the combo's permission is OnlyAllow, and other
         ' permission types skip the check. CType throws if the combo is not a BaseControl.
-        If CType(fields.TeamMemberUIDFilterComboBox, BaseControl).ControlPermissions.CurrentPermissionType = PermissionType.OnlyAllow Then
+        If fields.TeamMemberUIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.OnlyAllow Then
             ' Unlike in the grid, a missing item fails validation here.
             If TeamMemberUID_CACHEITEM Is Nothing Then
                 Return False
@@ -41,7 +41,7 @@ Module FILTER_PANEL_DATA
                 End If
             End If
         End If
-        If CType(fields.ClientIDFilterComboBox, BaseControl).ControlPermissions.CurrentPermissionType = PermissionType.OnlyAllow Then
+        If fields.ClientIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.OnlyAllow Then
             If ClientID_CACHEITEM Is Nothing Then
                 Return False
             Else
@@ -51,7 +51,7 @@ Module FILTER_PANEL_DATA
                 End If
             End If
         End If
-        If CType(fields.JobIDFilterComboBox, BaseControl).ControlPermissions.CurrentPermissionType = PermissionType.OnlyAllow Then
+        If fields.JobIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.OnlyAllow Then
             If JobID_CACHEITEM Is Nothing Then
                 Return False
             Else
@@ -61,7 +61,7 @@ Module FILTER_PANEL_DATA
                 End If
             End If
         End If
-        If CType(fields.ItemTypeIDFilterComboBox, BaseControl).ControlPermissions.CurrentPermissionType = PermissionType.OnlyAllow Then
+        If fields.ItemTypeIDFilterComboBox.ControlPermissions.CurrentPermissionType = PermissionType.OnlyAllow Then
             If ItemTypeID_CACHEITEM Is Nothing Then
                 Return False
             Else

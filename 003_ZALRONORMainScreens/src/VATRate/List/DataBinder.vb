@@ -170,7 +170,7 @@ Namespace VATRate.List
                         .Grid.ResetCounts()
 
                         ' Only rows flagged as deleted are sent for deletion.
-                        For Each deletedRow As DataRow In .Grid.Data.AsEnumerable.Where(Function(row) CType(row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName), Boolean?)).Select(Function(row) row)
+                        For Each deletedRow As DataRow In .Grid.Data.AsEnumerable.Where(Function(row) row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName)).Select(Function(row) row)
                             Dim deleteResult As ProcResult = RENNONOR.DataLayer.VATRate.Delete(deletedRow.Field(Of Integer?)(DAL.Silos.VATRate.Fields.VATRATEID))
                             If Not deleteResult.Success Then
                                 'Log if this is not deemed a user caused validation error
@@ -197,7 +197,7 @@ Namespace VATRate.List
 
                         ' Rows that are both changed and deleted are skipped here, because the
                         ' delete loop has already handled them.
-                        For Each changedRow As DataRow In .Grid.Data.AsEnumerable.Where(Function(row) CType(row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName), Boolean?) = True And CType(row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName), Boolean?) = False).Select(Function(row) row)
+                        For Each changedRow As DataRow In .Grid.Data.AsEnumerable.Where(Function(row) row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName) = True And row.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName) = False).Select(Function(row) row)
                             Dim saveResult As ProcResult = RENNONOR.DataLayer.VATRate.Save(changedRow.Field(Of DateTime?)(DAL.Silos.VATRate.Fields.DATEFROM), changedRow.Field(Of DateTime?)(DAL.Silos.VATRate.Fields.DATETO), changedRow.Field(Of Decimal?)(DAL.Silos.VATRate.Fields.VATRATE), changedRow.Field(Of Integer?)(DAL.Silos.VATRate.Fields.VATRATEID), changedRow.Field(Of Integer?)(DAL.Silos.VATRate.Fields.VATTYPEID))
                             If Not saveResult.Success Then
                                 'Log if this is not deemed a user caused validation error

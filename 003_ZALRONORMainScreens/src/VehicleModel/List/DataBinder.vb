@@ -160,7 +160,7 @@ Namespace VehicleModel.List
           Next
 
           For Each row In (From changedRow In f.Grid.Data Where changedRow.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_HASCHANGED.ColumnName).GetValueOrDefault() AndAlso Not changedRow.Field(Of Boolean?)(Fields.Grid_Columns.COLUMN_ISDELETED.ColumnName).GetValueOrDefault() Select changedRow)
-            pr = RENNONOR.DataLayer.VehicleModel.Save(row.Field(Of Boolean?)(ZALRONOR.Common.DAL.Silos.VehicleModel.Fields.ISACTIVE).GetValueOrDefault(), CType(row.Field(Of Int32?)(ZALRONOR.Common.DAL.Silos.VehicleModel.Fields.MANUFACTURERID), Int32?), CType(row.Field(Of Int32?)(ZALRONOR.Common.DAL.Silos.VehicleModel.Fields.VEHICLEMODELID), Int32?), CType(row.Field(Of String)(ZALRONOR.Common.DAL.Silos.VehicleModel.Fields.VEHICLEMODELNAME), String))
+            pr = RENNONOR.DataLayer.VehicleModel.Save(row.Field(Of Boolean?)(ZALRONOR.Common.DAL.Silos.VehicleModel.Fields.ISACTIVE).GetValueOrDefault(), row.Field(Of Int32?)(ZALRONOR.Common.DAL.Silos.VehicleModel.Fields.MANUFACTURERID), row.Field(Of Int32?)(ZALRONOR.Common.DAL.Silos.VehicleModel.Fields.VEHICLEMODELID), row.Field(Of String)(ZALRONOR.Common.DAL.Silos.VehicleModel.Fields.VEHICLEMODELNAME))
             If Not pr.Success Then
               If pr.IsNotValidation Then MainForm.LogScreenProcResultError(pr)
               row.SetField(Fields.Grid_Columns.COLUMN_ERRORTEXT.ColumnName, pr.UserErrorMessage)
