@@ -181,7 +181,7 @@ Public Class BusinessLogic
 				'set/reset control permissions
 				lastDirty = dataIsDirty
 				If dataIsDirty Then
-					buttonModalPermission = CType(2, Security.PermissionType)
+					buttonModalPermission = Security.PermissionType.DisabledNoWhitewash
 					textControlModalPermission = Security.PermissionType.ReadOnly
 				Else
 					buttonModalPermission = Security.PermissionType.FullAccess

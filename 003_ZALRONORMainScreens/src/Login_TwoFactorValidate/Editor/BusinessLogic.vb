@@ -230,7 +230,7 @@ Namespace Login_TwoFactorValidate.Editor
 
                 ' Type 2 gets the authenticator-app wording. Any other type gets the emailed-code
                 ' wording.
-                If .TwoFactorTypeID = 2 Then
+                If .TwoFactorTypeID = ZALRONOR.Common.DAL.Constants.Enums.TwoFactorType.Authenticator_App Then
                     Dim topText1 As String = $"We have a sent an email to {.MaskedEmailAddress} with instructions on how to set up your Authenticator app."
                     Dim topText2 As String = "Please enter the code shown in your authenticator app."
 

@@ -125,7 +125,7 @@ Namespace ProductSelection.Details
 				If Not .ProductID.HasValue AndAlso Not _cfg.IsInitialised Then .IsConsumable = False
 				If .ProductID.HasValue Then .ProductFullName = SCREENDATA.CacheItem.GetSingleValue(Of String)(ZALRONOR.Common.DAL.Silos.Product.Fields.PRODUCTFULLNAME)
 				If .ProductID.HasValue Then .ProductTypeID = SCREENDATA.CacheItem.GetSingleValue(Of Integer?)(ZALRONOR.Common.DAL.Silos.Product.Fields.PRODUCTTYPEID)
-				If Not .ProductID.HasValue AndAlso Not _cfg.IsInitialised Then .ProductTypeID = 3
+				If Not .ProductID.HasValue AndAlso Not _cfg.IsInitialised Then .ProductTypeID = ZALRONOR.Common.DAL.Constants.Enums.ProductType.ProductSelection
 				If .ProductID.HasValue Then .TargetQty = SCREENDATA.CacheItem.GetSingleValue(Of Decimal?)(ZALRONOR.Common.DAL.Silos.Product.Fields.TARGETQTY)
 
 				' The flag passed is True only when there is no record identity.

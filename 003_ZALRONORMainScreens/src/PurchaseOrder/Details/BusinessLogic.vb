@@ -43,7 +43,7 @@ Public Class BusinessLogic
     Public Sub ADDPURCHASEORDERBUTTON_Click(sender As System.Object, e As System.EventArgs)
         With _cfg.Fields
             Dim result = App.MainForm.OpenDialog(GetType(Screens.PurchaseOrder.Editor.Configuration), New Screens.PurchaseOrder.Editor.SpawnParameters With {
-                         .DeliveryLocationID = 1,
+                         .DeliveryLocationID = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot,
                          .PurchaseByUID = WFSV.CurrentUser.UserID,
                          .PurchaseByUserDisplayName = WFSV.CurrentUser.UserName})
             Dim editorFields = DirectCast(result.Fields, Screens.PurchaseOrder.Editor.Fields)
@@ -867,14 +867,14 @@ Public Class BusinessLogic
                 .PurchaseOrderID Is Nothing, _
                 .PurchaseOrderID IsNot Nothing, _
                 GeneralHelpers.ExactMatch(.HasLineItems, False), _
-                GeneralHelpers.ExactMatch(.OrderStatusID, 8), _
-                GeneralHelpers.ExactMatch(.OrderStatusID, 4), _
-                GeneralHelpers.ExactMatch(.OrderStatusID, 6), _
-                GeneralHelpers.ExactMatch(.OrderStatusID, 1), _
-                GeneralHelpers.ExactMatch(.OrderStatusID, 7), _
-                GeneralHelpers.ExactMatch(.OrderStatusID, 5), _
-                GeneralHelpers.ExactMatch(.OrderStatusID, 11), _
-                GeneralHelpers.ExactMatch(.OrderStatusID, 12) _
+                GeneralHelpers.ExactMatch(.OrderStatusID, ZALRONOR.Common.DAL.Constants.Enums.OrderStatus.Cancelled), _
+                GeneralHelpers.ExactMatch(.OrderStatusID, ZALRONOR.Common.DAL.Constants.Enums.OrderStatus.Confirmed), _
+                GeneralHelpers.ExactMatch(.OrderStatusID, ZALRONOR.Common.DAL.Constants.Enums.OrderStatus.Delivered), _
+                GeneralHelpers.ExactMatch(.OrderStatusID, ZALRONOR.Common.DAL.Constants.Enums.OrderStatus.Open), _
+                GeneralHelpers.ExactMatch(.OrderStatusID, ZALRONOR.Common.DAL.Constants.Enums.OrderStatus.OverDelivered), _
+                GeneralHelpers.ExactMatch(.OrderStatusID, ZALRONOR.Common.DAL.Constants.Enums.OrderStatus.PartiallyDelivered), _
+                GeneralHelpers.ExactMatch(.OrderStatusID, ZALRONOR.Common.DAL.Constants.Enums.OrderStatus.Pending), _
+                GeneralHelpers.ExactMatch(.OrderStatusID, ZALRONOR.Common.DAL.Constants.Enums.OrderStatus.Sent) _
                 )
 
         End With

@@ -59,7 +59,7 @@ Namespace PurchaseOrder.List
 				' Open the editor
 				Dim screenResult As ScreenResult = App.MainForm.OpenDialog(
 					GetType(Editor.Configuration),
-					New Editor.SpawnParameters With {.DeliveryLocationID = 1,
+					New Editor.SpawnParameters With {.DeliveryLocationID = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot,
 					                                 .PurchaseByUID = WFSV.CurrentUser.UserID,
 					                                 .PurchaseByUserDisplayName = WFSV.CurrentUser.UserName})
 

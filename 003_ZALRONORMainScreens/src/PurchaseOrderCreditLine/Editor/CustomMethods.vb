@@ -59,7 +59,7 @@ Namespace PurchaseOrderCreditLine.Editor
       Dim flds As Fields = _cfg.Fields
       ' Credit type 5 clears the order line ID, its selector and its summary together so none of
       ' them shows a stale link.
-      If flds.CreditTypeIDComboBox.SelectedValue = 5 Then
+      If flds.CreditTypeIDComboBox.SelectedValue = ZALRONOR.Common.DAL.Constants.Enums.CreditType.NotStockRelated Then
         flds.PurchaseOrderLineID = Nothing
         flds.PurchaseOrderLineIDSelector.Value = Nothing
         flds.OrderLineSummaryTextBox.Value = Nothing

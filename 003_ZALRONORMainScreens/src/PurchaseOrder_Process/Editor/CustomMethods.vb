@@ -34,9 +34,9 @@ Namespace PurchaseOrder_Process.Editor
         If Not String.IsNullOrEmpty(.SupplierContactEmailTextBox.Value) Then
           ' The code below treats 1 as email, 2 as print and 3 as both. An order with a contact
           ' email defaults to email, and any other order defaults to print.
-          .CommTypeIDComboBox.SelectedValue = 1
+          .CommTypeIDComboBox.SelectedValue = ZALRONOR.Common.DAL.Constants.Enums.CommType.EmailOnly
         Else
-          .CommTypeIDComboBox.SelectedValue = 2
+          .CommTypeIDComboBox.SelectedValue = ZALRONOR.Common.DAL.Constants.Enums.CommType.PrintOnly
         End If
 
         ' The checkbox starts ticked on an order that is already confirmed. Main_Save then skips
@@ -64,9 +64,9 @@ Namespace PurchaseOrder_Process.Editor
           .Confirm_Purchase_OrderCheckBox.IsChecked = False) Then Return New CustomMethodValidation("Please select ""Send Purchase Order"", ""Confirm Purchase Order"" or both")
 
         ' A value of 3 sets both flags, so the order is both printed and emailed.
-        EmailOnce = (.CommTypeIDComboBox.SelectedValue = 1 OrElse .CommTypeIDComboBox.SelectedValue = 3)
+        EmailOnce = (.CommTypeIDComboBox.SelectedValue = ZALRONOR.Common.DAL.Constants.Enums.CommType.EmailOnly OrElse .CommTypeIDComboBox.SelectedValue = ZALRONOR.Common.DAL.Constants.Enums.CommType.EmailAndPrint)
 
-        PrintOnce = (.CommTypeIDComboBox.SelectedValue = 2 OrElse .CommTypeIDComboBox.SelectedValue = 3)
+        PrintOnce = (.CommTypeIDComboBox.SelectedValue = ZALRONOR.Common.DAL.Constants.Enums.CommType.PrintOnly OrElse .CommTypeIDComboBox.SelectedValue = ZALRONOR.Common.DAL.Constants.Enums.CommType.EmailAndPrint)
 
         'Confirm
         If (.Confirm_Purchase_OrderCheckBox.IsChecked AndAlso Not .IsConfirmed) Then

@@ -100,10 +100,10 @@ Namespace Quote.Details
             With _cfg.Fields
                 ' Statuses 2, 3, 4 and 5 block new quote options. Any other status value allows
                 ' inserting.
-                If .QuoteStatusID = 2 OrElse _
-                    .QuoteStatusID = 3 OrElse _
-                    .QuoteStatusID = 4 OrElse _
-                    .QuoteStatusID = 5 Then
+                If .QuoteStatusID = ZALRONOR.Common.DAL.Constants.Enums.QuoteStatus.Sent OrElse _
+                    .QuoteStatusID = ZALRONOR.Common.DAL.Constants.Enums.QuoteStatus.Accepted OrElse _
+                    .QuoteStatusID = ZALRONOR.Common.DAL.Constants.Enums.QuoteStatus.Rejected OrElse _
+                    .QuoteStatusID = ZALRONOR.Common.DAL.Constants.Enums.QuoteStatus.Cancelled Then
                     Return False
                 End If
                 Return True

@@ -227,7 +227,7 @@ Public Class BusinessLogic
 
             ' Reset to the default location filter, and hide the content until Filter is clicked
             ' again.
-            .LocationIDFilter = 1
+            .LocationIDFilter = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot
 
             _cfg.IsFilterButtonClicked = False
 

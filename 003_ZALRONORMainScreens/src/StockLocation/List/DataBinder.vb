@@ -110,7 +110,7 @@ Namespace StockLocation.List
       End If
       ' The default filter applies only on first load when no value was passed in at spawn.
       If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then
-        f.LocationIDFilter = 1
+        f.LocationIDFilter = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot
       End If
       WFSV.IsSuppressEvents = False
 

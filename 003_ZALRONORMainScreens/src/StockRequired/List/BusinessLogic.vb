@@ -34,7 +34,7 @@ Public Class BusinessLogic
 		With _cfg.Fields
 			
 			Dim screenResult As ScreenResult = App.MainForm.OpenDialog(GetType(PurchaseOrder.Editor.Configuration), New PurchaseOrder.Editor.SpawnParameters() With {
-				.DeliveryLocationID = 1,
+				.DeliveryLocationID = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot,
 				.IsAutoPopulate = True,
 				.PurchaseByUID = WFSV.CurrentUser.UserID,
 				.PurchaseByUserDisplayName = WFSV.CurrentUser.UserName

@@ -178,7 +178,7 @@ Namespace Stock_Movement.List
                 .IsCurrentFilterCheckBox.IsChecked = True
 
                 ' Set Locked Filters to Back to ClearFilter Defaults
-                .LocationIDFilter = 1
+                .LocationIDFilter = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot
 
 
                 ' Set IsFilterButtonClicked

@@ -173,7 +173,7 @@ Public Class DataBinder
 
 			If Not _cfg.IsInitialised AndAlso _cfg.SpawnParameters.HasSpawnCallValue Then .IsCurrentFilterCheckBox.IsChecked = _cfg.SpawnParameters.IsCurrent
 
-			If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .LocationIDFilter = 1
+			If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then .LocationIDFilter = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot
 
 			' The product list depends on the product type. Without a type it is not reloaded and
 			' is made read-only.

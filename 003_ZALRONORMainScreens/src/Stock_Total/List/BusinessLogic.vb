@@ -162,7 +162,7 @@ Namespace Stock_Total.List
                 .ProductIDFilterComboBox.SelectedValue = Nothing
                 .DBSearchTextFilterTextBox.Value = Nothing
                 .HasUnAllocatedStockFilterCheckBox.IsChecked = New Boolean?(False)
-                .LocationIDFilter = 1
+                .LocationIDFilter = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot
                 ' With the flag cleared, Refresh keeps the content panel hidden until Filter is
                 ' pressed again.
                 _cfg.IsFilterButtonClicked = False

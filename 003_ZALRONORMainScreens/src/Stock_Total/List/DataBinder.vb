@@ -129,7 +129,7 @@ Public Class DataBinder
             ' location filter starts at 1.
             If Not _cfg.IsInitialised Then If _cfg.SpawnParameters.HasSpawnCallValue Then .ProductTypeIDFilterComboBox.SelectedValue = _cfg.SpawnParameters.ProductTypeID
             If Not _cfg.IsInitialised Then If Not _cfg.SpawnParameters.HasSpawnCallValue Then .HasUnAllocatedStockFilterCheckBox.IsChecked = False
-            If Not _cfg.IsInitialised Then If Not _cfg.SpawnParameters.HasSpawnCallValue Then .LocationIDFilter = 1
+            If Not _cfg.IsInitialised Then If Not _cfg.SpawnParameters.HasSpawnCallValue Then .LocationIDFilter = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot
 
             ' The product list depends on the selected product type. With no type chosen, the
             ' product filter is shown read-only and is not loaded.

@@ -164,7 +164,7 @@ Namespace Stocktake.List
                     .DateFromFilterDatePicker.Value = Nothing
                     .DateToFilterDatePicker.Value = Nothing
                     .IsUnconfirmedFilterCheckBox.IsChecked = True
-                    .LocationIDFilter = 1
+                    .LocationIDFilter = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot
 
                     ' With the flag cleared, Refresh applies the reset filters but keeps the
                     ' content panel hidden until Filter is pressed.

@@ -135,7 +135,7 @@ Namespace Stocktake.List
                 End If
 
                 If Not _cfg.IsInitialised AndAlso Not _cfg.SpawnParameters.HasSpawnCallValue Then
-                    .LocationIDFilter = 1
+                    .LocationIDFilter = ZALRONOR.Common.DAL.Constants.Enums.Location.ZALRONORDepot
                 End If
 
                 ' Enable event handling
