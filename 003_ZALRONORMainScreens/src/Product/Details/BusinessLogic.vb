@@ -650,16 +650,15 @@ Public Class BusinessLogic
                 ' Nothing flag gives Nothing, which Where treats as False, so rows never flagged
                 ' are not counted.
                 Dim q = From row In .ProductOptionGrid.Data Where Not row.Field(Of Boolean?)(Fields.ProductOptionGrid_Columns.COLUMN_ISVALID.ColumnName)
-                Dim q2 = From row In q
 
                 'If there are no invalid rows on the grid then we are valid
-                If Not q2.Any AndAlso .ProductOptionGrid.IsDirty AndAlso .ProductOptionGrid.IsCurrentRowNew Then
+                If Not q.Any AndAlso .ProductOptionGrid.IsDirty AndAlso .ProductOptionGrid.IsCurrentRowNew Then
 
                     Return ProductOptionGrid_RowIsValid(.ProductOptionGrid.CurrentRow(True))
 
                 Else
 
-                    Return Not q2.Any
+                    Return Not q.Any
 
                 End If
 
