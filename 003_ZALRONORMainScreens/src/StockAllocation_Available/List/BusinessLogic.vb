@@ -18,7 +18,6 @@ Namespace StockAllocation_Available.List
       ' Handles key down events on the screen
       Public Sub KeyDown(ByVal e As KeyEventArgs)
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
          With _cfg
 
             ' F11 and Alt+C return here and never reach the shortcuts below.
@@ -58,7 +57,6 @@ Namespace StockAllocation_Available.List
 
          End With
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
       End Sub
 
       ' Refreshes the grid
@@ -86,7 +84,6 @@ Namespace StockAllocation_Available.List
       ' ""Edit Details"" button click on grid
       Public Sub Grid_ButtonClick(ByVal sender As Object, ByVal buttonName As String, ByVal row As GridRow)
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
          With _cfg.Fields
             Select Case buttonName
                Case "GRID_EDITSTOCKALLOCATION_TRANSFERBUTTON"
@@ -106,14 +103,12 @@ Namespace StockAllocation_Available.List
 
          End With
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
       End Sub
 
       ' <summary>
       ' Open the editor when allowed in the list on a row double clicked
       ' </summary>
       Friend Sub Grid_RowDoubleClick(ByVal sender As Object, ByVal row As GridRow)
-#Disable Warning BC42105 ' Function doesn't return a value on all code paths
 #Disable Warning BC42105 ' Function doesn't return a value on all code paths
          With _cfg.Fields
             ' Double click opens the editor when the transfer button is fully enabled. It also
@@ -128,7 +123,6 @@ Namespace StockAllocation_Available.List
                Grid_ButtonClick(sender, "GRID_EDITSTOCKALLOCATION_TRANSFERBUTTON", row)
             End If
          End With
-#Enable Warning BC42105 ' Function doesn't return a value on all code paths
 #Enable Warning BC42105 ' Function doesn't return a value on all code paths
       End Sub
 
