@@ -815,7 +815,7 @@ Public Class BusinessLogic
         'Description: Performs validation on the main tab and saves the data when successful
 
         Dim successFlag = True
-        Dim reloadFlag = True
+        Dim gridSaved = True
         Dim isDirtyHasBeenReset = False
 
         With _cfg.Fields
@@ -835,7 +835,7 @@ Public Class BusinessLogic
 
             ' The screen reloads only after a successful save. A failed save keeps the user's
             ' unsaved edits.
-            If successFlag And reloadFlag Then
+            If successFlag And gridSaved Then
                 _cfg.Refresh()
 
             End If
@@ -849,7 +849,7 @@ Public Class BusinessLogic
         'Description: Saves the product option grid and reloads the screen when successful
 
         Dim successFlag = True
-        Dim reloadFlag = True
+        Dim gridSaved = True
         Dim isDirtyHasBeenReset = False
 
         With _cfg.Fields
@@ -858,11 +858,11 @@ Public Class BusinessLogic
 
             If successFlag Then
 
-                If reloadFlag Then
+                If gridSaved Then
 
                     ' The result of the grid save decides whether the whole screen reloads or only
                     ' the grid.
-                    reloadFlag = _cfg.DataBinder.ProductOptionGrid_Save()
+                    gridSaved = _cfg.DataBinder.ProductOptionGrid_Save()
 
                 End If
 
@@ -884,7 +884,7 @@ Public Class BusinessLogic
             End If
 
 
-            If successFlag And reloadFlag Then
+            If successFlag And gridSaved Then
                 _cfg.Refresh()
             Else
                 If successFlag Then

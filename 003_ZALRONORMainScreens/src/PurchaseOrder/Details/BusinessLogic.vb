@@ -1176,7 +1176,7 @@ Public Class BusinessLogic
 
     Public Sub MainSaveButton_Click(sender As System.Object, e As System.EventArgs)
         Dim saveIsSuccess = True
-        Dim refreshRequired = True
+        Dim gridSaved = True
         Dim postSaveIsSuccess As Boolean = False
 
         With _cfg.Fields
@@ -1200,7 +1200,7 @@ Public Class BusinessLogic
                     _cfg.BusinessLogic.Main_PostSave()
                 End If
                 '' Refresh
-                If saveIsSuccess And refreshRequired Then
+                If saveIsSuccess And gridSaved Then
                     _cfg.Refresh()
                 End If
 
@@ -1211,7 +1211,7 @@ Public Class BusinessLogic
 
     Public Sub PurchaseOrderLineSaveButton_Click(sender As System.Object, e As System.EventArgs)
         Dim saveIsSuccess = True
-        Dim refreshRequired = True
+        Dim gridSaved = True
         Dim postSaveIsSuccess As Boolean = False
 
         With _cfg.Fields
@@ -1224,7 +1224,7 @@ Public Class BusinessLogic
                 If saveIsSuccess Then
                     ' A False from the grid save skips the full screen refresh. In that case only
                     ' the grid is reloaded below and any row errors are reported.
-                    If refreshRequired Then refreshRequired = _cfg.DataBinder.PurchaseOrderLineGrid_Save()
+                    If gridSaved Then gridSaved = _cfg.DataBinder.PurchaseOrderLineGrid_Save()
 
                     ' Grid Data Action Tasks
                     If .PurchaseOrderLineGrid.IsPartialSuccess Then postSaveIsSuccess = True
@@ -1247,7 +1247,7 @@ Public Class BusinessLogic
                 End If
 
                 '' Refresh
-                If saveIsSuccess And refreshRequired Then
+                If saveIsSuccess And gridSaved Then
                     _cfg.Refresh()
                 Else
                     ' Grids always save

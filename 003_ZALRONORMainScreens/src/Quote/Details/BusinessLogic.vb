@@ -1614,7 +1614,7 @@ Namespace Quote.Details
         ''' </summary>
         Public Sub MainSaveButton_Click(sender As Object, e As EventArgs)
             Dim allSavesSuccess As Boolean = True
-            Dim refreshGrid As Boolean = True
+            Dim gridSaved As Boolean = True
             Dim isPartialSuccess As Boolean = False
 
             With _cfg.Fields
@@ -1634,7 +1634,7 @@ Namespace Quote.Details
                 If isPartialSuccess Then _cfg.BusinessLogic.Main_PostSave()
 
                 ' Final Refresh
-                If allSavesSuccess And refreshGrid Then _cfg.Refresh()
+                If allSavesSuccess And gridSaved Then _cfg.Refresh()
 
             End With
         End Sub
@@ -1646,7 +1646,7 @@ Namespace Quote.Details
         ''' </summary>
         Public Sub QuoteItemSaveButton_Click(sender As Object, e As EventArgs)
             Dim allSavesSuccess As Boolean = True
-            Dim refreshGrid As Boolean = True
+            Dim gridSaved As Boolean = True
             Dim isPartialSuccess As Boolean = False
 
             With _cfg.Fields
@@ -1665,7 +1665,7 @@ Namespace Quote.Details
                 ' Save child grids
                 If allSavesSuccess Then
                     ' Save QuoteItemGrid
-                    If refreshGrid Then refreshGrid = _cfg.DataBinder.QuoteItemGrid_Save()
+                    If gridSaved Then gridSaved = _cfg.DataBinder.QuoteItemGrid_Save()
                     If .QuoteItemGrid.IsPartialSuccess = True Then isPartialSuccess = True
                     If .QuoteItemGrid.HasError = True Then
                         ' For example, with ErrorCount 2 the message begins "2 record(s) could not
@@ -1678,7 +1678,7 @@ Namespace Quote.Details
                 End If
 
                 ' Final Refresh
-                If allSavesSuccess And refreshGrid Then
+                If allSavesSuccess And gridSaved Then
                     _cfg.Refresh()
                 Else
                     If allSavesSuccess = True Then
@@ -1698,7 +1698,7 @@ Namespace Quote.Details
         ''' </summary>
         Public Sub QuoteOptionSaveButton_Click(sender As Object, e As EventArgs)
             Dim allSavesSuccess As Boolean = True
-            Dim refreshGrid As Boolean = True
+            Dim gridSaved As Boolean = True
             Dim isPartialSuccess As Boolean = False
 
             With _cfg.Fields
@@ -1708,7 +1708,7 @@ Namespace Quote.Details
                 ' Save
                 If allSavesSuccess Then
                     ' Save QuoteOptionGrid
-                    If refreshGrid Then refreshGrid = _cfg.DataBinder.QuoteOptionGrid_Save()
+                    If gridSaved Then gridSaved = _cfg.DataBinder.QuoteOptionGrid_Save()
                     If .QuoteOptionGrid.IsPartialSuccess = True Then isPartialSuccess = True
                     If .QuoteOptionGrid.HasError = True Then
                         .QuoteOptionGrid.SaveErrorMessage = String.Format("{0} record(s) could not be saved. Please click the red error icon(s) to view details then amend and save, or cancel your changes.", .QuoteOptionGrid.ErrorCount)
@@ -1719,7 +1719,7 @@ Namespace Quote.Details
                 End If
 
                 ' Final Refresh
-                If allSavesSuccess And refreshGrid Then
+                If allSavesSuccess And gridSaved Then
                     _cfg.Refresh()
                 Else
                     If allSavesSuccess = True Then

@@ -344,7 +344,7 @@ Namespace RemoteServer.Editor
 
         ' --------------------------------------------------------------------------------------------
         Public Sub MainSaveButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-            Dim mustCancelClose As Boolean = True
+            Dim isSaved As Boolean = True
             Dim mustClose As Boolean = True
             Dim actionTaken As Boolean = False
             With _cfg.Fields
@@ -355,9 +355,9 @@ Namespace RemoteServer.Editor
                 If _cfg.DataBinder.Main_PreSave() = False Then Exit Sub
                 ' A False result means nothing was saved, so both blocks below are skipped and the
                 ' screen stays as it is.
-                mustCancelClose = _cfg.DataBinder.Main_Save()
-                If mustCancelClose Then actionTaken = True
-                If mustCancelClose And mustClose Then
+                isSaved = _cfg.DataBinder.Main_Save()
+                If isSaved Then actionTaken = True
+                If isSaved And mustClose Then
                     If _cfg.IsCloseOnSave Then
                         _cfg.DialogForm.DialogResult = System.Windows.Forms.DialogResult.OK
                     ElseIf Not _cfg.IsResetOnSave Then
@@ -370,7 +370,7 @@ Namespace RemoteServer.Editor
                 End If
                 ' This block runs independently of IsCloseOnSave, so with both flags set the
                 ' dialog result is OK and the screen is still reset.
-                If mustCancelClose And mustClose Then
+                If isSaved And mustClose Then
                     If _cfg.IsResetOnSave Then
                         _cfg.IsInitialised = False
                         _cfg.Refresh()

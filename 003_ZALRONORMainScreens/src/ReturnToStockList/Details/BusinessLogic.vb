@@ -704,7 +704,7 @@ Namespace ReturnToStockList.Details
         Public Sub MainSaveButton_Click(sender As System.Object, e As System.EventArgs)
 
             Dim validationIsEnabled As Boolean = True
-            Dim saveIsEnabled As Boolean = True
+            Dim gridSaved As Boolean = True
             Dim hasPartialSuccess As Boolean = False
 
             With _cfg.Fields
@@ -715,8 +715,8 @@ Namespace ReturnToStockList.Details
 
                 If validationIsEnabled Then
 
-                    If saveIsEnabled Then
-                        saveIsEnabled = _cfg.DataBinder.ProductionListItem_ReturnToStockGrid_Save()
+                    If gridSaved Then
+                        gridSaved = _cfg.DataBinder.ProductionListItem_ReturnToStockGrid_Save()
                     End If
                     If .ProductionListItem_ReturnToStockGrid.IsPartialSuccess Then
                         hasPartialSuccess = True
@@ -733,7 +733,7 @@ Namespace ReturnToStockList.Details
                 ' After a full successful save the whole screen reloads. On failure only the grid
                 ' is rebound, so the error flags on the failed rows become visible, and then the
                 ' message is shown.
-                If validationIsEnabled And saveIsEnabled Then
+                If validationIsEnabled And gridSaved Then
                     _cfg.Refresh()
                 Else
 

@@ -249,7 +249,7 @@ Public Class BusinessLogic
 
   Public Sub GridSaveButton_Click(sender As Object, e As EventArgs)
     Dim isValidSave = True
-    Dim isValidStructure = True
+    Dim gridSaved = True
     Dim hasErrors As Boolean = False
 
     With _cfg.Fields
@@ -259,8 +259,8 @@ Public Class BusinessLogic
       End If
 
       If isValidSave Then
-        If isValidStructure Then
-          isValidStructure = _cfg.DataBinder.Grid_Save()
+        If gridSaved Then
+          gridSaved = _cfg.DataBinder.Grid_Save()
         End If
 
         'Current batched SP is completed so handle errors for this batch
@@ -279,7 +279,7 @@ Public Class BusinessLogic
 
       ' A full success refreshes the whole screen. Otherwise the grid is rebound and the error
       ' message shown.
-      If isValidSave And isValidStructure Then
+      If isValidSave And gridSaved Then
         _cfg.Refresh()
       Else
         If isValidSave Then

@@ -308,7 +308,7 @@ Namespace VATRate.List
 		Public Sub GridSaveButton_Click(ByVal sender As Object, ByVal e As EventArgs)
 
 			Dim saveGrid As Boolean = True
-			Dim saveComboGrid As Boolean = True
+			Dim gridSaved As Boolean = True
 			Dim refreshGrid As Boolean = False
 
 			With _cfg.Fields
@@ -318,7 +318,7 @@ Namespace VATRate.List
 				If saveGrid Then
 
 					' -- Save Grid
-					If saveComboGrid Then saveComboGrid = _cfg.DataBinder.Grid_Save()
+					If gridSaved Then gridSaved = _cfg.DataBinder.Grid_Save()
 					If .Grid.IsPartialSuccess Then refreshGrid = True
 
 					' -- Set error message if required
@@ -332,7 +332,7 @@ Namespace VATRate.List
 				End If
 
 				' -- If no errors then refresh
-				If saveGrid And saveComboGrid Then
+				If saveGrid And gridSaved Then
 					_cfg.Refresh()
 				Else
 					If saveGrid Then

@@ -133,7 +133,7 @@ Namespace VATType.List
     ''' Holds the last applied lock state, so the main form is locked or unlocked only when that
     ''' state changes.
     ''' </summary>
-    Private _questionInProgress As Boolean
+    Private _isModal As Boolean
 
     Public Sub Grid_RefreshControlPermissions(userInteractionType As RalnoRo.WinForms.Constants.UserInteractionType,
                                               Optional gridName As String = Nothing)
@@ -141,23 +141,23 @@ Namespace VATType.List
 
       With _cfg.Fields
         'anything in the grids is dirty
-        Dim newQuestionInProgress = _cfg.DataBinder.IsDirty Or _cfg.Fields.Grid.IsDirty
+        Dim isDirty = _cfg.DataBinder.IsDirty Or _cfg.Fields.Grid.IsDirty
         Dim enableGrid = isValidGrid And Grid_IsValid()
 
         ' Main form and menu permissions change only when the lock state changes; button
         ' permissions below are worked out on every call.
-        If newQuestionInProgress = _questionInProgress Then GoTo Skip
+        If isDirty = _isModal Then GoTo Skip
 
-        _questionInProgress = newQuestionInProgress
+        _isModal = isDirty
 
-        App.MainForm.IsModal = newQuestionInProgress
+        App.MainForm.IsModal = isDirty
 
         Dim leftPermission As PermissionType
         Dim topPermission As PermissionType
 
         ' While edits are pending, the left menu and other windows are disabled and the top area
         ' is view only.
-        If newQuestionInProgress Then
+        If isDirty Then
           leftPermission = PermissionType.Disabled
           topPermission = PermissionType.ViewOnly
         Else
@@ -173,12 +173,12 @@ Namespace VATType.List
 Skip:
 
         'save button is always available when viewing
-        If newQuestionInProgress AndAlso enableGrid Then _
+        If isDirty AndAlso enableGrid Then _
             .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled _
             Else .GridSaveButton.ControlPermissions.ModalPermissionType = PermissionType.ViewOnly
 
         'cancel button is always enabled when a question is in progress
-        If newQuestionInProgress Then
+        If isDirty Then
           .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.Enabled
         Else
           .GridCancelButton.ControlPermissions.ModalPermissionType = PermissionType.ViewOnly
