@@ -62,7 +62,7 @@ Namespace Login_TwoFactorValidate.Editor
                 _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, Nothing, ex)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Nothing, ex)
 
             Finally
 
@@ -86,7 +86,7 @@ Namespace Login_TwoFactorValidate.Editor
                 _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, Nothing, ex)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Nothing, ex)
 
             Finally
 
@@ -108,7 +108,7 @@ Namespace Login_TwoFactorValidate.Editor
                 _cfg.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
 
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, Nothing, ex)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Nothing, ex)
 
             Finally
 

@@ -52,7 +52,7 @@ Namespace Login_TwoFactorValidate.Editor
                 Me.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
 
             Catch ex As Exception
-                Me.SetAbortAndClose(19, Nothing, ex)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Nothing, ex)
 
             Finally
 
@@ -129,7 +129,7 @@ Namespace Login_TwoFactorValidate.Editor
                 Me.SetAbortAndClose(scrEx.ErrorType, scrEx.Message, Nothing, scrEx.ParameterText, scrEx.UserErrorMessage)
 
             Catch ex As Exception
-                Me.SetAbortAndClose(19, Nothing, ex)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, Nothing, ex)
 
             Finally
 

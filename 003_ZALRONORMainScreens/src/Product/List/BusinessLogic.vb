@@ -182,7 +182,7 @@ Public Class BusinessLogic
     Catch ex As Exception
       ' Exceptions are not rethrown. The Finally block escalates to ScreenCriticalError whenever
       ' abort-and-close is set, including when it was set before this handler ran.
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then
         My.Forms.MainForm.ScreenCriticalError(Me._cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Product\Product.List\BusinessLogic.vb", "ProductTypeIDFilterComboBox_SelectedValueChanged")
@@ -207,7 +207,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then
         My.Forms.MainForm.ScreenCriticalError(Me._cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Product\Product.List\BusinessLogic.vb", "SupplierIDFilterComboBox_SelectedValueChanged")
@@ -232,7 +232,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then
         My.Forms.MainForm.ScreenCriticalError(Me._cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Product\Product.List\BusinessLogic.vb", "IsConsumableFilterCheckBox_ToggleStateChanged")
@@ -257,7 +257,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then
         My.Forms.MainForm.ScreenCriticalError(Me._cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Product\Product.List\BusinessLogic.vb", "DBSearchTextFilterTextBox_TextChanged")
@@ -282,7 +282,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       Me._cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then
         My.Forms.MainForm.ScreenCriticalError(Me._cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Product\Product.List\BusinessLogic.vb", "IsActiveFilterCheckBox_ToggleStateChanged")

@@ -99,7 +99,7 @@ Public Class Configuration
 
         Catch ex As Exception
             ' Any other exception closes the screen, with the stack trace as the parameter text.
-            Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Abort was cleared at the start, so this only fires for a failure raised inside this
             ' Try.
@@ -203,7 +203,7 @@ Public Class Configuration
             Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
         Catch ex As Exception
-            Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If Me.IsAbortAndClose Then
                 MainForm.ScreenCriticalError(Me, Nothing)

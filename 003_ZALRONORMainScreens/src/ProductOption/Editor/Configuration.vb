@@ -70,7 +70,7 @@ Namespace ProductOption.Editor
 			Catch ex As Exception
 				' Any failure that is not a ScreenDataException is reported with code 19, and the
 				' stack trace is passed as the parameter text.
-				Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				' Runs after either catch, but reports only when a failure set the abort flag.
 				If IsAbortAndClose Then
@@ -147,7 +147,7 @@ Namespace ProductOption.Editor
 			Catch ex As ScreenDataException
 				Me.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then
 					MainForm.ScreenCriticalError(

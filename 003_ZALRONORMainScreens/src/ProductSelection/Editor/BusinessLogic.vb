@@ -69,7 +69,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       ' The critical error is reported only when the abort flag is set, and the handler name is
       ' passed with it.
@@ -91,7 +91,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg, , , "EndClientIDComboBox_SelectedValueChanged")
@@ -111,7 +111,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg, , , "NewProductNameTextBox_TextChanged")
@@ -222,7 +222,7 @@ Public Class BusinessLogic
     Catch ex As ScreenDataException
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If _cfg.IsAbortAndClose Then
         MainForm.ScreenCriticalError(_cfg, , , "RefreshState")

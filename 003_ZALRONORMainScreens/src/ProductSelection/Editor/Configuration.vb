@@ -90,7 +90,7 @@ Public Class Configuration
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(19, ex.Message, ex.StackTrace)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If IsAbortAndClose Then
         MainForm.ScreenCriticalError(Me, , , "Initialise")
@@ -169,7 +169,7 @@ Public Class Configuration
     Catch ex As ZALRONOR.Common.Structures.ScreenDataException
       SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      SetAbortAndClose(19, ex.Message, ex.StackTrace)
+      SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
     Finally
       If IsAbortAndClose Then
         MainForm.ScreenCriticalError(Me, , , "Refresh")

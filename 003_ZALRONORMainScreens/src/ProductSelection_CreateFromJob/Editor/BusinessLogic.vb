@@ -73,7 +73,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If (_cfg.IsAbortAndClose) Then Main.MainForm.ScreenCriticalError(_cfg)
 			End Try
@@ -90,7 +90,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 			Catch ex As Exception
 				' Unexpected exceptions pass their stack trace as the parameter text so it reaches
 				' the critical error report.
-				_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If (_cfg.IsAbortAndClose) Then Main.MainForm.ScreenCriticalError(_cfg)
 			End Try
@@ -105,7 +105,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If (_cfg.IsAbortAndClose) Then Main.MainForm.ScreenCriticalError(_cfg)
 			End Try
@@ -201,7 +201,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				_cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+				_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If (_cfg.IsAbortAndClose) Then Main.MainForm.ScreenCriticalError(_cfg)
 			End Try

@@ -127,7 +127,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 			Catch ex As Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If (IsAbortAndClose) Then
 					ZALRONOR.Main.MainForm.ScreenCriticalError(Me)
@@ -202,7 +202,7 @@ Namespace ProductSelection_CreateFromJob.Editor
 			Catch ex As Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 			Finally
 				If (IsAbortAndClose) Then
 					MainForm.ScreenCriticalError(Me)

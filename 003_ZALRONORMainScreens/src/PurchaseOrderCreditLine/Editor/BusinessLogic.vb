@@ -112,7 +112,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         ' Every handler reports a critical error whenever the abort flag is set. A handler called
@@ -170,7 +170,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -192,7 +192,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -219,7 +219,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -266,7 +266,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -340,7 +340,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -374,7 +374,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -394,7 +394,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -414,7 +414,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -434,7 +434,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -455,7 +455,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -483,7 +483,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -508,7 +508,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -533,7 +533,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then
@@ -728,7 +728,7 @@ Namespace PurchaseOrderCreditLine.Editor
         _cfg.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Exit Sub
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Exit Sub
       Finally
         If _cfg.IsAbortAndClose Then

@@ -94,7 +94,7 @@ Namespace PurchaseOrderLine.Editor
             Catch sdEx As ScreenDataException
                 SetAbortAndClose(CType(sdEx.ErrorType, Integer), sdEx.Message, sdEx.ParameterText, sdEx.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(19, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 ' This runs on success as well, but reports only when one of the Catch blocks
                 ' above has set the abort flag.
@@ -174,7 +174,7 @@ Namespace PurchaseOrderLine.Editor
             Catch sdEx As ScreenDataException
                 SetAbortAndClose(CType(sdEx.ErrorType, Integer), sdEx.Message, sdEx.ParameterText, sdEx.UserErrorMessage)
             Catch ex As Exception
-                SetAbortAndClose(19, ex.Message, ex.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
             End Try

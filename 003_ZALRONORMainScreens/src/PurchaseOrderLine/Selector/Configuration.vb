@@ -84,7 +84,7 @@ Namespace PurchaseOrderLine.Selector
             Catch ex1 As Structures.ScreenDataException
                 SetAbortAndClose(CType(ex1.ErrorType, Integer), ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex2 As Exception
-                SetAbortAndClose(19, ex2.Message, ex2.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex2.Message, ex2.StackTrace)
             Finally
                 If IsAbortAndClose Then
                     MainForm.ScreenCriticalError(Me)
@@ -136,7 +136,7 @@ Namespace PurchaseOrderLine.Selector
             Catch ex1 As Structures.ScreenDataException
                 SetAbortAndClose(CType(ex1.ErrorType, Integer), ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex2 As Exception
-                SetAbortAndClose(19, ex2.Message, ex2.StackTrace)
+                SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex2.Message, ex2.StackTrace)
             Finally
                 If IsAbortAndClose Then
                     MainForm.ScreenCriticalError(Me)

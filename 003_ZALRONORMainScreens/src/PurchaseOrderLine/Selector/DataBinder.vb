@@ -80,7 +80,7 @@ Namespace PurchaseOrderLine.Selector
             Catch ex1 As Structures.ScreenDataException
                 _cfg.SetAbortAndClose(CType(ex1.ErrorType, Integer), ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
             Catch ex2 As Exception
-                _cfg.SetAbortAndClose(19, ex2.Message, ex2.StackTrace)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex2.Message, ex2.StackTrace)
             Finally
                 If _cfg.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(_cfg)

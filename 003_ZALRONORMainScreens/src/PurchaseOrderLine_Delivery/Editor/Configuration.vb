@@ -110,7 +110,7 @@ Public Class Configuration
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
             ' Any other exception also aborts, keeping the message and the stack trace.
-            SetAbortAndClose(19, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             ' Runs whether or not an exception occurred, so an abort flag set by either catch
             ' still closes the screen through MainForm.
@@ -189,7 +189,7 @@ Public Class Configuration
         Catch ex As ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19, ex.Message, ex.StackTrace)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
         Finally
             If IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

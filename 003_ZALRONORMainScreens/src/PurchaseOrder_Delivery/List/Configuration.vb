@@ -97,7 +97,7 @@ Public Class Configuration
             ' then reports it as a critical error.
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try
@@ -196,7 +196,7 @@ Public Class Configuration
         Catch ex As ScreenDataException
             SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me)
         End Try

@@ -74,7 +74,7 @@ Public Class Configuration
         Catch ex As Exception
             ' Any unexpected exception is reported with error type 19, the same code every
             ' catch-all handler in this screen uses, and the stack trace as parameter text.
-            Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' Runs for both handled exception types, so any abort raised during setup is reported
             ' as a critical screen error.
@@ -158,7 +158,7 @@ Public Class Configuration
         Catch ex As Common.Structures.ScreenDataException
             Me.SetAbortAndClose(CType(ex.ErrorType, Integer), ex.Message, ex.ParameterText, ex.UserErrorMessage)
         Catch ex As Exception
-            Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
         End Try

@@ -104,7 +104,7 @@ Public Class Configuration
 			' Set a custimized user message before handling further
 			SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			SetAbortAndClose(19, ex.Message, ex.StackTrace)
+			SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 		Finally
 			' Runs after either Catch, so the critical error is reported once for any failure.
 			If IsAbortAndClose Then
@@ -349,7 +349,7 @@ Public Class Configuration
 			' Set a custimized user message before handling further
 			SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 		Catch ex As Exception
-			SetAbortAndClose(19, ex.Message, ex.StackTrace)
+			SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 		Finally
 			' On abort, the dirty flag is cleared and the Main permissions are reapplied before
 			' the critical error is reported.

@@ -364,7 +364,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -411,7 +411,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -454,7 +454,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -497,7 +497,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -570,7 +570,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -613,7 +613,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -656,7 +656,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -699,7 +699,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -742,7 +742,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -785,7 +785,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -828,7 +828,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then
@@ -871,7 +871,7 @@ Public Class BusinessLogic
       _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Catch all unexpected exceptions, display a descriptive message and cancel
-      _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' Handle terminating errors for all data retrieval and binding
       If _cfg.IsAbortAndClose Then

@@ -92,7 +92,7 @@ Namespace Quote.List
 				Me.SetAbortAndClose(dtex.ErrorType, dtex.Message, dtex.ParameterText, dtex.UserErrorMessage)
 
 			Catch ex As Exception
-				Me.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+				Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 				' Either catch sets the abort flag, and the main form is told about the failure
@@ -213,7 +213,7 @@ Namespace Quote.List
 				Me.SetAbortAndClose(dtex.ErrorType, dtex.Message, dtex.ParameterText, dtex.UserErrorMessage)
 
 			Catch ex As Exception
-				Me.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+				Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
 
 			Finally
 				If Me.IsAbortAndClose Then

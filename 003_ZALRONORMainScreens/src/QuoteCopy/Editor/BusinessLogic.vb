@@ -47,7 +47,7 @@ Public Class BusinessLogic
       Me._cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
       ' Any other exception is recorded with code 19 and its stack trace as the parameter text.
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       ' This runs after either catch and only reports when an abort was recorded.
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg, Nothing)
@@ -153,7 +153,7 @@ Public Class BusinessLogic
     Catch ex As Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg, Nothing)
     End Try
@@ -182,7 +182,7 @@ Public Class BusinessLogic
     Catch ex As Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg, Nothing)
     End Try
@@ -207,7 +207,7 @@ Public Class BusinessLogic
     Catch ex As Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg, Nothing)
     End Try
@@ -237,7 +237,7 @@ Public Class BusinessLogic
     Catch ex As Structures.ScreenDataException
       Me._cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me._cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me._cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me._cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(Me._cfg, Nothing)
     End Try

@@ -95,7 +95,7 @@ Public Class Configuration
     Catch ex As Structures.ScreenDataException
       Me.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
     End Try
@@ -187,7 +187,7 @@ Public Class Configuration
     Catch ex As Structures.ScreenDataException
       Me.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
     Catch ex As Exception
-      Me.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+      Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
     Finally
       If Me.IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
     End Try

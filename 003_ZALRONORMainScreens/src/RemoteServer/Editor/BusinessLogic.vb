@@ -56,7 +56,7 @@ Namespace RemoteServer.Editor
                 ' exception is reported as error type 19, with the stack trace as parameter text.
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 ' The screen is reported as critically failed only when a caught error has flagged
                 ' it for abort and close.
@@ -75,7 +75,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "DisplayNameTextBox_TextChanged")
@@ -92,7 +92,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "EmailSignatureTextBox_TextChanged")
@@ -109,7 +109,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "IsSecureCheckBox_ToggleStateChanged")
@@ -126,7 +126,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "LoginPasswordTextBox_TextChanged")
@@ -143,7 +143,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "PortTextBox_TextChanged")
@@ -160,7 +160,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "RootFolderTextBox_TextChanged")
@@ -177,7 +177,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "ServerNameTextBox_TextChanged")
@@ -194,7 +194,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "ServerTypeIDComboBox_SelectedValueChanged")
@@ -211,7 +211,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "UNCFolderTextBox_TextChanged")
@@ -228,7 +228,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "UserNameTextBox_TextChanged")
@@ -334,7 +334,7 @@ Namespace RemoteServer.Editor
             Catch ex As Common.Structures.ScreenDataException
                 _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+                _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
             Finally
                 If _cfg.IsAbortAndClose Then
                     My.Forms.MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\RemoteServer\RemoteServer.Editor\BusinessLogic.vb", "RefreshState")

@@ -68,7 +68,7 @@ Namespace ReturnToStockList.Details
 				' exception reports its stack trace as the parameter text.
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\ReturnToStockList\ReturnToStockList.Details\Configuration.vb", NameOf(Initialise))
 			End Try
@@ -158,7 +158,7 @@ Namespace ReturnToStockList.Details
 			Catch ex As ZALRONOR.Common.Structures.ScreenDataException
 				SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 			Catch ex As Exception
-				SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+				SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 			Finally
 				If IsAbortAndClose Then
 					' The dirty flag is cleared before reporting, so the aborted screen is not

@@ -92,7 +92,7 @@ Public Class Configuration
 
         Catch ex As Exception
 
-            SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 
@@ -204,7 +204,7 @@ Public Class Configuration
 
         Catch ex As Exception
 
-            SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
         Finally
 

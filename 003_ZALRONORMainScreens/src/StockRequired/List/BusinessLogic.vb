@@ -237,7 +237,7 @@ Public Class BusinessLogic
 		Catch ex As Exception
 			' Exceptions other than ScreenDataException are reported with their stack trace as
 			' parameter text and no user message.
-			_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			' This runs for both catch paths. It also runs if an abort was already flagged, so any
 			' abort ends in the critical-error handling.
@@ -262,7 +262,7 @@ Public Class BusinessLogic
 		Catch ex1 As ScreenDataException
 			_cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 		End Try
@@ -286,7 +286,7 @@ Public Class BusinessLogic
 		Catch ex1 As ScreenDataException
 			_cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 		End Try
@@ -330,7 +330,7 @@ Public Class BusinessLogic
 		Catch ex1 As ScreenDataException
 			_cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 		End Try
@@ -354,7 +354,7 @@ Public Class BusinessLogic
 		Catch ex1 As ScreenDataException
 			_cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 		End Try
@@ -378,7 +378,7 @@ Public Class BusinessLogic
 		Catch ex1 As ScreenDataException
 			_cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 		End Try
@@ -402,7 +402,7 @@ Public Class BusinessLogic
 		Catch ex1 As ScreenDataException
 			_cfg.SetAbortAndClose(ex1.ErrorType, ex1.Message, ex1.ParameterText, ex1.UserErrorMessage)
 		Catch ex As Exception
-			_cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			_cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 		Finally
 			If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)
 		End Try

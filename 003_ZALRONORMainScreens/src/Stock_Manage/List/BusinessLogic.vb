@@ -266,7 +266,7 @@ Namespace Stock_Manage.List
         ' with type 19 and the stack trace in place of parameter text.
         _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
       Finally
         ' The abort flag is checked in Finally, after either catch has run, so the critical error
         ' screen appears only when an abort was recorded.
@@ -336,7 +336,7 @@ Namespace Stock_Manage.List
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, , ,)
       End Try
@@ -371,7 +371,7 @@ Namespace Stock_Manage.List
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, , ,)
       End Try
@@ -411,7 +411,7 @@ Namespace Stock_Manage.List
       Catch ex As ScreenDataException
         _cfg.SetAbortAndClose(CInt(ex.ErrorType), ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
       Finally
         If _cfg.IsAbortAndClose Then My.Forms.MainForm.ScreenCriticalError(_cfg, , ,)
       End Try

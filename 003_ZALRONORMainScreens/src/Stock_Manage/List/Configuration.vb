@@ -102,7 +102,7 @@ Namespace Stock_Manage.List
             Catch ex As Exception
                 ' Any exception other than ScreenDataException aborts the screen with error type
                 ' 19, passing the stack trace as the parameter text.
-                Me.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If Me.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(Me)
@@ -210,7 +210,7 @@ Namespace Stock_Manage.List
             Catch ex As ScreenDataException
                 Me.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
             Catch ex As Exception
-                Me.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+                Me.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
             Finally
                 If Me.IsAbortAndClose Then
                     MainForm.ScreenCriticalError(Me)

@@ -107,7 +107,7 @@ Public Class Configuration
 		Catch ex As Exception
 			' Any other exception aborts the screen with error type 19 and passes the stack trace
 			' as the parameter text.
-			SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 		Finally
 			If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)
@@ -231,7 +231,7 @@ Public Class Configuration
 			SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
 
 		Catch ex As Exception
-			SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+			SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
 
 		Finally
 			If IsAbortAndClose Then MainForm.ScreenCriticalError(Me, Nothing)

@@ -82,7 +82,7 @@ Public Class BusinessLogic
             ' MainForm.ScreenCriticalError.
             _cfg.SetAbortAndClose(CInt(exData.ErrorType), exData.Message, exData.ParameterText, exData.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -103,7 +103,7 @@ Public Class BusinessLogic
         Catch exData As Structures.ScreenDataException
             _cfg.SetAbortAndClose(CInt(exData.ErrorType), exData.Message, exData.ParameterText, exData.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg, Nothing)
@@ -196,7 +196,7 @@ Public Class BusinessLogic
         Catch exData As Structures.ScreenDataException
             _cfg.SetAbortAndClose(CInt(exData.ErrorType), exData.Message, exData.ParameterText, exData.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If (_cfg.IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(_cfg, Nothing)

@@ -41,7 +41,7 @@ Public Class Configuration
         Catch exData As Structures.ScreenDataException
             SetAbortAndClose(CInt(exData.ErrorType), exData.Message, exData.ParameterText, exData.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If (IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(Me, Nothing)
@@ -121,7 +121,7 @@ Public Class Configuration
         Catch exData As Structures.ScreenDataException
             SetAbortAndClose(CInt(exData.ErrorType), exData.Message, exData.ParameterText, exData.UserErrorMessage)
         Catch ex As Exception
-            SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If (IsAbortAndClose) Then
                 MainForm.ScreenCriticalError(Me, Nothing)

@@ -90,7 +90,7 @@ Namespace Supplier.Details
         ' reported as type 19, with its stack trace as parameter text and no user message.
         SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
       Finally
         ' Abort was cleared at the start, so this reports only a failure raised during this call.
         If Me.IsAbortAndClose Then Main.MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Supplier\Supplier.Details\Configuration.vb", "Initialise")
@@ -278,7 +278,7 @@ Namespace Supplier.Details
       Catch ex As ZALRONOR.Common.Structures.ScreenDataException
         SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+        SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
       Finally
         ' On abort, the dirty flag is cleared and the Main tab permissions are refreshed before
         ' the critical error is reported.

@@ -486,7 +486,7 @@ Namespace Supplier.Details
         ' reaching the caller.
         _cfg.SetAbortAndClose(ex.ErrorType, ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         ' Runs whenever the abort flag is set, including when it was already set before this call.
         If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing)

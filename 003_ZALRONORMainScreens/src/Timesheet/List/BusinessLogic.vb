@@ -327,7 +327,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             ' ScreenCriticalError runs only when one of the catches above set the abort flag.
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Timesheet\Timesheet.List\BusinessLogic.vb", "TeamMemberUIDFilterComboBox_SelectedValueChanged")
@@ -374,7 +374,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Timesheet\Timesheet.List\BusinessLogic.vb", "ClientIDFilterComboBox_SelectedValueChanged")
         End Try
@@ -400,7 +400,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Timesheet\Timesheet.List\BusinessLogic.vb", "JobIDFilterComboBox_SelectedValueChanged")
         End Try
@@ -426,7 +426,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Timesheet\Timesheet.List\BusinessLogic.vb", "ItemTypeIDFilterComboBox_SelectedValueChanged")
         End Try
@@ -452,7 +452,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Timesheet\Timesheet.List\BusinessLogic.vb", "DateFromFilterDatePicker_ValueChanged")
         End Try
@@ -478,7 +478,7 @@ Public Class BusinessLogic
         Catch sdex As ScreenDataException
             _cfg.SetAbortAndClose(sdex.ErrorType, sdex.Message, sdex.ParameterText, sdex.UserErrorMessage)
         Catch ex As Exception
-            _cfg.SetAbortAndClose(19, ex.Message, ex.StackTrace, Nothing)
+            _cfg.SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace, Nothing)
         Finally
             If _cfg.IsAbortAndClose Then MainForm.ScreenCriticalError(_cfg, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\Timesheet\Timesheet.List\BusinessLogic.vb", "DateToFilterDatePicker_ValueChanged")
         End Try

@@ -88,7 +88,7 @@ Namespace VehicleModel.List
         ' aborts with its stack trace.
         SetAbortAndClose(CType(ex.ErrorType, Int32), ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         ' Any failure during setup, of either exception type, ends with this screen's critical
         ' error.
@@ -148,7 +148,7 @@ Namespace VehicleModel.List
       Catch ex As ZALRONOR.Common.Structures.ScreenDataException
         SetAbortAndClose(CType(ex.ErrorType, Int32), ex.Message, ex.ParameterText, ex.UserErrorMessage)
       Catch ex As Exception
-        SetAbortAndClose(19, ex.Message, ex.StackTrace)
+        SetAbortAndClose(ZALRONOR.Common.DAL.Constants.Enums.ErrorType.ScreenUnhandledError, ex.Message, ex.StackTrace)
       Finally
         If IsAbortAndClose Then
           ' When aborting, the dirty flag is cleared and permissions are refreshed before the
