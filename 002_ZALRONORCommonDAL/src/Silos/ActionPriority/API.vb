@@ -54,9 +54,9 @@ Namespace Silos.ActionPriority
           item.ProcName = "usp_GetActionPriority"
           item.RootName = "ActionPriority"
           item.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-          item.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(9994)
-          item.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9994)
-          item.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(9994)
+          item.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetActionPriority)
+          item.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetActionPriority)
+          item.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetActionPriority)
 
           Dim conn As New Connection
           Dim comm As SqlClient.SqlCommand

@@ -61,9 +61,9 @@ Namespace Silos.Address
           item.ProcName = "usp_GetAddress"
           item.RootName = "Address"
           item.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-          item.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(9995)
-          item.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9995)
-          item.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(9995)
+          item.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetAddress)
+          item.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetAddress)
+          item.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetAddress)
 
           Dim conn As New Connection
           Dim comm As SqlClient.SqlCommand
@@ -183,7 +183,7 @@ Namespace Silos.Address
         Try
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           ' Key 10032 selects the save timeout, separate from the 9995 read settings.
-          comm = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10032), .CommandText = item.ProcName}
+          comm = New SqlClient.SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveAddress), .CommandText = item.ProcName}
           comm.Parameters.AddRange(parameters.ToArray)
           ' Output values can be read only after execution completes.
           comm.ExecuteNonQuery()

@@ -81,7 +81,7 @@ Public Class API
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10403)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessAddress_DeleteOrphans)
                 cmd.CommandText = vResult.ProcName
                 cmd.Parameters.AddRange(params.ToArray)
                 ' Attached before ExecuteNonQuery so that messages the server raises during the

@@ -76,9 +76,9 @@ Namespace Silos.BuildType
             .RootName = "BuildType"
             .PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
             ' The same key, 10181, selects the timeout, expiry and row cap for this read.
-            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10181)
-            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10181)
-            .MaxRows = RENNONOR.DataLayer.GetMaxRows(10181)
+            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetBuildType)
+            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetBuildType)
+            .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetBuildType)
           End With
 
           Dim myDB As New DAL.Framework.Connection  'connection pool minimises create/open/close
@@ -155,7 +155,7 @@ Namespace Silos.BuildType
         Try
           myDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           myCmd = New SqlClient.SqlCommand With {.Connection = myDB.Conn, .CommandType = CommandType.StoredProcedure,
-                                                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10182), .CommandText = myResult.ProcName}
+                                                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveBuildType), .CommandText = myResult.ProcName}
           myCmd.Parameters.AddRange(myParams.ToArray)
           myCmd.ExecuteNonQuery()
           ' A DBNull id is raised as an exception so that Finalise records a failure.
@@ -192,7 +192,7 @@ Namespace Silos.BuildType
         Try
           myDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           myCmd = New SqlClient.SqlCommand With {.Connection = myDB.Conn, .CommandType = CommandType.StoredProcedure,
-                                                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10180), .CommandText = myResult.ProcName}
+                                                   .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteBuildType), .CommandText = myResult.ProcName}
           myCmd.Parameters.AddRange(myParams.ToArray)
           myCmd.ExecuteNonQuery()
           myResult.Finalise(pErrorHandle, processStart, Nothing, Nothing, Nothing)

@@ -122,9 +122,9 @@ Namespace Silos.Client
                     CacheItem.RootName = "Client"
                     CacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The timeout, expiry and row cap are all read with the same key.
-                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(9998)
-                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(9998)
-                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(9998)
+                    CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient)
+                    CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient)
+                    CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient)
 
                     Dim Conn As New Connection
                     Dim cmd As SqlCommand
@@ -283,7 +283,7 @@ Namespace Silos.Client
                     cmd = New SqlCommand
                     cmd.Connection = Conn.Conn()
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10033)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClient)
                     cmd.CommandText = ProcResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
@@ -365,7 +365,7 @@ Namespace Silos.Client
                     cmd = New SqlCommand
                     cmd.Connection = Conn.Conn()
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10062)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClient)
                     cmd.CommandText = ProcResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
                     ' The rows-affected count is not checked, so deleting an ID that does not

@@ -73,9 +73,9 @@ Namespace Silos.ClientType
           ' The logging threshold, timeout, expiry and row cap all come from RENNONOR.DataLayer. The
           ' last three use the read procedure's settings.
           newCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10000)
-          newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10000)
-          newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10000)
+          newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClientType)
+          newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClientType)
+          newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClientType)
 
           Dim connection As New Connection
 
@@ -177,7 +177,7 @@ Namespace Silos.ClientType
 
           connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           ' Save, Get and Delete each use their own procedure's timeout.
-          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10034), .CommandText = procResult.ProcName}
+          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveClientType), .CommandText = procResult.ProcName}
           command.Parameters.AddRange(paramList.ToArray)
 
           command.ExecuteNonQuery()
@@ -234,7 +234,7 @@ Namespace Silos.ClientType
         Try
 
           connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10063), .CommandText = procResult.ProcName}
+          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteClientType), .CommandText = procResult.ProcName}
           command.Parameters.AddRange(paramList.ToArray)
 
           command.ExecuteNonQuery()

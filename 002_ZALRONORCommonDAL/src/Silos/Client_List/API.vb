@@ -94,9 +94,9 @@ GeneralHelpers.ExactMatch(LMaxRowsCheckItem.IsActive, IsActive) Then
                     LResult.RootName = "Client_List"
                     LResult.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' Timeout, expiry and row cap are all looked up with the same key.
-                    LResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15212)
-                    LResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15212)
-                    LResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(15212)
+                    LResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_List)
+                    LResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_List)
+                    LResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_List)
 
                     Dim LConnection As New Connection
                     Dim LCommand As SqlCommand

@@ -71,9 +71,9 @@ Namespace Silos.Client_SimpleList
                     LResult.ProcName = "usp_GetClient_SimpleList"
                     LResult.RootName = "Client_SimpleList"
                     LResult.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    LResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15074)
-                    LResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15074)
-                    LResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(15074)
+                    LResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetClient_SimpleList)
+                    LResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetClient_SimpleList)
+                    LResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetClient_SimpleList)
 
                     Dim LConnection As New Connection
                     Dim LCommand As SqlCommand

@@ -69,10 +69,10 @@ Public Class API
                 '### Logging Metrics ###
                 cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' The same key selects the timeout, the expiry and the row cap for this procedure.
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(14952)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
 
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(14952)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(14952)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCommType_ByPurchaseOrder)
 
                 '### Make DB Call ###
                 Dim sqlConnection As New Connection

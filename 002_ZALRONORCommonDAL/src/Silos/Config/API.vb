@@ -58,10 +58,10 @@ Public Class API
                 '### Logging Metrics ###
                 cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' The same key selects the timeout, the expiry and the row cap for this procedure.
-                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10017)
+                cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetConfig)
 
-                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10017)
-                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10017)
+                cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetConfig)
+                cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetConfig)
 
                 '### Make DB Call ###
                 Dim sqlConnection As New Connection
@@ -184,7 +184,7 @@ Public Class API
                 sqlCommand = New SqlClient.SqlCommand With {
                         .Connection = sqlConnection.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10028),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveConfig),
                         .CommandText = procResult.ProcName
                     }
                 sqlCommand.Parameters.AddRange(sqlParameters.ToArray)

@@ -68,7 +68,7 @@ Namespace Silos.Config_ClearSecurityRefresh
                     cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cm.Connection = cn.Conn
                     cm.CommandType = CommandType.StoredProcedure
-                    cm.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(14414)
+                    cm.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessConfig_ClearSecurityRefresh)
                     cm.CommandText = result.ProcName
                     cm.Parameters.AddRange(lParameters.ToArray)
 

@@ -94,9 +94,9 @@ Namespace Silos.Config_Deployment
                     cacheResult.ProcName = "usp_System_GetConfig_Deployment"
                     cacheResult.RootName = "Config_Deployment"
                     cacheResult.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19718)
-                    cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19718)
-                    cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(19718)
+                    cacheResult.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetConfig_Deployment)
+                    cacheResult.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetConfig_Deployment)
+                    cacheResult.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetConfig_Deployment)
                     Dim dbConn As New Connection
                     Dim sqlComm As SqlCommand
                     Dim SQLda As New SqlDataAdapter

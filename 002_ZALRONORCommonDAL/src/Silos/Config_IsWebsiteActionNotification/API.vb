@@ -52,7 +52,7 @@ Namespace Silos.Config_IsWebsiteActionNotification
                     With sqlComm
                         .Connection = dbConn.Conn
                         .CommandType = CommandType.StoredProcedure
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19783)
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessConfig_IsWebsiteActionNotification)
                         .CommandText = procResult.ProcName
                         .Parameters.AddRange(procParameterList.ToArray)
                         AddHandler .Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -59,7 +59,7 @@ Namespace Silos.Config_ReSetIsDeploymentInProgress
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13912)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_ReSetIsDeploymentInProgress)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(prm.ToArray)
 

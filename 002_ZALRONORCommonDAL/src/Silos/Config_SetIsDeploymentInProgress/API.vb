@@ -54,7 +54,7 @@ Namespace Silos.Config_SetIsDeploymentInProgress
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(13911)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessConfig_SetIsDeploymentInProgress)
           cmd.CommandText = result.ProcName
           cmd.Parameters.AddRange(prm.ToArray)
 

@@ -97,9 +97,9 @@ Namespace Silos.Contact
                     fromCache.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key is used to look up the timeout, the expiry and the row limit
                     ' for this query.
-                    fromCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10002)
-                    fromCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10002)
-                    fromCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(10002)
+                    fromCache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContact)
+                    fromCache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContact)
+                    fromCache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContact)
 
                     Dim conn As New Connection
                     Dim sqlDA As New SqlDataAdapter
@@ -246,7 +246,7 @@ Namespace Silos.Contact
 
                     cmd = New SqlCommand With {.Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10037),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContact),
                         .CommandText = procResult.ProcName
                     }
 
@@ -314,7 +314,7 @@ Namespace Silos.Contact
 
                     cmd = New SqlCommand With {.Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10064),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContact),
                         .CommandText = procResult.ProcName
                     }
 

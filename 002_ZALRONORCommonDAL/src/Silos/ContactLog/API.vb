@@ -87,9 +87,9 @@ Public Class API
         o.ProcName = "usp_GetContactLog"
         o.RootName = "ContactLog"
         o.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-        o.QueryTimeout =RENNONOR.DataLayer.GetQueryTimeout(10004)
-        o.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10004)
-        o.MaxRows = RENNONOR.DataLayer.GetMaxRows(10004)
+        o.QueryTimeout =RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContactLog)
+        o.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContactLog)
+        o.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLog)
         Using conn As New Connection
           Dim command As SqlCommand 
           Dim adapter As New SqlDataAdapter
@@ -165,7 +165,7 @@ Public Class API
         Try
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           command = New SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10065), .CommandText = o.ProcName}
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteContactLog), .CommandText = o.ProcName}
           command.Parameters.AddRange(sqlParameters.ToArray)
           command.ExecuteNonQuery()
           o.Finalise(sessionID,procExecStartTicks, Nothing, Nothing, Nothing)

@@ -54,9 +54,9 @@ Namespace Silos.ContactLog_ActionCount
           dbCacheItem.ProcName = "usp_GetContactLog_ActionCount"
           dbCacheItem.RootName = "ContactLog_ActionCount"
           dbCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          dbCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(13974)
-          dbCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(13974)
-          dbCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(13974)
+          dbCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContactLog_ActionCount)
+          dbCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContactLog_ActionCount)
+          dbCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLog_ActionCount)
 
           Dim oConn As New ZALRONOR.Common.DAL.Framework.Connection
           Dim oCmd As SqlClient.SqlCommand

@@ -95,9 +95,9 @@ Public Class API
                 result.ProcName = "usp_GetContactLog_ActionList"
                 result.RootName = "ContactLog_ActionList"
                 result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(9993)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(9993)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(9993)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContactLog_ActionList)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContactLog_ActionList)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContactLog_ActionList)
 
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand

@@ -84,7 +84,7 @@ Public Class API
                 cmd = New SqlClient.SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15409),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContactLog_Client),
                     .CommandText = result.ProcName
                     }
 

@@ -107,7 +107,7 @@ Public Class API
                 sqlCmd = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(15410),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveContactLog_Supplier),
                     .CommandText = proc.ProcName
                 }
                 sqlCmd.Parameters.AddRange(params.ToArray())

@@ -110,9 +110,9 @@ Public Class API
 				cacheItem.ProcName = "usp_GetContact_SimpleList"
 				cacheItem.RootName = "Contact_SimpleList"
 				cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15075)
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15075)
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15075)
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetContact_SimpleList)
 
 				Dim oConn As New Connection
 				Dim oCmd As SqlClient.SqlCommand

@@ -61,9 +61,9 @@ Public Class API
 				cacheItem.ProcName = "usp_GetCostType"
 				cacheItem.RootName = "CostType"
 				cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12618)
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12618)
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12618)
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCostType)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCostType)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCostType)
 
 				Dim oConn As New Connection
 				Dim oCmd As SqlClient.SqlCommand

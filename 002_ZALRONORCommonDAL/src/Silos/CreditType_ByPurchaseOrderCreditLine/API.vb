@@ -60,9 +60,9 @@ Namespace Silos.CreditType_ByPurchaseOrderCreditLine
 					dc.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 					' Timeout, expiry and row limit are all read with the same key, so they stay
 					' in step for this procedure.
-					dc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15633)
-					dc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15633)
-					dc.MaxRows = RENNONOR.DataLayer.GetMaxRows(15633)
+					dc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetCreditType_ByPurchaseOrderCreditLine)
+					dc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetCreditType_ByPurchaseOrderCreditLine)
+					dc.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetCreditType_ByPurchaseOrderCreditLine)
 					Dim daoConn As New Connection
 					Dim daoCmd As SqlCommand
 					Dim sdpAdp As New SqlDataAdapter

@@ -51,9 +51,9 @@ Namespace Silos.CurrentVersion
 					dc.ProcName = "usp_System_GetCurrentVersion"
 					dc.RootName = "CurrentVersion"
 					dc.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-					dc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(9991)
-					dc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(9991)
-					dc.MaxRows = RENNONOR.DataLayer.GetMaxRows(9991)
+					dc.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetCurrentVersion)
+					dc.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetCurrentVersion)
+					dc.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetCurrentVersion)
 					Dim daoConn As New Connection
 					Dim daoCmd As SqlCommand
 					Dim sdpAdp As New SqlDataAdapter
@@ -138,7 +138,7 @@ Namespace Silos.CurrentVersion
 					daoCmd = New SqlCommand With {
 						.Connection = daoConn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10027),
+						.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveCurrentVersion),
 						.CommandText = result.ProcName
 					}
 					daoCmd.Parameters.AddRange(daoParams.ToArray)

@@ -62,9 +62,9 @@ Public Class API
             returnedCacheItem.RootName = "DBMenuSection"
             returnedCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
             ' The same key, 9990, is passed to all three settings lookups, so keep them in step.
-            returnedCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(9990)
-            returnedCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(9990)
-            returnedCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(9990)
+            returnedCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBMenuSection)
+            returnedCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBMenuSection)
+            returnedCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBMenuSection)
 
             Dim conn As New Connection
             Dim cmd As SqlCommand

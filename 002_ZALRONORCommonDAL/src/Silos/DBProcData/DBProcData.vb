@@ -61,13 +61,13 @@ Namespace Silos.DBProcData
                     item.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
                     'if the config property is not set, then the timeout defaults to the sql default 30 secs
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18510)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBProcData)
 
                     'if the config property is set to null then the item will not expire and will be cached for the IIS pool process lifetime
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18510)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBProcData)
 
                     ' Nothing means no cap, because the check below is skipped.
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(18510)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBProcData)
 
                     'create instances of the database objects
                     Dim cn As New Framework.Connection

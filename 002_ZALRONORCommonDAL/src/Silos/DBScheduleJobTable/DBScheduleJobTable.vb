@@ -72,13 +72,13 @@ Namespace Silos.DBScheduleJobTable
                     item.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
                     'if the config property is not set, then the timeout defaults to the sql default 30 secs
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10296)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBScheduleJobTable)
 
                     'if the config property is set to null then the item will not expire and will be cached for the IIS pool process lifetime
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10296)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBScheduleJobTable)
 
                     ' Nothing means no cap, because the check below is skipped.
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(10296)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBScheduleJobTable)
 
                     'create instances of the database objects
                     Dim cn As New Framework.Connection

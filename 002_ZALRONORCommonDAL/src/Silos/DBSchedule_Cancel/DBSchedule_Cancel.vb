@@ -77,7 +77,7 @@ Namespace Silos.DBSchedule_Cancel
 
                     sqlCommand.Connection = conn.Conn
                     sqlCommand.CommandType = System.Data.CommandType.StoredProcedure
-                    sqlCommand.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15547)
+                    sqlCommand.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessDBSchedule_Cancel)
                     sqlCommand.CommandText = result.ProcName
                     sqlCommand.Parameters.AddRange(sqlParameters.ToArray)
                     AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage

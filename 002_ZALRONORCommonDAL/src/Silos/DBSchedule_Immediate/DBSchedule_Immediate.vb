@@ -74,7 +74,7 @@ Namespace Silos.DBSchedule_Immediate
 
                     sqlCommand.Connection = conn.Conn
                     sqlCommand.CommandType = System.Data.CommandType.StoredProcedure
-                    sqlCommand.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10855)
+                    sqlCommand.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessDBSchedule_Immediate)
                     sqlCommand.CommandText = result.ProcName
                     sqlCommand.Parameters.AddRange(sqlParameters.ToArray)
                     AddHandler sqlCommand.Connection.InfoMessage, AddressOf Proc_InfoMessage

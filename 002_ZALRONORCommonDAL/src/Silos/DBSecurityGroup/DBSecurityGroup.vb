@@ -74,9 +74,9 @@ Namespace Silos.DBSecurityGroup
                     processCacheItem.ProcName = "usp_Permissions_GetDBSecurityGroup"
                     processCacheItem.RootName = "DBSecurityGroup"
                     processCacheItem.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    processCacheItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10012)
-                    processCacheItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10012)
-                    processCacheItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10012)
+                    processCacheItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBSecurityGroup)
+                    processCacheItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBSecurityGroup)
+                    processCacheItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBSecurityGroup)
 
                     Dim conn As ZALRONOR.Common.DAL.Framework.Connection = New ZALRONOR.Common.DAL.Framework.Connection
                     Dim sqlCommand As System.Data.SqlClient.SqlCommand

@@ -113,12 +113,12 @@ Public Class API
 				cItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
 				'** DB Timeout
-				cItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10022)
+				cItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
 
 				'** Cache
-				cItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10022)
+				cItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
 				' The same key sets the timeout, cache expiry and row cap for this read.
-				cItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10022)
+				cItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser)
 
 				'------------------------------------------------------------
 				'' Data Provision.
@@ -266,7 +266,7 @@ Public Class API
 				sCmd = New SqlCommand()
 				sCmd.Connection = con.Conn
 				sCmd.CommandType = CommandType.StoredProcedure
-				sCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10029)
+				sCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser)
 				sCmd.CommandText = pResult.ProcName
 
 				'** Pass Parameters (Uses a 'ToArray()' call to avoid an Exception in SqlParameter when read from server)
@@ -351,7 +351,7 @@ Public Class API
 				sCmd = New SqlCommand()
 				sCmd.Connection = con.Conn
 				sCmd.CommandType = CommandType.StoredProcedure
-				sCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10060)
+				sCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUser)
 				sCmd.CommandText = pResult.ProcName
 
 				'** Pass Parameters (Uses a 'ToArray()' call to avoid an Exception in SqlParameter when read from server)

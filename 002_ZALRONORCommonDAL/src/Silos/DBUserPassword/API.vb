@@ -57,7 +57,7 @@ Namespace Silos.DBUserPassword
                 Dim start As Long = DateTime.Now.Ticks
                 Try
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-                    command = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18225), .CommandText = procResult.ProcName}
+                    command = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserPassword), .CommandText = procResult.ProcName}
                     command.Parameters.AddRange(procParams.ToArray)
 
                     command.ExecuteNonQuery()

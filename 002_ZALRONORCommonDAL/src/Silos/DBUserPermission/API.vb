@@ -85,9 +85,9 @@ Namespace Silos.DBUserPermission
                     item.ProcName = "usp_Permissions_GetDBUserPermission"
                     item.RootName = "DBUserPermission"
                     item.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10015)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10015)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(10015)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserPermission)
                     Dim conn As New Connection
                     Dim command As SqlCommand
                     Dim dataAdapter As New SqlDataAdapter

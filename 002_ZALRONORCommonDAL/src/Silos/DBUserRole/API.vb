@@ -67,9 +67,9 @@ Public Class API
                 cached.ProcName = "usp_Permissions_GetDBUserRole"
                 cached.RootName = "DBUserRole"
                 cached.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                cached.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(9987)
-                cached.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(9987)
-                cached.MaxRows = RENNONOR.DataLayer.GetMaxRows(9987)
+                cached.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRole)
+                cached.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRole)
+                cached.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRole)
 
                 Dim conn As New Framework.Connection
                 Dim command As SqlCommand
@@ -160,7 +160,7 @@ Public Class API
                 command = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10031),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRole),
                     .CommandText = result.ProcName
                 }
                 command.Parameters.AddRange(parameters.ToArray)
@@ -210,7 +210,7 @@ Public Class API
                 command = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10059),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_DeleteDBUserRole),
                     .CommandText = result.ProcName
                 }
                 command.Parameters.AddRange(parameters.ToArray)

@@ -64,9 +64,9 @@ Namespace Silos.DBUserRoleSecurity
                     resultItem.ProcName = "usp_Permissions_GetDBUserRoleSecurity"
                     resultItem.RootName = "DBUserRoleSecurity"
                     resultItem.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    resultItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(9989)
-                    resultItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9989)
-                    resultItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(9989)
+                    resultItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
+                    resultItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
+                    resultItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity)
 
                     Dim conn As New DAL.Framework.Connection
                     Dim sqlCmd As SqlClient.SqlCommand
@@ -180,7 +180,7 @@ Namespace Silos.DBUserRoleSecurity
                     sqlCmd = New SqlClient.SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10030),
+                        .CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUserRoleSecurity),
                         .CommandText = procResult.ProcName
                     }
 

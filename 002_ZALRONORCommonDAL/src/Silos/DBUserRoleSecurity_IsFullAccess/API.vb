@@ -74,9 +74,9 @@ Public Class API
                 item.RootName = "DBUserRoleSecurity_IsFullAccess"
                 item.PerformanceLogThreshold = DataLayer.PerformanceLogThreshold
                 ' Timeout, expiry and row limit are all read with the same key on each miss.
-                item.QueryTimeout = DataLayer.GetQueryTimeout(18027)
-                item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(18027)
-                item.MaxRows = DataLayer.GetMaxRows(18027)
+                item.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_IsFullAccess)
+                item.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_IsFullAccess)
+                item.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_IsFullAccess)
 
                 Dim conn As New Connection
                 Dim cmd As SqlCommand

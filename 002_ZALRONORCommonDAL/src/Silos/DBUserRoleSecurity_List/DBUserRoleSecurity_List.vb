@@ -81,9 +81,9 @@ Namespace Silos.DBUserRoleSecurity_List
                     resultItem.RootName = "DBUserRoleSecurity_List"
                     resultItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key is passed to the timeout, expiry and row-limit lookups.
-                    resultItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(17436)
-                    resultItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(17436)
-                    resultItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(17436)
+                    resultItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_List)
+                    resultItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_List)
+                    resultItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUserRoleSecurity_List)
 
                     Dim dbConnection As New Connection
                     Dim command As SqlCommand

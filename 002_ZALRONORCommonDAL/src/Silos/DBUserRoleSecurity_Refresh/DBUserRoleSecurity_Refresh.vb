@@ -63,7 +63,7 @@ Namespace Silos.DBUserRoleSecurity_Refresh
 
                     command.Connection = dbConnection.Conn
                     command.CommandType = CommandType.StoredProcedure
-                    command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18224)
+                    command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUserRoleSecurity_Refresh)
                     command.CommandText = result.ProcName
                     command.Parameters.AddRange(Params.ToArray)
 

@@ -69,9 +69,9 @@ Public Class API
 				foundItem.ProcName = "usp_Permissions_GetDBUser_ByUserName"
 				foundItem.RootName = "DBUser_ByUserName"
 				foundItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-				foundItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17102)
-                foundItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17102)
-                foundItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(17102)
+				foundItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
+                foundItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
+                foundItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ByUserName)
 
                 Dim cnn As New ZALRONOR.Common.DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand

@@ -85,7 +85,7 @@ Public Class API
         conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
         cmd.Connection = conn.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18434)
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_DeleteUnverified)
         cmd.CommandText = result.ProcName
         cmd.Parameters.AddRange(parameters.ToArray())
 

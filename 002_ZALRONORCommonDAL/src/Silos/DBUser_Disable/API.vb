@@ -68,7 +68,7 @@ Namespace Silos.DBUser_Disable
                     newcon.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     searchCommand.Connection = newcon.Conn
                     searchCommand.CommandType = CommandType.StoredProcedure ' only for SPROC interaction
-                    searchCommand.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18728) ' see Schema.sql, this is for SPROC interaction
+                    searchCommand.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_Disable) ' see Schema.sql, this is for SPROC interaction
                     searchCommand.CommandText = result.ProcName ' for SPROC and TABLE direct
                     searchCommand.Parameters.AddRange(theseParams.ToArray)
 

@@ -76,9 +76,9 @@ Namespace Silos.DBUser_ForcedLogOut
                     cachedItem.RootName = "DBUser_ForcedLogOut"
                     cachedItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key selects the timeout, the cache lifetime and the row limit.
-                    cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18210)
-                    cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18210)
-                    cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(18210)
+                    cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ForcedLogOut)
+                    cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ForcedLogOut)
+                    cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_ForcedLogOut)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

@@ -70,7 +70,7 @@ Public Class API
 
                 com.Connection = conn.Conn
                 com.CommandType = Data.CommandType.StoredProcedure
-                com.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18215)
+                com.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_ForcedLogOutDateTime)
                 com.CommandText = pr.ProcName
                 com.Parameters.AddRange(ss.ToArray)
 

@@ -55,7 +55,7 @@ Namespace Silos.DBUser_IsNotActive
 						SQLCmd = New SqlClient.SqlCommand With {
 						.Connection = DBConn.Conn,
 						.CommandType = CommandType.StoredProcedure,
-						.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18701),
+						.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser_IsNotActive),
 						.CommandText = result.ProcName
 					}
 						SQLCmd.Parameters.AddRange(queryParameters.ToArray)

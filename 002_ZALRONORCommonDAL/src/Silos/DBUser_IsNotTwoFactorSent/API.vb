@@ -52,9 +52,9 @@ Namespace Silos.DBUser_IsNotTwoFactorSent
                     item.ProcName = "usp_Permissions_GetDBUser_IsNotTwoFactorSent"
                     item.RootName = "DBUser_IsNotTwoFactorSent"
                     item.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    item.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18506)
-                    item.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18506)
-                    item.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18506)
+                    item.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsNotTwoFactorSent)
+                    item.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsNotTwoFactorSent)
+                    item.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_IsNotTwoFactorSent)
 
                     Using DBConn As New Connection
                         Dim SQLCmd As SqlClient.SqlCommand, DBAdapter As New SqlClient.SqlDataAdapter, DBTable As New DataTable, startTicks As Long = DateTime.Now.Ticks

@@ -59,7 +59,7 @@ Namespace Silos.DBUser_IsVerified
 						{
 							.Connection = lSqlConnection,
 							.CommandType = CommandType.StoredProcedure,
-							.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18030),
+							.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser_IsVerified),
 							.CommandText = lProcResult.ProcName
 						}
 					lSqlCommand.Parameters.AddRange(lParameters.ToArray())

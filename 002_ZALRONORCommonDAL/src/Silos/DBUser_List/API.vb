@@ -95,9 +95,9 @@ Namespace Silos.DBUser_List
                     result.ProcName = "usp_Permissions_GetDBUser_List"
                     result.RootName = "DBUser_List"
                     result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(17103)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(17103)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(17103)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_List)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_List)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetDBUser_List)
 
                     Dim cn As New Framework.Connection
                     Dim cmd As SqlClient.SqlCommand

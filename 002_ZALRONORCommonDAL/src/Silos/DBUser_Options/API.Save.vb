@@ -44,7 +44,7 @@ Namespace Silos.DBUser_Options
 				Dim startTime As Long = DateTime.Now.Ticks
 				Try
 					dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-					cmd = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(16573), .CommandText = Save.ProcName}
+					cmd = New SqlCommand With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveDBUser_Options), .CommandText = Save.ProcName}
 					cmd.Parameters.AddRange(plist.ToArray())
 					cmd.ExecuteNonQuery()
 					' A missing id becomes an exception, which the Catch below records like any

@@ -68,7 +68,7 @@ Namespace Silos.DBUser_PasswordResetEmailSent
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18218)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_PasswordResetEmailSent)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
                     ' PRINT and low-severity RAISERROR output arrive through this event during

@@ -63,7 +63,7 @@ Public Class API
                 dbConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 cmd.Connection = dbConnection.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18219)
+                cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_PasswordResetRequired)
                 cmd.CommandText = procResult.ProcName
                 cmd.Parameters.AddRange(parameters.ToArray())
                 AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

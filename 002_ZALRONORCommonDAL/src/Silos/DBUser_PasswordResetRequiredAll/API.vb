@@ -42,7 +42,7 @@ Namespace Silos.DBUser_PasswordResetRequiredAll
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18220)
+                    cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_PasswordResetRequiredAll)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(params.ToArray)
                     ' A fresh builder per run keeps messages from an earlier call out of this

@@ -70,7 +70,7 @@ Namespace Silos.DBUser_UnlockAccount
                     'db command
                     cmd.Connection = conn.Conn
                     cmd.CommandType = System.Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = Global.ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(19929)
+                    cmd.CommandTimeout = Global.ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_UnlockAccount)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(viewParams.ToArray)
 

@@ -73,7 +73,7 @@ Namespace Silos.DBUser_VerifyCode
 
                     cmd.Connection = cn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18222)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_VerifyCode)
 
                     cmd.CommandText = iResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray)

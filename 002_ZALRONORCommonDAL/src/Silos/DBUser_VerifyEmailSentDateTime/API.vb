@@ -70,7 +70,7 @@ Namespace Silos.DBUser_VerifyEmailSentDateTime
 
                     cmd.Connection = cn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(18223)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessDBUser_VerifyEmailSentDateTime)
 
                     cmd.CommandText = iResult.ProcName
                     cmd.Parameters.AddRange(params.ToArray)

@@ -37,7 +37,7 @@ Namespace Silos.DBWebCacheExpiry
           Try
             conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
             ' Timeout key differs from Get's and Delete's.
-            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18606), .CommandText = procResult.ProcName}
+            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveDBWebCacheExpiry), .CommandText = procResult.ProcName}
             cmd.Parameters.AddRange(params.ToArray)
             cmd.ExecuteNonQuery()
 
@@ -110,7 +110,7 @@ Namespace Silos.DBWebCacheExpiry
           Dim procStartTicks As Int64 = DateTime.Now.Ticks
           Try
             conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18604), .CommandText = procResult.ProcName}
+            cmd = New SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_DeleteDBWebCacheExpiry), .CommandText = procResult.ProcName}
             cmd.Parameters.AddRange(params.ToArray)
             cmd.ExecuteNonQuery()
 

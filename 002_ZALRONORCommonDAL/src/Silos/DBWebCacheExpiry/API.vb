@@ -64,9 +64,9 @@ Namespace Silos.DBWebCacheExpiry
           cacheItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
           ' Timeout, expiry and row limit are all looked up with the same key, so they stay
           ' matched for this proc.
-          cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18605)
-          cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18605)
-          cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18605)
+          cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
+          cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
+          cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDBWebCacheExpiry)
 
           Using conn As New Framework.Connection
             Dim cmd As SqlClient.SqlCommand = Nothing

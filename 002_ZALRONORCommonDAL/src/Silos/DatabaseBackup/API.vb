@@ -52,7 +52,7 @@ Namespace Silos.DatabaseBackup
                     daoConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     daoCmd.Connection = daoConn.Conn
                     daoCmd.CommandType = CommandType.StoredProcedure
-                    daoCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10409)
+                    daoCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessDatabaseBackup)
                     daoCmd.CommandText = result.ProcName
                     daoCmd.Parameters.AddRange(daoParams.ToArray)
 

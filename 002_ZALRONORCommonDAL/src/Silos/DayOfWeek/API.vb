@@ -61,9 +61,9 @@ Public Class API
             returnedCacheItem.RootName = "DayOfWeek"
             returnedCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
             ' The same key, 10020, is passed to all three settings lookups, so keep them in step.
-            returnedCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10020)
-            returnedCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10020)
-            returnedCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10020)
+            returnedCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetDayOfWeek)
+            returnedCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetDayOfWeek)
+            returnedCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetDayOfWeek)
 
             Dim conn As New Connection
             Dim cmd As SqlCommand

@@ -71,9 +71,9 @@ Namespace Silos.DeliveryStatus
                         .ProcName = "usp_GetDeliveryStatus"
                         .RootName = "DeliveryStatus"
                         .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                        .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12563)
-                        .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12563)
-                        .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12563)
+                        .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
+                        .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
+                        .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDeliveryStatus)
 
                         Dim SQLConn As New Framework.Connection
                         Dim cmd As SqlClient.SqlCommand

@@ -69,9 +69,9 @@ Namespace Silos.DimensionType
                         .ProcName = "usp_GetDimensionType"
                         .RootName = "DimensionType"
                         .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                        .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10479)
-                        .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10479)
-                        .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10479)
+                        .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetDimensionType)
+                        .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetDimensionType)
+                        .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetDimensionType)
 
                         Dim SQLConn As New Framework.Connection
                         Dim cmd As SqlClient.SqlCommand
@@ -179,7 +179,7 @@ Namespace Silos.DimensionType
                     cmd = New SqlClient.SqlCommand With {
                         .Connection = SQLConn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10480),
+                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveDimensionType),
                         .CommandText = Save.ProcName
                     }
                     cmd.Parameters.AddRange(Params.ToArray)
@@ -247,7 +247,7 @@ Namespace Silos.DimensionType
                     cmd = New SqlClient.SqlCommand With {
                         .Connection = SQLConn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10481),
+                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteDimensionType),
                         .CommandText = Delete.ProcName
                     }
                     cmd.Parameters.AddRange(Params.ToArray)

@@ -89,7 +89,7 @@ Public Class API
                     _appDbCredentials.UserName, _appDbCredentials.Password)
                 comm.Connection = conn.Conn
                 comm.CommandType = CommandType.StoredProcedure
-                comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(14831)
+                comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessErrorLog_Retry)
                 comm.CommandText = procResult.ProcName
                 comm.Parameters.AddRange(procParams.ToArray)
 

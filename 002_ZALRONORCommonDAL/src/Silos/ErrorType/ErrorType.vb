@@ -63,9 +63,9 @@ Namespace Silos.ErrorType
 					cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 					' The same key, 10076, selects the timeout, expiry and row limit for this
 					' procedure.
-					cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10076)
-					cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10076)
-					cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10076)
+					cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetErrorType)
+					cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetErrorType)
+					cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetErrorType)
 
 					' Execute SQL via a data adapter
 					Dim sqlConn As New Framework.Connection

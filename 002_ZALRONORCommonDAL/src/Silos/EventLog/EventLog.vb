@@ -75,9 +75,9 @@ Namespace Silos.EventLog
 					cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 					' The same key, 10019, selects the timeout, expiry and row limit for this
 					' procedure.
-					cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10019)
-					cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10019)
-					cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10019)
+					cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetEventLog)
+					cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetEventLog)
+					cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetEventLog)
 
 					' Execute SQL via a data adapter
 					Dim sqlConn As New Framework.Connection
@@ -240,7 +240,7 @@ Namespace Silos.EventLog
 					sqlCmd = New SqlCommand() With {
 											 .Connection = sqlConn.Conn,
 											 .CommandType = CommandType.StoredProcedure,
-											 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10035),
+											 .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveEventLog),
 											 .CommandText = procResult.ProcName}
 
 					' Add the parameters

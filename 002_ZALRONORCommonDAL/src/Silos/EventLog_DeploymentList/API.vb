@@ -88,9 +88,9 @@ Public Class API
                 ci.ProcName = "usp_System_GetEventLog_DeploymentList"
                 ci.RootName = "EventLog_DeploymentList"
                 ci.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(20124)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(20124)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(20124)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetEventLog_DeploymentList)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetEventLog_DeploymentList)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetEventLog_DeploymentList)
 
 
                 Dim conn As Framework.Connection = New Framework.Connection

@@ -105,9 +105,9 @@ Public Class API
                 requestItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                 ' All three settings are read with the same argument; keep them in step if it
                 ' changes.
-                requestItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15518)
-                requestItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15518)
-                requestItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15518)
+                requestItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetEventLog_List)
+                requestItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetEventLog_List)
+                requestItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetEventLog_List)
 
                 Dim conn As New Connection()
                 Dim cmd As SqlClient.SqlCommand

@@ -61,7 +61,7 @@ Public Class API
                 cmd = New SqlClient.SqlCommand()
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15509)
+                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveEventLog_Notes)
                 cmd.CommandText = result.ProcName
 
                 cmd.Parameters.AddRange(parameters.ToArray)

@@ -66,7 +66,7 @@ Namespace Silos.EventLog_Overnight
 
           cmd.Connection = cn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(20104)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessEventLog_Overnight)
           cmd.CommandText = PR.ProcName
 
           cmd.Parameters.AddRange(params.ToArray)

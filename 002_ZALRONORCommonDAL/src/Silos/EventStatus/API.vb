@@ -75,9 +75,9 @@ Namespace Silos.EventStatus
           CI.ProcName = "usp_System_GetEventStatus"
           CI.RootName = "EventStatus"
           CI.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10341)
-          CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10341)
-          CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(10341)
+          CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetEventStatus)
+          CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetEventStatus)
+          CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetEventStatus)
           Dim CN As New Connection
           Dim CMD As SqlClient.SqlCommand
           Dim DA As New SqlClient.SqlDataAdapter

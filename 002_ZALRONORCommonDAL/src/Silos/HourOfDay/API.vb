@@ -56,9 +56,9 @@ Namespace Silos.HourOfDay
           CI.ProcName = "usp_System_GetHourOfDay"
           CI.RootName = "HourOfDay"
           CI.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10016)
-          CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10016)
-          CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(10016)
+          CI.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetHourOfDay)
+          CI.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetHourOfDay)
+          CI.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetHourOfDay)
           Dim CN As New Connection
           Dim CMD As SqlClient.SqlCommand
           Dim DA As New SqlClient.SqlDataAdapter

@@ -80,9 +80,9 @@ Namespace Silos.ItemType
                     targetCacheItem.RootName = "ItemType"
                     targetCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key selects the timeout, expiry and row limit for this query.
-                    targetCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10187)
-                    targetCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10187)
-                    targetCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10187)
+                    targetCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetItemType)
+                    targetCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetItemType)
+                    targetCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetItemType)
 
                     Dim cn As New Connection
                     Dim cmd As SqlCommand
@@ -197,7 +197,7 @@ Namespace Silos.ItemType
                     sqlCmd.Connection = targetConnection.Conn
                     sqlCmd.CommandType = CommandType.StoredProcedure
                     ' Saves use their own timeout key, separate from the read query's key.
-                    sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10188)
+                    sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveItemType)
                     sqlCmd.CommandText = result.ProcName
                     sqlCmd.Parameters.AddRange(paramList.ToArray)
                     sqlCmd.ExecuteNonQuery()
@@ -258,7 +258,7 @@ Namespace Silos.ItemType
                     sqlCmd = New SqlCommand()
                     sqlCmd.Connection = targetConnection.Conn
                     sqlCmd.CommandType = CommandType.StoredProcedure
-                    sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10186)
+                    sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteItemType)
                     sqlCmd.CommandText = result.ProcName
                     sqlCmd.Parameters.AddRange(paramList.ToArray)
                     sqlCmd.ExecuteNonQuery()

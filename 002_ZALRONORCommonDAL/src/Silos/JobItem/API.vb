@@ -65,9 +65,9 @@ Namespace Silos.JobItem
           ci.RootName = "JobItem"
           ci.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
           ' The timeout, expiry and row limit all come from the same setting key.
-          ci.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10169)
-          ci.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10169)
-          ci.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10169)
+          ci.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobItem)
+          ci.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobItem)
+          ci.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobItem)
 
           Dim conn As New DAL.Framework.Connection
           Dim command As SqlClient.SqlCommand
@@ -217,7 +217,7 @@ Namespace Silos.JobItem
           command = New SqlClient.SqlCommand() With {
           .Connection = conn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10170),
+          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveJobItem),
           .CommandText = pr.ProcName
         }
           command.Parameters.AddRange(p.ToArray)
@@ -299,7 +299,7 @@ Namespace Silos.JobItem
           command = New SqlClient.SqlCommand() With {
           .Connection = conn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10168),
+          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteJobItem),
           .CommandText = pr.ProcName
         }
           command.Parameters.AddRange(p.ToArray)

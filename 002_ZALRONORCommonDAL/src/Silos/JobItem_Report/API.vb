@@ -83,9 +83,9 @@ Public Class API
                 returnItem.RootName = "JobItem_Report"
                 returnItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' Timeout, expiry and row cap are all read with the same key.
-                returnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15816)
-                returnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15816)
-                returnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15816)
+                returnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobItem_Report)
+                returnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobItem_Report)
+                returnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobItem_Report)
 
                 Dim conn As DAL.Framework.Connection = New DAL.Framework.Connection
                 Dim cmdGET As SqlCommand

@@ -82,9 +82,9 @@ Public Class API
                 returnItem.RootName = "JobOption"
                 returnItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' Timeout, expiry and row cap are all read with the same key.
-                returnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10508)
-                returnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10508)
-                returnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10508)
+                returnItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobOption)
+                returnItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobOption)
+                returnItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobOption)
 
                 Dim conn As DAL.Framework.Connection = New DAL.Framework.Connection
                 Dim cmdGET As SqlCommand
@@ -211,7 +211,7 @@ Public Class API
                 cmdPOST = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10509),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveJobOption),
                     .CommandText = returnItem.ProcName
                 }
 
@@ -287,7 +287,7 @@ Public Class API
                 cmdDELETE = New SqlCommand() With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10510),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteJobOption),
                     .CommandText = returnItem.ProcName
                 }
 

@@ -89,9 +89,9 @@ Namespace Silos.JobProductItem
                     ci.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' Timeout, expiry and row limit use key 12580. Save uses 12581 and Delete uses
                     ' 12579.
-                    ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12580)
-                    ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12580)
-                    ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(12580)
+                    ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobProductItem)
+                    ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobProductItem)
+                    ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobProductItem)
 
                     Dim conn As New Connection
 
@@ -214,7 +214,7 @@ Namespace Silos.JobProductItem
                     cmd = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12581),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveJobProductItem),
                         .CommandText = ret.ProcName
                     }
 
@@ -288,7 +288,7 @@ Namespace Silos.JobProductItem
                     cmd = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12579),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteJobProductItem),
                         .CommandText = ret.ProcName
                     }
 

@@ -88,9 +88,9 @@ Namespace Silos.JobProduct_Required
                     cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key, 12677, selects the timeout, expiry and row limit for this
                     ' query.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12677)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12677)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12677)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobProduct_Required)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobProduct_Required)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobProduct_Required)
 
                     Dim myConn As Connection = New Connection
 

@@ -97,9 +97,9 @@ Public Class API
                 store.RootName = "JobProduct_StockRequiredList"
 
                 store.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                store.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12679)
-                store.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12679)
-                store.MaxRows = RENNONOR.DataLayer.GetMaxRows(12679)
+                store.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobProduct_StockRequiredList)
+                store.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobProduct_StockRequiredList)
+                store.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobProduct_StockRequiredList)
 
                 Dim conn = New Connection
                 Dim sqlComm As SqlClient.SqlCommand

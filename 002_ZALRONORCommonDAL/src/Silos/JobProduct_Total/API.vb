@@ -93,9 +93,9 @@ Namespace Silos.JobProduct_Total
                     results.ProcName = "usp_GetJobProduct_Total"
                     results.RootName = "JobProduct_Total"
                     results.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    results.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12578)
-                    results.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12578)
-                    results.MaxRows = RENNONOR.DataLayer.GetMaxRows(12578)
+                    results.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJobProduct_Total)
+                    results.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJobProduct_Total)
+                    results.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJobProduct_Total)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand

@@ -74,9 +74,9 @@ Namespace Silos.Job_ByPurchaseOrder
                     cacheItem.RootName = "Job_ByPurchaseOrder"
                     cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The timeout, expiry minutes and row cap are all looked up with the same key.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12588)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12588)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12588)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJob_ByPurchaseOrder)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJob_ByPurchaseOrder)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJob_ByPurchaseOrder)
 
                     Dim conn As New Connection
                     Dim cmd As SqlClient.SqlCommand

@@ -102,7 +102,7 @@ Namespace Silos.Job_CalcTotals
                     storedProc.CommandType = CommandType.StoredProcedure
                     ' The timeout comes from the data layer instead of the SqlCommand default of
                     ' 30 seconds.
-                    storedProc.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12596)
+                    storedProc.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessJob_CalcTotals)
                     storedProc.CommandText = procRes.ProcName
                     storedProc.Parameters.AddRange(paramList.ToArray())
 

@@ -99,7 +99,7 @@ Namespace Silos.Job_Cancel
 
                     storedProc.Connection = dbConn.Conn
                     storedProc.CommandType = CommandType.StoredProcedure
-                    storedProc.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10213)
+                    storedProc.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessJob_Cancel)
                     storedProc.CommandText = procRes.ProcName
                     storedProc.Parameters.AddRange(paramList.ToArray())
 

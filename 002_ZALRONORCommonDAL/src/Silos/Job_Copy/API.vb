@@ -55,7 +55,7 @@ Namespace Silos.Job_Copy
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     [cmd].Connection = conn.Conn
                     [cmd].CommandType = CommandType.StoredProcedure
-                    [cmd].CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10720)
+                    [cmd].CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessJob_Copy)
                     [cmd].CommandText = result.ProcName
                     [cmd].Parameters.AddRange(parameters.ToArray())
                     AddHandler [cmd].Connection.InfoMessage, AddressOf Proc_InfoMessage

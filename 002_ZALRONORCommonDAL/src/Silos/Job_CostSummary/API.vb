@@ -109,9 +109,9 @@ Namespace Silos.Job_CostSummary
                     result.ProcName = "usp_GetJob_CostSummary"
                     result.RootName = "Job_CostSummary"
                     result.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    result.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13360)
-                    result.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(13360)
-                    result.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(13360)
+                    result.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJob_CostSummary)
+                    result.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJob_CostSummary)
+                    result.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJob_CostSummary)
                     Dim conn As New ZALRONOR.Common.DAL.Framework.Connection()
                     Dim [cmd] As SqlClient.SqlCommand
                     Dim da As New SqlClient.SqlDataAdapter()

@@ -76,7 +76,7 @@ Namespace Silos.Job_CreateFromQuote
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = System.Data.CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10209)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessJob_CreateFromQuote)
                     cmd.CommandText = result.ProcName
 
                     cmd.Parameters.AddRange(parameters.ToArray)

@@ -70,9 +70,9 @@ Namespace Silos.Job_Editor
                     cacheItem.RootName = "Job_Editor"
                     cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' Timeout, cache lifetime and row cap are all read under the same key.
-                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15192)
-                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15192)
-                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15192)
+                    cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJob_Editor)
+                    cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJob_Editor)
+                    cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJob_Editor)
 
                     Dim conn As New Framework.Connection
 

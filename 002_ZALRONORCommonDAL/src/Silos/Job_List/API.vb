@@ -220,9 +220,9 @@ Public Class API
                 criteriaMatchItem.ProcName = "usp_GetJob_List"
                 criteriaMatchItem.RootName = "Job_List"
                 criteriaMatchItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                criteriaMatchItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15152)
-                criteriaMatchItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15152)
-                criteriaMatchItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15152)
+                criteriaMatchItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJob_List)
+                criteriaMatchItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJob_List)
+                criteriaMatchItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJob_List)
 
                 With criteriaMatchItem
 

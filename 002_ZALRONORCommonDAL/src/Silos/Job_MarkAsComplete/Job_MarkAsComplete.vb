@@ -54,7 +54,7 @@ Namespace Silos.Job_MarkAsComplete
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10208)
+                    cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessJob_MarkAsComplete)
 
                     cmd.CommandText = procResult.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)

@@ -79,9 +79,9 @@ Namespace Silos.Job_SimpleList
                     cacheInstance.ProcName = "usp_GetJob_SimpleList"
                     cacheInstance.RootName = "Job_SimpleList"
                     cacheInstance.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    cacheInstance.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15076)
-                    cacheInstance.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15076)
-                    cacheInstance.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15076)
+                    cacheInstance.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetJob_SimpleList)
+                    cacheInstance.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetJob_SimpleList)
+                    cacheInstance.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetJob_SimpleList)
 
                     Dim conn As New DAL.Framework.Connection
                     Dim cmd As SqlCommand

@@ -83,7 +83,7 @@ Public Class API
 
                 cmd.Connection = conn.Conn
                 cmd.CommandType = CommandType.StoredProcedure
-                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13361)
+                cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessJob_UnMarkAsComplete)
                 cmd.CommandText = result.ProcName
                 cmd.Parameters.AddRange(SQLParameters.ToArray)
 

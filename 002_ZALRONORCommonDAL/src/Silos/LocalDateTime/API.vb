@@ -67,9 +67,9 @@ Public Class API
                 result.ProcName = "usp_System_GetLocalDateTime"
                 result.RootName = "LocalDateTime"
                 result.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18988)
-                result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18988)
-                result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18988)
+                result.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetLocalDateTime)
+                result.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetLocalDateTime)
+                result.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetLocalDateTime)
 
                 Dim conn As New Connection
                 Dim cmd As SqlClient.SqlCommand

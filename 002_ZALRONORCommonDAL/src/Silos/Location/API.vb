@@ -88,9 +88,9 @@ Namespace Silos.Location
 					locationCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 					' The same key, 10006, selects the timeout, expiry and row limit for this
 					' silo. Keep the three calls in step.
-					locationCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10006)
-					locationCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10006)
-					locationCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10006)
+					locationCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation)
+					locationCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation)
+					locationCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation)
 
 					' Establish connection.
 					Dim dbConn As New Framework.Connection
@@ -227,7 +227,7 @@ Namespace Silos.Location
 					dbConn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
 					' Create the command object.
-					dbCmd = New SqlCommand() With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10039), .CommandText = saveResult.ProcName}
+					dbCmd = New SqlCommand() With {.Connection = dbConn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveLocation), .CommandText = saveResult.ProcName}
 
 					' Associate parameters with stored procedure.
 					dbCmd.Parameters.AddRange(dbParameters.ToArray)

@@ -70,9 +70,9 @@ Namespace Silos.Location_List
           cachedItem.RootName = "Location_List"
 
           cachedItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15214)
-          cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15214)
-          cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15214)
+          cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation_List)
+          cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_List)
+          cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_List)
 
           Dim tmpConn As Connection = New Connection
           Dim tmpCmd As SqlCommand

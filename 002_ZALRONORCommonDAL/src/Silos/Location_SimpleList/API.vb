@@ -72,9 +72,9 @@ Namespace Silos.Location_SimpleList
           cachedItem.RootName = "Location_SimpleList"
 
           cachedItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15077)
-          cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15077)
-          cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15077)
+          cachedItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetLocation_SimpleList)
+          cachedItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetLocation_SimpleList)
+          cachedItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetLocation_SimpleList)
 
           Dim tmpConn As Connection = New Connection
           Dim tmpCmd As SqlCommand

@@ -89,9 +89,9 @@ Namespace Silos.LoginSession
                     currentItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' Timeout, cache expiry and row cap all come from data-layer settings looked
                     ' up by this silo's numeric key.
-                    currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(19325)
-                    currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(19325)
-                    currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(19325)
+                    currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetLoginSession)
+                    currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetLoginSession)
+                    currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetLoginSession)
 
                     'Full refresh
                     Dim conn As New Connection
@@ -230,7 +230,7 @@ Namespace Silos.LoginSession
                     cmd = New SqlCommand With {
                             .Connection = conn.Conn,
                             .CommandType = CommandType.StoredProcedure,
-                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(19288),
+                            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_SaveLoginSession),
                             .CommandText = saveResult.ProcName
                         }
                     cmd.Parameters.AddRange(parameters.ToArray)

@@ -64,7 +64,7 @@ Namespace Silos.LoginSession_Overnight
 
                     sqlCommand.Connection = connection.Conn
                     sqlCommand.CommandType = CommandType.StoredProcedure
-                    sqlCommand.CommandTimeout = CommonHelpers.RENNONOR.DataLayer.GetQueryTimeout(20105)
+                    sqlCommand.CommandTimeout = CommonHelpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_ProcessLoginSession_Overnight)
                     sqlCommand.CommandText = procResult.ProcName
                     sqlCommand.Parameters.AddRange(sqlParameterList.ToArray)
 

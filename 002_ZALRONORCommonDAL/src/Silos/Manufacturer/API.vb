@@ -73,9 +73,9 @@ Namespace Silos.Manufacturer
                     cacheItem.RootName = "Manufacturer"
                     cacheItem.PerformanceLogThreshold = CommonHelpers.RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key selects the timeout, expiry and row limit for this read.
-                    cacheItem.QueryTimeout = CommonHelpers.RENNONOR.DataLayer.GetQueryTimeout(10172)
-                    cacheItem.CacheExpiryMins = CommonHelpers.RENNONOR.DataLayer.GetCacheExpiryMins(10172)
-                    cacheItem.MaxRows = CommonHelpers.RENNONOR.DataLayer.GetMaxRows(10172)
+                    cacheItem.QueryTimeout = CommonHelpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetManufacturer)
+                    cacheItem.CacheExpiryMins = CommonHelpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetManufacturer)
+                    cacheItem.MaxRows = CommonHelpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetManufacturer)
                     Dim connection As New DAL.Framework.Connection
                     Dim sqlCommand As SqlClient.SqlCommand
                     Dim sqlAdapter As New SqlClient.SqlDataAdapter
@@ -197,7 +197,7 @@ Namespace Silos.Manufacturer
                                     {
                                         .Connection = connection.Conn,
                                         .CommandType = CommandType.StoredProcedure,
-                                        .CommandTimeout = CommonHelpers.RENNONOR.DataLayer.GetQueryTimeout(10173),
+                                        .CommandTimeout = CommonHelpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveManufacturer),
                                         .CommandText = procResult.ProcName
                                     }
                     sqlCommand.Parameters.AddRange(sqlParameterList.ToArray)
@@ -274,7 +274,7 @@ Namespace Silos.Manufacturer
                                     {
                                         .Connection = connection.Conn,
                                         .CommandType = CommandType.StoredProcedure,
-                                        .CommandTimeout = CommonHelpers.RENNONOR.DataLayer.GetQueryTimeout(10171),
+                                        .CommandTimeout = CommonHelpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteManufacturer),
                                         .CommandText = procResult.ProcName
                                     }
                     sqlCommand.Parameters.AddRange(sqlParameterList.ToArray)

@@ -113,9 +113,9 @@ Namespace Silos.Movement
           masterItem.ProcName = "usp_GetMovement"
           masterItem.RootName = "Movement"
           masterItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          masterItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12447)
-          masterItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12447)
-          masterItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12447)
+          masterItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement)
+          masterItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement)
+          masterItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement)
 
           Dim connection As New Connection
           Dim command As SqlCommand
@@ -258,7 +258,7 @@ Namespace Silos.Movement
           command = New SqlCommand() With {
            .Connection = connection.Conn,
            .CommandType = CommandType.StoredProcedure,
-           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12457),
+           .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveMovement),
            .CommandText = procResult.ProcName
           }
           command.Parameters.AddRange(parameters.ToArray)

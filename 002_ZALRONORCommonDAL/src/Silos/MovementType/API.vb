@@ -68,9 +68,9 @@ Public Class API
                 c.RootName = "MovementType"
                 c.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' Query timeout, expiry and row limit are all read with the same key.
-                c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12461)
-                c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12461)
-                c.MaxRows = RENNONOR.DataLayer.GetMaxRows(12461)
+                c.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovementType)
+                c.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovementType)
+                c.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovementType)
 
                 Dim dbCon As New Framework.Connection,
                     dbCmd As SqlClient.SqlCommand,

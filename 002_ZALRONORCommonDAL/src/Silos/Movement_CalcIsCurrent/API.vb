@@ -66,7 +66,7 @@ Namespace Silos.Movement_CalcIsCurrent
             SQLConnection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
             sqlCommand.Connection = SQLConnection.Conn
             sqlCommand.CommandType = CommandType.StoredProcedure
-            sqlCommand.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12463)
+            sqlCommand.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_CalcIsCurrent)
             sqlCommand.CommandText = result.ProcName
             sqlCommand.Parameters.AddRange(procParameters.ToArray())
             ' ---------- ---------- ---------- ---------- ---------- ---------- ----------

@@ -107,9 +107,9 @@ Namespace Silos.Movement_CurrentStock
           ci.ProcName = "usp_GetMovement_CurrentStock"
           ci.RootName = "Movement_CurrentStock"
           ci.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12460)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12460)
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(12460)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_CurrentStock)
 
           Dim db As New Connection
           Dim cmd As SqlClient.SqlCommand

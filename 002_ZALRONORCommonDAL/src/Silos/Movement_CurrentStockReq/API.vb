@@ -129,9 +129,9 @@ Public Class API
             cacheItemRequest.ProcName = "usp_GetMovement_CurrentStockReq"
             cacheItemRequest.RootName = "Movement_CurrentStockReq"
             cacheItemRequest.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-            cacheItemRequest.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12583)
-            cacheItemRequest.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12583)
-            cacheItemRequest.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12583)
+            cacheItemRequest.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetMovement_CurrentStockReq)
+            cacheItemRequest.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetMovement_CurrentStockReq)
+            cacheItemRequest.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetMovement_CurrentStockReq)
 
 
             Dim conn As New Framework.Connection

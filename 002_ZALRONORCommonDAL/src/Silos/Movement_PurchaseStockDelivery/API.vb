@@ -76,7 +76,7 @@ Namespace Silos.Movement_PurchaseStockDelivery
                     myDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     myCMD.Connection = myDB.Conn
                     myCMD.CommandType = CommandType.StoredProcedure
-                    myCMD.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12558)
+                    myCMD.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_PurchaseStockDelivery)
                     myCMD.CommandText = myResult.ProcName
                     myCMD.Parameters.AddRange(myParams.ToArray)
                     AddHandler myCMD.Connection.InfoMessage, AddressOf Proc_InfoMessage

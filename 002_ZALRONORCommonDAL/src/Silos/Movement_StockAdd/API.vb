@@ -65,7 +65,7 @@ Namespace Silos.Movement_StockAdd
                     myDB.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     myCMD.Connection = myDB.Conn
                     myCMD.CommandType = CommandType.StoredProcedure
-                    myCMD.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12452)
+                    myCMD.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockAdd)
                     myCMD.CommandText = myResult.ProcName
                     myCMD.Parameters.AddRange(myParams.ToArray)
                     AddHandler myCMD.Connection.InfoMessage, AddressOf Proc_InfoMessage

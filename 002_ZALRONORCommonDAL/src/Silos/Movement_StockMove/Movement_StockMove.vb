@@ -71,7 +71,7 @@ Namespace Silos.Movement_StockMove
 
                     ' set up the parameters for the SQL command
                     cmd.Connection = webconn.Conn : cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12454)
+                    cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockMove)
                     cmd.CommandText = procResult.ProcName : cmd.Parameters.AddRange(sqlParams.ToArray())
 
                     ' Then execute the procedure

@@ -69,7 +69,7 @@ Namespace Silos.Movement_StockScrap
 
                     ' set up the parameters for the SQL command
                     cmd.Connection = webconn.Conn : cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12455)
+                    cmd.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessMovement_StockScrap)
                     cmd.CommandText = procasr.ProcName : cmd.Parameters.AddRange(sqlParams.ToArray())
 
                     ' Then execute the procedure

@@ -50,9 +50,9 @@ Namespace Silos.OrderStatus
                     d.ProcName = "usp_GetOrderStatus"                       ' Loads the Master Data.
                     d.RootName = "OrderStatus"                        ' Initialises the resultset.
                     d.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    d.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12562)
-                    d.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12562)
-                    d.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12562)
+                    d.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetOrderStatus)
+                    d.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetOrderStatus)
+                    d.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetOrderStatus)
 
                     ' Initialise the connection and command
                     Dim webconn As New Framework.Connection

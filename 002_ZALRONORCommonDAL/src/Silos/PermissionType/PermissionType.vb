@@ -93,9 +93,9 @@ Namespace Silos.PermissionType
                     result.RootName = "PermissionType"
                     result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(9999)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(9999)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(9999)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetPermissionType)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetPermissionType)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetPermissionType)
 
                     Dim connection As New DAL.Framework.Connection
                     Dim cmd As SqlCommand

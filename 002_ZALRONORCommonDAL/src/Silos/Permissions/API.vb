@@ -77,9 +77,9 @@ Public Class API
                 result.ProcName = "usp_Permissions_GetPermissions"
                 result.RootName = "Permissions"
                 result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10010)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10010)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(10010)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetPermissions)
                 Dim conn As New Connection()
                 Dim da As New SqlDataAdapter()
                 Dim dt As New DataTable()

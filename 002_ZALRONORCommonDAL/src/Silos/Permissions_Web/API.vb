@@ -83,9 +83,9 @@ Public Class API
                 result.ProcName = "usp_Permissions_GetPermissions_Web"
                 result.RootName = "Permissions_Web"
                 result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(18433)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(18433)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(18433)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetPermissions_Web)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetPermissions_Web)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetPermissions_Web)
                 Dim conn As New Connection()
                 Dim da As New SqlDataAdapter()
                 Dim dt As New DataTable()

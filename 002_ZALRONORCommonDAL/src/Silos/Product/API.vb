@@ -58,10 +58,10 @@ Public Class API
                 results.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' Key 12431 selects the timeout, expiry and row limit for this query. Save and
                 ' Delete use their own keys.
-                results.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12431)
+                results.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct)
 
-                results.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12431)
-                results.MaxRows = RENNONOR.DataLayer.GetMaxRows(12431)
+                results.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct)
+                results.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct)
                 Dim conn As New DAL.Framework.Connection
                 Dim cmd As SqlClient.SqlCommand
                 Dim adapter As New SqlClient.SqlDataAdapter
@@ -164,7 +164,7 @@ Public Class API
 
             Try
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-                cmd = New Data.SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12433), .CommandText = results.ProcName}
+                cmd = New Data.SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProduct), .CommandText = results.ProcName}
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
                 ' ProductID is InputOutput. A DBNull returned for it is raised here and recorded
@@ -210,7 +210,7 @@ Public Class API
 
             Try
                 conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-                cmd = New Data.SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12429), .CommandText = results.ProcName}
+                cmd = New Data.SqlClient.SqlCommand() With {.Connection = conn.Conn, .CommandType = Data.CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProduct), .CommandText = results.ProcName}
                 cmd.Parameters.AddRange(params.ToArray)
                 cmd.ExecuteNonQuery()
                 results.Finalise(exceptionMessage, startTicks, Nothing, Nothing, Nothing)

@@ -82,9 +82,9 @@ Public Class API
 				currentAPI.ProcName = "usp_GetProductSelectionItem"
 				currentAPI.RootName = "ProductSelectionItem"
 				currentAPI.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-				currentAPI.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12439)
-				currentAPI.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12439)
-				currentAPI.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12439)
+				currentAPI.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductSelectionItem)
+				currentAPI.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductSelectionItem)
+				currentAPI.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductSelectionItem)
 
 				Dim gdc As New Framework.Connection
 				Dim adapter As New SqlDataAdapter
@@ -214,7 +214,7 @@ Public Class API
 				cmd = New SqlCommand() With {
 					.Connection = gdc.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12440),
+					.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductSelectionItem),
 					.CommandText = r.ProcName
 				}
 
@@ -283,7 +283,7 @@ Public Class API
 				cmd = New SqlCommand() With {
 					.Connection = gdc.Conn,
 					.CommandType = CommandType.StoredProcedure,
-					.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12438),
+					.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductSelectionItem),
 					.CommandText = r.ProcName
 				}
 

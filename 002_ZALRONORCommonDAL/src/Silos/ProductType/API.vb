@@ -106,9 +106,9 @@ Namespace Silos.ProductType
                     result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' One key selects the timeout, the expiry minutes and the row limit for this
                     ' read.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12432)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12432)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(12432)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductType)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductType)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductType)
 
                     Dim conn As New Connection
                     Dim cmd As SqlCommand
@@ -227,7 +227,7 @@ Namespace Silos.ProductType
                     cmd = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12434),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductType),
                         .CommandText = result.ProcName
                     }
                     cmd.Parameters.AddRange(sqlParams.ToArray)
@@ -303,7 +303,7 @@ Namespace Silos.ProductType
                     cmd = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12430),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductType),
                         .CommandText = result.ProcName
                     }
                     cmd.Parameters.AddRange(sqlParams.ToArray)

@@ -94,9 +94,9 @@ Namespace Silos.Product_SimpleList
 					_cache.ProcName = "usp_GetProduct_SimpleList"
 					_cache.RootName = "Product_SimpleList"
 					_cache.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-					_cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15078)
-					_cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15078)
-					_cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(15078)
+					_cache.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
+					_cache.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
+					_cache.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProduct_SimpleList)
 
 					Dim _dal As New Connection
 					Dim _command As SqlClient.SqlCommand

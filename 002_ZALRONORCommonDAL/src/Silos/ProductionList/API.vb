@@ -87,9 +87,9 @@ Namespace Silos.ProductionList
                     result.ProcName = "usp_GetProductionList"
                     result.RootName = "ProductionList"
                     result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12473)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12473)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(12473)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductionList)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductionList)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductionList)
 
                     Dim conn As New Connection
                     Dim dba As New SqlDataAdapter
@@ -187,7 +187,7 @@ Namespace Silos.ProductionList
                     comm = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12471),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteProductionList),
                         .CommandText = result.ProcName
                     }
                     comm.Parameters.AddRange(params.ToArray)

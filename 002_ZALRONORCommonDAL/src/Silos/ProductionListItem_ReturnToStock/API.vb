@@ -84,9 +84,9 @@ Namespace Silos.ProductionListItem_ReturnToStock
      resultItem.RootName = "ProductionListItem_ReturnToStock"
      resultItem.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
      ' The same key drives the timeout, cache lifetime and row limit for this fetch.
-     resultItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15235)
-     resultItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15235)
-     resultItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15235)
+     resultItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductionListItem_ReturnToStock)
+     resultItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductionListItem_ReturnToStock)
+     resultItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductionListItem_ReturnToStock)
 
      Dim conn As New ZALRONOR.Common.DAL.Framework.Connection
      Dim cmd As SqlCommand
@@ -194,7 +194,7 @@ Namespace Silos.ProductionListItem_ReturnToStock
      cmd = New SqlCommand With {
       .Connection = conn.Conn,
       .CommandType = CommandType.StoredProcedure,
-      .CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12632),
+      .CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveProductionListItem_ReturnToStock),
       .CommandText = procResult.ProcName
      }
      cmd.Parameters.AddRange(parameters.ToArray)

@@ -68,9 +68,9 @@ Namespace Silos.ProductionListType
                     result.ProcName = "usp_GetProductionListType"
                     result.RootName = "ProductionListType"
                     result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12629)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12629)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(12629)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductionListType)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductionListType)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductionListType)
 
                     Dim conn As New Connection
                     Dim dba As New SqlDataAdapter

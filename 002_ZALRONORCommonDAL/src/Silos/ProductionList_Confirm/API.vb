@@ -53,7 +53,7 @@ Namespace Silos.ProductionList_Confirm
 
           cm.Connection = cn.Conn
           cm.CommandType = Data.CommandType.StoredProcedure
-          cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12475)
+          cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductionList_Confirm)
           cm.CommandText = result.ProcName
           cm.Parameters.AddRange(sqlParameters.ToArray())
           AddHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -52,7 +52,7 @@ Namespace Silos.ProductionList_Generate
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12605)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductionList_Generate)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray())
                     ' The builder is reset on each call, so Information holds only messages from
@@ -197,9 +197,9 @@ Namespace Silos.ProductionList_List
                     cacheEntry.ProcName = "usp_GetProductionList_List"
                     cacheEntry.RootName = "ProductionList_List"
                     cacheEntry.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15218)
-                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15218)
-                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(15218)
+                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetProductionList_List)
+                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetProductionList_List)
+                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetProductionList_List)
                     Dim conn As New Connection()
                     Dim cmd As SqlCommand
                     Dim adapter As New SqlDataAdapter()

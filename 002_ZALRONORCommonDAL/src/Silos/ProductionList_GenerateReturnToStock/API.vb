@@ -68,7 +68,7 @@ Namespace Silos.ProductionList_GenerateReturnToStock
 
           cm.Connection = cn.Conn
           cm.CommandType = Data.CommandType.StoredProcedure
-          cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12630)
+          cm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessProductionList_GenerateReturnToStock)
           cm.CommandText = result.ProcName
           cm.Parameters.AddRange(sqlParameters.ToArray())
           AddHandler cm.Connection.InfoMessage, AddressOf Proc_InfoMessage

@@ -84,9 +84,9 @@ Namespace Silos.PurchaseOrder
                     CacheItem.ProcName = "usp_GetPurchaseOrder"
                     CacheItem.RootName = "PurchaseOrder"
                     CacheItem.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    CacheItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12547)
-                    CacheItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12547)
-                    CacheItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12547)
+                    CacheItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
+                    CacheItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
+                    CacheItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder)
 
                     Dim conn As New Connection
                     Dim comm As SqlCommand
@@ -208,7 +208,7 @@ Namespace Silos.PurchaseOrder
                     comm = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12550),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrder),
                         .CommandText = result.ProcName
                         }
                     comm.Parameters.AddRange(parameters.ToArray)

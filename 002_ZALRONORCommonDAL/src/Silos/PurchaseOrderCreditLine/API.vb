@@ -115,9 +115,9 @@ Namespace Silos.PurchaseOrderCreditLine
                     cacheEntry.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' QueryTimeout becomes the command timeout below, and MaxRows caps the rows
                     ' kept.
-                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12545)
-                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12545)
-                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(12545)
+                    cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
+                    cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
+                    cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderCreditLine)
 
                     'DB Connection and data reader
                     Dim conn As New Connection
@@ -268,7 +268,7 @@ Namespace Silos.PurchaseOrderCreditLine
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12549)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SavePurchaseOrderCreditLine)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 
@@ -354,7 +354,7 @@ Namespace Silos.PurchaseOrderCreditLine
 
                     cmd.Connection = conn.Conn
                     cmd.CommandType = CommandType.StoredProcedure
-                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12560)
+                    cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeletePurchaseOrderCreditLine)
                     cmd.CommandText = result.ProcName
                     cmd.Parameters.AddRange(parameters.ToArray)
 

@@ -96,9 +96,9 @@ Public Class API
 
                 cacheHitData.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' One key selects the timeout, expiry and row limit for this query.
-                cacheHitData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12594)
-                cacheHitData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12594)
-                cacheHitData.MaxRows = RENNONOR.DataLayer.GetMaxRows(12594)
+                cacheHitData.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Analysis)
+                cacheHitData.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Analysis)
+                cacheHitData.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Analysis)
 
                 Dim dbConn As New Connection
                 Dim DBCmd As SqlCommand

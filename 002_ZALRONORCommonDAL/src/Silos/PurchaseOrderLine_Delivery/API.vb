@@ -97,9 +97,9 @@ Public Class API
                     .PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key, 15236, is passed as is to all three settings lookups. Changing
                     ' it moves timeout, expiry and row limit together.
-                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15236)
-                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15236)
-                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(15236)
+                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Delivery)
+                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Delivery)
+                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Delivery)
 
                     'PROCEDURE CALL TO FILL TABLE - Use ONLY Parameters that will be used to call DB
                     Dim dalc As New DAL.Framework.Connection

@@ -109,9 +109,9 @@ Public Class API
                     .PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key, 15627, is passed as is to all three settings lookups. Changing
                     ' it moves timeout, expiry and row limit together.
-                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15627)
-                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15627)
-                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(15627)
+                    .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
+                    .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
+                    .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_DeliveryList)
 
                     'PROCEDURE CALL TO FILL TABLE - Use ONLY Parameters that will be used to call DB
                     Dim dalc As New DAL.Framework.Connection

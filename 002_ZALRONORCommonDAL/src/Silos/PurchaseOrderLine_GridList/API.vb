@@ -79,9 +79,9 @@ Namespace Silos.PurchaseOrderLine_GridList
           dataItemFound.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
           ' Timeout, expiry and row cap are read with one shared key, so all three follow the same
           ' configuration entry.
-          dataItemFound.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15245)
-          dataItemFound.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15245)
-          dataItemFound.MaxRows = RENNONOR.DataLayer.GetMaxRows(15245)
+          dataItemFound.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_GridList)
+          dataItemFound.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_GridList)
+          dataItemFound.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_GridList)
 
           'Set up connection and command
           Dim dbConnection As New Connection

@@ -109,9 +109,9 @@ Namespace Silos.PurchaseOrderLine_List
           dataItemFound.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
           ' Timeout, expiry and row cap share one key, so all three follow the same configuration
           ' entry.
-          dataItemFound.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12541)
-          dataItemFound.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12541)
-          dataItemFound.MaxRows = RENNONOR.DataLayer.GetMaxRows(12541)
+          dataItemFound.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_List)
+          dataItemFound.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_List)
+          dataItemFound.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_List)
 
           'Set up connection and command
           Dim dbConnection As New Connection

@@ -91,9 +91,9 @@ Namespace Silos.PurchaseOrderLine_Search
                     ' Set perforance logging and timeout values
                     item.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' All three settings are looked up with the same key as the timeout.
-                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12543)
-                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12543)
-                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(12543)
+                    item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
+                    item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
+                    item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrderLine_Search)
 
                     Dim conn = New Connection
                     Dim cmd As SqlCommand

@@ -84,9 +84,9 @@ Namespace Silos.PurchaseOrder_ByJob
                     CurrentCacheItem.RootName = "PurchaseOrder_ByJob"
                     CurrentCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' Timeout, expiry and row limit are all read with the same key.
-                    CurrentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12598)
-                    CurrentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12598)
-                    CurrentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12598)
+                    CurrentCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_ByJob)
+                    CurrentCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_ByJob)
+                    CurrentCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_ByJob)
 
                     Dim conn As New Framework.Connection
                     Dim sqlCmd As SqlCommand

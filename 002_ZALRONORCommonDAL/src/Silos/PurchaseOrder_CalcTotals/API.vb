@@ -79,7 +79,7 @@ Namespace Silos.PurchaseOrder_CalcTotals
 
                     sqlComm.Connection = conn.Conn
                     sqlComm.CommandType = System.Data.CommandType.StoredProcedure
-                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12557)
+                    sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_CalcTotals)
                     sqlComm.CommandText = res.ProcName
                     sqlComm.Parameters.AddRange(sqlParams.ToArray)
 

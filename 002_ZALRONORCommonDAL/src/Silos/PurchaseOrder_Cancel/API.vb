@@ -65,7 +65,7 @@ Namespace Silos.PurchaseOrder_Cancel
 
 					cmd.Connection = con.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12556)
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Cancel)
 					cmd.CommandText = result.ProcName
 
 					cmd.Parameters.AddRange(procParams.ToArray())

@@ -62,7 +62,7 @@ Namespace Silos.PurchaseOrder_Confirm
 
 					cmd.Connection = con.Conn
 					cmd.CommandType = CommandType.StoredProcedure
-					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12555)
+					cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Confirm)
 					cmd.CommandText = result.ProcName
 
 					cmd.Parameters.AddRange(procParams.ToArray())

@@ -114,9 +114,9 @@ Namespace Silos.PurchaseOrder_List
           CacheItem.ProcName = "usp_GetPurchaseOrder_List"
           CacheItem.RootName = "PurchaseOrder_List"
           CacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12542)
-          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12542)
-          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12542)
+          CacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
+          CacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
+          CacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_List)
 
           Dim conn As New Connection
           Dim cmd As SqlCommand

@@ -61,7 +61,7 @@ Namespace Silos.PurchaseOrder_Pending
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           cmd.Connection = conn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12554)
+          cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Pending)
           cmd.CommandText = procResult.ProcName
           cmd.Parameters.AddRange(procParams.ToArray)
 

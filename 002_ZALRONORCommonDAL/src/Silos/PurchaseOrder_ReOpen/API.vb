@@ -81,7 +81,7 @@ Public Class API
                 '--- Execute Query ---
                 sqlComm.Connection = objDBSave.Conn
                 sqlComm.CommandType = CommandType.StoredProcedure
-                sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12553)
+                sqlComm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_ReOpen)
                 sqlComm.CommandText = result.ProcName
 
                 sqlComm.Parameters.AddRange(sqlParameterList.ToArray)

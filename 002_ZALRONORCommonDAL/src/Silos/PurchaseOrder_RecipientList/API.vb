@@ -94,9 +94,9 @@ Public Class API
                 result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' Timeout, cache lifetime and row limit are all read from the data layer settings
                 ' with the same key.
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15661)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15661)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(15661)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetPurchaseOrder_RecipientList)
                 '--- Open Database Connection ---
                 Dim objDBSave As New Connection
                 Dim sqlComm As SqlCommand

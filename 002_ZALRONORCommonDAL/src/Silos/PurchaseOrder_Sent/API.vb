@@ -57,7 +57,7 @@ Namespace Silos.PurchaseOrder_Sent
           cnn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           cmd.Connection = cnn.Conn
           cmd.CommandType = CommandType.StoredProcedure
-          cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12552)
+          cmd.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessPurchaseOrder_Sent)
 
           cmd.CommandText = p.ProcName
           cmd.Parameters.AddRange(params.ToArray())

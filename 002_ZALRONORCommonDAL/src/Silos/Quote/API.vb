@@ -103,9 +103,9 @@ Public Class API
 #Region " SQL Connection & Initialise Query "
 				' Timeout, expiry and row cap all come from the same key, so changing the key
 				' moves all three.
-				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10195)
-				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10195)
-				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10195)
+				newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuote)
+				newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuote)
+				newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuote)
 #End Region
 
 				Dim cn As Framework.Connection = New Framework.Connection
@@ -273,7 +273,7 @@ Public Class API
 				cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
 				' Ensure Command Connection is set to our app connection
-				cmd = New SqlClient.SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10196), .CommandText = result.ProcName}
+				cmd = New SqlClient.SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveQuote), .CommandText = result.ProcName}
 
 				' Add the SQL parameters to the SqlCommand
 				cmd.Parameters.AddRange(SqlParams.ToArray)
@@ -355,7 +355,7 @@ Public Class API
 				cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
 
 				' Ensure Command Connection is set to our app connection
-				cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10194), .CommandText = result.ProcName}
+				cmd = New SqlCommand With {.Connection = cn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteQuote), .CommandText = result.ProcName}
 
 				' Add the SQL parameters to the SqlCommand
 				cmd.Parameters.AddRange(SqlParams.ToArray)

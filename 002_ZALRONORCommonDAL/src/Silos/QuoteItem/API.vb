@@ -70,9 +70,9 @@ Public Class API
                 ret.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' The same key reads the timeout, expiry and row cap, so all three settings change
                 ' together.
-                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10198)
-                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10198)
-                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(10198)
+                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuoteItem)
+                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuoteItem)
+                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuoteItem)
 
                 Dim conn As New Connection
                 Dim sqlCmd As SqlClient.SqlCommand
@@ -181,7 +181,7 @@ Public Class API
                 sqlCmd = New SqlClient.SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10199),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveQuoteItem),
                     .CommandText = ret.ProcName
                 }
                 sqlCmd.Parameters.AddRange(procParams.ToArray)
@@ -243,7 +243,7 @@ Public Class API
                 sqlCmd = New SqlClient.SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10197),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteQuoteItem),
                     .CommandText = ret.ProcName
                 }
                 sqlCmd.Parameters.AddRange(procParams.ToArray)

@@ -65,9 +65,9 @@ Public Class API
                 ret.ProcName = "usp_GetQuoteItem_Report"
                 ret.RootName = "QuoteItem_Report"
                 ret.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15817)
-                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15817)
-                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(15817)
+                ret.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuoteItem_Report)
+                ret.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuoteItem_Report)
+                ret.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuoteItem_Report)
 
                 Dim conn As New Connection
                 Dim sqlCmd As SqlClient.SqlCommand

@@ -82,11 +82,11 @@ Namespace Silos.QuoteOption
                     'Populate the Performance Logging Threshold
                     returnObject.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     'How long before the query times out?
-                    returnObject.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10201)
+                    returnObject.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuoteOption)
                     'How long do we cache for?
-                    returnObject.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10201)
+                    returnObject.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuoteOption)
                     'How many rows are we prepared to send to the UI?
-                    returnObject.MaxRows = RENNONOR.DataLayer.GetMaxRows(10201)
+                    returnObject.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuoteOption)
 
                     Dim conn As New Connection 'Utility function to create a new SQLConnection object to our database and state.
                     Dim cmd As SqlCommand
@@ -203,7 +203,7 @@ Namespace Silos.QuoteOption
                     'This method handles its own exceptions, it will not throw an error
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     'Instantiate a new SQLCommand from the SQLConnection
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10202), .CommandText = returnObject.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveQuoteOption), .CommandText = returnObject.ProcName}
                     'Add the parameters
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()
@@ -258,7 +258,7 @@ Namespace Silos.QuoteOption
                     'This method handles its own exceptions, it will not throw an error
                     conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     'Instantiate a new SQLCommand from the SQLConnection
-                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10200), .CommandText = returnObject.ProcName}
+                    cmd = New SqlCommand With {.Connection = conn.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteQuoteOption), .CommandText = returnObject.ProcName}
                     'Add the parameters
                     cmd.Parameters.AddRange(parameters.ToArray)
                     cmd.ExecuteNonQuery()

@@ -70,11 +70,11 @@ Namespace Silos.QuoteStatus
                     'Populate the Performance Logging Threshold
                     returnObject.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     'How long before the query times out?
-                    returnObject.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10193)
+                    returnObject.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuoteStatus)
                     'How long do we cache for?
-                    returnObject.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10193)
+                    returnObject.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuoteStatus)
                     'How many rows are we prepared to send to the UI?
-                    returnObject.MaxRows = RENNONOR.DataLayer.GetMaxRows(10193)
+                    returnObject.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuoteStatus)
 
                     Dim conn As New Connection 'Utility function to create a new SQLConnection object to our database and state.
                     Dim cmd As SqlCommand

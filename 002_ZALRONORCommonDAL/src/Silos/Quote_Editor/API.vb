@@ -68,9 +68,9 @@ Public Class API
                 outItem.RootName = "Quote_Editor"
                 outItem.PerformanceLogThreshold = DataLayer.PerformanceLogThreshold
                 ' Timeout, expiry and row limit are all read with the same settings key.
-                outItem.QueryTimeout = DataLayer.GetQueryTimeout(15108)
-                outItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(15108)
-                outItem.MaxRows = DataLayer.GetMaxRows(15108)
+                outItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuote_Editor)
+                outItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuote_Editor)
+                outItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuote_Editor)
                 Dim dc As New Connection
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

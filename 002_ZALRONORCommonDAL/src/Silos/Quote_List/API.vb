@@ -67,9 +67,9 @@ Public Class API
                 outItem.RootName = "Quote_List"
                 outItem.PerformanceLogThreshold = DataLayer.PerformanceLogThreshold
                 ' Timeout, expiry and row limit are all read with the same settings key.
-                outItem.QueryTimeout = DataLayer.GetQueryTimeout(15095)
-                outItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(15095)
-                outItem.MaxRows = DataLayer.GetMaxRows(15095)
+                outItem.QueryTimeout = DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuote_List)
+                outItem.CacheExpiryMins = DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuote_List)
+                outItem.MaxRows = DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuote_List)
                 Dim dc As New Connection
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter

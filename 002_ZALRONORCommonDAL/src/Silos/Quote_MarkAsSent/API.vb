@@ -69,7 +69,7 @@ Namespace Silos.Quote_MarkAsSent
                     cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                     cm.Connection = cn.Conn
                     cm.CommandType = CommandType.StoredProcedure
-                    cm.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10206)
+                    cm.CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessQuote_MarkAsSent)
                     cm.CommandText = RetProcResult.ProcName
                     cm.Parameters.AddRange(Params.ToArray)
 

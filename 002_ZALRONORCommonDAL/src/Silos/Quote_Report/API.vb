@@ -73,9 +73,9 @@ Namespace Silos.Quote_Report
                     RequestedCacheItem.RootName = "Quote_Report"
                     RequestedCacheItem.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                     ' Timeout, expiry and row limit are all looked up with the same key.
-                    RequestedCacheItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15216)
-                    RequestedCacheItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15216)
-                    RequestedCacheItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15216)
+                    RequestedCacheItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuote_Report)
+                    RequestedCacheItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuote_Report)
+                    RequestedCacheItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuote_Report)
 
                     Dim cn As New ZALRONOR.Common.DAL.Framework.Connection()
                     Dim cm As SqlCommand

@@ -85,9 +85,9 @@ Public Class API
                 CacheTemp.ProcName = "usp_GetQuote_Search"
                 CacheTemp.RootName = "Quote_Search"
                 CacheTemp.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                CacheTemp.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10218)
-                CacheTemp.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10218)
-                CacheTemp.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10218)
+                CacheTemp.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetQuote_Search)
+                CacheTemp.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetQuote_Search)
+                CacheTemp.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetQuote_Search)
                 Dim sqlConnection As New DAL.Framework.Connection
                 Dim sqlCommand As SqlClient.SqlCommand
                 Dim adapter As New SqlClient.SqlDataAdapter

@@ -63,7 +63,7 @@ Public Class API
             With sqlCommand
                 .Connection = sqlConnection.Conn
                 .CommandType = CommandType.StoredProcedure
-                .CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10207)
+                .CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessQuote_SetStatus)
                 .CommandText = Result.ProcName
             End With
             sqlCommand.Parameters.AddRange(ListOfParams.ToArray)

@@ -62,7 +62,7 @@ Public Class API
         With cmd
           .Connection = connection.Conn
           .CommandType = System.Data.CommandType.StoredProcedure
-          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10042)
+          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessRefreshIndexes)
           .CommandText = mProcResult.ProcName
           .Parameters.AddRange(mParameters.ToArray)
         End With

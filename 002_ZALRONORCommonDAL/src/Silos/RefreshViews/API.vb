@@ -63,7 +63,7 @@ Public Class API
         With cmd
           .Connection = connection.Conn
           .CommandType = System.Data.CommandType.StoredProcedure
-          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10047)
+          .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Admin_ProcessRefreshViews)
           .CommandText = mProcResult.ProcName
           .Parameters.AddRange(mParameters.ToArray)
         End With

@@ -89,9 +89,9 @@ Public Class API
                 cacheItemToReturn.RootName = "RemoteServer"
 
                 cacheItemToReturn.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10878)
-                cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10878)
-                cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(10878)
+                cacheItemToReturn.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetRemoteServer)
+                cacheItemToReturn.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServer)
+                cacheItemToReturn.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServer)
 
                 Dim lp_Conn As New Connection
                 Dim lp_Comm As SqlCommand
@@ -222,7 +222,7 @@ Public Class API
                 lp_Comm = New SqlCommand
                 lp_Comm.Connection = lp_Conn.Conn
                 lp_Comm.CommandType = CommandType.StoredProcedure
-                lp_Comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10881)
+                lp_Comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_SaveRemoteServer)
                 lp_Comm.CommandText = lp_ProcResult.ProcName
                 lp_Comm.Parameters.AddRange(lp_Params.ToArray)
                 lp_Comm.ExecuteNonQuery()
@@ -287,7 +287,7 @@ Public Class API
                 lp_Comm = New SqlCommand
                 lp_Comm.Connection = lp_Conn.Conn
                 lp_Comm.CommandType = CommandType.StoredProcedure
-                lp_Comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10880)
+                lp_Comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_DeleteRemoteServer)
                 lp_Comm.CommandText = lp_ProcResult.ProcName
                 lp_Comm.Parameters.AddRange(lp_Params.ToArray)
                 lp_Comm.ExecuteNonQuery()

@@ -47,9 +47,9 @@ Public Class API
           .ProcName = "usp_System_GetRemoteServerType"
           .RootName = "RemoteServerType"
           .PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-          .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10879)
-          .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10879)
-          .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10879)
+          .QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetRemoteServerType)
+          .CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetRemoteServerType)
+          .MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetRemoteServerType)
         End With
 
         Dim connection As New Connection

@@ -60,7 +60,7 @@ Public Class API
                 lp_Conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
                 lp_Comm.Connection = lp_Conn.Conn
                 lp_Comm.CommandType = CommandType.StoredProcedure
-                lp_Comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(14530)
+                lp_Comm.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_ProcessRevokeAndGrant)
                 lp_Comm.CommandText = lp_ProcResult.ProcName
                 lp_Comm.Parameters.AddRange(lp_Params.ToArray)
 

@@ -59,9 +59,9 @@ Public Function [Get]() As CacheItem
             cacheEntry.RootName = "SQLRole_Inactive"
             cacheEntry.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
             ' One key feeds timeout, expiry and row limit; keep the three in step.
-            cacheEntry.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10003)
-            cacheEntry.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10003)
-            cacheEntry.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10003)
+            cacheEntry.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetSQLRole_Inactive)
+            cacheEntry.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetSQLRole_Inactive)
+            cacheEntry.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetSQLRole_Inactive)
 
             Dim dbConnection As New Connection()
             Dim command As SqlCommand

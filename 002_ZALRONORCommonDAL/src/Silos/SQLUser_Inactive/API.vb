@@ -59,9 +59,9 @@ Public Function [Get]() As CacheItem
             cacheEntry.RootName = "SQLUser_Inactive"
             cacheEntry.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
             ' One key feeds timeout, expiry and row limit; keep the three in step.
-            cacheEntry.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10001)
-            cacheEntry.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10001)
-            cacheEntry.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10001)
+            cacheEntry.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetSQLUser_Inactive)
+            cacheEntry.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetSQLUser_Inactive)
+            cacheEntry.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetSQLUser_Inactive)
 
             Dim dbConnection As New Connection()
             Dim command As SqlCommand

@@ -62,9 +62,9 @@ Public Function [Get]() As CacheItem
             cacheEntry.RootName = "SQLUser_IsMissing"
             cacheEntry.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
             ' One key feeds timeout, expiry and row limit; keep the three in step.
-            cacheEntry.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18213)
-            cacheEntry.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18213)
-            cacheEntry.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18213)
+            cacheEntry.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetSQLUser_IsMissing)
+            cacheEntry.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetSQLUser_IsMissing)
+            cacheEntry.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetSQLUser_IsMissing)
 
             Dim dbConnection As New Connection()
             Dim command As SqlCommand

@@ -108,10 +108,10 @@ Namespace Silos.StockAllocation
           ci.ProcName = "usp_GetStockAllocation"
           ci.RootName = "StockAllocation"
           ci.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12587)
-          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12587)
+          ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockAllocation)
+          ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockAllocation)
           ' All three settings are read with the same key, so they stay in step for this lookup.
-          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(12587)
+          ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockAllocation)
 
           Dim conn As New Connection
           Dim cmd As SqlCommand

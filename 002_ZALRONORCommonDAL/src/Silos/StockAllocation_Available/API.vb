@@ -71,9 +71,9 @@ Namespace Silos.StockAllocation_Available
                     tmpCacheItem.RootName = "StockAllocation_Available"
                     tmpCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key selects the timeout, the expiry and the row limit.
-                    tmpCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12676)
-                    tmpCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12676)
-                    tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12676)
+                    tmpCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockAllocation_Available)
+                    tmpCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockAllocation_Available)
+                    tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockAllocation_Available)
 
                     Dim connection As DAL.Framework.Connection = New DAL.Framework.Connection
                     Dim sqlCmd As SqlCommand

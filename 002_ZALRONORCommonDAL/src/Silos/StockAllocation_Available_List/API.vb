@@ -70,9 +70,9 @@ Namespace Silos.StockAllocation_Available_List
                     tmpCacheItem.RootName = "StockAllocation_Available_List"
                     tmpCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key selects the timeout, the expiry and the row limit.
-                    tmpCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15222)
-                    tmpCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15222)
-                    tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15222)
+                    tmpCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockAllocation_Available_List)
+                    tmpCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockAllocation_Available_List)
+                    tmpCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockAllocation_Available_List)
 
                     Dim connection As DAL.Framework.Connection = New DAL.Framework.Connection
                     Dim sqlCmd As SqlCommand

@@ -51,7 +51,7 @@ Namespace Silos.StockAllocation_Correction
      conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
      cmd.Connection = conn.Conn
      cmd.CommandType = CommandType.StoredProcedure
-     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12674)
+     cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessStockAllocation_Correction)
      cmd.CommandText = retVal.ProcName
      cmd.Parameters.AddRange(parameters.ToArray())
      AddHandler cmd.Connection.InfoMessage, AddressOf Proc_InfoMessage

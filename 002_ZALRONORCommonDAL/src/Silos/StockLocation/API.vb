@@ -72,9 +72,9 @@ Public Class API
                 ci.ProcName = "usp_GetStockLocation"
                 ci.RootName = "StockLocation"
                 ci.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10007)
-                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10007)
-                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(10007)
+                ci.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockLocation)
+                ci.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockLocation)
+                ci.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockLocation)
 
                 Dim Conn As New Connection
                 Dim Cmd As SqlCommand
@@ -192,7 +192,7 @@ Public Class API
                 Cmd = New SqlCommand With {
                     .Connection = Conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10040),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockLocation),
                     .CommandText = pr.ProcName
                 }
                 'add the procedure's parameters, including the output parameter
@@ -261,7 +261,7 @@ Public Class API
                 Cmd = New SqlCommand With {
                     .Connection = Conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10067),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockLocation),
                     .CommandText = pr.ProcName
                 }
                 'add the procedure's parameters

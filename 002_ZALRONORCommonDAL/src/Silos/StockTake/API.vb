@@ -73,9 +73,9 @@ Public Class API
         candidateCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
         ' The same setting key drives the timeout, the cache lifetime and the row limit, so they
         ' change together.
-        candidateCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12448)
-        candidateCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12448)
-        candidateCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12448)
+        candidateCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockTake)
+        candidateCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockTake)
+        candidateCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockTake)
 
         ' Load cache from database.
         Dim cn As New Framework.Connection
@@ -188,7 +188,7 @@ Public Class API
         cmd = New SqlClient.SqlCommand With {
           .Connection = cn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12458),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStockTake),
           .CommandText = result.ProcName
         }
         cmd.Parameters.AddRange(SQLParameters.ToArray)
@@ -258,7 +258,7 @@ Public Class API
         cmd = New SqlClient.SqlCommand With {
           .Connection = cn.Conn,
           .CommandType = CommandType.StoredProcedure,
-          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12446),
+          .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteStockTake),
           .CommandText = result.ProcName
         }
         cmd.Parameters.AddRange(SQLParameters.ToArray)

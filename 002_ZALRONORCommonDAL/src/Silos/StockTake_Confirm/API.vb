@@ -57,7 +57,7 @@ Public Class API
         cn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
         cmd.Connection = cn.Conn
         cmd.CommandType = CommandType.StoredProcedure
-        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12456)
+        cmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessStockTake_Confirm)
         cmd.CommandText = result.ProcName
         cmd.Parameters.AddRange(SQLParameters.ToArray)
 

@@ -85,9 +85,9 @@ Namespace Silos.StockTake_List
                     newItem.ProcName = "usp_GetStockTake_List"
                     newItem.RootName = "StockTake_List"
                     newItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15208)
-                    newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15208)
-                    newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15208)
+                    newItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStockTake_List)
+                    newItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStockTake_List)
+                    newItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStockTake_List)
 
                     Dim db As New ZALRONOR.Common.DAL.Framework.Connection
                     Dim cmd As SqlCommand

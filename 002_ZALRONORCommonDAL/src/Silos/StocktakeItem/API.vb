@@ -109,9 +109,9 @@ Namespace Silos.StocktakeItem
           requestItem.ProcName = "usp_GetStocktakeItem"
           requestItem.RootName = "StocktakeItem"
           requestItem.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-          requestItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12449)
-          requestItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12449)
-          requestItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12449)
+          requestItem.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem)
+          requestItem.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem)
+          requestItem.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem)
 
           Dim dataTableStart As Long
 
@@ -240,7 +240,7 @@ Namespace Silos.StocktakeItem
           command = New SqlClient.SqlCommand() With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12459),
+            .CommandTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveStocktakeItem),
             .CommandText = saveItem.ProcName
           }
           command.Parameters.AddRange(sqlParameters.ToArray)

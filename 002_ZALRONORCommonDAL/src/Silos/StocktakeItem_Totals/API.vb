@@ -92,11 +92,11 @@ Public Class API
                 doc.RootName = "StocktakeItem_Totals"
 
                 doc.PerformanceLogThreshold = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                doc.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12450)
-                doc.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12450)
+                doc.QueryTimeout = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
+                doc.CacheExpiryMins = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
 
 
-                doc.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12450)
+                doc.MaxRows = ZALRONOR.Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetStocktakeItem_Totals)
 
                 Dim conn As New Framework.Connection
                 Dim cmd As SqlClient.SqlCommand

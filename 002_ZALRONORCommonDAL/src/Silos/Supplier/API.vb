@@ -113,9 +113,9 @@ Namespace Silos.Supplier
                     CurrentCacheItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
                     ' All three read settings come from the same key, while Save and Delete use
                     ' their own keys for the timeout.
-                    CurrentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12422)
-                    CurrentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(12422)
-                    CurrentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(12422)
+                    CurrentCacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplier)
+                    CurrentCacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplier)
+                    CurrentCacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplier)
                     Dim CurrentConnection As New Connection
                     Dim CurrentSqlCommand As SqlCommand
                     Dim CurrentSqlAdapter As New SqlDataAdapter
@@ -287,7 +287,7 @@ Namespace Silos.Supplier
                     CurrentSqlCommand = New SqlCommand With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12423),
+                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplier),
                         .CommandText = result.ProcName
                     }
 
@@ -404,7 +404,7 @@ Namespace Silos.Supplier
                     CurrentSqlCommand = New SqlCommand With {
                         .Connection = Conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(12421),
+                        .CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplier),
                         .CommandText = result.ProcName
                     }
 

@@ -81,9 +81,9 @@ Public Class API
                 result.ProcName = "usp_GetSupplierProduct"
                 result.RootName = "SupplierProduct"
                 result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12572)
-                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12572)
-                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(12572)
+                result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierProduct)
+                result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierProduct)
+                result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierProduct)
                 'Go to the database
                 Dim cn As New Connection
                 Dim cmd As SqlCommand
@@ -176,7 +176,7 @@ Public Class API
                 cmd = New SqlCommand() With {
                     .Connection = cn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12573),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierProduct),
                     .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(p.ToArray)
@@ -228,7 +228,7 @@ Public Class API
                 cmd = New SqlCommand() With {
                     .Connection = cn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12574),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierProduct),
                     .CommandText = result.ProcName
                 }
                 cmd.Parameters.AddRange(p.ToArray)

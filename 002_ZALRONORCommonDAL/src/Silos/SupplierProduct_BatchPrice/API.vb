@@ -58,7 +58,7 @@ Public Class API
         connection.OpenConn(Me._appDbCredentials.Server, Me._appDbCredentials.Database, Me._appDbCredentials.UserName, Me._appDbCredentials.Password)
         command.Connection = connection.Conn
         command.CommandType = CommandType.StoredProcedure
-        command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(13226)
+        command.CommandTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_ProcessSupplierProduct_BatchPrice)
         command.CommandText = executionItem.ProcName
         command.Parameters.AddRange(params.ToArray)
         ' The handler is attached before execution so that messages printed by the procedure are

@@ -73,9 +73,9 @@ Public Class API
         requestedItem.RootName = "SupplierProduct_SimpleList"
         requestedItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
         ' The timeout, expiry and row limit are all looked up with the same key.
-        requestedItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(15080)
-        requestedItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(15080)
-        requestedItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(15080)
+        requestedItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierProduct_SimpleList)
+        requestedItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierProduct_SimpleList)
+        requestedItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierProduct_SimpleList)
 
 
         Dim connection As New Connection

@@ -80,9 +80,9 @@ Public Class API
                 cacheEntry.RootName = "SupplierType"
                 cacheEntry.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                 ' The same key sets timeout, expiry and row cap for this load.
-                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12467)
-                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12467)
-                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(12467)
+                cacheEntry.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplierType)
+                cacheEntry.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplierType)
+                cacheEntry.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplierType)
                 Dim conn As New Connection
                 Dim cmd As SqlCommand
                 Dim da As New SqlDataAdapter
@@ -180,7 +180,7 @@ Public Class API
                 cmd = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12469),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveSupplierType),
                         .CommandText = q.ProcName
                 }
                 cmd.Parameters.AddRange(params.ToArray)
@@ -241,7 +241,7 @@ Public Class API
                 cmd = New SqlCommand With {
                     .Connection = conn.Conn,
                     .CommandType = CommandType.StoredProcedure,
-                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12470),
+                    .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteSupplierType),
                     .CommandText = q.ProcName
                 }
                 cmd.Parameters.AddRange(params.ToArray)

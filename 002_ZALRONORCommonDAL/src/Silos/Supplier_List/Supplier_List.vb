@@ -75,11 +75,11 @@ Partial Public Class API
 
 				cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15207)
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplier_List)
 
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15207)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplier_List)
 
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15207)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplier_List)
 
 				Dim db As New Connection
 				Dim cmd As SqlCommand

@@ -66,11 +66,11 @@ Partial Public Class API
 
 				cacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
-				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(15079)
+				cacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetSupplier_SimpleList)
 
-				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(15079)
+				cacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetSupplier_SimpleList)
 
-				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(15079)
+				cacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetSupplier_SimpleList)
 
 				Dim db As New Connection
 				Dim cmd As SqlCommand

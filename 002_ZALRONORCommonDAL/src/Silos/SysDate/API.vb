@@ -68,9 +68,9 @@ Namespace Silos.SysDate
                     '########### CacheItem Behaviour Settings
                     cacheEntry.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold       'debug timings - 0/nullable means don't log this one.
                     ' The same key selects the timeout, the expiry and the row limit.
-                    cacheEntry.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10018)                 'db timeout
-                    cacheEntry.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10018)             'how long to cache this
-                    cacheEntry.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10018)                           'limit rows returned
+                    cacheEntry.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetSysDate)                 'db timeout
+                    cacheEntry.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetSysDate)             'how long to cache this
+                    cacheEntry.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetSysDate)                           'limit rows returned
 
                     '########### DB Vars
                     Dim dbConnection As Connection = New Connection()

@@ -65,9 +65,9 @@ Namespace Silos.SysDateTime
                     '########### CacheItem Behaviour Settings
                     cacheEntry.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold       'debug timings - 0/nullable means don't log this one.
                     ' The same key selects the timeout, the expiry and the row limit.
-                    cacheEntry.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(10021)                 'db timeout
-                    cacheEntry.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(10021)             'how long to cache this
-                    cacheEntry.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(10021)                           'limit rows returned
+                    cacheEntry.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetSysDateTime)                 'db timeout
+                    cacheEntry.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetSysDateTime)             'how long to cache this
+                    cacheEntry.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetSysDateTime)                           'limit rows returned
 
                     '########### DB Vars
                     Dim dbConnection As Connection = New Connection()

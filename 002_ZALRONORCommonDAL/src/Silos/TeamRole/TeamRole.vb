@@ -93,9 +93,9 @@ Namespace Silos.TeamRole
                     MasterCacheItem.RootName = "TeamRole"
 
                     MasterCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-                    MasterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12607)
-                    MasterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12607)
-                    MasterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(12607)
+                    MasterCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTeamRole)
+                    MasterCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTeamRole)
+                    MasterCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTeamRole)
 
                     'Populate SQL Params
                     Dim cnn As New ZALRONOR.Common.DAL.Framework.Connection
@@ -242,7 +242,7 @@ Namespace Silos.TeamRole
                     'Create a Command object
                     cmd = New SqlCommand With {.Connection = cnn.Conn, _
                         .CommandType = CommandType.StoredProcedure, _
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12608), _
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTeamRole), _
                         .CommandText = CallResult.ProcName}
 
                     'Add parameters
@@ -333,7 +333,7 @@ Namespace Silos.TeamRole
                     'Create a Command object
                     cmd = New SqlCommand With {.Connection = cnn.Conn, _
                         .CommandType = CommandType.StoredProcedure, _
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12606), _
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTeamRole), _
                         .CommandText = CallResult.ProcName}
 
                     'Add parameters

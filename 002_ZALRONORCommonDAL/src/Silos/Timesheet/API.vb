@@ -105,9 +105,9 @@ Namespace Silos.Timesheet
 
             .PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
 
-            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(12610)
-            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(12610)
-            .MaxRows = RENNONOR.DataLayer.GetMaxRows(12610)
+            .QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTimesheet)
+            .CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTimesheet)
+            .MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTimesheet)
 
             Dim conn As New Connection
 
@@ -227,7 +227,7 @@ Namespace Silos.Timesheet
           sqlCmd = New SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12612),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTimesheet),
             .CommandText = thisItem.ProcName
           }
           sqlCmd.Parameters.AddRange(procParams.ToArray)
@@ -301,7 +301,7 @@ Namespace Silos.Timesheet
           sqlCmd = New SqlCommand With {
             .Connection = conn.Conn,
             .CommandType = CommandType.StoredProcedure,
-            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(12609),
+            .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTimesheet),
             .CommandText = thisItem.ProcName
           }
           sqlCmd.Parameters.AddRange(procParams.ToArray)

@@ -73,9 +73,9 @@ Namespace Silos.Title
           ' The logging threshold, timeout, expiry and row cap all come from RENNONOR.DataLayer. The
           ' last three use the read procedure's settings.
           newCacheItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-          newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10008)
-          newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10008)
-          newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10008)
+          newCacheItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetTitle)
+          newCacheItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetTitle)
+          newCacheItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetTitle)
 
           Dim connection As New Connection
 
@@ -179,7 +179,7 @@ Namespace Silos.Title
 
           connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           ' Save, Get and Delete each use their own procedure's timeout.
-          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10023), .CommandText = procResult.ProcName}
+          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveTitle), .CommandText = procResult.ProcName}
           command.Parameters.AddRange(paramList.ToArray)
 
           command.ExecuteNonQuery()
@@ -236,7 +236,7 @@ Namespace Silos.Title
         Try
 
           connection.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
-          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10068), .CommandText = procResult.ProcName}
+          Dim command = New Data.SqlClient.SqlCommand With {.Connection = connection.Conn, .CommandType = CommandType.StoredProcedure, .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteTitle), .CommandText = procResult.ProcName}
           command.Parameters.AddRange(paramList.ToArray)
 
           command.ExecuteNonQuery()

@@ -45,9 +45,9 @@ Namespace Silos.TrafficLight
                     cacheItem.ProcName = "usp_System_GetTrafficLight"
                     cacheItem.RootName = "TrafficLight"
                     cacheItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(9985)
-                    cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(9985)
-                    cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(9985)
+                    cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
+                    cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
+                    cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_System_GetTrafficLight)
                     Dim dataConnection As New Connection
                     Dim sqlCommand As SqlCommand
                     Dim dataAdapter As New SqlDataAdapter

@@ -45,9 +45,9 @@ Namespace Silos.UnauthorisedSession
                     cacheItem.ProcName = "usp_Permissions_GetUnauthorisedSession"
                     cacheItem.RootName = "UnauthorisedSession"
                     cacheItem.PerformanceLogThreshold = Common.Helpers.RENNONOR.DataLayer.PerformanceLogThreshold
-                    cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(18700)
-                    cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(18700)
-                    cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(18700)
+                    cacheItem.QueryTimeout = Common.Helpers.RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_Permissions_GetUnauthorisedSession)
+                    cacheItem.CacheExpiryMins = Common.Helpers.RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_Permissions_GetUnauthorisedSession)
+                    cacheItem.MaxRows = Common.Helpers.RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_Permissions_GetUnauthorisedSession)
                     Dim dataConnection As New Connection
                     Dim sqlCommand As SqlCommand
                     Dim dataAdapter As New SqlDataAdapter

@@ -61,9 +61,9 @@ Namespace Silos.VATRate
           currentItem.RootName = "VATRate"
           currentItem.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
           ' The same key 10009 selects this read's query timeout, cache lifetime and row limit.
-          currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10009)
-          currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10009)
-          currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(10009)
+          currentItem.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVATRate)
+          currentItem.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVATRate)
+          currentItem.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVATRate)
 
           Dim conn As New ZALRONOR.Common.DAL.Framework.Connection(),
                     comm As SqlCommand,
@@ -165,7 +165,7 @@ Namespace Silos.VATRate
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           comm = New SqlCommand() With {.Connection = conn.Conn,
                                         .CommandType = CommandType.StoredProcedure,
-                                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10024),
+                                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATRate),
                                         .CommandText = result.ProcName}
 
           comm.Parameters.AddRange(params.ToArray())
@@ -228,7 +228,7 @@ Namespace Silos.VATRate
           conn.OpenConn(_appDbCredentials.Server, _appDbCredentials.Database, _appDbCredentials.UserName, _appDbCredentials.Password)
           comm = New SqlCommand() With {.Connection = conn.Conn,
                                         .CommandType = CommandType.StoredProcedure,
-                                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10069),
+                                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATRate),
                                         .CommandText = result.ProcName}
 
           comm.Parameters.AddRange(params.ToArray())

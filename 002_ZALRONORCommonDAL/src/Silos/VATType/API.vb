@@ -83,9 +83,9 @@ Namespace Silos.VATType
                     result.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
                     ' The same key sets the timeout, the cache expiry and the row limit for this
                     ' read.
-                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10011)
-                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10011)
-                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(10011)
+                    result.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVATType)
+                    result.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVATType)
+                    result.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVATType)
 
                     Dim conn = New Framework.Connection
                     Dim comm As SqlCommand
@@ -192,7 +192,7 @@ Namespace Silos.VATType
                     comm = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10025),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVATType),
                         .CommandText = result.ProcName
                     }
                     comm.Parameters.AddRange(Params.ToArray())
@@ -248,7 +248,7 @@ Namespace Silos.VATType
                     comm = New SqlCommand With {
                         .Connection = conn.Conn,
                         .CommandType = CommandType.StoredProcedure,
-                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10070),
+                        .CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVATType),
                         .CommandText = result.ProcName
                     }
                     comm.Parameters.AddRange(Params.ToArray())

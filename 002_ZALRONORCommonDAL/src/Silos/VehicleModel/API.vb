@@ -89,9 +89,9 @@ Public Class API
 				item.ProcName = "usp_GetVehicleModel"
 				item.RootName = "VehicleModel"
 				item.PerformanceLogThreshold = RENNONOR.DataLayer.PerformanceLogThreshold
-				item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(10175)
-				item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(10175)
-				item.MaxRows = RENNONOR.DataLayer.GetMaxRows(10175)
+				item.QueryTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_GetVehicleModel)
+				item.CacheExpiryMins = RENNONOR.DataLayer.GetCacheExpiryMins(Constants.Enums.DBProcData.usp_GetVehicleModel)
+				item.MaxRows = RENNONOR.DataLayer.GetMaxRows(Constants.Enums.DBProcData.usp_GetVehicleModel)
 
 				p = New Framework.Connection
 				sqlCmd = New SqlCommand
@@ -214,7 +214,7 @@ Public Class API
 				sqlCmd = New SqlCommand
 				sqlCmd.Connection = p.Conn
 				sqlCmd.CommandType = CommandType.StoredProcedure
-				sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10176)
+				sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_SaveVehicleModel)
 				sqlCmd.CommandText = result.ProcName
 				sqlCmd.Parameters.AddRange(parameters.ToArray())
 				sqlCmd.ExecuteNonQuery()
@@ -282,7 +282,7 @@ Public Class API
 				sqlCmd = New SqlCommand
 				sqlCmd.Connection = p.Conn
 				sqlCmd.CommandType = CommandType.StoredProcedure
-				sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(10174)
+				sqlCmd.CommandTimeout = RENNONOR.DataLayer.GetQueryTimeout(Constants.Enums.DBProcData.usp_DeleteVehicleModel)
 				sqlCmd.CommandText = result.ProcName
 				sqlCmd.Parameters.AddRange(parameters.ToArray())
 				sqlCmd.ExecuteNonQuery()
