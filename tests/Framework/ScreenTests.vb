@@ -39,6 +39,21 @@ Namespace Framework
             End Sub
         End Class
 
+        Private Class NestingScreen
+            Inherits CountingScreen
+            Public Shared ParentDialog As DialogForm
+            Public Shared TopAfterNestedOpen As DialogForm
+            Public Overrides Sub ShowScreen()
+                ' As a dialog: once shown it opens its own type again, then the user presses OK.
+                AddHandler DialogForm.Shown, Sub()
+                                                 App.MainForm.OpenDialog(GetType(NestingScreen), Nothing)
+                                                 ParentDialog = DialogForm
+                                                 TopAfterNestedOpen = App.MainForm.CurrentDialog
+                                                 DialogForm.DialogResult = DialogResult.OK
+                                             End Sub
+            End Sub
+        End Class
+
         <Fact>
         Public Sub OpenScreenDocksTheViewAndReusesTheConfiguration()
             Using form As New TestMainForm
@@ -80,6 +95,20 @@ Namespace Framework
 
                 Assert.Equal(DialogResult.OK, result.Result)
                 Assert.Equal("the fields", result.Fields)
+                Assert.Null(form.CurrentDialog)
+            End Using
+        End Sub
+
+        <Fact>
+        Public Sub DialogOpeningItsOwnTypeStaysOnTopOfTheOpenDialogs()
+            Using form As New TestMainForm
+                NestingScreen.ParentDialog = Nothing
+                NestingScreen.TopAfterNestedOpen = Nothing
+
+                form.OpenDialog(GetType(NestingScreen), Nothing)
+
+                Assert.NotNull(NestingScreen.ParentDialog)
+                Assert.Same(NestingScreen.ParentDialog, NestingScreen.TopAfterNestedOpen)
                 Assert.Null(form.CurrentDialog)
             End Using
         End Sub

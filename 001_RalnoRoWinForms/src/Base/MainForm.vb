@@ -564,6 +564,7 @@ Namespace Base
         Public Function OpenDialog(ByVal configurationType As Type, ByVal spawnParameters As ISpawnParameters) As ScreenResult
             Dim config As Configuration = Nothing
             Dim isNewScreen As Boolean = False
+            Dim isPushed As Boolean = False
 
             MousePointerHelper.ShowUIHourGlass()
 
@@ -634,6 +635,7 @@ Namespace Base
                     ' the dialog is up, CurrentDialog and CurrentForm point at it, and any dialog
                     ' opened from it takes it as owner.
                     _openDialogs.Push(config.DialogForm)
+                    isPushed = True
 
                     ' ShowDialog blocks until the form closes. Fields are read afterwards, so they
                     ' hold the state at closing.
@@ -654,9 +656,10 @@ Namespace Base
                     Dim screenArea As String = configurationType.FullName.Split(".")(0)
                     Dim screenName As String = configurationType.FullName.Replace($"{screenArea}.Main.Screens.", "").Replace(".Configuration", "")
 
-                    ' Pops only when the top entry belongs to this configuration, so a failure
-                    ' before the push never removes another dialog's entry.
-                    If CurrentDialog?.Configuration Is config Then
+                    ' Pops only what this call pushed, and only while it is still on top. A failure
+                    ' before the push pops nothing, even when the top entry is a dialog of this type
+                    ' that opened this one and so shares this configuration.
+                    If isPushed AndAlso CurrentDialog?.Configuration Is config Then
                         DeregisterOpenDialog()
                     End If
 
