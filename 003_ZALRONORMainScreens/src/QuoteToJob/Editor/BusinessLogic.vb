@@ -195,6 +195,8 @@ End Sub
 			' The quote status is set here, before the data save; if it fails nothing is saved.
 			If Not _cfg.BusinessLogic.Main_PreSave() Then Exit Sub
 			isSaveDataSuccess = _cfg.DataBinder.Main_Save()
+			' A failed data save sets the status back from the data (Sent for a quote with no job).
+			If Not isSaveDataSuccess Then ZALRONOR.Common.Helpers.RENNONOR.DataLayer.Quote_SetStatus.Execute(.QuoteID, Nothing)
 
 			If isSaveDataSuccess Then isPostSaveSuccess = True
 
