@@ -192,6 +192,7 @@ Public Class Configuration
         ' On abort the binder's dirty flag is cleared and permissions are recomputed, so the main
         ' form can leave modal mode before the screen closes.
         DataBinder.IsDirty = False
+        Fields.Grid.IsDirty = False
         BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.Refresh)
         MainForm.ScreenCriticalError(Me, Nothing)
       End If

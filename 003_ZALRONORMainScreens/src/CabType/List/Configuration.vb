@@ -89,6 +89,7 @@ Public Class Configuration
                 ' Clearing IsDirty stops the aborted screen from counting as holding unsaved grid
                 ' changes.
                 DataBinder.IsDirty = False
+                Fields.Grid.IsDirty = False
                 BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ScreenRefresh)
                 MainForm.ScreenCriticalError(Me)
             End If

@@ -167,6 +167,7 @@ Namespace ClientType.List
                     With Me.DataBinder
                         .IsDirty = False
                     End With
+                    Me.Fields.Grid.IsDirty = False
 
                     Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.ReadnAdd, Nothing)
                     MainForm.ScreenCriticalError(Me, Nothing)

@@ -183,6 +183,7 @@ Public Class Configuration
                 ' Clearing the binder's dirty flag stops it from keeping the screen modal before
                 ' the error is reported.
                 Me.DataBinder.IsDirty = False
+                Me.Fields.Grid.IsDirty = False
                 Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                 MainForm.ScreenCriticalError(Me, Nothing)
             End If

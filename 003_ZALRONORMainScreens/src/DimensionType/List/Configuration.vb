@@ -174,6 +174,7 @@ Public Class Configuration
                 ' there was no need to call 'DoNotMakeDirty(value)' because it is being  
                 ' set here directly.. as ClearAbortAndClose is never called.
                 DataBinder.IsDirty = False
+                Fields.Grid.IsDirty = False
                 BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.Screen)
                 My.Forms.MainForm.ScreenCriticalError(Me)
             End If

@@ -149,6 +149,7 @@ Public Class Configuration
             ' reported, so the screen does not report unsaved changes it cannot save.
             If IsAbortAndClose = True Then
                 DataBinder.IsDirty = False
+                Fields.Grid.IsDirty = False
                 BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.NonSpecific, Nothing)
                 MainForm.ScreenCriticalError(Me)
             End If

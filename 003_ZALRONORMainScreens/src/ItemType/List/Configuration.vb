@@ -124,6 +124,7 @@ Public Class Configuration
                 ' Clearing the binder's dirty flag first means the permission refresh does not
                 ' keep other windows locked on its account.
                 Me.DataBinder.IsDirty = False
+                Me.Fields.Grid.IsDirty = False
                 Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.View)
                 MainForm.ScreenCriticalError(Me, Nothing)
             End If

@@ -143,6 +143,7 @@ Public Class Configuration
             ' recalculated, so the menu and window locks are released.
             If Me.IsAbortAndClose Then
                 Me.DataBinder.IsDirty = False 'data binds set everything to dirty = true
+                Me.Fields.Grid.IsDirty = False
                 Me.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.FormLoad)
                 MainForm.ScreenCriticalError(Me)
             End If

@@ -123,6 +123,7 @@ Namespace ProductType.List
                 ' the screen is reported.
                 If IsAbortAndClose Then
                     DataBinder.IsDirty = False
+                    Fields.Grid.IsDirty = False
                     BusinessLogic.Grid_RefreshControlPermissions( Global.RalnoRo.WinForms.Constants.UserInteractionType.View, Nothing )
                     MainForm.ScreenCriticalError(Me, Nothing)
                 End If

@@ -213,6 +213,7 @@ Public Class Configuration
                 ' Clear the binder's dirty flag before recalculating permissions, so a failed
                 ' refresh does not leave the lock set because of the binder.
                 DataBinder.IsDirty = False
+                Fields.Grid.IsDirty = False
                 BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.None, Nothing)
                 MainForm.ScreenCriticalError(Me, Nothing)
 

@@ -251,6 +251,7 @@ Namespace SupplierProduct.List
                     ' ensure the main filters are bound the next time
                     '------------------------------------------------
                     Me.DataBinder.IsDirty = False
+                    Me.Fields.Grid.IsDirty = False
 
                     ' ensure grid control permissions are removed since some things are not refreshed
                     '---------------------------------------------------------------------------------

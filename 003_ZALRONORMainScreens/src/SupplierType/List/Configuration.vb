@@ -175,6 +175,7 @@ Public Class Configuration
             If MyBase.IsAbortAndClose Then
                 ' Something has gone wrong so ensure everything disabled.
                 Me.DataBinder.IsDirty = False
+                Me.Fields.Grid.IsDirty = False
                 Me.BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.ControlFocusChanged)
                 My.Forms.MainForm.ScreenCriticalError(Me, Nothing, "C:\ProjectsSVN\ZALRONOR\ZALRONOR.Main\Screens\Gen\SupplierType\SupplierType.List\Configuration.vb", "Refresh")
             End If

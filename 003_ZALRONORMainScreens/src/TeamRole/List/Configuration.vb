@@ -145,6 +145,7 @@ Public Class Configuration
         ' The binder's dirty flag is cleared and permissions recomputed before the critical error
         ' is raised, so its pending state does not keep other windows locked.
         DataBinder.IsDirty = False
+        Fields.Grid.IsDirty = False
         BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.Initialisation)
         MainForm.ScreenCriticalError(Me)
       End If

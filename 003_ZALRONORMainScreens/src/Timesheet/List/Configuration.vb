@@ -247,6 +247,7 @@ Namespace Timesheet.List
                     ' On abort the dirty flag is cleared and grid permissions are refreshed before
                     ' the screen is reported.
                     _dataBinder.IsDirty = False
+                    Me.Fields.Grid.IsDirty = False
                     _businessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                     MainForm.ScreenCriticalError(Me)
                 End If

@@ -252,11 +252,12 @@ Namespace Title.List
 			Catch ex As Exception
 				SetAbortAndClose(46, ex.Message, ex.StackTrace)
 			Finally
-				' On abort, the dirty flag is cleared and permissions are reapplied before the
+				' On abort, both dirty flags are cleared and permissions are reapplied before the
 				' critical error is raised. This leaves no pending-save state on the screen.
 				With Me
 					If .IsAbortAndClose Then
 						.DataBinder.IsDirty = False
+						.Fields.Grid.IsDirty = False
 						.BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
 
 						MainForm.ScreenCriticalError(Me)

@@ -202,6 +202,7 @@ Namespace VATRate.List
                 If Me.IsAbortAndClose() Then
                     'Set dirty status
                     Me.DataBinder.IsDirty = False
+                    Me.Fields.Grid.IsDirty = False
                     'Set permissions based on initial mode, view or read write
                     Me.BusinessLogic.Grid_RefreshControlPermissions(UserInteractionType.Initial)
 

@@ -137,6 +137,7 @@ Public Class Configuration
                 ' On failure the screen is marked clean and permissions are reapplied before the
                 ' critical error is raised.
                 DataBinder.IsDirty = False
+                Fields.Grid.IsDirty = False
                 BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
                 MainForm.ScreenCriticalError(Me)
             End If

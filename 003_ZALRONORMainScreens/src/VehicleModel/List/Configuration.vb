@@ -154,6 +154,7 @@ Namespace VehicleModel.List
           ' When aborting, the dirty flag is cleared and permissions are refreshed before the
           ' critical error is shown.
           DataBinder.IsDirty = False
+          Fields.Grid.IsDirty = False
           BusinessLogic.Grid_RefreshControlPermissions(RalnoRo.WinForms.Constants.UserInteractionType.Refresh)
           MainForm.ScreenCriticalError(Me)
         End If
